@@ -1060,7 +1060,7 @@ Public Class Aplicacion
         ' the text "<campo> no existe" rather than an exception.
         Dim typ_tipoObjeto As Type,
             typ_tipoColumna As Type = Nothing,
-            fld_campo As System.Reflection.FieldInfo = Nothing,
+            fld_campo As System.Reflection.PropertyInfo = Nothing,
             obj_registro As Object,
             oApp As Reflection.Assembly = Reflection.Assembly.GetAssembly(GetType(cat_atributo))
 
@@ -1071,14 +1071,14 @@ Public Class Aplicacion
         var_campo(0) = "a_str_"
         var_campo(1) = "a_int_"
         If Not obj_registro Is Nothing Then
-            fld_campo = typ_tipoObjeto.GetField("a_bol_active")
+            fld_campo = typ_tipoObjeto.GetProperty("a_bol_active")
             p_bln_activo = fld_campo.GetValue(obj_registro)
 
             fld_campo = Nothing
             Dim var_i As Integer
             For var_i = 0 To var_campo.Length - 1
                 If fld_campo Is Nothing Then
-                    fld_campo = typ_tipoObjeto.GetField(var_campo(var_i) & p_str_campo)
+                    fld_campo = typ_tipoObjeto.GetProperty(var_campo(var_i) & p_str_campo)
                 Else
                     ' Pushing var_i past the end leaves the loop once a field is found.
                     var_i = var_campo.Length
@@ -1195,7 +1195,7 @@ Public Class Aplicacion
                     Dim typ_objeto As Type
 
                     Dim typ_tipoUsuario As Type
-                    Dim fld_usuario As System.Reflection.FieldInfo
+                    Dim fld_usuario As System.Reflection.PropertyInfo
                     Dim metodoInsertar As System.Reflection.MethodInfo
                     Dim oRegistro As Object
                     Dim oApp As Reflection.Assembly = Reflection.Assembly.GetAssembly(GetType(cat_atributo))
@@ -1208,7 +1208,7 @@ Public Class Aplicacion
 
                     ' The field is "a_int_id" plus the key suffix with dots as "_", for
                     ' example "a_int_id_equipo".
-                    fld_usuario = typ_objeto.GetField("a_int_id" & p_str_tabla.Substring(3).Replace(".", "_"))
+                    fld_usuario = typ_objeto.GetProperty("a_int_id" & p_str_tabla.Substring(3).Replace(".", "_"))
                     fld_usuario.SetValue(oRegistro, p_int_idObjetoDestino)
 
                     metodoInsertar = oRegistro.GetType().GetMethod("f_strInsertar")
@@ -1312,16 +1312,16 @@ Public Class Aplicacion
         Dim typ_objeto As Type = oApp.GetType("capadatos.samm_datos." & p_str_tabla)
         Dim oRegistro As Object
         Dim typ_tipoUsuario As Type
-        Dim fld_usuario As System.Reflection.FieldInfo
+        Dim fld_usuario As System.Reflection.PropertyInfo
         Dim metodoActualizar As System.Reflection.MethodInfo
 
         oRegistro = Activator.CreateInstance(typ_objeto, p_int_usuarioActual)
         typ_tipoUsuario = Nothing
 
-        fld_usuario = typ_objeto.GetField("a_bol_active")
+        fld_usuario = typ_objeto.GetProperty("a_bol_active")
         fld_usuario.SetValue(oRegistro, True)
 
-        fld_usuario = typ_objeto.GetField("a_int_id")
+        fld_usuario = typ_objeto.GetProperty("a_int_id")
         fld_usuario.SetValue(oRegistro, p_int_id)
 
         metodoActualizar = oRegistro.GetType().GetMethod("f_strActivar")
@@ -1346,17 +1346,17 @@ Public Class Aplicacion
         Dim typ_objeto As Type = oApp.GetType("capadatos.samm_datos." & p_str_tabla)
         Dim oRegistro As Object
         Dim typ_tipoUsuario As Type
-        Dim fld_usuario As System.Reflection.FieldInfo
+        Dim fld_usuario As System.Reflection.PropertyInfo
         Dim metodoActualizar As System.Reflection.MethodInfo
 
 
         oRegistro = Activator.CreateInstance(typ_objeto, p_int_idUsuario)
         typ_tipoUsuario = Nothing
 
-        fld_usuario = typ_objeto.GetField("a_bol_active")
+        fld_usuario = typ_objeto.GetProperty("a_bol_active")
         fld_usuario.SetValue(oRegistro, False)
 
-        fld_usuario = typ_objeto.GetField("a_int_id")
+        fld_usuario = typ_objeto.GetProperty("a_int_id")
         fld_usuario.SetValue(oRegistro, p_int_id)
 
         metodoActualizar = oRegistro.GetType().GetMethod("f_strActivar")

@@ -98,7 +98,7 @@ Public Module Catalogo
         dtt_documentosHistorico = doc_itemDocumento.f_dttdoc_itemDocumentos("id_catalogo in " & _
                                                                             "(select id_catalogo from cat_detalleTempario " & _
                                                                             "where active=1 and [id_catalogo.tempario]=" & p_int_idTempario & ") and doc_documento_fechaCierre_ff<" & Idae.f_str_fechaBD(p_dat_fechaHasta) & " and doc_documento_fechaCierre_ff>" & _
-                                                                            Idae.f_str_fechaBD(p_dat_fechaDesde) & " and doc_documento_id_estadoTipoDocumento=" & f_int_estadoDocumento("CER", enu_TipoDocumento.CierreOts, p_str_eidEstadoTipoDocumento) & _
+                                                                            Idae.f_str_fechaBD(p_dat_fechaDesde) & " and doc_documento_id_estadoTipoDocumento=" & Documento.f_int_estadoDocumento("CER", enu_TipoDocumento.CierreOts, p_str_eidEstadoTipoDocumento) & _
                                                                             ")" & _
                                                                             " group by(id_catalogo", "id_catalogo", "id_catalogo,avg(cantidadEjecutado)as cantidad", p_str_eidItemDocumento)
 
@@ -393,7 +393,7 @@ Public Module Catalogo
     ''' back to whether the type affects inventory.
     ''' </summary>
     Public Function f_bln_incluidoEnFacturaTodo(ByVal p_obj_catalogo As capadatos.samm_datos.cat_catalogo) As Boolean
-        Dim str_facturarTodo As String = f_str_parametroGeneral(enu_config.facturaTodo.ToString(), "catalogo", p_obj_catalogo.f_str_getEid())
+        Dim str_facturarTodo As String = Aplicacion.f_str_parametroGeneral(enu_config.facturaTodo.ToString(), "catalogo", p_obj_catalogo.f_str_getEid())
         If str_facturarTodo = "" Then
             Return (New cat_tipoCatalogo(p_obj_catalogo.a_int_id_tipoCatalogo, -1)).a_bol_afectaInventario
         Else

@@ -391,7 +391,7 @@ Partial Public Class Documento
                         ' l_lista is shared by all items. Each expense id is therefore saved only
                         ' once per document, even when its detail matches several items.
                         If l_lista.IndexOf(ldtv_gasto.Item(i).Item("idGas")) = -1 Then
-                            l_str_sql &= f_str_guardarItemDocumento(l_obj_item,, l_obj_item.f_str_getUid, p_str_eid, p_int_idUsuario, True, ldtv_gasto.Item(i).Item("idGas"))
+                            l_str_sql &= f_str_guardarItemDocumento(l_obj_item, False, l_obj_item.f_str_getUid, p_str_eid, p_int_idUsuario, True, ldtv_gasto.Item(i).Item("idGas"))
                             l_lista.Add(ldtv_gasto.Item(i).Item("idGas"))
                         End If
                     Next

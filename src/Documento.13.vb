@@ -199,7 +199,7 @@ Partial Public Class Documento
     v_dtt_tabla = doc_subtipoDocumento_atributo.f_dttdoc_subtipoDocumento_atributos("[id_subtipoDocumento]=" & p_int_idsubTipoDoc & " and cat_atributo_esObligatorio=1 and cat_atributo_esVariable=0 and active=1", "cat_atributo_id_seccionAtributo", "cat_atributo_id_tipoAtributo,cat_atributo_id_seccionAtributo,id_atributo,cat_atributo_atributo,-1 as ordenSeccion,''as valor,0 as id_opcionatributo,[subtipoDocumento_atributo] as valorDefecto, cat_atributo_esObligatorio as obligatorio,unidad", p_str_eid)
 
     If v_dtt_tabla.Rows.Count > 0 AndAlso
-      Aplicacion.f_str_parametroGeneral(enu_config.crearDocAtributoObligatorio.ToString, , p_str_eid) = "1" Then
+      Aplicacion.f_str_parametroGeneral(enu_config.crearDocAtributoObligatorio.ToString, "documentos", p_str_eid) = "1" Then
       Return True
     Else
       Return False
@@ -283,7 +283,7 @@ Partial Public Class Documento
             v_obj_documento = v_obj_entrada
             ' The state change works on a doc_documento variable. The result is copied back so the
             ' typed variable refers to the object left after the call.
-            v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario)
+            v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
             v_obj_entrada = v_obj_documento
             v_str_resultado = v_obj_respuesta
 
@@ -308,7 +308,7 @@ Partial Public Class Documento
               If New doc_documento(p_idOC).a_int_id_estadoTipoDocumento <> v_int_idEstado_nuevo AndAlso (doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & v_obj_OC.a_int_id & " and cantidadplaneado>cantidadejecutado", , "id", p_str_eid).Rows.Count = 0) Then
                 'Cambia el estado de la OC
                 v_obj_documento = v_obj_OC
-                v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario)
+                v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
                 v_obj_OC = v_obj_documento
                 v_str_resultado = v_obj_respuesta
               End If
@@ -372,7 +372,7 @@ Partial Public Class Documento
             End If
             'Cambia el estado de la salida
             v_obj_documento = v_obj_salida
-            v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario)
+            v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
             v_obj_salida = v_obj_documento
             v_str_resultado = v_obj_respuesta
 

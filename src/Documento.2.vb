@@ -96,7 +96,7 @@ Private Shared Function f_bol_preliquidacionParaOT(p_obj_documento As capadatos.
     End If
     Return False
 End Function
-Public Shared Function f_int_tipoPreliquidacion(ByVal p_tipoPre As enu_tipoPreliquidacion, ByVal p_str_eid_config As String) As Integer
+Public Overloads Shared Function f_int_tipoPreliquidacion(ByVal p_tipoPre As enu_tipoPreliquidacion, ByVal p_str_eid_config As String) As Integer
     Dim dvw_config As New DataView(gen_config.f_dttgen_configes("modulo = 'ots'", "eid", "config, valor", p_str_eid_config), "", "", System.Data.DataViewRowState.CurrentRows)
     Select Case p_tipoPre
         Case enu_tipoPreliquidacion.subITotalCliente

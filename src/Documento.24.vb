@@ -141,7 +141,7 @@ Partial Public Class Documento
         ' Each following step runs only while the result is still empty, so the first message
         ' returned stops the chain.
         If l_str_retorno = "" Then
-            l_str_retorno = New Documento().f_str_agregarHistorico(l_doc_docSalida, l_doc_docSalida.a_int_id_estadoTipoDocumento, p_str_eid, p_str_uid, p_int_idUsuario)
+            l_str_retorno = New Documento().f_str_agregarHistorico(l_doc_docSalida, l_doc_docSalida.a_int_id_estadoTipoDocumento, p_str_eid, p_str_uid, p_int_idUsuario, "")
         End If
 
         If l_str_retorno = "" Then
@@ -161,7 +161,7 @@ Partial Public Class Documento
                 If l_dtt_estados.Rows.Count > 0 Then
                     l_enu_estado = l_dtt_estados.Rows(0)("id_estadotipodocumento_destino")
                 End If
-                l_str_retorno = New Documento().f_str_cambiarEstadoDocumento(l_doc_docSalida, l_enu_estado, p_str_eid, p_str_uid, p_int_idUsuario)
+                l_str_retorno = New Documento().f_str_cambiarEstadoDocumento(l_doc_docSalida, l_enu_estado, p_str_eid, p_str_uid, p_int_idUsuario, p_str_eid, p_str_eid)
             End If
         End If
         Return l_str_retorno
@@ -232,7 +232,7 @@ Partial Public Class Documento
         End If
         Return l_str_tieneParciales
     End Function
-    Public Shared Function f_str_guardarItemDocumento(ByRef p_obj_item As samm_datos.doc_itemDocumento, _
+    Public Overloads Shared Function f_str_guardarItemDocumento(ByRef p_obj_item As samm_datos.doc_itemDocumento, _
             ByVal p_int_idTipodocumento As Integer, _
             ByVal p_bol_planeado As Boolean, _
             ByVal p_obj_programacion As samm_datos.ort_programacion, _

@@ -104,7 +104,7 @@ Partial Public Class Equipo
         Dim lst_ids As New System.Collections.Generic.List(Of String)
         Dim lng_id As Long
         For Each str_id As String In p_str_lista.Split(","c)
-            If Long.TryParse(str_id, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture, lng_id) Then lst_ids.Add(lng_id.ToString(Globalization.CultureInfo.InvariantCulture))
+            If Long.TryParse(str_id, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture, lng_id) Then lst_ids.Add(lng_id.ToString(System.Globalization.CultureInfo.InvariantCulture))
         Next
         If lst_ids.Count = 0 Then Return "0"
         Return String.Join(",", lst_ids)
@@ -340,7 +340,7 @@ Partial Public Class Equipo
         Dim str_ocultos As String = ""
         ' The eid is parsed as a Long and rewritten, so only a number enters the SQL. A
         ' non-numeric eid throws before the query runs.
-        Dim ln_campos As DataTable = samm_datos.gen_config.f_dttgen_configes("modulo = 'param' and eid=" & Long.Parse(p_str_eid, Globalization.NumberStyles.Integer, Globalization.CultureInfo.InvariantCulture).ToString(Globalization.CultureInfo.InvariantCulture) & " and config='CamposEquipos'", "eid", "valor", p_str_eid)
+        Dim ln_campos As DataTable = samm_datos.gen_config.f_dttgen_configes("modulo = 'param' and eid=" & Long.Parse(p_str_eid, System.Globalization.NumberStyles.Integer, System.Globalization.CultureInfo.InvariantCulture).ToString(System.Globalization.CultureInfo.InvariantCulture) & " and config='CamposEquipos'", "eid", "valor", p_str_eid)
         If ln_campos.Rows.Count > 0 Then
             Dim str_campos As String = ln_campos.Rows(0).Item("valor")
             ' The config value lists the fields to keep visible, so every field whose code is

@@ -1117,7 +1117,7 @@ Public Class Seguridad
         Dim bln_tieneLicencia As Boolean = False
         Dim int_licenciasActivas As Int32 = 0
         Dim str_ids As String = ""
-        Dim dtt_sesionesActivas As DataTable = auditoria.f_dtt_sesiones_activas
+        Dim dtt_sesionesActivas As DataTable = capadatos.samm_datos.auditoria.f_dtt_sesiones_activas
         dtt_sesionesActivas.Columns.Add("id_usuario")
 
         Dim dtt_sesiones As DataTable = Nothing

@@ -21,6 +21,19 @@ Public Enum enu_tipoCatalogo
     Temparios = 4
     Productos = 5
     Otros = 6
+    ''' <summary>Alias de Actividades.</summary>
+    Actividad = Actividades
+    ''' <summary>Alias de Repuestos (Documento.10.vb recostea los repuestos desde inventario).</summary>
+    repuesto = Repuestos
+    ''' <summary>Alias de Temparios (Documento.24.vb compara el tipo 4 con el tempario).</summary>
+    Tempario = Temparios
+    ''' <summary>Alias de Productos.</summary>
+    PRODUCTO = Productos
+    ''' <summary>Alias de Actividades: al cobrar un SERVICIO se le asocian soportes (cat_soporteActividad), y al costear devuelve 0 como la actividad, que se costea por programación.</summary>
+    SERVICIO = Actividades
+    ACTIVO_FIJO = 7
+    KIT = 8
+    GASTO = 9
 End Enum
 
 Public Enum enu_catalogoPredeterminado
@@ -46,6 +59,8 @@ Public Enum enu_subTipoCatalogo
     Componentes = 11
     'CODIGO DE LOS SUBTIPOS DE ALQUILER EN TABLA ALQ_TARIFA
     tarifaAlquiler = 12
+    ''' <summary>Alias de Actividades: la cantidad del soporte se suma de cat_soporteActividad, que cuelga de las actividades del tempario.</summary>
+    soporte = Actividades
    
 End Enum
 
@@ -86,6 +101,10 @@ Public Enum enu_replicarComentario
     cmnuevodocumento = 2
     ccrelevante = 3
     cmrelevante = 4
+    aprobadoOrigenConRecodatoriosAprobado = 5
+    origenConTodosRecordatoriosResueltosAprobado = 6
+    origenSinRecordatoriosAprobado = 7
+    origenSinRecordatoriosResueltosAprobado = 8
 
 End Enum
 
@@ -129,6 +148,8 @@ Public Enum enu_tipoMovimientoALQ
     ''' so comparing raw numbers across the two enums can match unrelated members.
     ''' </summary>
     reservaMovimiento = 7
+    ''' <summary>Alias de enu_tipoSerial.equipoSalidaParaAlquiler, que Alquiler.vb escribe en el mismo sitio.</summary>
+    movimiento_ot = enu_tipoSerial.equipoSalidaParaAlquiler
 End Enum
 
 ''' <summary>
@@ -161,6 +182,17 @@ Public Enum enu_subTipoDocumento
     engineDown = 13
     entradaTaller = 14
     salidaTaller = 15
+    generico = 0
+    ''' <summary>Alias de salidaTaller: f_str_generarSoporte crea la salida con el estado inicial de salidaTaller.</summary>
+    salidaSoporte = salidaTaller
+    ''' <summary>Alias de entradaTaller: f_str_devolverSoporte crea la entrada con el estado inicial de entradaTaller.</summary>
+    entradaSoporte = entradaTaller
+    ''' <summary>Alias de salidaSoporte: OT.f_dtt_soportes lista las salidas de soporte de la OT.</summary>
+    salidaParaReparacion = salidaSoporte
+    ''' <summary>Alias de entradaSoporte: la entrada que devuelve lo que salió en salidaParaReparacion.</summary>
+    entradaReparado = entradaSoporte
+    ''' <summary>Alias de salidaTaller: Alquiler.f_str_crearRS, gemelo de doc_Alquiler.f_str_crearRS, usa el subtipo 15.</summary>
+    salidaAlquiler = salidaTaller
 End Enum
 
 ''' <summary>
@@ -314,6 +346,10 @@ Public Enum enu_diaHabil
     diaCalendario = 0
     sigDia = 1
     antDia = 2
+    ''' <summary>Alias de sigDia.</summary>
+    Posterior = sigDia
+    ''' <summary>Alias de antDia.</summary>
+    Previo = antDia
 End Enum
 
 ''' <summary>
@@ -368,6 +404,23 @@ Public Enum enu_tipoProgramacion
     aplazada = 4
     cancelada = 5
     reportada = 6
+    ''' <summary>Alias de ot_asignada: Programacion.7.vb crea las programaciones de técnico con tipo 3.</summary>
+    ProgramacionTecnico = ot_asignada
+    ''' <summary>Alias de ot_asignada: las programaciones de una OT se guardan con tipo 3.</summary>
+    ProgramacionOT = ot_asignada
+    ''' <summary>Alias de ot_asignada: al editar, Programacion.4.vb guarda tipo 3 y valida cruces contra programada.</summary>
+    programada = ot_asignada
+    ''' <summary>Alias de aplazada: la programación vieja que se mueve queda aplazada (Programacion.5.vb, tipo 4).</summary>
+    Aplazamiento = aplazada
+    ''' <summary>Alias de reportada: los reportes técnicos se programan con tipo 6.</summary>
+    reporte_tecnico = reportada
+    reprogramada = 12
+    incapacitada = 13
+    Planificacion = 14
+    Programado = 15
+    programadoSinTecnico = 16
+    noProgramado = 17
+    ot_relacionada = 18
 End Enum
 
 Public Enum enu_seccionesReporte
@@ -419,6 +472,9 @@ Public Enum enu_tipoTraza
     reporteTecnico = 999
     documento = 9999
     estadoEquipo = 99999
+    soporte = 8
+    salidaTaller = 9
+    EventoRegistroTrabajo = 10
 End Enum
 
 ''' <summary>
@@ -443,6 +499,8 @@ Public Enum enu_tipoTarifa
     HoraStanbBy = 7
     HorasUso = 8
     ElementoProducido = 9
+    ''' <summary>Alias de HoraAdicional: tarifa de las horas por encima de las incluidas.</summary>
+    PeriodoExtra = HoraAdicional
 End Enum
 
 ''' <summary>
@@ -469,6 +527,9 @@ Public Enum enu_tipoPreliquidacion
     cliente = 1
     distribuidor = 2
     fabricante = 3
+    subITotalCliente = 4
+    subITotalDistribuidor = 5
+    subITotalFabricante = 6
 End Enum
 
 ''' <summary>
@@ -490,6 +551,8 @@ Public Enum enu_tipoServicio
     retrabajo = 5
     garantaInterna = 6
     garantaFbrica = 7
+    ''' <summary>Alias de enu_tipoProgramacion.ProgramacionOT: Alquiler.vb lo compara con id_tipoProgramacion donde doc_Alquiler.vb usa ProgramacionOT.</summary>
+    MDP = enu_tipoProgramacion.ProgramacionOT
 End Enum
 
 Public Enum enu_relacion
@@ -533,6 +596,8 @@ Public Enum enu_periodoAlquiler
     semana = 4
     mesCalendario = 5
     unidad = 6
+    ''' <summary>Alias de hora.</summary>
+    Horas = hora
 End Enum
 
 Public Enum enu_estadoPrestamo
@@ -695,6 +760,14 @@ Public Enum enu_tipoCampo
     bit = 4
     fecha = 5
     atributo = 6
+    ''' <summary>Alias de fecha.</summary>
+    datetime = fecha
+    ''' <summary>Alias de numero.</summary>
+    numerico = numero
+    Estado = 7
+    UsuarioActivo = 8
+    ListBase = 9
+    textoFormato = 10
 End Enum
 
 Public Enum enu_usoSeccionAtributo
@@ -1045,6 +1118,31 @@ Public Enum enu_tipoDocumento
     ''' Zero is the default of an unassigned variable, so an unset document type reads as gas_gasto.
     ''' </summary>
     gas_gasto = 0
+    ' Este orden de declaración hace que ToString (Mono) siga dando ot, solicitud, entrada, salida, ordenCompra y alquiler, que Documento.15.vb, Documento.22.vb, Seguridad.vb y Aplicacion.vb concatenan como nombres de tabla.
+    ''' <summary>Alias de ot.</summary>
+    ordenTrabajo = ot
+    ''' <summary>Alias de ordenCompra: lo recostea f_str_recostear con p_bol_ordenCompra.</summary>
+    compra = ordenCompra
+    ''' <summary>Alias de solicitud.</summary>
+    SOLICITUDSERVICIO = solicitud
+    ''' <summary>Alias de solicitud: se cierra con el estado CER del tipo 1.</summary>
+    solicitudInventario = solicitud
+    ''' <summary>Alias de entrada: Alquiler.f_str_crearRE, gemelo de doc_Alquiler.f_str_crearRE.</summary>
+    OPERACION_MANTENIMIENTO = entrada
+    ''' <summary>Alias de salida: Alquiler.f_str_crearRS, gemelo de doc_Alquiler.f_str_crearRS.</summary>
+    OPERACION_ENTREGA = salida
+    ''' <summary>Alias de alquiler: f_int_subtipoAlquiler busca los subtipos de tipo hes.</summary>
+    hes = alquiler
+    salidaAlquiler = 14
+    entradaAlquiler = 15
+    reserva = 16
+    acta = 17
+    contrato = 18
+    DOC_CONTRATO = 19
+    SolicitudCliente = 20
+    devolucionCompra = 21
+    ''' <summary>Alias de ot: estado CER de las OT cerradas.</summary>
+    CierreOts = ot
 End Enum
 
 Public Enum enu_tipoAtributo
