@@ -71,9 +71,9 @@ Namespace samm_datos
         devuelto = 3
     End Enum
 
-    ''' <summary>Estado de documento cerrado.</summary>
+    ''' <summary>El estado CER de la orden de trabajo (doc_estadoTipoDocumento 2 * 10 + 4).</summary>
     Public Enum enu_estadoDocumento
-        cerrado = 3
+        cerrado = 24
     End Enum
 
     ''' <summary>Tipos de documento cuyo estado CER se busca, como sellario.enu_tipoDocumento.</summary>

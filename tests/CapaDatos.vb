@@ -88,4 +88,54 @@ Public Class CapaDatos
         Assert.NotEqual("", Idae.f_str_ejecutarComandoSQL("exec procedimientoQueNoExiste @p_id=1"))
     End Sub
 
+    <Fact>
+    Public Sub Subtipo_guardaEnSuTablaYEnLaDelPadre()
+        Dim l_obj_ot As New doc_documento_ot(1)
+        l_obj_ot.a_str_prefijo = "OT"
+        l_obj_ot.a_int_documento_numero = 4711
+        l_obj_ot.a_int_id_tipodocumento = 2
+        l_obj_ot.a_int_id_estadoTipoDocumento = 21
+        l_obj_ot.a_str_motivoServicio = "Revisión"
+        Assert.Equal("", l_obj_ot.f_strInsertar("lic", "01"))
+
+        ' El documento general ve la orden con el mismo id, y la orden carga lo suyo y lo del padre.
+        Dim l_obj_documento As New doc_documento(l_obj_ot.a_int_id, 1)
+        Assert.Equal("OT", l_obj_documento.a_str_prefijo)
+        Assert.Equal(2, l_obj_documento.a_int_id_tipodocumento)
+        Dim l_obj_cargada As New doc_documento_ot(l_obj_ot.a_int_id, 1)
+        Assert.Equal("Revisión", l_obj_cargada.a_str_motivoServicio)
+        Assert.Equal(4711, l_obj_cargada.a_int_documento_numero)
+        ' La vista del subtipo lleva las columnas de la vista del padre con su prefijo.
+        Dim l_dtt As DataTable = doc_documento_ot.f_dttdoc_documento_otes("id=" & l_obj_ot.a_int_id & " and doc_documento_ot_doc_estadoTipoDocumento_estadoTipodocumento_codigo='NUE'", "", "motivoServicio, doc_documento_ot_prefijo", "01")
+        Assert.Equal("OT", l_dtt.Rows(0)("doc_documento_ot_prefijo"))
+    End Sub
+
+    <Fact>
+    Public Sub Lista_filtraPorUnaColumnaDeUnaTablaUnida()
+        Dim l_str_marca As String = Guid.NewGuid().ToString("N")
+        Dim l_obj_sucursal As New ter_sucursal(1)
+        l_obj_sucursal.a_str_sucursal = "Sede " & l_str_marca
+        Assert.Equal("", l_obj_sucursal.f_strInsertar("lic", "01"))
+        Dim l_obj_equipo As New equ_equipo(1)
+        l_obj_equipo.a_str_equipo = "Bomba"
+        l_obj_equipo.a_int_id_sucursal = l_obj_sucursal.a_int_id
+        Assert.Equal("", l_obj_equipo.f_strInsertar("lic", "01"))
+
+        Dim l_dtt As DataTable = equ_equipo.f_dttequ_equipos("ter_sucursal_sucursal='Sede " & l_str_marca & "'", "", "id, equipo, ter_sucursal_sucursal", "01")
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(l_obj_equipo.a_int_id, CInt(l_dtt.Rows(0)("id")))
+    End Sub
+
+    <Fact>
+    Public Sub Reflexion_listaDeUnaTablaPorSuNombre()
+        Dim l_str_marca As String = Guid.NewGuid().ToString("N")
+        f_int_tercero("R" & l_str_marca, "01")
+        ' El nombre con punto lleva a la clase doc_documento_ot y a su lista f_dttdoc_documento_otes.
+        Assert.NotNull(sellario.Aplicacion.f_dtt_datosXtabla("doc_documento.ot", "1=0", "id", "01"))
+        Dim l_dtt As DataTable = sellario.Aplicacion.f_dtt_datosXtabla("ter_tercero", "tercero='R" & l_str_marca & "'", "id, tercero", "01")
+        Assert.Equal(1, l_dtt.Rows.Count)
+        ' Una tabla sin clase no tiene lista.
+        Assert.Null(sellario.Aplicacion.f_dtt_datosXtabla("tabla_que_no_existe", "", "id", "01"))
+    End Sub
+
 End Class
