@@ -301,7 +301,7 @@ Public Class Alquiler
             p_obj_RE.a_str_asunto = p_alquiler.a_str_alquiler
             p_obj_RE.a_str_direccionEntrega = objSucursal.a_str_Direccion
             .a_str_documento = p_alquiler.a_str_alquiler
-            .a_str_prefijo = New samm_datos.doc_subtipoDocumento(.a_int_id_subtipoDocumento).a_str_prefijo
+            .a_str_prefijo = New samm_datos.doc_subtipoDocumento(.a_int_id_subtipoDocumento, 0).a_str_prefijo
         End With
         Return p_obj_RE.f_strInsertar(p_str_uid, p_str_eid)
     End Function
@@ -342,7 +342,7 @@ Public Class Alquiler
             p_obj_RS.a_str_asunto = p_alquiler.a_str_alquiler
             p_obj_RS.a_str_direccionEntrega = objSucursal.a_str_Direccion
             .a_str_documento = p_alquiler.a_str_alquiler
-            .a_str_prefijo = New samm_datos.doc_subtipoDocumento(.a_int_id_subtipoDocumento).a_str_prefijo
+            .a_str_prefijo = New samm_datos.doc_subtipoDocumento(.a_int_id_subtipoDocumento, 0).a_str_prefijo
         End With
         Return p_obj_RS.f_strInsertar(p_str_uid, p_str_eid)
     End Function
@@ -509,7 +509,7 @@ Public Class Alquiler
         If dtt_automaticos.Rows.Count > 0 Then
             ' The branch comes from the warehouse of the first linked item, and all returned
             ' equipment goes to that one branch.
-            Dim objSucursal As New samm_datos.ter_sucursal(New samm_datos.gen_bodega(dtt_automaticos.Rows(0).Item("idBod")).a_int_id_sucursal, p_int_usuario)
+            Dim objSucursal As New samm_datos.ter_sucursal(New samm_datos.gen_bodega(dtt_automaticos.Rows(0).Item("idBod"), 0).a_int_id_sucursal, p_int_usuario)
             ' The query keeps only lines of this rental that have real equipment and are linked to
             ' the entry. Reading 0 and the current server time are supplied as constants for the
             ' movement step.
@@ -528,7 +528,7 @@ Public Class Alquiler
             Next
             ' The entry document's closing date is used as the movement date.
             Dim dttEquipos As DataTable = New Equipo().f_dtt_registrarMovimientosAlquileres(dtt_equipos, t_obj_alquiler, enu_tipoMovimientoALQ.movimiento, _
-                                                                             New samm_datos.doc_documento_entrada(p_int_entrada).a_dat_fechaCierre_ff, _
+                                                                             New samm_datos.doc_documento_entrada(p_int_entrada, 0).a_dat_fechaCierre_ff, _
                                                                              Aplicacion.f_str_textoRecurso("res_mensajes", "motivoDevolucion"), _
                                                                              p_str_eid, _
                                                                              p_str_uid, _
@@ -606,7 +606,7 @@ Public Class Alquiler
                 .a_int_id_tercero_cliente = objEquipo.a_int_id_tercero
             End If
             .a_str_documento = p_alquiler.a_str_alquiler
-            .a_str_prefijo = New samm_datos.doc_subtipoDocumento(p_ot.a_int_id_subtipoDocumento).a_str_prefijo
+            .a_str_prefijo = New samm_datos.doc_subtipoDocumento(p_ot.a_int_id_subtipoDocumento, 0).a_str_prefijo
             .a_int_id_estadoTipoDocumento = Documento.f_int_estadoInicial(.a_int_id_subtipoDocumento, p_str_eid)
             p_ot.a_int_id_equipo = p_int_equipo
             p_ot.a_str_contacto = objEquipo.a_str_nombreContacto
@@ -1069,7 +1069,7 @@ Public Class Alquiler
 
 
                 ' Copied from the subtype before the insert so that it is saved with the rental.
-                objAlquiler.a_bol_ejecutaDevolucion = (New samm_datos.doc_subtipoDocumento(p_int_idSubtipoALQ)).a_bol_ejecutaDevolucion
+                objAlquiler.a_bol_ejecutaDevolucion = (New samm_datos.doc_subtipoDocumento(p_int_idSubtipoALQ, 0)).a_bol_ejecutaDevolucion
                 strSol = .f_strInsertar(p_str_uid, p_str_eid)
 
 
@@ -1131,7 +1131,7 @@ Public Class Alquiler
                                     .a_int_id_usuario = p_int_idUsuario
                                     .a_int_conRespuesta = 0
                                     .a_int_finalizado = 0
-                                    .a_str_documentoComentario = New samm_datos.doc_estadoTipoDocumento(estadoAprobada).a_str_estadoTipoDocumento
+                                    .a_str_documentoComentario = New samm_datos.doc_estadoTipoDocumento(estadoAprobada, 0).a_str_estadoTipoDocumento
                                     If strSol = "" Then
                                         strSol = .f_strInsertar(p_str_uid, p_str_eid)
 

@@ -111,7 +111,7 @@ Partial Public Class Documento
         End If
 
         ' Permissions come from the profile of the user passed in, not from the document.
-        l_obj_seg.s_setPermisos(New seg_usuario(p_int_idUsuario).a_int_id_perfil)
+        l_obj_seg.s_setPermisos(New seg_usuario(p_int_idUsuario, 0).a_int_id_perfil)
 
         Dim l_enu_tipoDocumento As enu_tipoDocumento = p_obj_documento.a_int_id_tipodocumento()
         l_bol_tienePermisoEditarTempario = l_obj_seg.f_bol_tienePermisoItemDocumento(l_enu_tipoDocumento, "editarTempario")
@@ -227,7 +227,7 @@ Partial Public Class Documento
         Dim l_str_codigoCerrado As String = "CER"
         'Se establece en APROBADO, porque hay dos estados que se visualizan el mismo lugar y con el mismo color, "aprobado" y "cerrado",
         'el estado que se debe ver en el Ready para el comercial es aprobado, Y en SSAM solo debe verse cerrado
-        Dim l_obj_subtipoDocumento As New doc_subtipoDocumento(p_int_idSupTipoDocumento)
+        Dim l_obj_subtipoDocumento As New doc_subtipoDocumento(p_int_idSupTipoDocumento, 0)
         If l_obj_subtipoDocumento.a_int_id_tipoDocumento = 4 And Not f_bol_esPreliquidacion(l_obj_subtipoDocumento, p_str_eid) Then
             l_str_codigoCerrado = "APR"
         End If

@@ -14,8 +14,8 @@ Partial Public Class Documento
     ''' "5/10". With no parent the result is "0/0".
     ''' </summary>
     Public Shared Function f_str_calcularCantidadSolicitada(ByVal p_int_idDocumento As Integer, ByVal p_int_idItem As Integer, ByVal p_str_eid As String) As String
-        Dim l_obj_documento As New doc_documento(p_int_idDocumento)
-        Dim l_obj_item As New doc_itemDocumento(p_int_idItem)
+        Dim l_obj_documento As New doc_documento(p_int_idDocumento, 0)
+        Dim l_obj_item As New doc_itemDocumento(p_int_idItem, 0)
         Dim l_obj_documentoHijo As doc_documento
         Dim l_DTT_documentos As DataTable
         Dim l_DTT_items As DataTable
@@ -30,7 +30,7 @@ Partial Public Class Documento
             l_DTT_documentos = doc_documento.f_dttdoc_documentos("id_documento=" & l_obj_documento.a_int_id_documento & "and [id_estadoTipoDocumento] not in (select id from doc_estadoTipoDocumento where estadoTipoDocumento_codigo='CAN') and [doc_subtipoDocumento_id_tipoDocumento] =" & l_obj_documento.a_int_id_tipodocumento, "", "id", p_str_eid)
 
             For Each l_DRW_documentos In l_DTT_documentos.Rows
-                l_obj_documentoHijo = New doc_documento(l_DRW_documentos("id"))
+                l_obj_documentoHijo = New doc_documento(l_DRW_documentos("id"), 0)
                 l_DTT_items = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & l_obj_documentoHijo.a_int_id & " and id_catalogo=" & l_obj_item.a_int_id_catalogo, "", "cantidadPlaneado", p_str_eid)
                 For Each l_DRW_items In l_DTT_items.Rows
                     ' Double-to-text conversion by & follows the current culture, so a fraction
@@ -65,7 +65,7 @@ Partial Public Class Documento
 
         If l_str_resultado = "" Then
 
-            l_obj_tipoCatalogo = New cat_tipoCatalogo(p_obj_catalogo.a_int_id_tipoCatalogo)
+            l_obj_tipoCatalogo = New cat_tipoCatalogo(p_obj_catalogo.a_int_id_tipoCatalogo, 0)
             Return Not l_obj_tipoCatalogo.a_bol_afectaInventario
         Else
             ' True only if the type id is listed. Entries are compared as exact text, so "3,7"
@@ -102,9 +102,9 @@ Partial Public Class Documento
         If p_str_checkotPadre Then
             ' Copies the quotation's planned items into its parent document instead of creating a
             ' new work order.
-            t_str_error = t_str_error & Documento.f_str_replicarItemsNormales(New doc_documento(l_obj_cotizacion.a_int_id_documento), l_obj_cotizacion, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado, p_str_eid, p_str_uid, p_int_idUsuario, False)
+            t_str_error = t_str_error & Documento.f_str_replicarItemsNormales(New doc_documento(l_obj_cotizacion.a_int_id_documento, 0), l_obj_cotizacion, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado, p_str_eid, p_str_uid, p_int_idUsuario, False)
 
-            t_str_error = t_str_error & f_str_actualizarItems(l_obj_cotizacion, New doc_documento(l_obj_cotizacion.a_int_id_documento), p_str_eid, p_int_idUsuario)
+            t_str_error = t_str_error & f_str_actualizarItems(l_obj_cotizacion, New doc_documento(l_obj_cotizacion.a_int_id_documento, 0), p_str_eid, p_int_idUsuario)
 
 
             l_bol_esAseguirOT = True
@@ -156,9 +156,9 @@ Partial Public Class Documento
         Dim l_obj_cotizacion As New doc_documento_cotizacion(p_int_idCot, p_int_idUsuario)
 
         If p_str_crearOT = 1 Then
-            t_str_error = t_str_error & Documento.f_str_replicarItemsNormales(New doc_documento(l_obj_cotizacion.a_int_id_documento), l_obj_cotizacion, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado, p_str_eid, p_str_uid, p_int_idUsuario, False)
+            t_str_error = t_str_error & Documento.f_str_replicarItemsNormales(New doc_documento(l_obj_cotizacion.a_int_id_documento, 0), l_obj_cotizacion, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado, p_str_eid, p_str_uid, p_int_idUsuario, False)
 
-            t_str_error = t_str_error & f_str_actualizarItems(l_obj_cotizacion, New doc_documento(l_obj_cotizacion.a_int_id_documento), p_str_eid, p_int_idUsuario)
+            t_str_error = t_str_error & f_str_actualizarItems(l_obj_cotizacion, New doc_documento(l_obj_cotizacion.a_int_id_documento, 0), p_str_eid, p_int_idUsuario)
 
 
             l_bol_esAseguirOT = True
@@ -263,12 +263,12 @@ Partial Public Class Documento
         ' The enum's numeric value is compared as text against tipodocumento.
         l_dvw_documentosHijos.RowFilter = "tipodocumento='" & enu_tipoDocumento.solicitud & "'"
         If l_dvw_documentosHijos.ToTable.Rows.Count > 0 Then
-            l_obj_solicitud = New doc_documento_solicitud(l_dvw_documentosHijos.ToTable.Rows(0)("id"))
-            l_obj_equipo = New equ_equipo(l_obj_solicitud.a_int_id_equipo)
-            l_obj_sucursal = New ter_sucursal(l_obj_solicitud.a_int_id_sucursal)
-            l_obj_tercero = New ter_tercero(l_obj_solicitud.a_int_id_tercero_cliente)
+            l_obj_solicitud = New doc_documento_solicitud(l_dvw_documentosHijos.ToTable.Rows(0)("id"), 0)
+            l_obj_equipo = New equ_equipo(l_obj_solicitud.a_int_id_equipo, 0)
+            l_obj_sucursal = New ter_sucursal(l_obj_solicitud.a_int_id_sucursal, 0)
+            l_obj_tercero = New ter_tercero(l_obj_solicitud.a_int_id_tercero_cliente, 0)
             ' Picks the work-order priority whose code matches the request's priority code.
-            l_dttPrioridadesDisponibles = doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("prioridadDocumento_codigo='" & New doc_prioridadDocumento(l_obj_solicitud.a_int_id_prioridadDocumento).a_str_prioridadDocumento_codigo & "' and id_tipodocumento=" & enu_tipoDocumento.ordenTrabajo, "", "id", p_str_eid)
+            l_dttPrioridadesDisponibles = doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("prioridadDocumento_codigo='" & New doc_prioridadDocumento(l_obj_solicitud.a_int_id_prioridadDocumento, 0).a_str_prioridadDocumento_codigo & "' and id_tipodocumento=" & enu_tipoDocumento.ordenTrabajo, "", "id", p_str_eid)
 
             l_obj_ordenT.a_int_id_sucursal = l_obj_solicitud.a_int_id_sucursal
             l_obj_ordenT.a_str_motivoServicio = l_obj_solicitud.a_str_motivoServicio
@@ -285,10 +285,10 @@ Partial Public Class Documento
             l_obj_ordenT.a_str_direccionUbicacion = l_obj_solicitud.a_str_direccion
             l_obj_ordenT.a_int_id_zona = l_obj_solicitud.a_int_id_zona
         Else
-            l_obj_equipo = New equ_equipo(p_obj_cotizacion.a_int_id_equipo)
-            l_obj_sucursal = New ter_sucursal(p_obj_cotizacion.a_int_id_sucursal)
-            l_obj_tercero = New ter_tercero(p_obj_cotizacion.a_int_id_tercero_cliente)
-            l_dttPrioridadesDisponibles = doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("prioridadDocumento_codigo='" & New doc_prioridadDocumento(p_obj_cotizacion.a_int_id_prioridadDocumento).a_str_prioridadDocumento_codigo & "' and id_tipodocumento=" & enu_tipoDocumento.ordenTrabajo, "", "id", p_str_eid)
+            l_obj_equipo = New equ_equipo(p_obj_cotizacion.a_int_id_equipo, 0)
+            l_obj_sucursal = New ter_sucursal(p_obj_cotizacion.a_int_id_sucursal, 0)
+            l_obj_tercero = New ter_tercero(p_obj_cotizacion.a_int_id_tercero_cliente, 0)
+            l_dttPrioridadesDisponibles = doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("prioridadDocumento_codigo='" & New doc_prioridadDocumento(p_obj_cotizacion.a_int_id_prioridadDocumento, 0).a_str_prioridadDocumento_codigo & "' and id_tipodocumento=" & enu_tipoDocumento.ordenTrabajo, "", "id", p_str_eid)
 
             l_obj_ordenT.a_int_id_sucursal = p_obj_cotizacion.a_int_id_sucursal
             l_obj_ordenT.a_str_motivoServicio = p_obj_cotizacion.a_str_documento_cotizacion
@@ -308,7 +308,7 @@ Partial Public Class Documento
         ' IIf evaluates both branches. Prefix and initial state below depend on this subtype, so
         ' it must be set first.
         l_obj_ordenT.a_int_id_subtipoDocumento = IIf(p_int_idSubtipoOT > 0, p_int_idSubtipoOT, enu_subTipoDocumento.ordenTrabajo)
-        l_obj_ordenT.a_str_prefijo = New doc_subtipoDocumento(l_obj_ordenT.a_int_id_subtipoDocumento).a_str_prefijo
+        l_obj_ordenT.a_str_prefijo = New doc_subtipoDocumento(l_obj_ordenT.a_int_id_subtipoDocumento, 0).a_str_prefijo
         l_obj_ordenT.a_int_id_estadoTipoDocumento = f_int_estadoInicial(l_obj_ordenT.a_int_id_subtipoDocumento, p_str_eid)
         ' Links the work order to the quotation as its parent document.
         l_obj_ordenT.a_int_id_documento = p_obj_cotizacion.a_int_id

@@ -20,12 +20,12 @@ Partial Public Class Documento
         Dim v_obj_doc_ddi As samm_datos.doc_itemDocumento
         Dim r_obj_item As DataRow
         Dim v_obj_estado As samm_datos.doc_documento_estadoTipoDocumento
-        Dim v_obj_sucursal As New samm_datos.ter_sucursal(p_obj_cotizacion.a_int_id_sucursal)
-        Dim v_obj_tercero As New samm_datos.ter_tercero(p_obj_cotizacion.a_int_id_tercero_cliente)
+        Dim v_obj_sucursal As New samm_datos.ter_sucursal(p_obj_cotizacion.a_int_id_sucursal, 0)
+        Dim v_obj_tercero As New samm_datos.ter_tercero(p_obj_cotizacion.a_int_id_tercero_cliente, 0)
         ' Priorities are per document type. The quote's priority code is looked up again among
         ' requisition priorities, with single quotes doubled for the SQL filter.
         Dim v_dttr_prioridad As DataTable = samm_datos.doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("prioridadDocumento_codigo='" & _
-                                                                                                           Replace(New samm_datos.doc_prioridadDocumento(p_obj_cotizacion.a_int_id_prioridadDocumento).a_str_prioridadDocumento_codigo, "'", "''") & "' and id_tipodocumento=" & enu_tipoDocumento.requisicion,
+                                                                                                           Replace(New samm_datos.doc_prioridadDocumento(p_obj_cotizacion.a_int_id_prioridadDocumento, 0).a_str_prioridadDocumento_codigo, "'", "''") & "' and id_tipodocumento=" & enu_tipoDocumento.requisicion,
                                                                                                            , "id", p_str_eid)
         Dim r_obj_item_ori As DataRow
         Dim v_int_idEstadoIn As Integer
@@ -258,7 +258,7 @@ Partial Public Class Documento
     ''' that type has no such code.
     ''' </summary>
     Protected Friend Shared Function f_int_prioridadDeOtroDoc(ByVal p_int_idPrioridad As Integer, ByVal p_enu_tipoDocumento As enu_tipoDocumento, ByVal p_str_eid As String) As Integer
-        Dim v_obj_prioridad As New samm_datos.doc_prioridadDocumento(p_int_idPrioridad)
+        Dim v_obj_prioridad As New samm_datos.doc_prioridadDocumento(p_int_idPrioridad, 0)
         Dim v_dttr_rows As DataTable
 
         v_dttr_rows = samm_datos.doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("prioridaddocumento_codigo='" & Replace(v_obj_prioridad.a_str_prioridadDocumento_codigo, "'", "''") & "' and id_tipodocumento=" & p_enu_tipoDocumento, , "id", p_str_eid)

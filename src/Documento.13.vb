@@ -33,7 +33,7 @@ Partial Public Class Documento
 
     ' Only runs when the parent's type id is 2. For any other parent nothing is changed and an
     ' empty string is returned.
-    If New doc_documento(p_obj_documentoOC.a_int_id_documento).a_int_id_tipodocumento = 2 Then
+    If New doc_documento(p_obj_documentoOC.a_int_id_documento, 0).a_int_id_tipodocumento = 2 Then
       For Each v_dtr_dtr In v_dtt_itemsOC.Rows
         v_dtv_itemsSOL = v_dtt_itemsSOL.DefaultView
         ' Parent items are matched to the order line by catalog id. Only the first match is
@@ -163,7 +163,7 @@ Partial Public Class Documento
 
     ' Requisitions are closed through their parent only when that parent exists and has type id 3.
     If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.requisicion And p_obj_documento.a_int_id_documento > 0 _
-       And New doc_documento(p_obj_documento.a_int_id_documento).a_int_id_tipodocumento = 3 Then
+       And New doc_documento(p_obj_documento.a_int_id_documento, 0).a_int_id_tipodocumento = 3 Then
       s_cerrarRequisicion(New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario), p_obj_documento, p_eid, p_uid, p_int_idUsuario)
     End If
   End Sub
@@ -305,7 +305,7 @@ Partial Public Class Documento
               ' Partial receipts leave the order's state unchanged. It moves to executed only when
               ' no item has a planned quantity above its executed quantity and it is not already
               ' in that state.
-              If New doc_documento(p_idOC).a_int_id_estadoTipoDocumento <> v_int_idEstado_nuevo AndAlso (doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & v_obj_OC.a_int_id & " and cantidadplaneado>cantidadejecutado", , "id", p_str_eid).Rows.Count = 0) Then
+              If New doc_documento(p_idOC, 0).a_int_id_estadoTipoDocumento <> v_int_idEstado_nuevo AndAlso (doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & v_obj_OC.a_int_id & " and cantidadplaneado>cantidadejecutado", , "id", p_str_eid).Rows.Count = 0) Then
                 'Cambia el estado de la OC
                 v_obj_documento = v_obj_OC
                 v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)

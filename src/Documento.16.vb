@@ -64,8 +64,8 @@ Partial Public Class Documento
             dtt_bodegas = doc_documento.f_dtt_cat_catalogo_bodegas_itemDocumento(p_int_idDocumento)
 
             For Each rw_bodega As DataRow In dtt_bodegas.Rows
-                obj_cat = New cat_catalogo(rw_bodega("id_catalogo"))
-                obj_tipoCat = New cat_tipoCatalogo(obj_cat.a_int_id_tipoCatalogo)
+                obj_cat = New cat_catalogo(rw_bodega("id_catalogo"), 0)
+                obj_tipoCat = New cat_tipoCatalogo(obj_cat.a_int_id_tipoCatalogo, 0)
                 bol_puedeDespachar = True
 
                 If Not p_dtt_elementosAentregar Is Nothing Then
@@ -80,7 +80,7 @@ Partial Public Class Documento
                 ' The check runs only when the warehouse forbids negative stock and the item was
                 ' not excluded by an "entregar" value of 0.
                 If Not rw_bodega("permiteSalidasEnRojo") And bol_puedeDespachar Then
-                    If New gen_bodega(rw_bodega("id_bodega")).a_bol_usaLocalizacion Then
+                    If New gen_bodega(rw_bodega("id_bodega"), 0).a_bol_usaLocalizacion Then
                         ' This scans every location line of the document, not only those of the
                         ' current warehouse row. The first location left negative blocks the whole
                         ' document.
@@ -155,15 +155,15 @@ Partial Public Class Documento
         Dim obj_equipo As equ_equipo
 
         obj_ot = New doc_documento_ot(p_int_idUsuario)
-        obj_equipo = New equ_equipo(p_int_equipo)
-        obj_sucursal = New ter_sucursal(p_obj_ot.a_int_id_sucursal)
-        obj_tercero = New ter_tercero(p_obj_ot.a_int_id_tercero_cliente)
+        obj_equipo = New equ_equipo(p_int_equipo, 0)
+        obj_sucursal = New ter_sucursal(p_obj_ot.a_int_id_sucursal, 0)
+        obj_tercero = New ter_tercero(p_obj_ot.a_int_id_tercero_cliente, 0)
 
         ' The description joins the equipment serial, equipment, branch and client names with
         ' spaces.
         obj_ot.a_str_documento_ot = obj_equipo.a_str_equipo_serial & " " & obj_equipo.a_str_equipo & " " & obj_sucursal.a_str_sucursal & " " & obj_tercero.a_str_tercero
         obj_ot.a_int_id_subtipoDocumento = p_int_subtipoDocumento
-        obj_ot.a_str_prefijo = (New doc_subtipoDocumento(obj_ot.a_int_id_subtipoDocumento)).a_str_prefijo
+        obj_ot.a_str_prefijo = (New doc_subtipoDocumento(obj_ot.a_int_id_subtipoDocumento, 0)).a_str_prefijo
         obj_ot.a_int_id_estadoTipoDocumento = f_int_estadoInicial(obj_ot.a_int_id_subtipoDocumento, p_str_eid)
         obj_ot.a_int_id_documento = 0
         obj_ot.a_int_id_departamentoSolicitud = p_obj_ot.a_int_id_departamentoSolicitud
@@ -194,8 +194,8 @@ Partial Public Class Documento
     End Function
 
     Public Shared Function f_bol_creadoporusuarioActual(ByVal p_int_id As Integer, ByVal p_int_usuario As Integer, ByVal p_str_empresa As String) As Boolean
-        Dim obj_comentario As doc_documentoComentario = New doc_documentoComentario(p_int_id)
-        Dim obj_usuario As seg_usuario = New seg_usuario(p_int_usuario)
+        Dim obj_comentario As doc_documentoComentario = New doc_documentoComentario(p_int_id, 0)
+        Dim obj_usuario As seg_usuario = New seg_usuario(p_int_usuario, 0)
         Dim bol_puedeVer As Boolean = False 'False , se requerirá que tenga permiso
         Dim dtt_permisos As DataTable = Nothing
         ' Users with profile id 1 pass no matter who wrote the comment; otherwise only the
@@ -229,7 +229,7 @@ Partial Public Class Documento
                 dtt_padres.Rows.Add(dtt_padres.NewRow)
                 dtt_padres.Rows.Item(dtt_padres.Rows.Count - 1)("id") = rw_doc("id").ToString
                 dtt_padres.Rows.Item(dtt_padres.Rows.Count - 1)("padre") = rw_doc("id_documento").ToString
-                obj_padre = New doc_documento(rw_doc("id_documento"))
+                obj_padre = New doc_documento(rw_doc("id_documento"), 0)
                 dtt_padres.Rows.Item(dtt_padres.Rows.Count - 1)("item") = obj_padre.a_str_prefijo & "_" & obj_padre.a_int_documento_numero
                 obj_padre = Nothing
             Next

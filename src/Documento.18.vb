@@ -32,10 +32,10 @@ Partial Public Class Documento
         For Each drw In p_dtt_items.Rows
             'SI EL ITEM ES SUBTEMPARIO
             '-----------------------------------
-            Dim item As New capadatos.samm_datos.cat_catalogo(drw("id_catalogo"))
+            Dim item As New capadatos.samm_datos.cat_catalogo(drw("id_catalogo"), 0)
             ' Only child items are checked. Top-level items never trigger consolidation.
             If CInt(drw("id_superior")) > 0 Then  'SI TIENE UN ID DE SUPERIOR DIFERENTE DE CERO
-                If arrTipoCatalogo.Contains(New capadatos.samm_datos.cat_subtipoCatalogo(item.a_int_id_subTipoCatalogo).a_int_id_tipoCatalogo()) Then
+                If arrTipoCatalogo.Contains(New capadatos.samm_datos.cat_subtipoCatalogo(item.a_int_id_subTipoCatalogo, 0).a_int_id_tipoCatalogo()) Then
                     'SI ENCUENTRA UN ITEM DEL TIPO CONFIGURADO DETIENE LA CONSOLIDACION
                     bol_aConsolidar = True
                     Exit For
@@ -55,7 +55,7 @@ Partial Public Class Documento
         Dim str_res As String = ""
 
         'VALIDAR.
-        p_dtt = f_dtt_validarDatos(New capadatos.samm_datos.doc_documento(p_idDocumento), p_idUsuario, p_dtt, p_eid, p_uid)
+        p_dtt = f_dtt_validarDatos(New capadatos.samm_datos.doc_documento(p_idDocumento, 0), p_idUsuario, p_dtt, p_eid, p_uid)
 
         'GUARDAR ITEMS
         str_res = f_str_guardarItems(p_dtt, p_idDocumento, p_uid, p_eid, p_idUsuario, p_enu_idTipoDocumento)
@@ -75,7 +75,7 @@ Partial Public Class Documento
         Dim str_res As String = ""
 
         'VALIDAR.
-        Dim dttItems As Data.DataTable = f_dtt_validarDatos(New capadatos.samm_datos.doc_documento(p_idDocumento), p_idUsuario, Nothing, p_eid, p_uid, False, p_bol_aplicarDescuento)
+        Dim dttItems As Data.DataTable = f_dtt_validarDatos(New capadatos.samm_datos.doc_documento(p_idDocumento, 0), p_idUsuario, Nothing, p_eid, p_uid, False, p_bol_aplicarDescuento)
 
         'GUARDAR ITEMS
         str_res = f_str_guardarItems(dttItems, p_idDocumento, p_uid, p_eid, p_idUsuario, p_enu_idTipoDocumento)
@@ -367,7 +367,7 @@ Partial Public Class Documento
                     Else
                         '190612
                         'al entrar acá se usa valor del tempario, si coincide podemos tomarlo del padre
-                        tmpObj = New capadatos.samm_datos.cat_catalogo_tempario(dve_catalogo_tempario.ToTable.Rows(0)("tempario"))
+                        tmpObj = New capadatos.samm_datos.cat_catalogo_tempario(dve_catalogo_tempario.ToTable.Rows(0)("tempario"), 0)
                         ' A tempario with no sale price keeps the values already computed on the
                         ' row, the same as the non-tempario path.
                         If tmpObj.a_dbl_precioVenta = 0 Then
@@ -392,7 +392,7 @@ Partial Public Class Documento
                                 ' id_catalogo is set to the tempario only while it is priced and
                                 ' then reset to 0, so the item is saved as a non-catalog item.
                                 .a_int_id_catalogo = tmpObj.a_int_id()
-                                valor = f_dbl_cobrar(tmpObj, itd, New capadatos.samm_datos.doc_documento(itd.a_int_id_documento).a_int_id_tipodocumento, p_uid, p_eid, p_idUsuario)
+                                valor = f_dbl_cobrar(tmpObj, itd, New capadatos.samm_datos.doc_documento(itd.a_int_id_documento, 0).a_int_id_tipodocumento, p_uid, p_eid, p_idUsuario)
                                 .a_dbl_valorUnitarioPlaneado = valor
                                 .a_int_id_catalogo = 0
                             End If

@@ -94,11 +94,11 @@ Partial Public Class Documento
         l_doc_docSalida.a_str_direccionEntrega = l_doc_OT.a_str_direccionUbicacion
         l_doc_docSalida.a_str_asunto = "Salida Repuestos"
         l_doc_docSalida.a_str_observaciones = l_doc_OT.a_str_motivoServicio
-        l_doc_docSalida.a_str_solicitante = New samm_datos.seg_usuario(p_int_idUsuario).a_str_nombre
+        l_doc_docSalida.a_str_solicitante = New samm_datos.seg_usuario(p_int_idUsuario, 0).a_str_nombre
         l_doc_docSalida.a_int_id_sucursal = l_doc_OT.a_int_id_sucursal
 
         'nutriendo el id y prefijo del tipo de documento sugerido
-        Dim l_obj_subtipoDoc As New samm_datos.doc_subtipoDocumento(7)
+        Dim l_obj_subtipoDoc As New samm_datos.doc_subtipoDocumento(7, 0)
         ' Subtype 7 here must stay the same as the subtype set on the document and the one used in
         ' the state lookup below.
         l_doc_docSalida.a_str_prefijo = l_obj_subtipoDoc.a_str_prefijo
@@ -183,7 +183,7 @@ Partial Public Class Documento
             l_obj_item.a_int_id_bodega = l_dtr_registro("id_bodega")
             l_obj_item.a_int_id_catalogo = l_dtr_registro("id_catalogo")
             l_obj_item.a_int_id_centroCosto = l_dtr_registro("id_centroCosto")
-            l_obj_item.a_str_itemDocumento = New samm_datos.cat_catalogo(l_dtr_registro("id_catalogo")).a_str_catalogo
+            l_obj_item.a_str_itemDocumento = New samm_datos.cat_catalogo(l_dtr_registro("id_catalogo"), 0).a_str_catalogo
             If p_dtt_itemsEntrega.Columns.Contains("detalle") Then l_obj_item.a_str_detalle = l_dtr_registro("detalle")
             s_actualizarEjecutadosYPlaneados(l_obj_item, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.noReplica, enu_tipoPreliquidacion.ninguno, p_obj_salida.a_dbl_trm)
             ' The quantity is assigned after the planned/executed update so that the row's
@@ -199,7 +199,7 @@ Partial Public Class Documento
     ''' compute the executed cost.
     ''' </summary>
     Public Overloads Shared Function f_str_guardarItemDocumento(ByRef p_obj_item As samm_datos.doc_itemDocumento, ByVal p_bol_planeado As Boolean, ByVal p_uid As String, ByVal p_eid As String, ByVal p_int_idUsuario As Integer, Optional ByVal p_bln_totalizar As Boolean = True, Optional ByVal p_int_idGasto As Integer = 0, Optional ByVal p_str_estadoTipoDocumento As String = "") As String
-        Dim l_int_idTipoDocumento = New samm_datos.doc_documento(p_obj_item.a_int_id_documento).a_int_id_tipodocumento
+        Dim l_int_idTipoDocumento = New samm_datos.doc_documento(p_obj_item.a_int_id_documento, 0).a_int_id_tipodocumento
         Return f_str_guardarItemDocumento(p_obj_item, l_int_idTipoDocumento, p_bol_planeado, Nothing, p_uid, p_eid, p_int_idUsuario, p_bln_totalizar, -1, p_int_idGasto, p_str_estadoTipoDocumento)
     End Function
     Public Overloads Shared Function f_str_guardarItemDocumento(ByRef p_obj_item As samm_datos.doc_itemDocumento, ByVal p_bol_planeado As Boolean, ByVal p_obj_programacion As samm_datos.ort_programacion, ByVal p_uid As String, ByVal p_eid As String, ByVal p_int_idUsuario As Integer) As String
@@ -272,13 +272,13 @@ Partial Public Class Documento
                     If f_bln_esDevolucion(p_obj_item) Then
                         p_obj_item.a_dbl_valorUnitarioPlaneado = f_dbl_valorUnitarioDevolucion(p_obj_item)
                     Else
-                        If New samm_datos.doc_tipoDocumento(p_int_idTipodocumento).a_bol_esSalida Then
+                        If New samm_datos.doc_tipoDocumento(p_int_idTipodocumento, 0).a_bol_esSalida Then
                             p_obj_item.a_dbl_valorUnitarioPlaneado = f_dbl_cobrar(l_obj_catalogo, p_obj_item, p_int_idTipodocumento, p_uid, p_eid, p_int_idUsuario)
                         Else
-                            If New samm_datos.doc_tipoDocumento((New samm_datos.doc_documento(New samm_datos.doc_documento(p_obj_item.a_int_id_documento).a_int_id_documento).a_int_id_tipodocumento)).a_bol_esSalida And Not New samm_datos.doc_documento(p_obj_item.a_int_id_documento).a_int_id_tipodocumento = p_k_enu_tipoDocumento_alquiler Then
-                                p_obj_item.a_dbl_valorUnitarioPlaneado = f_dbl_compra(l_obj_catalogo, New samm_datos.doc_documento(p_obj_item.a_int_id_documento).a_int_id_tipodocumento, p_obj_item.a_int_id_documento)
+                            If New samm_datos.doc_tipoDocumento((New samm_datos.doc_documento(New samm_datos.doc_documento(p_obj_item.a_int_id_documento, 0).a_int_id_documento, 0).a_int_id_tipodocumento), 0).a_bol_esSalida And Not New samm_datos.doc_documento(p_obj_item.a_int_id_documento, 0).a_int_id_tipodocumento = p_k_enu_tipoDocumento_alquiler Then
+                                p_obj_item.a_dbl_valorUnitarioPlaneado = f_dbl_compra(l_obj_catalogo, New samm_datos.doc_documento(p_obj_item.a_int_id_documento, 0).a_int_id_tipodocumento, p_obj_item.a_int_id_documento)
                             ElseIf p_obj_item.a_int_id_itemDocumento = 0 And p_obj_item.a_dbl_valorUnitarioPlaneado = 0 Then
-                                p_obj_item.a_dbl_valorUnitarioPlaneado = f_dbl_compra(l_obj_catalogo, New samm_datos.doc_documento(p_obj_item.a_int_id_documento).a_int_id_tipodocumento, p_obj_item.a_int_id_documento)
+                                p_obj_item.a_dbl_valorUnitarioPlaneado = f_dbl_compra(l_obj_catalogo, New samm_datos.doc_documento(p_obj_item.a_int_id_documento, 0).a_int_id_tipodocumento, p_obj_item.a_int_id_documento)
                             End If
                         End If
 
@@ -287,7 +287,7 @@ Partial Public Class Documento
                 s_elementoListaprecioDOC(p_obj_item)
                 ' A transfer takes stock from its origin warehouse, so the warehouse is
                 ' overwritten before costing.
-                If p_int_idTipodocumento = p_k_enu_tipoDocumento_traslado Then p_obj_item.a_int_id_bodega = New samm_datos.doc_documento_traslado(p_obj_item.a_int_id_documento).a_int_id_bodega_origen
+                If p_int_idTipodocumento = p_k_enu_tipoDocumento_traslado Then p_obj_item.a_int_id_bodega = New samm_datos.doc_documento_traslado(p_obj_item.a_int_id_documento, 0).a_int_id_bodega_origen
                 p_obj_item.a_dbl_costoPlaneado = f_dbl_costear(p_obj_item, l_obj_catalogo, p_obj_item.a_dbl_cantidadPlaneado, p_eid, p_int_idUsuario, p_obj_item.a_int_id_bodega, p_int_idGasto)
                 ' Costing above already used the quantity as received. The default of 1 only
                 ' affects the stored quantity and the subtotals.
@@ -297,11 +297,11 @@ Partial Public Class Documento
                 If p_int_idTipodocumento = p_K_enu_tipoDocumento_cotizacion Then
                     l_doc_cot = New samm_datos.doc_documento_cotizacion(p_obj_item.a_int_id_documento, p_int_idUsuario)
                     If Not l_doc_cot.a_bol_esAIU Then
-                        p_obj_item.a_dbl_porciva = New samm_datos.gen_impuesto(l_obj_catalogo.a_int_id_impuesto).a_dbl_valor
+                        p_obj_item.a_dbl_porciva = New samm_datos.gen_impuesto(l_obj_catalogo.a_int_id_impuesto, 0).a_dbl_valor
                     End If
                 Else
                     If Not p_int_idTipodocumento = p_k_enu_tipoDocumento_alquiler Then
-                        p_obj_item.a_dbl_porciva = New samm_datos.gen_impuesto(l_obj_catalogo.a_int_id_impuesto).a_dbl_valor
+                        p_obj_item.a_dbl_porciva = New samm_datos.gen_impuesto(l_obj_catalogo.a_int_id_impuesto, 0).a_dbl_valor
 
                     End If
                 End If
@@ -310,10 +310,10 @@ Partial Public Class Documento
             Else
                 ' An existing planned item is re-costed only when its warehouse or its quantity
                 ' changed. Otherwise the stored planned cost is kept.
-                If p_obj_item.a_int_id_bodega <> New samm_datos.doc_itemDocumento(p_obj_item.a_int_id).a_int_id_bodega Or f_dbl_nuevacantidad(p_obj_item, True) <> 0 Then
+                If p_obj_item.a_int_id_bodega <> New samm_datos.doc_itemDocumento(p_obj_item.a_int_id, 0).a_int_id_bodega Or f_dbl_nuevacantidad(p_obj_item, True) <> 0 Then
                     ' Only expense type code "ADG" costs with the expense and renames the item
                     ' from it. Every other case costs as if no expense were given.
-                    If New samm_datos.gas_tipoGasto(New samm_datos.gas_gasto(p_int_idGasto).a_int_id_tipogasto).a_str_tipoGasto_codigo = "ADG" Then
+                    If New samm_datos.gas_tipoGasto(New samm_datos.gas_gasto(p_int_idGasto, 0).a_int_id_tipogasto, 0).a_str_tipoGasto_codigo = "ADG" Then
                         p_obj_item.a_dbl_costoPlaneado = f_dbl_costear(p_obj_item, l_obj_catalogo, p_obj_item.a_dbl_cantidadPlaneado, p_eid, p_int_idUsuario, p_obj_item.a_int_id_bodega, p_int_idGasto)
                         p_obj_item.a_str_itemDocumento = f_str_detalleGasto(p_int_idGasto, p_obj_item, p_int_idUsuario)
                     Else
@@ -363,7 +363,7 @@ Partial Public Class Documento
             ' The parent-item link must be set before the insert or update below so that it is
             ' stored with the item.
             l_str_retorno = f_str_enlazarItemPadre(p_obj_item, p_int_idTipodocumento)
-            If p_obj_item.a_int_id = 0 Then p_obj_item.a_dbl_porciva = New samm_datos.gen_impuesto(l_obj_catalogo.a_int_id_impuesto).a_dbl_valor
+            If p_obj_item.a_int_id = 0 Then p_obj_item.a_dbl_porciva = New samm_datos.gen_impuesto(l_obj_catalogo.a_int_id_impuesto, 0).a_dbl_valor
 
 
             s_subtotales(p_obj_item, p_int_idTipodocumento, p_int_idUsuario)
@@ -398,8 +398,8 @@ Partial Public Class Documento
     Public Shared Function f_dbl_compra(ByVal p_obj_cat As samm_datos.cat_catalogo, ByVal p_int_tipo As enu_tipoDocumento, ByVal p_int_id_documento As Integer) As Double
         Dim l_dbl_valor As Double = 0
         Dim l_dtt_itms_doc As New DataTable
-        If Not New samm_datos.doc_tipoDocumento(p_int_tipo).a_bol_esSalida Then
-            Dim l_obj_doc As New samm_datos.doc_documento(p_int_id_documento)
+        If Not New samm_datos.doc_tipoDocumento(p_int_tipo, 0).a_bol_esSalida Then
+            Dim l_obj_doc As New samm_datos.doc_documento(p_int_id_documento, 0)
             If l_obj_doc.a_int_id_tercero_proveedor > 0 Then
                 l_dtt_itms_doc = samm_datos.cat_catalogo_listaPrecio.f_dttcat_catalogo_listaPrecios(" id_catalogo=" & p_obj_cat.a_int_id & " and id_listaprecio in (select id_listaprecio from ter_tercero where active=1 and id=" & l_obj_doc.a_int_id_tercero_proveedor & ")")
 
@@ -415,8 +415,8 @@ Partial Public Class Documento
     End Function
 
     Private Shared Function f_str_enlazarItemPadre(ByRef p_obj_item As samm_datos.doc_itemDocumento, ByVal p_enu_tipoDocumento As enu_tipoDocumento) As String
-        Dim l_doc_documento As New samm_datos.doc_documento(p_obj_item.a_int_id_documento)
-        Dim l_doc_documentoPadre As New samm_datos.doc_documento(l_doc_documento.a_int_id_documento)
+        Dim l_doc_documento As New samm_datos.doc_documento(p_obj_item.a_int_id_documento, 0)
+        Dim l_doc_documentoPadre As New samm_datos.doc_documento(l_doc_documento.a_int_id_documento, 0)
         Dim l_dtt_itemPadre As DataTable
         Dim l_str_retorno As String = ""
 

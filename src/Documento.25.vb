@@ -29,7 +29,7 @@ Partial Public Class Documento
             If p_obj_item.a_int_id = 0 Then
                 objContratosCatalogo.a_dbl_consumida += p_obj_item.a_dbl_cantidadEjecutado
             Else
-                Dim objItemOriginal As New samm_datos.doc_itemDocumento(p_obj_item.a_int_id)
+                Dim objItemOriginal As New samm_datos.doc_itemDocumento(p_obj_item.a_int_id, 0)
                 objContratosCatalogo.a_dbl_consumida += p_obj_item.a_dbl_cantidadEjecutado - objItemOriginal.a_dbl_cantidadEjecutado
             End If
             Return objContratosCatalogo.f_strActualizar()
@@ -46,10 +46,10 @@ Partial Public Class Documento
     ''' </summary>
     Private Shared Function f_str_excepcionGuardarItemDocumento(ByVal t_catalogo As samm_datos.cat_catalogo, ByVal p_obj_item As samm_datos.doc_itemDocumento, ByVal p_int_idTipoDocumento As enu_tipoDocumento, ByVal p_int_idUsuario As Integer) As String
         'exepciones para documentos de traslado
-        Dim objTipoCatalogo As New samm_datos.cat_tipoCatalogo(t_catalogo.a_int_id_tipoCatalogo)
+        Dim objTipoCatalogo As New samm_datos.cat_tipoCatalogo(t_catalogo.a_int_id_tipoCatalogo, 0)
         If p_int_idTipoDocumento = enu_tipoDocumento.traslado Then
             If p_obj_item.a_int_id_bodega = 0 Then
-                p_obj_item.a_int_id_bodega = New samm_datos.doc_documento_traslado(p_obj_item.a_int_id_documento).a_int_id_bodega_origen
+                p_obj_item.a_int_id_bodega = New samm_datos.doc_documento_traslado(p_obj_item.a_int_id_documento, 0).a_int_id_bodega_origen
             End If
             If Not objTipoCatalogo.a_bol_afectaInventario Then Return "elementoNoAfectaInventario"
         End If
@@ -62,7 +62,7 @@ Partial Public Class Documento
     Public Shared Function f_dbl_nuevacantidad(ByVal p_obj_itemdocumento As samm_datos.doc_itemDocumento, ByVal p_bol_planeado As Boolean) As Double
         ' Difference between the given item and its stored row, e.g. planned 10 against stored 7
         ' gives 3.
-        Dim objitemAnterior As New samm_datos.doc_itemDocumento(p_obj_itemdocumento.a_int_id)
+        Dim objitemAnterior As New samm_datos.doc_itemDocumento(p_obj_itemdocumento.a_int_id, 0)
         If p_bol_planeado Then
             Return p_obj_itemdocumento.a_dbl_cantidadPlaneado - objitemAnterior.a_dbl_cantidadPlaneado
         Else
@@ -198,7 +198,7 @@ Partial Public Class Documento
         Dim l_bol_esAIU As Boolean = False
         Dim l_obj_documento_cotizacion As samm_datos.doc_documento_cotizacion = Nothing
         If p_int_idTipoDocumento = enu_tipoDocumento.cotizacion Then
-            l_obj_documento_cotizacion = New samm_datos.doc_documento_cotizacion(p_obj_itemdocumento.a_int_id_documento)
+            l_obj_documento_cotizacion = New samm_datos.doc_documento_cotizacion(p_obj_itemdocumento.a_int_id_documento, 0)
             l_bol_esAIU = l_obj_documento_cotizacion.a_bol_esAIU
         End If
 
@@ -266,7 +266,7 @@ Partial Public Class Documento
         ' they come from the programming's own eid.
         Dim l_str_eidCab As String = IIf(Aplicacion.f_bol_tablaMultiempresa("gen_config"), "01", l_str_eid)
 
-        Dim l_obj_usuarioActividad As New samm_datos.seg_usuario(p_obj_programacion.a_int_id_usuario)
+        Dim l_obj_usuarioActividad As New samm_datos.seg_usuario(p_obj_programacion.a_int_id_usuario, 0)
 
         Dim l_dbl_horasFestivas As Double = Aplicacion.f_dbl_horasFestivas(p_obj_programacion.a_dbl_duracion, p_obj_programacion.a_dat_desde_fh, l_str_eid)
         Dim l_dbl_horasNocturnas As Double = Aplicacion.f_dbl_horasNocturnas(p_obj_programacion.a_dbl_duracion, p_obj_programacion.a_dat_desde_fh, l_str_eid)
@@ -310,11 +310,11 @@ Partial Public Class Documento
             If l_dtt_programacionesTecnicos.Rows.Count > 0 Then
                 l_dbl_valorHoraTemporal = f_dbl_valorActividadTodosLosTecnicos(p_obj_programacion, l_str_eid)
             Else 'Si no existe otro tecnico con esta actividad
-                Dim l_obj_usuarioOt As New samm_datos.seg_usuario(p_obj_programacion.a_int_id_usuario)
+                Dim l_obj_usuarioOt As New samm_datos.seg_usuario(p_obj_programacion.a_int_id_usuario, 0)
                 l_dbl_valorHoraTemporal = l_obj_usuarioOt.a_dbl_costoHora
             End If
         Else
-            Dim l_obj_usuarioOt As New samm_datos.seg_usuario(p_obj_programacion.a_int_id_usuario)
+            Dim l_obj_usuarioOt As New samm_datos.seg_usuario(p_obj_programacion.a_int_id_usuario, 0)
             l_dbl_valorHoraTemporal = l_obj_usuarioOt.a_dbl_costoHora
         End If
 
@@ -476,7 +476,7 @@ Partial Public Class Documento
             Next
             ' The stored item is reloaded, so unsaved changes to the executed quantity on
             ' p_obj_item are not counted.
-            Dim l_obj_item As New samm_datos.doc_itemDocumento(p_obj_item.a_int_id)
+            Dim l_obj_item As New samm_datos.doc_itemDocumento(p_obj_item.a_int_id, 0)
             f_dbl_contarGasto += l_obj_item.a_dbl_cantidadEjecutado
         End If
         Return f_dbl_contarGasto

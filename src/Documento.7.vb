@@ -20,11 +20,11 @@ Partial Public Class Documento
         ' The decimal setting is read per company only when gen_config is multi-company. Otherwise
         ' it is read for "01".
         t_int_decimales = Aplicacion.f_str_parametroGeneral(enu_config.decimalesFloat.ToString, "general", IIf(Aplicacion.f_bol_tablaMultiempresa("gen_config") = True, p_eid, "01"))
-        t_obj_documento = New doc_documento(p_int_idDocumento)
+        t_obj_documento = New doc_documento(p_int_idDocumento, 0)
 
         t_dtt_items = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & p_int_idDocumento & " and cat_catalogo_id_subtipoCatalogo in (select cat_subtipoCatalogo.id from cat_subtipoCatalogo inner join cat_tipoCatalogo on cat_tipocatalogo.id=cat_subtipoCatalogo.id_tipocatalogo where cat_subtipoCatalogo.active=1 and cat_tipoCatalogo.afectaInventario=1)", "", "id,id_catalogo,id_bodega,cantidadPlaneado,cantidadEjecutado,valorUnitarioPlaneado,valorUnitarioEjecutado", p_eid)
         Dim t_int_idUsuario As Integer = p_int_idUsuario
-        Dim t_obj_documentoPadre As New doc_documento(p_int_idDocumento)
+        Dim t_obj_documentoPadre As New doc_documento(p_int_idDocumento, 0)
         p_dtt_itemsAfectados = New DataTable
         p_dtt_itemsAfectados.Columns.Add(New DataColumn("id", GetType(Integer)))
         p_dtt_itemsAfectados.Columns.Add(New DataColumn("id_itemdocumento", GetType(Integer)))
@@ -51,7 +51,7 @@ Partial Public Class Documento
                 ' With duplicate warehouse rows, only a message is added and stock stays
                 ' unchanged. The item is still saved and reported below.
                 If t_dtv_bodegasItems.ToTable.Rows.Count > 1 Then
-                    t_str_query &= "; errorDE Logica (datos duplicados en catalogo '" & t_obj_catalogo.a_str_codigoInventario & "', bodega '" & New gen_bodega(t_drw_items("id_bodega")).a_str_bodega & "')"
+                    t_str_query &= "; errorDE Logica (datos duplicados en catalogo '" & t_obj_catalogo.a_str_codigoInventario & "', bodega '" & New gen_bodega(t_drw_items("id_bodega"), 0).a_str_bodega & "')"
                 Else
                     t_dbl_costo = -1
                     If t_dtv_bodegasItems.ToTable.Rows.Count > 0 Then
@@ -79,14 +79,14 @@ Partial Public Class Documento
                             If t_obj_documento.a_int_id_tipodocumento = 8 Then
                                 ' For a transfer, only the destination warehouse gets a new cost.
                                 ' Any other warehouse on the document keeps its cost.
-                                If t_obj_catalogoBodega.a_int_id_bodega = New doc_documento_traslado(p_int_idDocumento).a_int_id_bodega_destino Then
-                                    t_dtv_bodegasItems.RowFilter = "id_catalogo=" & t_obj_catalogo.a_int_id & " and id_bodega=" & New doc_documento_traslado(p_int_idDocumento).a_int_id_bodega_origen.ToString
+                                If t_obj_catalogoBodega.a_int_id_bodega = New doc_documento_traslado(p_int_idDocumento, 0).a_int_id_bodega_destino Then
+                                    t_dtv_bodegasItems.RowFilter = "id_catalogo=" & t_obj_catalogo.a_int_id & " and id_bodega=" & New doc_documento_traslado(p_int_idDocumento, 0).a_int_id_bodega_origen.ToString
                                     ' The origin cost is copied only when the origin has exactly
                                     ' one row and the destination cost is still 0. "And" evaluates
                                     ' both sides. In every other case the transfer cost is
                                     ' computed.
                                     If t_dtv_bodegasItems.ToTable.Rows.Count = 1 And t_obj_catalogoBodega.a_dbl_costo = 0 Then
-                                        t_obj_catalogoBodega.a_dbl_costo = New cat_catalogo_bodega(t_dtv_bodegasItems.ToTable.Rows(0)("id")).a_dbl_costo
+                                        t_obj_catalogoBodega.a_dbl_costo = New cat_catalogo_bodega(t_dtv_bodegasItems.ToTable.Rows(0)("id"), 0).a_dbl_costo
                                     Else
                                         t_obj_catalogoBodega.a_dbl_costo = f_dbl_costoEnBodegaParaTraslado(t_obj_itemDocumento, t_obj_documentoPadre.a_dbl_trm, t_obj_catalogoBodega)
                                     End If
@@ -114,7 +114,7 @@ Partial Public Class Documento
                     ' Location stock is adjusted only while the accumulated text is still empty.
                     ' Once an earlier item, a duplicate warning or this save has added text, this
                     ' and all later items skip the location adjustment.
-                    If New gen_bodega(t_obj_catalogoBodega.a_int_id_bodega).a_bol_usaLocalizacion And t_str_query = "" Then
+                    If New gen_bodega(t_obj_catalogoBodega.a_int_id_bodega, 0).a_bol_usaLocalizacion And t_str_query = "" Then
                         t_str_query &= f_str_ajustarExistenciasLocalizaciones(t_obj_catalogoBodega, t_obj_itemDocumento.a_int_id, p_bol_salida, p_int_idUsuario, p_eid, p_uid)
                     End If
                 End If
@@ -212,7 +212,7 @@ Partial Public Class Documento
             ' Rewrites the caller's table in place so that each row points one level higher, to
             ' the parent of the item it pointed to. The "id" column still holds the child item. A
             ' row whose parent item has no parent becomes 0 and is then skipped.
-            t_drw_item("id_itemdocumento") = New doc_itemDocumento(t_drw_item("id_itemdocumento")).a_int_id_itemDocumento
+            t_drw_item("id_itemdocumento") = New doc_itemDocumento(t_drw_item("id_itemdocumento"), 0).a_int_id_itemDocumento
         Next
         Return p_dtt_itemsHijo
     End Function
@@ -330,7 +330,7 @@ Partial Public Class Documento
             ' Inserts a copy of the child item into the parent with every planned value at zero,
             ' so only the executed figures count there. The new id is read back from the object
             ' after the save.
-            t_str_query &= f_str_guardarItemDocumento(t_obj_itemDocumento, New doc_documento(p_int_idDocumento).a_int_id_tipodocumento, False, Nothing, p_uid, p_eid, p_int_idUsuario, False, t_obj_itemDocumento.a_dbl_costoEjecutado, 0, "")
+            t_str_query &= f_str_guardarItemDocumento(t_obj_itemDocumento, New doc_documento(p_int_idDocumento, 0).a_int_id_tipodocumento, False, Nothing, p_uid, p_eid, p_int_idUsuario, False, t_obj_itemDocumento.a_dbl_costoEjecutado, 0, "")
             t_int_id_item = t_obj_itemDocumento.a_int_id
             ' Reloads the child so the zeroed planned values and the changed document are not
             ' written back onto it. Only its link to the new parent item changes.

@@ -33,7 +33,7 @@ Partial Public Class Equipo
         ' registered.
         If dtt_base.Rows.Count = 0 Then
             For Each fila_horometro In p_dtt_equipos.Rows
-                obj_seDes = New ter_sucursal(fila_horometro("id_sucursal"))
+                obj_seDes = New ter_sucursal(fila_horometro("id_sucursal"), 0)
                 obj_equipo = New equ_equipo(fila_horometro("id_equipo"), p_int_usuario)
                 ' With no equipment id or no destination equipment (id_equipoDes = 0), this is a
                 ' move to a branch. Only the reservaMovimiento and movimiento types create a trace
@@ -337,7 +337,7 @@ Partial Public Class Equipo
             Dim blWasError As Boolean = False
             Dim dttContrato As DataTable = cnt_contratoEquipo.f_dttcnt_contratoEquipos("id_equipo = " & p_id_equipo & " and active = 1", , , p_str_eid)
             For Each fila As DataRow In dttContrato.Rows
-                Contrato.s_ajustarCronograma(New cnt_contratoEquipo(fila.Item("id")), p_int_idUsuario, True, -1, p_str_uid, p_str_eid, p_str_eid, p_str_eid)
+                Contrato.s_ajustarCronograma(New cnt_contratoEquipo(fila.Item("id"), 0), p_int_idUsuario, True, -1, p_str_uid, p_str_eid, p_str_eid, p_str_eid)
             Next
         End If
 
@@ -363,7 +363,7 @@ Partial Public Class Equipo
     End Function
 
     Public Shared Function f_dtt_overHaults(ByVal p_int_idEquipo As Integer) As DataTable
-        Dim obj_equipo As New equ_equipo(p_int_idEquipo), dtt_resultado As DataTable
+        Dim obj_equipo As New equ_equipo(p_int_idEquipo, 0), dtt_resultado As DataTable
         dtt_resultado = capadatos.samm_datos.equ_overhall.f_dttequ_overhalles("id_equipo=" & p_int_idEquipo, "fecha_ff ",, obj_equipo.f_str_getEid())
         Return dtt_resultado
     End Function
@@ -373,7 +373,7 @@ Partial Public Class Equipo
     ''' initial reading.
     ''' </summary>
     Public Shared Function f_dtt_ciclosHorometro(ByVal p_int_idEquipo As Integer) As DataTable
-        Dim obj_equipo As New equ_equipo(p_int_idEquipo), fila_ciclo As DataRow, dtt_resultado As DataTable
+        Dim obj_equipo As New equ_equipo(p_int_idEquipo, 0), fila_ciclo As DataRow, dtt_resultado As DataTable
         dtt_resultado = capadatos.samm_datos.equ_cicloHorometro.f_dttequ_cicloHorometros("id_equipo=" & p_int_idEquipo, "nciclo", "horometroInicial,horometroFinal,nciclo,id", obj_equipo.f_str_getEid())
         dtt_resultado.Columns.Add(New DataColumn("horas", GetType(Double)))
         For Each fila_ciclo In dtt_resultado.Rows
@@ -391,7 +391,7 @@ Partial Public Class Equipo
     Public Shared Function f_int_idAlquilerEquipoEvento(ByVal p_int_equipo As Integer, ByVal p_int_evento As Integer) As Integer
         ' Returns 0 when no active trace for this equipment is tied to a rental.
         Dim int_idResultado As Integer = 0
-        Dim obj_evento As New dis_evento(p_int_evento)
+        Dim obj_evento As New dis_evento(p_int_evento, 0)
         Dim dtt_resultado As DataTable = equ_trazabilidad.f_dttequ_trazabilidades(" id in ( select  equ_trazabilidad.id as traza from dis_evento inner join equ_trazabilidad on " &
                                                                                   Quavavan.f_str_fechaBD_hora(obj_evento.a_dat_fechaHoraInicio_ff) & ">= equ_trazabilidad .fecha_ff  and   equ_trazabilidad .fecha_ff <= " & Quavavan.f_str_fechaBD_hora(obj_evento.a_dat_duracion_hh) &
                                                                                   " and  equ_trazabilidad.id_equipo =dis_evento.id_equipo and equ_trazabilidad.active=1 and equ_trazabilidad.id_equipo>0 and equ_trazabilidad .[id_documento.alquiler]>0 and equ_trazabilidad.id_equipo= " & p_int_equipo &
@@ -453,7 +453,7 @@ Partial Public Class Equipo
             obj_equipoPadre = New equ_equipo(p_int_equipo, p_int_usuario)
             p_int_equipopadre = p_int_equipo
         End If
-        obj_tercero = New ter_tercero(obj_equipoPadre.a_int_id_tercero)
+        obj_tercero = New ter_tercero(obj_equipoPadre.a_int_id_tercero, 0)
         obj_equipoact.a_int_id_tercero = obj_equipoPadre.a_int_id_tercero
         obj_equipoact.a_int_id_sucursal = obj_equipoPadre.a_int_id_sucursal
         obj_equipoact.a_int_id_zona = obj_equipoPadre.a_int_id_zona

@@ -2,12 +2,12 @@ Imports capadatos.samm_datos
 Public Class Perfil
 
     Public Shared Function f_bool_esCliente(ByVal p_int_idPerfil As Integer, ByVal p_str_eid As String) As Boolean
-        Dim l_seg_perfil As seg_perfil = New seg_perfil(p_int_idPerfil)
+        Dim l_seg_perfil As seg_perfil = New seg_perfil(p_int_idPerfil, 0)
         Return l_seg_perfil.a_bol_paraCliente
     End Function
 
     Public Shared Function f_bool_esProveedor(ByVal p_int_idPerfil As Integer, ByVal p_str_eid As String) As Boolean
-        Dim l_seg_perfil As seg_perfil = New seg_perfil(p_int_idPerfil)
+        Dim l_seg_perfil As seg_perfil = New seg_perfil(p_int_idPerfil, 0)
         Return l_seg_perfil.a_bol_paraProveedor
     End Function
 

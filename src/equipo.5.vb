@@ -97,7 +97,7 @@ Partial Public Class Equipo
                 ' The catalog is read from a new equ_equipo built from the component id, not from
                 ' the passed object. The hour meter only moves forward here: an equal reading is
                 ' accepted, a lower one is ignored.
-                If f_bol_manejaHorometro(New equ_equipo(p_obj_componente.a_int_id).a_int_id_catalogo_equipo) Then
+                If f_bol_manejaHorometro(New equ_equipo(p_obj_componente.a_int_id, 0).a_int_id_catalogo_equipo) Then
                     If p_dbl_horometro >= p_obj_componente.a_dbl_horometroActual Then
                         p_obj_componente.a_dbl_horometroActual = p_dbl_horometro
                     End If
@@ -215,7 +215,7 @@ Partial Public Class Equipo
 
             ' The subject and the document text both take the movement observations.
             .a_str_documento = p_asunto
-            .a_str_prefijo = New doc_subtipoDocumento(.a_int_id_subtipoDocumento).a_str_prefijo
+            .a_str_prefijo = New doc_subtipoDocumento(.a_int_id_subtipoDocumento, 0).a_str_prefijo
 
         End With
 
@@ -260,7 +260,7 @@ Partial Public Class Equipo
             .a_str_direccionEntrega = objSucursalDestino.a_str_Direccion
 
             .a_str_documento = p_asunto
-            .a_str_prefijo = New doc_subtipoDocumento(.a_int_id_subtipoDocumento).a_str_prefijo
+            .a_str_prefijo = New doc_subtipoDocumento(.a_int_id_subtipoDocumento, 0).a_str_prefijo
 
         End With
 

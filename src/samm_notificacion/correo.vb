@@ -205,9 +205,9 @@ Namespace samm_notificacion
             Dim l_obj_resources = New System.Resources.ResourceManager("Resources.res_plantillaMail", System.Reflection.Assembly.Load("App_GlobalResources"))
             Dim l_str_archivo, l_str_archivoAruta As String
             l_dtr_fila = p_dtt_datos.Rows(0)
-            Dim l_obj_usuario = New seg_usuario(CInt(l_dtr_fila("id_usuario")))
+            Dim l_obj_usuario = New seg_usuario(CInt(l_dtr_fila("id_usuario")), 0)
 
-            l_obj_otDocumento = New doc_documento_ot(CInt(l_dtr_fila("id_documento.ot")))
+            l_obj_otDocumento = New doc_documento_ot(CInt(l_dtr_fila("id_documento.ot")), 0)
             l_date_inicioServicio = l_dtr_fila("desde_fh")
             l_date_fin = l_dtr_fila("desde_fh").AddHours(l_dtr_fila("duracion"))
 
@@ -224,7 +224,7 @@ Namespace samm_notificacion
                 l_str_archivo = l_str_archivo.Replace("[DTINICIO]", Format(l_date_inicioServicio, "yyyy") + Format(l_date_inicioServicio, "MM") + Format(l_date_inicioServicio, "dd"))
                 l_str_archivo = l_str_archivo.Replace("[HRINICIO]", Format(l_date_inicioServicio.AddHours(5), "HH") + Format(l_date_inicioServicio, "mm") + Format(l_date_inicioServicio, "ss"))
                 l_str_archivo = l_str_archivo.Replace("[UBICACION]", l_obj_otDocumento.a_str_direccionUbicacion)
-                l_str_archivo = l_str_archivo.Replace("[PRIORIDAD]", CStr(IIf(New doc_prioridadDocumento(l_obj_otDocumento.a_int_id_prioridadDocumento).a_str_prioridadDocumento_codigo = "ALTA", "1", "0")))
+                l_str_archivo = l_str_archivo.Replace("[PRIORIDAD]", CStr(IIf(New doc_prioridadDocumento(l_obj_otDocumento.a_int_id_prioridadDocumento, 0).a_str_prioridadDocumento_codigo = "ALTA", "1", "0")))
                 l_str_archivo = l_str_archivo.Replace("[ASUNTO]", l_obj_otDocumento.a_str_documento_ot)
                 Dim l_fil_temp As FileStream
                 Try
@@ -675,7 +675,7 @@ Namespace samm_notificacion
         Public Function f_str_envioCorreoReporteTecnico(p_obj_programacion As capadatos.samm_datos.ort_programacion, p_str_eid As String, p_str_uid As String, p_int_usuarioActual As Integer) As String
             Dim l_obj_dtt_datosxEnviar As DataTable
             l_obj_dtt_datosxEnviar = capadatos.samm_datos.gen_envioCorreo.f_dttgen_envioCorreos("estrategia>0 and envioCorreo_codigo like '" & 1 & "_%'", "", "id,envioCorreo,estrategia,envioCorreo_codigo,tabla,id_reporte,correoAdicional,plantillaAdjunto,id_remitenteCorreo,gen_remitenteCorreo_esGSuite", p_str_eid)
-            Dim l_obj_documento As New doc_documento_ot(p_obj_programacion.a_int_id_documento_ot) 'asumiento que tiene una ot especifica
+            Dim l_obj_documento As New doc_documento_ot(p_obj_programacion.a_int_id_documento_ot, 0) 'asumiento que tiene una ot especifica
             Return Me.f_str_envioCorreoXRegla(l_obj_dtt_datosxEnviar, p_obj_programacion.a_int_id, "", p_str_eid, p_str_uid, p_int_usuarioActual)
         End Function
 
