@@ -2712,3 +2712,26 @@ INSERT INTO doc_estadoTipoDocumento (id, eid, id_tipoDocumento, estadoTipoDocume
   WHERE e.codigo <> 'DEV' OR t.id = 9;
 INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta)
   VALUES ('01', 'Alta', 'ALTA', 8), ('01', 'Media', 'MEDIA', 24), ('01', 'Baja', 'BAJA', 72);
+
+-- Filas de referencia, procedimientos y funciones de cada área.
+
+-- Documentos.
+
+
+-- Alquileres y préstamos.
+
+
+-- Equipos.
+
+
+-- Contratos.
+
+
+-- Programación, reportes y técnicos.
+
+
+-- Seguridad, aplicación, terceros y taxonomía.
+
+
+-- Notificaciones.
+
