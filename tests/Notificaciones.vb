@@ -1,0 +1,195 @@
+Imports System.IO
+Imports System.Net.Mail
+Imports sellario
+Imports sellario.samm_notificacion
+Imports servidores
+
+''' <summary>
+''' Notificaciones y servicios web (área 11): el motor de reglas de correo, el envío directo por SMTP
+''' y por la API de notificaciones, el registro de envíos, los puntos de integración y el sitio de
+''' soporte. Los servidores son los de stubs/servidores, iniciados una vez en 127.0.0.1 en los
+''' puertos de tests/App.config; la petición web de cada prueba va al puerto del servicio
+''' info_sammWeb.asmx (el de My.Settings).
+''' </summary>
+Public Class Notificaciones
+
+    Private Const c_int_puertoSitio As Integer = 8092
+    Private Const c_str_soporte As String = "soporte@sellario.test"
+    Private Shared ReadOnly s_obj_bloqueo As New Object
+    Private Shared s_obj_api As ApiNotificaciones
+    Private Shared s_obj_smtp As ServidorSmtp
+    Private Shared s_obj_info As InfoSammWeb
+    Private Shared s_obj_soporte As SitioSoporte
+
+    Private ReadOnly m_str_marca As String = Datos.f_str_marca()
+
+    Public Sub New()
+        SyncLock s_obj_bloqueo
+            If s_obj_api Is Nothing Then
+                Dim l_str_carpeta As String = Path.Combine(Path.GetTempPath(), "sellario_servidores_" & Process.GetCurrentProcess().Id)
+                Dim l_strV_soporte As String() = Configuration.ConfigurationManager.AppSettings("urlSoporte").Split(";"c)
+                s_obj_api = New ApiNotificaciones(New Uri(Configuration.ConfigurationManager.AppSettings("urlAPI")).Port, Path.Combine(l_str_carpeta, "api"))
+                s_obj_smtp = New ServidorSmtp(New SmtpClient().Port, Path.Combine(l_str_carpeta, "smtp"))
+                s_obj_info = New InfoSammWeb(c_int_puertoSitio, Path.Combine(l_str_carpeta, "reportes"))
+                s_obj_soporte = New SitioSoporte(New Uri(l_strV_soporte(0)).Port, Path.Combine(l_str_carpeta, "soporte"), l_strV_soporte(1), l_strV_soporte(2))
+            End If
+        End SyncLock
+        PeticionWeb.s_iniciar(c_int_puertoSitio)
+        Datos.s_config("otros", "correoServidor", "127.0.0.1")
+        Datos.s_config("otros", "correoRemitente", "notificaciones@sellario.test")
+        Datos.s_config("otros", "correoCertificado", "0")
+        Datos.s_config("otros", "correoPuerto", "")
+        Datos.s_config("otros", "correoCredenciales", "")
+    End Sub
+
+#Region "Ayudas"
+    ''' <summary>Un usuario con correo y cargo, y con una sesión abierta (la API pide la sesión de quien envía).</summary>
+    Private Function f_int_usuario(ByVal p_str_nombre As String, Optional ByVal p_int_idCargo As Integer = 0, Optional ByVal p_bol_sesion As Boolean = True) As Integer
+        Dim l_int_id As Integer = Datos.f_int_usuario(p_str_nombre & m_str_marca)
+        Dim l_obj As New seg_usuario(l_int_id, 1)
+        l_obj.a_str_email = f_str_correo(p_str_nombre)
+        l_obj.a_int_id_cargo = p_int_idCargo
+        Assert.Equal("", l_obj.f_strActualizar())
+        If p_bol_sesion Then s_sesion(l_int_id)
+        Return l_int_id
+    End Function
+
+    Private Sub s_sesion(ByVal p_int_idUsuario As Integer)
+        Dim l_obj As New seg_sesion(p_int_idUsuario)
+        l_obj.a_str_sesion = "ses" & Datos.f_str_marca()
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+    End Sub
+
+    Private Function f_str_correo(ByVal p_str_nombre As String) As String
+        Return p_str_nombre & "." & m_str_marca & "@cliente.test"
+    End Function
+
+    Private Function f_int_cargo() As Integer
+        Dim l_obj As New seg_cargo(1)
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    Private Function f_int_remitente(ByVal p_str_remitente As String, ByVal p_str_servidor As String, Optional ByVal p_str_credenciales As String = "", Optional ByVal p_bol_esGSuite As Boolean = False) As Integer
+        Dim l_obj As New gen_remitenteCorreo(1)
+        l_obj.a_str_remitenteCorreo = p_str_remitente
+        l_obj.a_str_servidor = p_str_servidor
+        l_obj.a_str_credenciales = p_str_credenciales
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update gen_remitenteCorreo set esGSuite = " & If(p_bol_esGSuite, 1, 0) & " where id = " & l_obj.a_int_id)
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Una regla de correo (gen_envioCorreo) y los cargos que la reciben.</summary>
+    Private Function f_int_regla(ByVal p_str_codigo As String, ByVal p_str_asunto As String, ByVal p_str_tabla As String, ByVal p_intV_cargos As Integer(),
+                                 Optional ByVal p_int_idEstado As Integer = 0, Optional ByVal p_int_idSubtipo As Integer = 0, Optional ByVal p_int_idRemitente As Integer = 0,
+                                 Optional ByVal p_int_idReporte As Integer = 0, Optional ByVal p_str_plantillaAdjunto As String = "", Optional ByVal p_str_correoAdicional As String = "") As Integer
+        Dim l_int_id As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into gen_envioCorreo (eid, uid, envioCorreo, envioCorreo_codigo, estrategia, tabla, id_estadoTipoDocumento, id_subtipodocumento, id_remitenteCorreo, id_reporte, plantillaAdjunto, correoAdicional) values ('01', 'lic', '" &
+                                                                    p_str_asunto & "', '" & p_str_codigo & "', 1, '" & p_str_tabla & "', " & p_int_idEstado & ", " & p_int_idSubtipo & ", " & p_int_idRemitente & ", " & p_int_idReporte & ", '" & p_str_plantillaAdjunto & "', '" & p_str_correoAdicional & "'); select last_insert_id()").Rows(0)(0))
+        For Each l_int_cargo As Integer In p_intV_cargos
+            tablas.f_dtt_ejecutarcomando("insert into seg_cargo_enviocorreo (eid, id_cargo, id_envioCorreo) values ('01', " & l_int_cargo & ", " & l_int_id & ")")
+        Next
+        Return l_int_id
+    End Function
+
+    ''' <summary>Las reglas de la prueba se borran al final, porque el motor toma las reglas activas o no.</summary>
+    Private Sub s_borrarReglas(ParamArray p_intV_reglas As Integer())
+        tablas.f_dtt_ejecutarcomando("delete from gen_envioCorreo where id in (" & String.Join(",", p_intV_reglas) & ")")
+    End Sub
+
+    ''' <summary>Los correos que recibió la API y que mencionan la marca de la prueba, en orden de llegada.</summary>
+    Private Function f_strL_correosApi() As List(Of String)
+        Return Directory.GetDirectories(s_obj_api.CarpetaCorreos).OrderBy(Function(c) c).
+            Select(Function(c) File.ReadAllText(Path.Combine(c, "correo.txt"))).Where(Function(t) t.Contains(m_str_marca)).ToList()
+    End Function
+
+    Private Function f_str_carpetaCorreoApi(ByVal p_str_asunto As String) As String
+        Return Directory.GetDirectories(s_obj_api.CarpetaCorreos).Single(Function(c) f_str_campo(File.ReadAllText(Path.Combine(c, "correo.txt")), "Asunto") = p_str_asunto)
+    End Function
+
+    Private Shared Function f_str_campo(ByVal p_str_correo As String, ByVal p_str_campo As String) As String
+        Return p_str_correo.Split(CChar(vbLf)).Select(Function(l) l.TrimEnd(CChar(vbCr))).First(Function(l) l.StartsWith(p_str_campo & ": ")).Substring(p_str_campo.Length + 2)
+    End Function
+
+    Private Function f_str_archivo(ByVal p_str_nombre As String, ByVal p_str_texto As String) As String
+        Dim l_str_ruta As String = Path.Combine(Path.GetTempPath(), p_str_nombre & "_" & m_str_marca & ".txt")
+        File.WriteAllText(l_str_ruta, p_str_texto)
+        Return l_str_ruta
+    End Function
+
+    Private Shared Function f_dtt_correos(ParamArray p_strV_correos As String()) As DataTable
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("email")
+        For Each l_str As String In p_strV_correos
+            l_dtt.Rows.Add(l_str)
+        Next
+        Return l_dtt
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub COR_4_enviaPorSmtpConElRemitenteDeLaRegla()
+        Dim l_int_idRemitente As Integer = f_int_remitente("ventas." & m_str_marca & "@sellario.test", "127.0.0.1", "claveVentas")
+        Dim l_obj_correo As New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid)
+        l_obj_correo.s_setRemitenteSegunReglaDeCorreo(l_int_idRemitente)
+        Dim l_msg As New MailMessage()
+        l_msg.To.Add(f_str_correo("ana"))
+        l_msg.To.Add(f_str_correo("luis"))
+        l_msg.Subject = "Aviso " & m_str_marca
+        l_msg.Body = "Mensaje de prueba"
+
+        Assert.Equal("", l_obj_correo.f_str_enviarEMail(l_msg))
+
+        Dim l_str_eml As String = Directory.GetFiles(s_obj_smtp.Carpeta).Select(Function(a) File.ReadAllText(a)).Single(Function(t) t.Contains(f_str_correo("ana")))
+        Assert.Contains("X-Sobre-Remitente: ventas." & m_str_marca & "@sellario.test" & vbCrLf, l_str_eml)
+        Assert.Contains("X-Sobre-Destinatarios: " & f_str_correo("ana") & "," & f_str_correo("luis") & "," & c_str_soporte & vbCrLf, l_str_eml)
+        Assert.Contains("X-Sobre-Usuario: ventas." & m_str_marca & "@sellario.test" & vbCrLf, l_str_eml)
+
+        ' Un remitente que no existe deja el de gen_config; el servidor "noenviarmail" apaga los envíos.
+        l_obj_correo.s_setRemitenteSegunReglaDeCorreo(0)
+        Assert.True(l_obj_correo.f_bol_validarEnviodeCorreos())
+        Datos.s_config("otros", "correoServidor", "noenviarmail")
+        Assert.False(New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_bol_validarEnviodeCorreos())
+        ' Un servidor que no atiende: el error vuelve como texto.
+        Dim l_obj_correoCaido As New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid)
+        l_obj_correoCaido.s_setRemitenteSegunReglaDeCorreo(f_int_remitente("ventas@sellario.test", "127.0.0.2"))
+        Dim l_msg2 As New MailMessage()
+        l_msg2.To.Add(f_str_correo("ana"))
+        Assert.NotEqual("", l_obj_correoCaido.f_str_enviarEMail(l_msg2))
+    End Sub
+
+    <Fact>
+    Public Sub COR_4_enviaPorLaApiConParametrosYConDatos()
+        Dim l_int_idUsuario As Integer = f_int_usuario("envia")
+        Dim l_obj_correo As New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid)
+        Dim l_obj_modelo As New CorreoModel With {.m_msg_mail = New MailMessage() With {.Subject = "Parametros " & m_str_marca}, .m_str_responderA = f_str_correo("envia")}
+        l_obj_modelo.m_strV_destinatarios.AddRange({f_str_correo("ana"), f_str_correo("luis")})
+
+        Assert.Equal("", l_obj_correo.f_str_enviarEMail(l_obj_modelo, "<p>Hola [0], su pedido [1] está listo.</p><img src=""../../images/correo/logo.png""/>", {"Ana", "P-77"}, l_int_idUsuario))
+
+        ' El mismo objeto sigue con el usuario que envía; los datos llenan los [campos] del cuerpo.
+        Dim l_dtt_datos As New DataTable
+        l_dtt_datos.Columns.Add("cliente")
+        l_dtt_datos.Columns.Add("total")
+        l_dtt_datos.Rows.Add("Ferretería Sur", "1500")
+        Dim l_obj_modelo2 As New CorreoModel With {.m_msg_mail = New MailMessage() With {.Subject = "Datos " & m_str_marca}, .m_str_cuerpo = "<p>Cliente [cliente], total [total] [sinDato]</p>", .m_dtt_datos = l_dtt_datos}
+        l_obj_modelo2.m_strV_destinatarios.Add(f_str_correo("luis"))
+        Assert.Equal("", l_obj_correo.f_str_enviarEMail(l_obj_modelo2))
+
+        Dim l_strL As List(Of String) = f_strL_correosApi()
+        Assert.Equal(2, l_strL.Count)
+        Assert.Equal("basic", f_str_campo(l_strL(0), "Canal"))
+        Assert.Equal(f_str_correo("ana") & "," & f_str_correo("luis"), f_str_campo(l_strL(0), "Para"))
+        Assert.Equal(c_str_soporte, f_str_campo(l_strL(0), "Cco"))
+        Assert.Equal(f_str_correo("envia"), f_str_campo(l_strL(0), "ResponderA"))
+        Assert.Contains("<p>Hola Ana, su pedido P-77 está listo.</p><img src=""" & Aplicacion.f_str_sitioWeb & "/images/correo/logo.png""/>", l_strL(0))
+        Assert.Equal(seg_sesion.f_dttseg_sesiones("id_usuario_creo = " & l_int_idUsuario, "", "sesion", "01").Rows(0)(0).ToString, f_str_campo(l_strL(0), "Sesion"))
+        Assert.EndsWith("<p>Cliente Ferretería Sur, total 1500 [sinDato]</p>", l_strL(1))
+
+        ' Quien no tiene una sesión abierta no puede enviar por la API.
+        Dim l_obj_modelo3 As New CorreoModel With {.m_msg_mail = New MailMessage() With {.Subject = "Sin sesion " & m_str_marca}}
+        l_obj_modelo3.m_strV_destinatarios.Add(f_str_correo("ana"))
+        Assert.Equal("No existe sesion de este usuario para enviar correo", l_obj_correo.f_str_enviarEMail(l_obj_modelo3, "x", {}, f_int_usuario("sinsesion", 0, False)))
+    End Sub
+
+End Class
