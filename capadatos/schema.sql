@@ -2734,4 +2734,7 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 
 -- Notificaciones.
+-- Parámetros que el motor de correo lee sin mirar si existen: correoCertificado (el constructor de
+-- samm_notificacion.Correo le aplica CBool) y archivosEnBD (Rows(0) al juntar los adjuntos).
+INSERT INTO gen_config (eid, modulo, config, Valor) VALUES ('01', 'otros', 'correoCertificado', '0'), ('01', 'general', 'archivosEnBD', '0');
 

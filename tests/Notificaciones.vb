@@ -125,6 +125,25 @@ Public Class Notificaciones
         Next
         Return l_dtt
     End Function
+    ''' <summary>Un documento del subtipo y estado dados, con su prefijo y un número.</summary>
+    Private Function f_obj_documento(ByVal p_int_idSubtipo As Integer, ByVal p_int_idEstado As Integer) As doc_documento
+        Dim l_obj As New doc_documento(1)
+        l_obj.a_int_id_subtipoDocumento = p_int_idSubtipo
+        l_obj.a_int_id_tipodocumento = New doc_subtipoDocumento(p_int_idSubtipo, 1).a_int_id_tipoDocumento
+        l_obj.a_int_id_estadoTipoDocumento = p_int_idEstado
+        l_obj.a_str_prefijo = New doc_subtipoDocumento(p_int_idSubtipo, 1).a_str_prefijo
+        l_obj.a_int_documento_numero = New Random().Next(1000, 999999)
+        l_obj.a_str_documento = "Documento " & m_str_marca
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj
+    End Function
+
+    ''' <summary>Las filas del detalle del único registro de envío de una regla.</summary>
+    Private Shared Function f_dtt_detalleEnvio(ByVal p_int_idRegla As Integer) As DataTable
+        Dim l_dtt_registro As DataTable = gen_registroEnvio.f_dttgen_registroEnvios("id_envioCorreo = " & p_int_idRegla, "id", "", "01")
+        Assert.Equal(1, l_dtt_registro.Rows.Count)
+        Return gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio = " & l_dtt_registro.Rows(0)("id").ToString, "id", "", "01")
+    End Function
 #End Region
 
     <Fact>
@@ -190,6 +209,75 @@ Public Class Notificaciones
         Dim l_obj_modelo3 As New CorreoModel With {.m_msg_mail = New MailMessage() With {.Subject = "Sin sesion " & m_str_marca}}
         l_obj_modelo3.m_strV_destinatarios.Add(f_str_correo("ana"))
         Assert.Equal("No existe sesion de este usuario para enviar correo", l_obj_correo.f_str_enviarEMail(l_obj_modelo3, "x", {}, f_int_usuario("sinsesion", 0, False)))
+    End Sub
+
+    <Fact>
+    Public Sub COR_1_enviaElDocumentoConSusAdjuntosAQuienesDiceLaRegla()
+        Dim l_int_idCargo As Integer = f_int_cargo()
+        f_int_usuario("ana", l_int_idCargo)
+        f_int_usuario("luis", l_int_idCargo)
+        Dim l_int_idUsuario As Integer = f_int_usuario("envia")
+        Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.ordenTrabajo, 22)
+        Dim l_int_idRegla As Integer = f_int_regla("4_cambioEstado", "Documento [prefijo]-[documento_numero] " & m_str_marca, "doc_documento", {l_int_idCargo}, 22, enu_subTipoDocumento.ordenTrabajo)
+        Dim l_int_idReglaVacia As Integer = f_int_regla("4_cambioEstado", "Sin destinatarios " & m_str_marca, "doc_documento", {}, 23, enu_subTipoDocumento.ordenTrabajo)
+        Try
+            Dim l_strV_adjuntos As String() = {f_str_archivo("acta", "Acta de entrega"), f_str_archivo("fotos", "Fotos del equipo")}
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario,
+                                                                                                                f_dtt_correos(f_str_correo("cliente")), Nothing, l_strV_adjuntos, f_str_correo("envia")))
+
+            Dim l_str_numero As String = "OT-" & l_obj_doc.a_int_documento_numero
+            Dim l_str_carpeta As String = f_str_carpetaCorreoApi("Documento " & l_str_numero & " " & m_str_marca)
+            Dim l_str_correo As String = File.ReadAllText(Path.Combine(l_str_carpeta, "correo.txt"))
+            Assert.Equal(f_str_correo("ana") & "," & f_str_correo("luis") & "," & f_str_correo("cliente"), f_str_campo(l_str_correo, "Para"))
+            Assert.Equal(f_str_correo("envia"), f_str_campo(l_str_correo, "ResponderA"))
+            Assert.Equal(l_int_idRegla.ToString, f_str_campo(l_str_correo, "IdEnvioCorreo"))
+            Assert.Contains("El documento <b>" & l_str_numero & "</b> cambió de estado", l_str_correo)
+            Assert.Equal("Acta de entrega", File.ReadAllText(Path.Combine(l_str_carpeta, Path.GetFileName(l_strV_adjuntos(0)))))
+            Assert.Equal("Fotos del equipo", File.ReadAllText(Path.Combine(l_str_carpeta, Path.GetFileName(l_strV_adjuntos(1)))))
+            Dim l_dtt_detalle As DataTable = f_dtt_detalleEnvio(l_int_idRegla)
+            Assert.Equal(1, l_dtt_detalle.Rows.Count)
+            Assert.Equal(l_obj_doc.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
+            Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
+            Assert.Equal(f_str_correo("ana") & "," & f_str_correo("luis") & "," & f_str_correo("cliente"), l_dtt_detalle.Rows(0)("email"))
+
+            ' Una regla sin destinatarios no envía: el detalle del registro lo dice.
+            l_obj_doc.a_int_id_estadoTipoDocumento = 23
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario))
+            l_dtt_detalle = f_dtt_detalleEnvio(l_int_idReglaVacia)
+            Assert.False(CBool(l_dtt_detalle.Rows(0)("enviado")))
+            Assert.Contains(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "correo_sinEmailDestinatario"), l_dtt_detalle.Rows(0)("detalleRegistroEnvio").ToString)
+            Assert.Contains("El correo no tiene destinatarios válidos", l_dtt_detalle.Rows(0)("detalleRegistroEnvio").ToString)
+        Finally
+            s_borrarReglas(l_int_idRegla, l_int_idReglaVacia)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub COR_1_enviaElReporteFirmadoALosCorreosDados()
+        Dim l_int_idUsuario As Integer = f_int_usuario("tecnico")
+        Dim l_obj_prog As New ort_programacion(l_int_idUsuario)
+        l_obj_prog.a_str_programacion = "tecnico_OT-" & m_str_marca
+        l_obj_prog.a_int_id_usuario = l_int_idUsuario
+        l_obj_prog.a_dat_desde_fh = Now.Date.AddHours(8)
+        l_obj_prog.a_dbl_duracion = 2
+        Assert.Equal("", l_obj_prog.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_int_idRegla As Integer = f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {})
+        Try
+            Dim l_str_firmado As String = f_str_archivo("reporteFirmado", "Reporte con firma del cliente")
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_envioCorreoReporteTecnicoFirmado(l_obj_prog.a_int_id, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario,
+                                                                                                                         {l_str_firmado}, f_dtt_correos(f_str_correo("cliente"), f_str_correo("jefe"))))
+
+            Dim l_str_carpeta As String = f_str_carpetaCorreoApi("Reporte firmado tecnico_OT-" & m_str_marca)
+            Dim l_str_correo As String = File.ReadAllText(Path.Combine(l_str_carpeta, "correo.txt"))
+            Assert.Equal(f_str_correo("cliente") & "," & f_str_correo("jefe"), f_str_campo(l_str_correo, "Para"))
+            Assert.Contains("Se adjunta el documento firmado", l_str_correo)
+            Assert.Equal("Reporte con firma del cliente", File.ReadAllText(Path.Combine(l_str_carpeta, Path.GetFileName(l_str_firmado))))
+            Dim l_dtt_detalle As DataTable = f_dtt_detalleEnvio(l_int_idRegla)
+            Assert.Equal(l_obj_prog.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
+            Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
+        Finally
+            s_borrarReglas(l_int_idRegla)
+        End Try
     End Sub
 
 End Class
