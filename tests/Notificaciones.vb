@@ -138,11 +138,9 @@ Public Class Notificaciones
         Return l_obj
     End Function
 
-    ''' <summary>Las filas del detalle del único registro de envío de una regla.</summary>
+    ''' <summary>Las filas del detalle de los registros de envío de una regla (uno por envío), en orden.</summary>
     Private Shared Function f_dtt_detalleEnvio(ByVal p_int_idRegla As Integer) As DataTable
-        Dim l_dtt_registro As DataTable = gen_registroEnvio.f_dttgen_registroEnvios("id_envioCorreo = " & p_int_idRegla, "id", "", "01")
-        Assert.Equal(1, l_dtt_registro.Rows.Count)
-        Return gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio = " & l_dtt_registro.Rows(0)("id").ToString, "id", "", "01")
+        Return gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio in (select id from gen_registroEnvio where id_envioCorreo = " & p_int_idRegla & ")", "id", "", "01")
     End Function
 #End Region
 
@@ -275,6 +273,42 @@ Public Class Notificaciones
             Dim l_dtt_detalle As DataTable = f_dtt_detalleEnvio(l_int_idRegla)
             Assert.Equal(l_obj_prog.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
             Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
+        Finally
+            s_borrarReglas(l_int_idRegla)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub COR_2_respondeUnComentarioPorCorreo()
+        Dim l_int_idUsuario As Integer = f_int_usuario("responde")
+        Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.solicitudServicio, 11)
+        Dim l_obj_comentario As New doc_documentoComentario(l_int_idUsuario)
+        l_obj_comentario.a_int_id_documento = l_obj_doc.a_int_id
+        l_obj_comentario.a_str_documentoComentario = "Consulta " & m_str_marca
+        l_obj_comentario.a_str_comentario = "El repuesto llega el lunes."
+        l_obj_comentario.a_int_id_usuario = l_int_idUsuario
+        Assert.Equal("", l_obj_comentario.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_int_idRegla As Integer = f_int_regla("8_respuestaComentario", "Respuesta a [documentoComentario]", "doc_documentoComentario", {})
+        Try
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarRespuestaComentario(l_obj_comentario, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario,
+                                                                                                                  f_dtt_correos(f_str_correo("autor"), f_str_correo("copia"))))
+
+            Dim l_str_correo As String = File.ReadAllText(Path.Combine(f_str_carpetaCorreoApi("Respuesta a Consulta " & m_str_marca), "correo.txt"))
+            Assert.Equal(f_str_correo("autor") & "," & f_str_correo("copia"), f_str_campo(l_str_correo, "Para"))
+            Assert.Equal(f_str_correo("autor"), f_str_campo(l_str_correo, "ResponderA"))
+            Assert.Contains("<b>Consulta " & m_str_marca & "</b>:</p><p>El repuesto llega el lunes.</p>", l_str_correo)
+            Dim l_dtt_detalle As DataTable = f_dtt_detalleEnvio(l_int_idRegla)
+            Assert.Equal(l_obj_comentario.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
+            Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
+            Assert.Equal("", l_dtt_detalle.Rows(0)("detalleRegistroEnvio"))
+
+            ' Una dirección con espacios queda anotada en el registro; el correo sale a las válidas.
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarRespuestaComentario(l_obj_comentario, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario,
+                                                                                                                  f_dtt_correos(f_str_correo("autor"), "mal " & f_str_correo("copia"))))
+            l_dtt_detalle = f_dtt_detalleEnvio(l_int_idRegla)
+            Assert.Equal(2, l_dtt_detalle.Rows.Count)
+            Assert.Contains(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "correo_contieneEspacios"), l_dtt_detalle.Rows(1)("detalleRegistroEnvio").ToString)
+            Assert.Equal(f_str_correo("autor"), f_str_campo(f_strL_correosApi().Last(), "Para"))
         Finally
             s_borrarReglas(l_int_idRegla)
         End Try

@@ -3,9 +3,9 @@
 ' - POST api/notificaciones/correo/basic y api/notificaciones/correo/GSuite, con Basic
 '   "token@envioCorreo:<sesión>": recibe el correo (Asunto, Cuerpo en base64, Receptores, bcc,
 '   ResponderA, IdEnvioCorreo, Archivos con nombre y base64; un archivo sin base64 es una ruta de
-'   este mismo equipo y se lee de ahí) y lo "envía" escribiéndolo en Carpeta\correos\<n>\correo.txt
-'   con sus adjuntos al lado. Responde {respuesta, descripcion}: 200 si lo envió, 400 si no tiene
-'   ningún destinatario válido o falta un adjunto.
+'   este mismo equipo y se lee de ahí) y lo "envía" a sus direcciones válidas escribiéndolo en
+'   Carpeta\correos\<n>\correo.txt con sus adjuntos al lado. Responde {respuesta, descripcion}:
+'   200 si lo envió, 400 si no tiene ningún destinatario válido o falta un adjunto.
 ' - POST api/documentos/notificarPuntosIntegracion, con Basic "token@cambioestado:<token>": recibe
 '   la lista [{id_documento, id_puntoIntegracion}] y deja un aviso por punto en
 '   Carpeta\integraciones\<n>.txt.
@@ -130,7 +130,7 @@ Namespace Global.servidores
             If p_obj_lista IsNot Nothing Then
                 For Each l_obj As JToken In p_obj_lista
                     Dim l_str As String = CStr(l_obj).Trim()
-                    If l_str.Contains("@") Then l_strL.Add(l_str)
+                    If Text.RegularExpressions.Regex.IsMatch(l_str, "^[^@\s,]+@[^@\s,]+\.[^@\s,]+$") Then l_strL.Add(l_str)
                 Next
             End If
             Return l_strL
