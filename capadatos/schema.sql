@@ -2737,4 +2737,9 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 -- Parámetros que el motor de correo lee sin mirar si existen: correoCertificado (el constructor de
 -- samm_notificacion.Correo le aplica CBool) y archivosEnBD (Rows(0) al juntar los adjuntos).
 INSERT INTO gen_config (eid, modulo, config, Valor) VALUES ('01', 'otros', 'correoCertificado', '0'), ('01', 'general', 'archivosEnBD', '0');
+-- Los alquileres con el correo de su cliente como email_tercero: la tabla de las reglas de correo
+-- "7_" (notificacionAlquiler), que Correo.f_strenviarCorreoAlquileres lee por su nombre ("v_").
+CREATE VIEW v_notificacionAlquiler AS
+  SELECT d.id, d.eid, d.active, d.prefijo, d.documento_numero, d.documento, d.id_tercero_cliente, a.fechaFin_ff, t.tercero, t.email AS email_tercero
+  FROM doc_documento d JOIN `doc_documento.alquiler` a ON a.id = d.id LEFT JOIN ter_tercero t ON t.id = d.id_tercero_cliente;
 

@@ -314,4 +314,80 @@ Public Class Notificaciones
         End Try
     End Sub
 
+    <Fact>
+    Public Sub COR_3_notificaLosAlquileresConRegistroYReintento()
+        ' La regla de alquileres envía por GSuite y actúa como el usuario 1, que necesita su sesión.
+        s_sesion(1)
+        Dim l_int_idUsuario As Integer = f_int_usuario("alquileres")
+        Dim l_int_idRegla As Integer = f_int_regla("7_notificacionAlquiler", "Su alquiler [prefijo]-[documento_numero] " & m_str_marca, "v_notificacionAlquiler", {},
+                                                   p_int_idRemitente:=f_int_remitente("alquileres@sellario.test", "smtp.gmail.com", "", True))
+        Dim l_intV_alquileres As Integer() = {f_int_alquiler(f_str_correo("clienteA")), f_int_alquiler("clienteSinCorreo")}
+        Try
+            Dim l_obj_correo As New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid)
+            Dim l_dtr_regla As DataRow = gen_envioCorreo.f_dttgen_envioCorreos("id = " & l_int_idRegla, "", "id,envioCorreo,estrategia,envioCorreo_codigo,tabla,id_reporte,correoAdicional,plantillaAdjunto,id_remitenteCorreo,gen_remitenteCorreo_esGSuite", Datos.c_str_eid).Rows(0)
+
+            ' Primer envío: se registra, se anotan los alquileres y se envía a cada uno.
+            Dim l_int_idRegistro1 As Integer = f_int_registrarEnvio(l_obj_correo, l_dtr_regla, l_intV_alquileres, 0, l_int_idUsuario)
+            Dim l_strV_respuestas As String() = l_intV_alquileres.Select(Function(a) f_str_notificarAlquiler(l_obj_correo, l_dtr_regla, a, l_int_idRegistro1, l_int_idUsuario)).ToArray()
+            Assert.Equal("", l_strV_respuestas(0))
+            Assert.Equal(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorServidor") & "El correo no tiene destinatarios válidos<br>", l_strV_respuestas(1))
+            Assert.Equal("", l_obj_correo.f_str_actualizarRegistroEnvio(l_int_idRegistro1, True, l_int_idUsuario, Datos.c_str_eid))
+            Assert.True(CBool(gen_registroEnvio.f_dttgen_registroEnvios("id = " & l_int_idRegistro1, "", "reintentar", "01").Rows(0)(0)))
+
+            ' Se corrige el correo del cliente: el alquiler pendiente ya no coincide con lo registrado.
+            tablas.f_dtt_ejecutarcomando("update ter_tercero set email = '" & f_str_correo("clienteB") & "' where id = (select id_tercero_cliente from doc_documento where id = " & l_intV_alquileres(1) & ")")
+            Assert.Equal(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorAplicacion") & Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorDestinatario") & "<br>",
+                         l_obj_correo.f_strenviarCorreoAlquileres(l_dtr_regla, l_intV_alquileres(1), Datos.c_str_eid, l_int_idRegistro1))
+
+            ' El reintento anota solo lo que quedó por enviar y lo envía.
+            Dim l_int_idRegistro2 As Integer = f_int_registrarEnvio(l_obj_correo, l_dtr_regla, l_intV_alquileres, l_int_idRegistro1, l_int_idUsuario)
+            Dim l_dtt_detalle2 As DataTable = gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio = " & l_int_idRegistro2, "", "", "01")
+            Assert.Equal(1, l_dtt_detalle2.Rows.Count)
+            Assert.Equal(l_intV_alquileres(1), CInt(l_dtt_detalle2.Rows(0)("idObjeto")))
+            Assert.Equal("", f_str_notificarAlquiler(l_obj_correo, l_dtr_regla, l_intV_alquileres(1), l_int_idRegistro2, l_int_idUsuario))
+            Assert.True(CBool(gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio = " & l_int_idRegistro2, "", "enviado", "01").Rows(0)(0)))
+            Assert.Equal(l_int_idRegistro1, CInt(gen_registroEnvio.f_dttgen_registroEnvios("id = " & l_int_idRegistro2, "", "id_registroEnvio", "01").Rows(0)(0)))
+
+            Dim l_strL As List(Of String) = f_strL_correosApi()
+            Assert.Equal(2, l_strL.Count)
+            Assert.Equal({f_str_correo("clienteA"), f_str_correo("clienteB")}, l_strL.Select(Function(c) f_str_campo(c, "Para")).ToArray())
+            Assert.All(l_strL, Sub(c) Assert.Equal("gsuite", f_str_campo(c, "Canal")))
+            Assert.Contains("Le enviamos una notificación sobre su alquiler de equipos.", l_strL(1))
+        Finally
+            s_borrarReglas(l_int_idRegla)
+        End Try
+    End Sub
+
+    Private Function f_int_alquiler(ByVal p_str_correoCliente As String) As Integer
+        Dim l_obj_tercero As New ter_tercero(Datos.f_int_tercero("Cliente " & Datos.f_str_marca()), 1)
+        l_obj_tercero.a_str_email = p_str_correoCliente
+        Assert.Equal("", l_obj_tercero.f_strActualizar())
+        Dim l_obj As New doc_documento_alquiler(1)
+        l_obj.a_int_id_subtipoDocumento = 16
+        l_obj.a_int_id_tipodocumento = 9
+        l_obj.a_int_id_estadoTipoDocumento = 93
+        l_obj.a_str_prefijo = "ALQ"
+        l_obj.a_int_documento_numero = New Random().Next(1000, 999999)
+        l_obj.a_int_id_tercero_cliente = l_obj_tercero.a_int_id
+        l_obj.a_dat_fechaFin_ff = Now.Date.AddDays(3)
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Lo que hace la página de envíos: registra el envío de la regla y anota los alquileres por enviar.</summary>
+    Private Function f_int_registrarEnvio(ByVal p_obj_correo As Correo, ByVal p_dtr_regla As DataRow, ByVal p_intV_alquileres As Integer(), ByVal p_int_idRegistroAnterior As Integer, ByVal p_int_idUsuario As Integer) As Integer
+        Assert.Equal("", p_obj_correo.f_str_registrarEnvioCorreo("Notificación de alquileres", "v_notificacionAlquiler", p_int_idRegistroAnterior > 0, CInt(p_dtr_regla("id")), p_int_idRegistroAnterior, p_int_idUsuario, Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_int_idRegistro As Integer = CInt(gen_registroEnvio.f_dttgen_registroEnvios("id_envioCorreo = " & p_dtr_regla("id").ToString, "id desc", "top 1 id", "01").Rows(0)(0))
+        Dim l_dtt_alquileres As DataTable = tablas.f_dtt_tablasIDAE("v_notificacionAlquiler", "id, email_tercero", "id in (" & String.Join(",", p_intV_alquileres) & ")")
+        Assert.Equal("", p_obj_correo.f_str_insertarCorreosRegistroEnvio(l_dtt_alquileres, l_int_idRegistro, p_int_idUsuario, Datos.c_str_uid, Datos.c_str_eid, p_int_idRegistroAnterior))
+        Return l_int_idRegistro
+    End Function
+
+    ''' <summary>Lo que hace la página por cada alquiler: lo envía y anota el resultado (si falló, queda para reenviar).</summary>
+    Private Function f_str_notificarAlquiler(ByVal p_obj_correo As Correo, ByVal p_dtr_regla As DataRow, ByVal p_int_idAlquiler As Integer, ByVal p_int_idRegistro As Integer, ByVal p_int_idUsuario As Integer) As String
+        Dim l_str_respuesta As String = p_obj_correo.f_strenviarCorreoAlquileres(p_dtr_regla, p_int_idAlquiler, Datos.c_str_eid, p_int_idRegistro)
+        Assert.Equal("", p_obj_correo.f_str_actualizarDetalleRegistroEnvio(p_int_idAlquiler, p_int_idRegistro, l_str_respuesta, l_str_respuesta = "", l_str_respuesta <> "", p_int_idUsuario, Datos.c_str_eid))
+        Return l_str_respuesta
+    End Function
+
 End Class
