@@ -2040,7 +2040,8 @@ CREATE TABLE `syn_puntoIntegracion_estadoTipoDocumento` (
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `puntoIntegracion_estadoTipoDocumento` TEXT NOT NULL DEFAULT '',
   `idRolEstado` TEXT NOT NULL DEFAULT '',
-  `id_estadoTipoDocumento` INT NOT NULL DEFAULT 0
+  `id_estadoTipoDocumento` INT NOT NULL DEFAULT 0,
+  `id_puntoIntegracion` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `tax_nivelTax` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

@@ -390,4 +390,34 @@ Public Class Notificaciones
         Return l_str_respuesta
     End Function
 
+    <Fact>
+    Public Sub DOC_2_avisaElCambioDeEstadoALosPuntosDeIntegracion()
+        Dim l_int_idUsuario As Integer = f_int_usuario("integra")
+        Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.ordenTrabajo, 21)
+        ' El estado dice en su descripción la ruta de la API que recibe el aviso.
+        Dim l_obj_estado As New doc_estadoTipoDocumento(1)
+        l_obj_estado.a_int_id_tipoDocumento = 2
+        l_obj_estado.a_str_estadoTipoDocumento = "Integrado " & m_str_marca
+        l_obj_estado.a_str_estadoTipoDocumento_codigo = "INT"
+        l_obj_estado.a_str_descripcion = "api/documentos/notificarPuntosIntegracion"
+        Assert.Equal("", l_obj_estado.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        For Each l_int_punto As Integer In {41, 42}
+            tablas.f_dtt_ejecutarcomando("insert into syn_puntoIntegracion_estadoTipoDocumento (eid, id_estadoTipoDocumento, idRolEstado, id_puntoIntegracion) values ('01', " & l_obj_estado.a_int_id & ", '0', " & l_int_punto & ")")
+        Next
+
+        Assert.Equal("", New Documento().f_str_consumirPuntoIntegracionXEstadoDocumento(l_obj_doc, l_obj_estado.a_int_id, "Listo para facturar", True, "tok" & m_str_marca, l_int_idUsuario, Datos.c_str_eid, Datos.c_str_uid))
+
+        Dim l_str_aviso As String = Directory.GetFiles(s_obj_api.CarpetaIntegraciones).Select(Function(a) File.ReadAllText(a)).Single(Function(t) t.Contains("tok" & m_str_marca))
+        Assert.Contains("documento " & l_obj_doc.a_int_id & " punto 41" & vbLf & "documento " & l_obj_doc.a_int_id & " punto 42", l_str_aviso.Replace(vbCr, ""))
+        Dim l_dtt_historico As DataTable = doc_documento_estadoTipoDocumento.f_dttdoc_documento_estadoTipoDocumentos("id_documento = " & l_obj_doc.a_int_id, "id", "", "01")
+        Assert.Equal(1, l_dtt_historico.Rows.Count)
+        Assert.Equal(l_obj_estado.a_int_id, CInt(l_dtt_historico.Rows(0)("id_estadoTipoDocumento")))
+        Assert.Equal("Listo para facturar" & Environment.NewLine & "SAMMAPI: " & Environment.NewLine & "{""respuesta"":200,""descripcion"":""Notificados 2 puntos de integración del documento " & l_obj_doc.a_int_id & """}", l_dtt_historico.Rows(0)("notas"))
+        Assert.Equal("Listo para facturar", doc_documentoComentario.f_dttdoc_documentoComentarios("id_documento = " & l_obj_doc.a_int_id, "", "comentario", "01").Rows(0)(0))
+
+        ' Sin token no se llama a la API: queda solo el histórico.
+        Assert.Equal("", New Documento().f_str_consumirPuntoIntegracionXEstadoDocumento(l_obj_doc, l_obj_estado.a_int_id, "Otra vez", False, "", l_int_idUsuario, Datos.c_str_eid, Datos.c_str_uid))
+        Assert.Equal("Otra vez", doc_documento_estadoTipoDocumento.f_dttdoc_documento_estadoTipoDocumentos("id_documento = " & l_obj_doc.a_int_id, "id desc", "notas", "01").Rows(0)(0))
+    End Sub
+
 End Class
