@@ -2743,4 +2743,9 @@ INSERT INTO gen_config (eid, modulo, config, Valor) VALUES ('01', 'otros', 'corr
 CREATE VIEW v_notificacionAlquiler AS
   SELECT d.id, d.eid, d.active, d.prefijo, d.documento_numero, d.documento, d.id_tercero_cliente, a.fechaFin_ff, t.tercero, t.email AS email_tercero
   FROM doc_documento d JOIN `doc_documento.alquiler` a ON a.id = d.id LEFT JOIN ter_tercero t ON t.id = d.id_tercero_cliente;
+-- La prioridad ALTA de las solicitudes (tipo 1), que Documento.f_str_CrearSolicitudAyuda manda al
+-- sitio de soporte.
+INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_tipoDocumento)
+  SELECT '01', 'Alta', 'ALTA', 8, 1 FROM DUAL
+  WHERE NOT EXISTS (SELECT 1 FROM doc_prioridadDocumento WHERE eid = '01' AND id_tipoDocumento = 1 AND prioridadDocumento_codigo = 'ALTA');
 

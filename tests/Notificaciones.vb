@@ -420,4 +420,33 @@ Public Class Notificaciones
         Assert.Equal("Otra vez", doc_documento_estadoTipoDocumento.f_dttdoc_documento_estadoTipoDocumentos("id_documento = " & l_obj_doc.a_int_id, "id desc", "notas", "01").Rows(0)(0))
     End Sub
 
+    <Fact>
+    Public Sub DOC_32_creaLaSolicitudDeAyudaEnElSitioDeSoporte()
+        Dim l_str_respuesta As String = Documento.f_str_CrearSolicitudAyuda("No cierra la OT " & m_str_marca, f_int_usuario("ayuda"), Datos.c_str_eid, Datos.c_str_uid)
+
+        ' La respuesta del sitio vuelve tal cual (sin corchetes): la solicitud creada.
+        Dim l_obj_respuesta As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(l_str_respuesta)
+        Assert.Equal("No cierra la OT " & m_str_marca, CStr(l_obj_respuesta("motivoServicio")))
+        Dim l_obj_solicitud As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(Path.Combine(s_obj_soporte.CarpetaSolicitudes, CStr(l_obj_respuesta("numero")) & ".json")))
+        Assert.Equal(Datos.c_str_uid, CStr(l_obj_solicitud("id_equipo")))
+        Assert.Equal(CInt(enu_subTipoDocumento.solicitudServicio), CInt(l_obj_solicitud("id_subtipoDocumento")))
+        Assert.Equal(CInt(doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("id_tipoDocumento = 1 and prioridadDocumento_codigo = 'ALTA'", "", "id", "01").Rows(0)(0)), CInt(l_obj_solicitud("id_prioridadDocumento")))
+        Assert.Equal("No cierra la OT " & m_str_marca, CStr(l_obj_solicitud("motivoServicio")))
+    End Sub
+
+    <Fact>
+    Public Sub SEG_7_reportaLaLicenciaAlApiDeSoporte()
+        Dim l_int_antes As Integer = If(Directory.Exists(s_obj_soporte.CarpetaCaracteristicas), Directory.GetFiles(s_obj_soporte.CarpetaCaracteristicas).Length, 0)
+
+        Assert.Equal("", Aplicacion.f_str_ApiCredenciales("usuario", "clave"))
+
+        ' La característica UIS del "equipo" que es la licencia de esta instalación, con la fecha de hoy.
+        Dim l_strV_archivos As String() = Directory.GetFiles(s_obj_soporte.CarpetaCaracteristicas).OrderBy(Function(a) a).ToArray()
+        Assert.Equal(l_int_antes + 1, l_strV_archivos.Length)
+        Dim l_obj As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(l_strV_archivos.Last()))
+        Assert.Equal("UIS", CStr(l_obj("id_atributo")))
+        Assert.Equal(Configuration.ConfigurationManager.AppSettings("licencia"), CStr(l_obj("id_equipo")))
+        Assert.Equal(Now.ToString("yyyy-MM-dd"), CStr(l_obj("equipoAtributo")))
+    End Sub
+
 End Class
