@@ -449,4 +449,59 @@ Public Class Notificaciones
         Assert.Equal(Now.ToString("yyyy-MM-dd"), CStr(l_obj("equipoAtributo")))
     End Sub
 
+    <Fact>
+    Public Sub CNT_7_recuerdaPorCorreoLasVisitasQueSeAcercan()
+        Dim l_int_idCargo As Integer = f_int_cargo()
+        f_int_usuario("coordina", l_int_idCargo)
+        f_int_usuario("supervisa", l_int_idCargo)
+        Dim l_int_idUsuario As Integer = f_int_usuario("contratos")
+        Dim l_obj_contrato As New cnt_contrato(l_int_idUsuario)
+        l_obj_contrato.a_str_contrato = "Contrato " & m_str_marca
+        l_obj_contrato.a_int_diasCumplimiento = 2
+        Assert.Equal("", l_obj_contrato.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Cliente " & m_str_marca), "Sede " & m_str_marca)
+        ' Dos visitas que vencen en los días de cumplimiento del contrato, una lejana y una ya recordada.
+        Dim l_intV_visitas As Integer() = {f_int_visita(l_obj_contrato.a_int_id, l_int_idSucursal, Now.Date.AddDays(2).AddHours(9), ""),
+                                           f_int_visita(l_obj_contrato.a_int_id, l_int_idSucursal, Now.Date.AddDays(2).AddHours(15), ""),
+                                           f_int_visita(l_obj_contrato.a_int_id, l_int_idSucursal, Now.Date.AddDays(20), ""),
+                                           f_int_visita(l_obj_contrato.a_int_id, l_int_idSucursal, Now.Date.AddDays(2).AddHours(10), "ya recordada")}
+        Dim l_int_idRegla As Integer = f_int_regla("6_recordatorioVisita", "Recordatorio [visitaFija]", "cnt_visitaFija", {l_int_idCargo})
+        Try
+            Contrato.s_enviarcorreosVisitas(l_int_idUsuario, Datos.c_str_eid)
+
+            Dim l_strL As List(Of String) = f_strL_correosApi()
+            Assert.Equal(2, l_strL.Count)
+            For i As Integer = 0 To 1
+                Assert.Equal("Recordatorio Visita " & i & " " & m_str_marca, f_str_campo(l_strL(i), "Asunto"))
+                Assert.Equal(f_str_correo("coordina") & "," & f_str_correo("supervisa"), f_str_campo(l_strL(i), "Para"))
+                Assert.Contains("Le recordamos la visita <b>Visita " & i & " " & m_str_marca & "</b>", l_strL(i))
+                Dim l_obj_visita As New cnt_visitaFija(l_intV_visitas(i), 1)
+                Assert.EndsWith("|" & f_str_correo("coordina") & "," & f_str_correo("supervisa"), l_obj_visita.a_str_correoRecordatorio)
+                Assert.Equal(l_intV_visitas(i), CInt(f_dtt_detalleEnvio(l_int_idRegla).Rows(i)("idObjeto")))
+            Next
+            Assert.Equal("", New cnt_visitaFija(l_intV_visitas(2), 1).a_str_correoRecordatorio)
+            Assert.Equal("ya recordada", New cnt_visitaFija(l_intV_visitas(3), 1).a_str_correoRecordatorio)
+
+            ' Una segunda pasada no repite los recordatorios.
+            Contrato.s_enviarcorreosVisitas(l_int_idUsuario, Datos.c_str_eid)
+            Assert.Equal(2, f_strL_correosApi().Count)
+        Finally
+            s_borrarReglas(l_int_idRegla)
+        End Try
+    End Sub
+
+    Private Function f_int_visita(ByVal p_int_idContrato As Integer, ByVal p_int_idSucursal As Integer, ByVal p_dat_fecha As Date, ByVal p_str_correoRecordatorio As String) As Integer
+        Dim l_obj_equipo As New cnt_contratoEquipo(1)
+        l_obj_equipo.a_int_id_contrato = p_int_idContrato
+        l_obj_equipo.a_int_id_equipo = Datos.f_int_equipo(p_int_idSucursal, "S" & Datos.f_str_marca())
+        Assert.Equal("", l_obj_equipo.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj As New cnt_visitaFija(1)
+        l_obj.a_int_id_contratoEquipo = l_obj_equipo.a_int_id
+        l_obj.a_dat_fecha_ff = p_dat_fecha
+        l_obj.a_str_visitaFija = "Visita " & cnt_visitaFija.f_dttcnt_visitaFijas("cnt_contratoEquipo_id_contrato = " & p_int_idContrato, "", "id", "").Rows.Count & " " & m_str_marca
+        l_obj.a_str_correoRecordatorio = p_str_correoRecordatorio
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
 End Class
