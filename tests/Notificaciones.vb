@@ -504,4 +504,48 @@ Public Class Notificaciones
         Return l_obj.a_int_id
     End Function
 
+    <Fact>
+    Public Sub PRG_2_laProgramacionAvisaACadaTecnicoConLaCitaYElReporte()
+        Dim l_int_idUsuario As Integer = f_int_usuario("programa")
+        Dim l_intV_tecnicos As Integer() = {f_int_usuario("tecuno", 0, False), f_int_usuario("tecdos", 0, False)}
+        Dim l_obj_ot As New doc_documento_ot(1)
+        l_obj_ot.a_int_id_subtipoDocumento = enu_subTipoDocumento.ordenTrabajo
+        l_obj_ot.a_int_id_tipodocumento = 2
+        l_obj_ot.a_int_id_estadoTipoDocumento = 22
+        l_obj_ot.a_str_prefijo = "OT"
+        l_obj_ot.a_int_documento_numero = New Random().Next(1000, 999999)
+        l_obj_ot.a_str_documento_ot = "Mantenimiento " & m_str_marca
+        l_obj_ot.a_str_direccionUbicacion = "Calle 5 # 10-20"
+        Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        ' La regla avisa al técnico de cada programación (correoAdicional), con la cita y el reporte 7.
+        Dim l_int_idRegla As Integer = f_int_regla("2_programacion", "Programación [programacion]", "ort_programacion", {}, p_int_idReporte:=7,
+                                                   p_str_plantillaAdjunto:="citaProgramacion.ics", p_str_correoAdicional:="seg_usuario|id=[id_usuario]*")
+        Try
+            Dim l_dat_inicio As Date = Now.Date.AddDays(30).AddHours(8)
+            Assert.Equal(0, Programacion.f_bln_agregarProgramacionUnitaria(l_obj_ot.a_int_id, String.Join(",", l_intV_tecnicos), l_dat_inicio, 3, "Cambio de aceite", "", l_int_idUsuario,
+                                                                            Datos.c_str_uid, Datos.c_str_eid, Web.HttpContext.Current.Server.MapPath("../../archivos/temp/"), ""))
+
+            Dim l_dtt_prog As DataTable = ort_programacion.f_dttort_programaciones("[id_documento.ot] = " & l_obj_ot.a_int_id, "id", "id, id_usuario, programacion", "01")
+            Assert.Equal(2, l_dtt_prog.Rows.Count)
+            For i As Integer = 0 To 1
+                Dim l_str_nombre As String = {"tecuno", "tecdos"}(i)
+                Dim l_int_idProg As Integer = CInt(l_dtt_prog.Rows(i)("id"))
+                Dim l_str_carpeta As String = f_str_carpetaCorreoApi("Programación " & l_str_nombre & m_str_marca & "_OT-" & l_obj_ot.a_int_documento_numero)
+                Dim l_str_correo As String = File.ReadAllText(Path.Combine(l_str_carpeta, "correo.txt"))
+                Assert.Equal(f_str_correo(l_str_nombre), f_str_campo(l_str_correo, "Para"))
+                Assert.Equal(f_str_campo(l_str_correo, "Sesion"), seg_sesion.f_dttseg_sesiones("id_usuario_creo = " & l_int_idUsuario, "", "sesion", "01").Rows(0)(0).ToString)
+                Assert.Contains("con una duración de 3 horas", l_str_correo)
+                ' La cita de calendario del técnico y el reporte que escribió info_sammWeb.asmx.
+                Dim l_str_cita As String = File.ReadAllText(Path.Combine(l_str_carpeta, "citaProgramacion_" & l_int_idProg & "_" & l_intV_tecnicos(i) & ".ics"))
+                Assert.Contains("DTSTART:" & l_dat_inicio.ToString("yyyyMMdd") & "T" & l_dat_inicio.AddHours(5).ToString("HH") & "0000Z", l_str_cita)
+                Assert.Contains("SUMMARY:Mantenimiento " & m_str_marca, l_str_cita)
+                Assert.Contains("LOCATION:Calle 5 # 10-20", l_str_cita)
+                Assert.Contains("Registro " & l_int_idProg, File.ReadAllText(Path.Combine(l_str_carpeta, "reporte_7_" & l_int_idProg & ".txt")))
+                Assert.True(CBool(f_dtt_detalleEnvio(l_int_idRegla).Rows(i)("enviado")))
+            Next
+        Finally
+            s_borrarReglas(l_int_idRegla)
+        End Try
+    End Sub
+
 End Class
