@@ -548,4 +548,30 @@ Public Class Notificaciones
         End Try
     End Sub
 
+    <Fact>
+    Public Sub DOC_1_elCambioDeEstadoEnviaElCorreoDeSuRegla()
+        If Aplicacion.f_str_parametroGeneral("devolverElementosOT", "documentos", "01") = "" Then Datos.s_config("documentos", "devolverElementosOT", "0")
+        Dim l_int_idCargo As Integer = f_int_cargo()
+        f_int_usuario("ana", l_int_idCargo)
+        f_int_usuario("luis", l_int_idCargo)
+        Dim l_int_idUsuario As Integer = f_int_usuario("aprueba")
+        Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.ordenTrabajo, 21)
+        Dim l_int_idRegla As Integer = f_int_regla("4_cambioEstado", "Aprobado [prefijo]-[documento_numero]", "doc_documento", {l_int_idCargo}, 22, enu_subTipoDocumento.ordenTrabajo)
+        Try
+            Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_doc, 22, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario, "", "", "Aprobada por el cliente " & m_str_marca,
+                                                                          Nothing, True, f_dtt_correos(f_str_correo("cliente"))))
+
+            Assert.Equal(22, New doc_documento(l_obj_doc.a_int_id, 1).a_int_id_estadoTipoDocumento)
+            Dim l_str_correo As String = File.ReadAllText(Path.Combine(f_str_carpetaCorreoApi("Aprobado OT-" & l_obj_doc.a_int_documento_numero), "correo.txt"))
+            Assert.Equal(f_str_correo("ana") & "," & f_str_correo("luis") & "," & f_str_correo("cliente"), f_str_campo(l_str_correo, "Para"))
+            Assert.Contains("El documento <b>OT-" & l_obj_doc.a_int_documento_numero & "</b> cambió de estado", l_str_correo)
+            Dim l_dtt_detalle As DataTable = f_dtt_detalleEnvio(l_int_idRegla)
+            Assert.Equal(1, l_dtt_detalle.Rows.Count)
+            Assert.Equal(l_obj_doc.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
+            Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
+        Finally
+            s_borrarReglas(l_int_idRegla)
+        End Try
+    End Sub
+
 End Class
