@@ -5,12 +5,21 @@ Imports sellario.samm_notificacion
 Imports servidores
 
 ''' <summary>
+''' Las pruebas de notificaciones corren solas, después de las demás: sus reglas de correo valen para
+''' todos los documentos y programaciones de la base, y cambian los parámetros de correo de gen_config.
+''' </summary>
+<CollectionDefinition("Notificaciones", DisableParallelization:=True)>
+Public Class ColeccionNotificaciones
+End Class
+
+''' <summary>
 ''' Notificaciones y servicios web (área 11): el motor de reglas de correo, el envío directo por SMTP
 ''' y por la API de notificaciones, el registro de envíos, los puntos de integración y el sitio de
 ''' soporte. Los servidores son los de stubs/servidores, iniciados una vez en 127.0.0.1 en los
 ''' puertos de tests/App.config; la petición web de cada prueba va al puerto del servicio
 ''' info_sammWeb.asmx (el de My.Settings).
 ''' </summary>
+<Collection("Notificaciones")>
 Public Class Notificaciones
 
     Private Const c_int_puertoSitio As Integer = 8092
@@ -37,9 +46,6 @@ Public Class Notificaciones
         PeticionWeb.s_iniciar(c_int_puertoSitio)
         Datos.s_config("otros", "correoServidor", "127.0.0.1")
         Datos.s_config("otros", "correoRemitente", "notificaciones@sellario.test")
-        Datos.s_config("otros", "correoCertificado", "0")
-        Datos.s_config("otros", "correoPuerto", "")
-        Datos.s_config("otros", "correoCredenciales", "")
     End Sub
 
 #Region "Ayudas"
@@ -167,6 +173,7 @@ Public Class Notificaciones
         Assert.True(l_obj_correo.f_bol_validarEnviodeCorreos())
         Datos.s_config("otros", "correoServidor", "noenviarmail")
         Assert.False(New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_bol_validarEnviodeCorreos())
+        Datos.s_config("otros", "correoServidor", "127.0.0.1")
         ' Un servidor que no atiende: el error vuelve como texto.
         Dim l_obj_correoCaido As New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid)
         l_obj_correoCaido.s_setRemitenteSegunReglaDeCorreo(f_int_remitente("ventas@sellario.test", "127.0.0.2"))
@@ -571,6 +578,30 @@ Public Class Notificaciones
             Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
         Finally
             s_borrarReglas(l_int_idRegla)
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub COR_1_losFallosDelEnvioQuedanEnElRegistroDeCadaRegla()
+        Dim l_int_idCargo As Integer = f_int_cargo()
+        f_int_usuario("ana", l_int_idCargo)
+        Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.cotizacion, 42)
+        ' Una regla cuyo código no tiene plantilla y otra que sí; quien envía no tiene sesión.
+        Dim l_intV_reglas As Integer() = {f_int_regla("4_sinPlantilla", "Sin plantilla " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion),
+                                          f_int_regla("4_cambioEstado", "Sin sesion " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion)}
+        Try
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, f_int_usuario("sinsesion", 0, False)))
+
+            Assert.Empty(f_strL_correosApi())
+            Dim l_dtr_sinPlantilla As DataRow = f_dtt_detalleEnvio(l_intV_reglas(0)).Rows(0)
+            Assert.False(CBool(l_dtr_sinPlantilla("enviado")))
+            Assert.Equal(f_str_correo("ana"), l_dtr_sinPlantilla("email"))
+            Assert.Equal(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorAplicacion") & Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorPlantilla") & "<br>", l_dtr_sinPlantilla("detalleRegistroEnvio"))
+            Dim l_dtr_sinSesion As DataRow = f_dtt_detalleEnvio(l_intV_reglas(1)).Rows(0)
+            Assert.False(CBool(l_dtr_sinSesion("enviado")))
+            Assert.EndsWith(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorServidor") & "No existe sesion de este usuario para enviar correo<br>", l_dtr_sinSesion("detalleRegistroEnvio").ToString)
+        Finally
+            s_borrarReglas(l_intV_reglas)
         End Try
     End Sub
 
