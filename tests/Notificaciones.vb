@@ -131,6 +131,7 @@ Public Class Notificaciones
         Next
         Return l_dtt
     End Function
+
     ''' <summary>Un documento del subtipo y estado dados, con su prefijo y un número.</summary>
     Private Function f_obj_documento(ByVal p_int_idSubtipo As Integer, ByVal p_int_idEstado As Integer) As doc_documento
         Dim l_obj As New doc_documento(1)
@@ -171,15 +172,20 @@ Public Class Notificaciones
         ' Un remitente que no existe deja el de gen_config; el servidor "noenviarmail" apaga los envíos.
         l_obj_correo.s_setRemitenteSegunReglaDeCorreo(0)
         Assert.True(l_obj_correo.f_bol_validarEnviodeCorreos())
+        Dim l_msg3 As New MailMessage() With {.Subject = "Aviso", .Body = "Otro mensaje"}
+        l_msg3.To.Add(f_str_correo("pedro"))
+        Assert.Equal("", l_obj_correo.f_str_enviarEMail(l_msg3))
+        Assert.Contains("X-Sobre-Remitente: notificaciones@sellario.test" & vbCrLf & "X-Sobre-Destinatarios: " & f_str_correo("pedro") & ",",
+                        Directory.GetFiles(s_obj_smtp.Carpeta).Select(Function(a) File.ReadAllText(a)).Single(Function(t) t.Contains(f_str_correo("pedro"))))
         Datos.s_config("otros", "correoServidor", "noenviarmail")
         Assert.False(New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_bol_validarEnviodeCorreos())
         Datos.s_config("otros", "correoServidor", "127.0.0.1")
         ' Un servidor que no atiende: el error vuelve como texto.
         Dim l_obj_correoCaido As New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid)
         l_obj_correoCaido.s_setRemitenteSegunReglaDeCorreo(f_int_remitente("ventas@sellario.test", "127.0.0.2"))
-        Dim l_msg2 As New MailMessage()
+        Dim l_msg2 As New MailMessage() With {.Subject = "Aviso", .Body = "Sin servidor"}
         l_msg2.To.Add(f_str_correo("ana"))
-        Assert.NotEqual("", l_obj_correoCaido.f_str_enviarEMail(l_msg2))
+        Assert.StartsWith("Message could not be sent.-//-Connection ", l_obj_correoCaido.f_str_enviarEMail(l_msg2))
     End Sub
 
     <Fact>
