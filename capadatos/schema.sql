@@ -2013,7 +2013,8 @@ CREATE TABLE `seg_usuario` (
   `usuario` TEXT NOT NULL DEFAULT '',
   `usuario_codigo` TEXT NOT NULL DEFAULT '',
   `cargo` TEXT NOT NULL DEFAULT '',
-  `id_grupo` INT NOT NULL DEFAULT 0
+  `id_grupo` INT NOT NULL DEFAULT 0,
+  `clave` TEXT NOT NULL DEFAULT ''
 );
 CREATE TABLE `seg_usuario_catalogo.equipo` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

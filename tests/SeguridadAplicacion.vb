@@ -1,0 +1,257 @@
+Imports System.Configuration
+Imports System.Security.Cryptography
+Imports System.Text
+Imports System.Text.RegularExpressions
+Imports sellario
+
+''' <summary>
+''' Seguridad (ingreso, sesiones, permisos, claves, licencia), las tablas genéricas de la
+''' aplicación, empresas, terceros, taxonomía, auditoría y el inicio.
+''' </summary>
+Public Class SeguridadAplicacion
+
+#Region "Ayudas"
+    ''' <summary>La clave guardada: Base64 de una sal de 16 bytes seguida de SHA1(sal + texto UTF-8).</summary>
+    Private Shared Function f_str_hashClave(ByVal p_str_clave As String) As String
+        Dim l_bytV_sal(15) As Byte
+        Using l_rng As New RNGCryptoServiceProvider()
+            l_rng.GetBytes(l_bytV_sal)
+        End Using
+        Using l_sha As New SHA1Managed()
+            Dim l_bytV_hash As Byte() = l_sha.ComputeHash(l_bytV_sal.Concat(Encoding.UTF8.GetBytes(p_str_clave)).ToArray())
+            Return Convert.ToBase64String(l_bytV_sal.Concat(l_bytV_hash).ToArray())
+        End Using
+    End Function
+
+    ''' <summary>Un usuario de la empresa dada con su clave guardada.</summary>
+    Private Shared Function f_int_usuario(ByVal p_str_login As String, ByVal p_int_idPerfil As Integer, Optional ByVal p_str_eid As String = c_str_eid,
+                                          Optional ByVal p_str_clave As String = "", Optional ByVal p_int_idCargo As Integer = 0, Optional ByVal p_int_idJefe As Integer = 0) As Integer
+        Dim l_obj As New seg_usuario(1)
+        l_obj.a_str_usuario = p_str_login
+        l_obj.a_str_nombre = "Nombre " & p_str_login
+        l_obj.a_int_id_perfil = p_int_idPerfil
+        l_obj.a_int_id_cargo = p_int_idCargo
+        l_obj.a_int_id_usuario = p_int_idJefe
+        l_obj.a_bol_accesoActivo = True
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, p_str_eid))
+        If p_str_clave <> "" Then
+            tablas.f_dtt_ejecutarcomando("update seg_usuario set clave='" & f_str_hashClave(p_str_clave) & "' where id=" & l_obj.a_int_id)
+        End If
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_int_sesion(ByVal p_int_idUsuario As Integer, ByVal p_str_sesion As String, ByVal p_int_minutosInactiva As Integer) As Integer
+        Dim l_obj As New seg_sesion(p_int_idUsuario)
+        l_obj.a_str_sesion = p_str_sesion
+        Assert.Equal("", l_obj.f_strInsertar("", c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update seg_sesion set fechaCreacion=dateadd(minute, -" & (p_int_minutosInactiva + 10) & ", getdate()), fechaModificacion=dateadd(minute, -" & p_int_minutosInactiva & ", getdate()) where id=" & l_obj.a_int_id)
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_str_licencia() As String
+        Return ConfigurationManager.AppSettings("licencia")
+    End Function
+#End Region
+
+#Region "Seguridad"
+    <Fact>
+    Public Sub SEG_1_sinLicenciaElIngresoSeRechaza()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_admin As Integer = f_int_usuario("adm" & l_str_marca, 1, p_str_clave:="Clave.123")
+        Dim l_int_otro As Integer = f_int_usuario("usu" & l_str_marca, 2, p_str_clave:="Clave.123")
+
+        ' El perfil 1 no pasa por la vigencia de la licencia, pero debe estar en la lista cifrada de
+        ' superadministradores, que sin licencia no tiene a nadie.
+        Dim l_est As Seguridad.est_VariablesAutenticacion = New Seguridad().f_est_validarUsuario("adm" & l_str_marca, "Clave.123", "", 1, f_str_licencia(), f_str_licencia(), c_str_eid, "ses" & l_str_marca)
+        Assert.False(l_est.bln_autenticado)
+        Assert.True(l_est.bln_licenciaActiva)
+        Assert.Equal(l_int_admin, l_est.int_id_usuario)
+        Assert.Equal(0, l_est.int_id_sesion)
+
+        ' Cualquier otro perfil pasa por la vigencia: sin llaves no hay fecha de expiración que leer.
+        Dim l_str_problema As String = ""
+        Assert.Throws(Of InvalidCastException)(Function() New Seguridad().f_est_validarUsuario("usu" & l_str_marca, "Clave.123", "", 1, f_str_licencia(), f_str_licencia(), c_str_eid, "ses" & l_str_marca, True, l_str_problema))
+        Assert.Equal("", l_str_problema)
+
+        ' Nadie entra: no se abre sesión ni se toca la cuenta.
+        Assert.Equal(0, seg_sesion.f_dttseg_sesiones("id_usuario_modifico in (" & l_int_admin & "," & l_int_otro & ")", "", "id", "").Rows.Count)
+        For Each l_int_id As Integer In {l_int_admin, l_int_otro}
+            Dim l_obj As New seg_usuario(l_int_id, 1)
+            Assert.Equal(0, l_obj.a_int_intentosFallidos)
+            Assert.Equal(0, l_obj.a_int_numeroIngresos)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub SEG_2_cierraLasSesionesInactivasYListaLasAbiertas()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_u1 As Integer = f_int_usuario("s1" & l_str_marca, 2)
+        Dim l_int_u2 As Integer = f_int_usuario("s2" & l_str_marca, 2)
+        s_config("seguridad", "minutosSesion", "60")
+        Dim l_int_s1 As Integer = f_int_sesion(l_int_u1, "a" & l_str_marca, 120)
+        Dim l_int_s2 As Integer = f_int_sesion(l_int_u2, "b" & l_str_marca, 120)
+        Dim l_int_s3 As Integer = f_int_sesion(l_int_u1, "c" & l_str_marca, 30)
+
+        Dim l_dtv As New DataView(Auditoria.f_dttsesionesActivas())
+        l_dtv.RowFilter = "id_sesion in (" & l_int_s1 & "," & l_int_s2 & "," & l_int_s3 & ")"
+        Assert.Equal(3, l_dtv.Count)
+        l_dtv.RowFilter = "id_sesion=" & l_int_s2
+        Assert.Equal("Nombre s2" & l_str_marca, l_dtv(0)("usuario"))
+        Assert.Equal(1, CInt(l_dtv(0)("inactividad")))
+        Assert.Equal("b" & l_str_marca, Seguridad.f_str_usuarioYaEstaLogeado(New seg_usuario(l_int_u2, 1), c_str_eid, c_str_eid, "sesion"))
+
+        ' Cierra las que pasan de minutosSesion; sin licencia no puede sumar los minutos consumidos.
+        Assert.Throws(Of InvalidCastException)(Function() New Seguridad().f_int_cerrarSesionUsuarios(f_str_licencia(), c_str_eid))
+        Assert.Equal(c_str_sesionCerrada, New seg_sesion(l_int_s1, 1).a_str_sesion)
+        Assert.Equal(c_str_sesionCerrada, New seg_sesion(l_int_s2, 1).a_str_sesion)
+        Assert.Equal("c" & l_str_marca, New seg_sesion(l_int_s3, 1).a_str_sesion)
+        Assert.Equal("", Seguridad.f_str_usuarioYaEstaLogeado(New seg_usuario(l_int_u2, 1), c_str_eid, c_str_eid, "sesion"))
+        Assert.Equal(l_int_s3.ToString, Seguridad.f_str_usuarioYaEstaLogeado(New seg_usuario(l_int_u1, 1), c_str_eid, c_str_eid, "id"))
+
+        ' Cierre con otro límite: cuenta usuarios y minutos (del ingreso a la última actividad más el límite).
+        Dim l_int_usuarios, l_int_minutos As Integer
+        Seguridad.s_cerrarsesiones("20", l_int_usuarios, l_int_minutos)
+        Assert.Equal(c_str_sesionCerrada, New seg_sesion(l_int_s3, 1).a_str_sesion)
+        Assert.True(l_int_usuarios >= 1)
+        Assert.True(l_int_minutos >= 30)
+        l_dtv = New DataView(Auditoria.f_dttsesionesActivas())
+        l_dtv.RowFilter = "id_sesion in (" & l_int_s1 & "," & l_int_s2 & "," & l_int_s3 & ")"
+        Assert.Equal(0, l_dtv.Count)
+    End Sub
+
+    Private Const c_str_sesionCerrada As String = "ok"
+
+    <Fact>
+    Public Sub SEG_3_permisosDeUnPerfil()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_perfil As Integer = f_int_perfil("p" & l_str_marca)
+        Dim l_int_otroPerfil As Integer = f_int_perfil("q" & l_str_marca)
+        Dim l_str_pagina As String = "pag" & l_str_marca & ".aspx"
+        Dim l_str_tabla As String = "tab" & l_str_marca
+        Dim l_int_pagina As Integer = f_int_funcionalidad("Página", 0, 3, l_str_pagina, "")
+        Dim l_int_tab As Integer = f_int_funcionalidad("Equipos", l_int_pagina, 1, "tabEquipos", "")
+        Dim l_int_barra As Integer = f_int_funcionalidad("Archivos", l_int_pagina, 2, l_str_tabla, "archivos")
+        Dim l_int_boton As Integer = f_int_funcionalidad("Guardar", l_int_pagina, 5, "btnGuardar", "guardar")
+        Dim l_int_item As Integer = f_int_funcionalidad("Imprimir OT", l_int_pagina, 5, "doc_documento.ot", "imprimir")
+        For Each l_obj In {({l_int_pagina, ""}), ({l_int_tab, l_str_pagina}), ({l_int_barra, l_str_tabla}), ({l_int_boton, l_str_pagina}), ({l_int_item, l_str_pagina})}
+            tablas.f_dtt_ejecutarcomando("insert into seg_perfil_funcionalidad (eid, id_perfil, id_funcionalidad, controlPadre, active) values ('01', " & l_int_perfil & ", " & l_obj(0) & ", '" & l_obj(1) & "', 1)")
+        Next
+
+        Dim l_obj_seguridad As New Seguridad()
+        l_obj_seguridad.s_setPermisos(l_int_perfil)
+        Assert.Equal(5, l_obj_seguridad.GetPermisos().Rows.Count)
+        Assert.True(l_obj_seguridad.f_bln_tienePermiso(l_str_pagina, "guardar"))
+        Assert.False(l_obj_seguridad.f_bln_tienePermiso(l_str_pagina, "eliminar"))
+        Assert.True(l_obj_seguridad.f_bol_tienePermisoEnBarraHerramientas(l_int_perfil, l_str_tabla, "archivos"))
+        Assert.False(l_obj_seguridad.f_bol_tienePermisoEnBarraHerramientas(l_int_perfil, "otra", "archivos"))
+        Assert.True(l_obj_seguridad.f_bol_tienePermisoItemDocumento(enu_tipoDocumento.ot, "imprimir"))
+        Assert.False(l_obj_seguridad.f_bol_tienePermisoItemDocumento(enu_tipoDocumento.solicitud, "imprimir"))
+        Assert.True(l_obj_seguridad.f_bol_permisosASPX(l_str_pagina, c_str_eid))
+        Assert.True(l_obj_seguridad.f_bol_permisosASPX("libre" & l_str_marca & ".aspx", c_str_eid))
+        Assert.Equal("Equipos", l_obj_seguridad.f_dtt_permisoTabEquipos(l_int_perfil, l_int_tab).Rows(0)("funcionalidad"))
+        Assert.Equal("tabEquipos", l_obj_seguridad.f_dtt_permisosTAB(l_int_perfil, l_int_pagina).Rows(0)("nombrecontrol"))
+        Assert.Equal(1, l_obj_seguridad.f_dtt_permisosBarraHerramientas(l_int_perfil, l_int_pagina).Rows.Count)
+
+        ' Otro perfil sin permisos: la página con funcionalidad le queda cerrada.
+        Dim l_obj_otro As New Seguridad()
+        l_obj_otro.s_setPermisos(l_int_otroPerfil)
+        Assert.Equal(0, l_obj_otro.GetPermisos().Rows.Count)
+        Assert.False(l_obj_otro.f_bol_permisosASPX(l_str_pagina, c_str_eid))
+        Assert.False(l_obj_otro.f_bln_tienePermiso(l_str_pagina, "guardar"))
+        Assert.Equal(0, l_obj_otro.f_dtt_permisosTAB(l_int_otroPerfil, l_int_pagina).Rows.Count)
+
+        ' El perfil 1 lo puede todo y ve las pestañas desde las funcionalidades.
+        Dim l_obj_admin As New Seguridad()
+        l_obj_admin.s_setPermisos(1)
+        Assert.True(l_obj_admin.f_bln_tienePermiso(l_str_pagina, "eliminar"))
+        Assert.True(l_obj_admin.f_bol_permisosASPX(l_str_pagina, c_str_eid))
+        Assert.Equal("tabEquipos", l_obj_admin.f_dtt_permisosTAB(1, l_int_pagina).Rows(0)("nombrecontrol"))
+        Assert.Equal("Equipos", l_obj_admin.f_dtt_permisoTabEquipos(1, l_int_tab).Rows(0)("funcionalidad"))
+
+        ' Sin perfil no hay permisos que cargar.
+        Assert.Equal("Debe inicializar la clase Seguridad con un idPerfil", Assert.Throws(Of Exception)(Function() New Seguridad().GetPermisos()).Message)
+    End Sub
+
+    Private Shared Function f_int_perfil(ByVal p_str_nombre As String) As Integer
+        Dim l_obj As New seg_perfil(1)
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update seg_perfil set perfil='" & p_str_nombre & "' where id=" & l_obj.a_int_id)
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_int_funcionalidad(ByVal p_str_nombre As String, ByVal p_int_padre As Integer, ByVal p_int_tipo As Integer, ByVal p_str_control As String, ByVal p_str_comando As String) As Integer
+        Return CInt(tablas.f_dtt_ejecutarcomando("insert into gui_funcionalidad (eid, funcionalidad, id_funcionalidad, id_tipoFuncionalidad, nombreControl, nombrecomando, active) values ('01', '" &
+                                                 p_str_nombre & "', " & p_int_padre & ", " & p_int_tipo & ", '" & p_str_control & "', '" & p_str_comando & "', 1); select last_insert_id() as id").Rows(0)("id"))
+    End Function
+
+    <Fact>
+    Public Sub SEG_4_politicaYGeneracionDeClaves()
+        s_config("seguridad", "claveExigeMayusculas", "1")
+        s_config("seguridad", "claveExigeNumeros", "1")
+        s_config("seguridad", "claveExigeSimbolos", "0")
+        s_config("seguridad", "claveLongitudMinima", "8")
+        Dim l_str_expresion As String = Seguridad.f_str_expresionRegularClaveSegura(c_str_eid)
+        Assert.Matches(l_str_expresion, "Segura123")
+        Assert.DoesNotMatch(l_str_expresion, "segura123")
+        Assert.DoesNotMatch(l_str_expresion, "SeguraSin")
+        Assert.DoesNotMatch(l_str_expresion, "Seg12")
+
+        Dim l_str_clave As String = Seguridad.f_str_GenerarClave()
+        Assert.Matches("^[a-zA-Z0-9]{7}$", l_str_clave)
+        Assert.Matches("^[a-zA-Z0-9]{12}$", Seguridad.f_str_GenerarClave(12))
+        Assert.Equal(24, New Seguridad().a_int_longitudClaveCifrado)
+
+        ' Sin exigencias la política es solo la longitud.
+        For Each l_str_config As String In {"claveExigeMayusculas", "claveExigeNumeros"}
+            s_config("seguridad", l_str_config, "0")
+        Next
+        Assert.Equal(".{8,}", Seguridad.f_str_expresionRegularClaveSegura(c_str_eid))
+    End Sub
+
+    <Fact>
+    Public Sub SEG_5_superadministradoresSinLicencia()
+        Dim l_str_eid As String = "S" & f_str_marca().Substring(0, 8)
+        Dim l_int_u1 As Integer = f_int_usuario("a" & l_str_eid, 2, l_str_eid)
+        Dim l_int_u2 As Integer = f_int_usuario("b" & l_str_eid, 1, l_str_eid)
+        Assert.Equal(1, Seguridad.f_int_numerodeSuperAdministradores(l_str_eid))
+
+        ' El usuario pasa al perfil 1: sin licencia no hay lista cifrada que leer (el valor vacío no
+        ' se puede descifrar) y no se guarda nada.
+        Dim l_obj_usuario As New seg_usuario(l_int_u1, 1)
+        l_obj_usuario.a_int_id_perfil = 1
+        Assert.Equal("", l_obj_usuario.f_strActualizar())
+        Dim l_obj_seguridad As New Seguridad()
+        Assert.Throws(Of CryptographicException)(Function() l_obj_seguridad.f_str_keySuperAdministrador(l_obj_usuario, 2, False, f_str_licencia()))
+        Assert.Equal(2, Seguridad.f_int_numerodeSuperAdministradores(l_str_eid))
+        Assert.False(l_obj_seguridad.f_bol_usuarioEsSuperAdministrador(l_int_u1, l_str_eid, f_str_licencia()))
+        Assert.False(l_obj_seguridad.f_bol_usuarioEsSuperAdministrador(l_int_u2, l_str_eid, f_str_licencia()))
+        Assert.Equal(0, CInt(tablas.f_dtt_ejecutarcomando("select count(*) as n from seg_clave").Rows(0)("n")))
+
+        ' Sin cambio de perfil y sin eliminar no hay nada que hacer.
+        Assert.Equal("", l_obj_seguridad.f_str_keySuperAdministrador(l_obj_usuario, 1, False, f_str_licencia()))
+    End Sub
+
+    <Fact>
+    Public Sub SEG_6_parametrosDeLicenciaSinLicencia()
+        Dim l_obj_seguridad As New Seguridad()
+        Assert.Equal("", l_obj_seguridad.f_str_valorConfiguracion(enu_claveConfiguracion.maximoUsuarios, f_str_licencia()))
+        Assert.Equal("", l_obj_seguridad.f_str_guardarValorConfiguracion(enu_claveConfiguracion.maximoUsuarios, "5", f_str_licencia()))
+        Assert.Equal("", New Seguridad().f_str_valorConfiguracion(enu_claveConfiguracion.maximoUsuarios, f_str_licencia()))
+
+        ' Sin licencia el máximo de usuarios es 0: con otra sesión abierta el límite ya se alcanzó.
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_u1 As Integer = f_int_usuario("l1" & l_str_marca, 2)
+        Dim l_int_u2 As Integer = f_int_usuario("l2" & l_str_marca, 2)
+        f_int_sesion(l_int_u2, "x" & l_str_marca, 0)
+        Assert.True(l_obj_seguridad.f_bol_usuariosActivosXlicencia(l_int_u1, c_str_eid, f_str_licencia(), f_str_licencia()))
+
+        ' El cifrado de los valores: TripleDES con la licencia como llave.
+        Dim l_str_cifrado As String = l_obj_seguridad.f_str_encriptar("valor " & l_str_marca, "llave")
+        Assert.Equal(Seguridad.f_str_encSerial("valor " & l_str_marca, "llave"), l_str_cifrado)
+        Assert.Equal("valor " & l_str_marca, l_obj_seguridad.f_str_decriptar(l_str_cifrado, "llave"))
+        Assert.Equal(l_obj_seguridad.a_str_licenciaBasica, Seguridad.f_str_licencia(True, l_obj_seguridad.a_str_BDpruebas, "L-1"))
+        Assert.Equal("L-1", Seguridad.f_str_licencia(False, l_obj_seguridad.a_str_BDpruebas, "L-1"))
+    End Sub
+#End Region
+
+End Class
