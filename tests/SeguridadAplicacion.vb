@@ -252,6 +252,48 @@ Public Class SeguridadAplicacion
         Assert.Equal(l_obj_seguridad.a_str_licenciaBasica, Seguridad.f_str_licencia(True, l_obj_seguridad.a_str_BDpruebas, "L-1"))
         Assert.Equal("L-1", Seguridad.f_str_licencia(False, l_obj_seguridad.a_str_BDpruebas, "L-1"))
     End Sub
+    <Fact>
+    Public Sub SEG_8_registroEditable()
+        Dim l_str_marca As String = f_str_marca()
+        ' Un registro creado con la licencia de esta instalación (vacía en la configuración) es editable;
+        ' uno que trae otra licencia necesita un acceso que lo permita.
+        Dim l_obj_propio As New ter_tercero(1)
+        Assert.Equal("", l_obj_propio.f_strInsertar(f_str_licencia(), c_str_eid))
+        Dim l_obj_ajeno As New ter_tercero(1)
+        Assert.Equal("", l_obj_ajeno.f_strInsertar("OTRA-LIC", c_str_eid))
+        Assert.True(Aplicacion.f_bol_registroEditable(l_obj_propio.f_str_getUid(), "ter_tercero"))
+        Assert.False(Aplicacion.f_bol_registroEditable(l_obj_ajeno.f_str_getUid(), "ter_tercero"))
+        tablas.f_dtt_ejecutarcomando("insert into gen_accesosSamm (eid, accesosSamm, esSalida, edita, active) values ('01', '" & l_obj_ajeno.f_str_getUid() & "', 0, 0, 1)")
+        Assert.False(Aplicacion.f_bol_registroEditable(l_obj_ajeno.f_str_getUid(), "ter_tercero"))
+        tablas.f_dtt_ejecutarcomando("update gen_accesosSamm set edita=1 where accesosSamm='" & l_obj_ajeno.f_str_getUid() & "'")
+        Assert.True(Aplicacion.f_bol_registroEditable(l_obj_ajeno.f_str_getUid(), "ter_tercero"))
+        Assert.True(Aplicacion.f_bln_registroPorDefecto("OTRA-LIC"))
+        Assert.False(Aplicacion.f_bln_registroPorDefecto(l_obj_ajeno.f_str_getUid()))
+
+        ' En el control principal un documento es editable según su estado; otra tabla siempre.
+        Dim l_int_nuevo As Integer = f_int_documento(enu_tipoDocumento.ot, 21)
+        Dim l_int_cerrado As Integer = f_int_documento(enu_tipoDocumento.ot, 24)
+        Assert.Equal("True", Aplicacion.f_bol_ObjetoEditable(l_int_nuevo, "doc_documento_ot", True, 2))
+        Assert.Equal("False", Aplicacion.f_bol_ObjetoEditable(l_int_cerrado, "doc_documento_ot", True, 2))
+        Assert.Equal("True", Aplicacion.f_bol_ObjetoEditable(l_obj_ajeno.a_int_id, "ter_tercero", True, 2))
+
+        ' Fuera de él manda el permiso "archivos" de la barra de herramientas del perfil.
+        Dim l_int_perfil As Integer = f_int_perfil("e" & l_str_marca)
+        Dim l_int_barra As Integer = f_int_funcionalidad("Archivos", 0, 2, "ter_tercero", "archivos")
+        tablas.f_dtt_ejecutarcomando("insert into seg_perfil_funcionalidad (eid, id_perfil, id_funcionalidad, controlPadre, active) values ('01', " & l_int_perfil & ", " & l_int_barra & ", 'ter_tercero', 1)")
+        Assert.Equal("True", Aplicacion.f_bol_ObjetoEditable(l_obj_ajeno.a_int_id, "ter_tercero", False, l_int_perfil))
+        Assert.Equal("False", Aplicacion.f_bol_ObjetoEditable(l_obj_ajeno.a_int_id, "equ_equipo", False, l_int_perfil))
+        Assert.Equal("True", Aplicacion.f_bol_ObjetoEditable(l_obj_ajeno.a_int_id, "equ_equipo", False, 1))
+    End Sub
+
+    Private Shared Function f_int_documento(ByVal p_enu_tipo As enu_tipoDocumento, ByVal p_int_estado As Integer) As Integer
+        Dim l_obj As New doc_documento(1)
+        l_obj.a_int_id_tipodocumento = p_enu_tipo
+        l_obj.a_int_id_estadoTipoDocumento = p_int_estado
+        l_obj.a_str_documento = "Documento " & f_str_marca()
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
 #End Region
 
 End Class
