@@ -296,4 +296,30 @@ Public Class SeguridadAplicacion
     End Function
 #End Region
 
+#Region "Aplicación"
+    Private Shared Function f_int_empresa(ByVal p_str_codigo As String, ByVal p_str_nombre As String) As Integer
+        Return CInt(tablas.f_dtt_ejecutarcomando("insert into gen_empresa (eid, empresa, codigo, active) values ('" & p_str_codigo & "', '" & p_str_nombre & "', '" & p_str_codigo & "', 1); select last_insert_id() as id").Rows(0)("id"))
+    End Function
+
+    <Fact>
+    Public Sub APL_1_listadoDeEmpresas()
+        Dim l_str_codigo As String = "01" & f_str_marca().Substring(0, 6)
+        f_int_empresa(l_str_codigo & "01", "Planta")
+        f_int_empresa(l_str_codigo, "Sede")
+
+        Assert.True(New Aplicacion().f_bol_instalacionMultiempresa())
+        Assert.Equal("01", Aplicacion.f_str_EmpresaPorDefecto())
+        ' Cada empresa lleva un punto por carácter de su código después de los dos primeros.
+        Dim l_dtv As DataView = New Aplicacion().f_dtt_listadoEmpresas(l_str_codigo)
+        Assert.Equal(2, l_dtv.Count)
+        Assert.Equal("......Sede", l_dtv(0)("empresa"))
+        Assert.Equal("........Planta", l_dtv(1)("empresa"))
+        Assert.Equal(l_str_codigo & "01", l_dtv(1)("codigo"))
+
+        Assert.False(Aplicacion.f_bol_esEmpresaHoja(l_str_codigo))
+        Assert.True(Aplicacion.f_bol_esEmpresaHoja(l_str_codigo & "01"))
+        Assert.False(Aplicacion.f_bol_esEmpresaHoja(l_str_codigo & "99"))
+    End Sub
+#End Region
+
 End Class
