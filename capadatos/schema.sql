@@ -1730,6 +1730,18 @@ CREATE TABLE `gen_moneda` (
   `cambio` DOUBLE NOT NULL DEFAULT 0,
   `abreviatura` TEXT NOT NULL DEFAULT ''
 );
+CREATE TABLE `gen_presupuestoEmpresa` (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  eid VARCHAR(20) NOT NULL DEFAULT '',
+  uid VARCHAR(100) NOT NULL DEFAULT '',
+  active BOOLEAN NOT NULL DEFAULT 1,
+  fechaCreacion DATETIME(6) NOT NULL DEFAULT '1900-01-01',
+  fechaModificacion DATETIME(6) NOT NULL DEFAULT '1900-01-01',
+  id_usuario_creo INT NOT NULL DEFAULT 0,
+  id_usuario_modifico INT NOT NULL DEFAULT 0,
+  `presupuestoEmpresa` TEXT NOT NULL DEFAULT '',
+  `id_empresa` INT NOT NULL DEFAULT 0
+);
 CREATE TABLE `gen_registroEnvio` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
   eid VARCHAR(20) NOT NULL DEFAULT '',
@@ -2570,6 +2582,7 @@ INSERT INTO gen_tabla (tabla) VALUES ('alq_detallealquiler_itemdocumento'),
   ('gen_localizacion'),
   ('gen_localizacion_itemDocumento'),
   ('gen_moneda'),
+  ('gen_presupuestoEmpresa'),
   ('gen_registroEnvio'),
   ('gen_remitenteCorreo'),
   ('gen_tipoServicio'),

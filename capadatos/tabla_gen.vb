@@ -78,6 +78,11 @@ Namespace samm_datos
     Partial Public Class gen_config
         Inherits registro
 
+        Public Property a_str_config As String
+        Public Property a_str_descripcion As String
+        Public Property a_str_modulo As String
+        Public Property a_str_valor As String
+
         Public Sub New(ByVal p_int_idUsuario As Integer)
             MyBase.New(p_int_idUsuario)
         End Sub

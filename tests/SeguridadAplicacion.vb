@@ -320,6 +320,45 @@ Public Class SeguridadAplicacion
         Assert.True(Aplicacion.f_bol_esEmpresaHoja(l_str_codigo & "01"))
         Assert.False(Aplicacion.f_bol_esEmpresaHoja(l_str_codigo & "99"))
     End Sub
+    <Fact>
+    Public Sub APL_2_pasaLosDatosDeUnaEmpresaAOtroCodigo()
+        Dim l_str_marca As String = f_str_marca().Substring(0, 8)
+        Dim l_str_viejo As String = "V" & l_str_marca, l_str_nuevo As String = "N" & l_str_marca, l_str_otro As String = "M" & l_str_marca
+        Dim l_int_viejo As Integer = f_int_empresa(l_str_viejo, "Vieja")
+        Dim l_int_nuevo As Integer = f_int_empresa(l_str_nuevo, "Nueva")
+        Dim l_obj_tercero As New ter_tercero(1)
+        l_obj_tercero.a_str_tercero = "T" & l_str_marca
+        Assert.Equal("", l_obj_tercero.f_strInsertar(c_str_uid, l_str_viejo))
+        Dim l_obj_sucursal As New ter_sucursal(1)
+        l_obj_sucursal.a_int_id_tercero = l_obj_tercero.a_int_id
+        Assert.Equal("", l_obj_sucursal.f_strInsertar(c_str_uid, l_str_viejo))
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca, 2, l_str_viejo)
+        For Each l_str_config As String In {"claveLongitudMinima", "minutosSesion"}
+            tablas.f_dtt_ejecutarcomando("insert into gen_config (eid, modulo, config, valor, active) values ('" & l_str_viejo & "', 'seguridad', '" & l_str_config & "', '9', 1)")
+        Next
+        tablas.f_dtt_ejecutarcomando("insert into gen_presupuestoEmpresa (eid, presupuestoEmpresa, id_empresa, active) values ('" & l_str_viejo & "', 'P" & l_str_marca & "', " & l_int_viejo & ", 1)")
+
+        ' Copia: los datos pasan al código nuevo, los usuarios se quedan y la configuración se duplica.
+        Assert.Equal("", Empresa.f_str_actualizarEID(l_str_nuevo, l_str_viejo, l_int_nuevo, l_int_viejo, 1, False))
+        Assert.Equal(l_str_nuevo, New ter_tercero(l_obj_tercero.a_int_id, 1).f_str_getEid())
+        Assert.Equal(l_str_nuevo, New ter_sucursal(l_obj_sucursal.a_int_id, 1).f_str_getEid())
+        Assert.Equal(l_str_viejo, New seg_usuario(l_int_usuario, 1).f_str_getEid())
+        Assert.Equal("9", Aplicacion.f_str_parametroGeneral("claveLongitudMinima", "seguridad", l_str_viejo))
+        Assert.Equal("9", Aplicacion.f_str_parametroGeneral("claveLongitudMinima", "seguridad", l_str_nuevo))
+        Assert.Equal(2, gen_config.f_dttgen_configes("eid='" & l_str_nuevo & "' and modulo='seguridad'", "", "id", l_str_nuevo).Rows.Count)
+        Dim l_dtr_presupuesto As DataRow = tablas.f_dtt_ejecutarcomando("select eid, id_empresa from gen_presupuestoEmpresa where presupuestoEmpresa='P" & l_str_marca & "'").Rows(0)
+        Assert.Equal(l_int_nuevo, CInt(l_dtr_presupuesto("id_empresa")))
+        Assert.Equal(l_str_nuevo, l_dtr_presupuesto("eid"))
+
+        ' Un código que no cabe devuelve el error de la primera tabla que lo intenta y no sigue.
+        Assert.Contains("eid", Empresa.f_str_actualizarEID(New String("X"c, 21), l_str_nuevo, l_int_viejo, l_int_nuevo, 1, False))
+        Assert.Equal(l_str_nuevo, New ter_tercero(l_obj_tercero.a_int_id, 1).f_str_getEid())
+
+        ' Traslado: los usuarios también pasan y la configuración vieja se desactiva.
+        Assert.Equal("", Empresa.f_str_actualizarEID(l_str_otro, l_str_viejo, l_int_nuevo, l_int_viejo, 1, True))
+        Assert.Equal(l_str_otro, New seg_usuario(l_int_usuario, 1).f_str_getEid())
+        Assert.Equal(2, gen_config.f_dttgen_configes("eid='" & l_str_viejo & "' and active=0", "", "id", l_str_viejo).Rows.Count)
+    End Sub
 #End Region
 
 End Class
