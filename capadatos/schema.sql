@@ -1631,7 +1631,8 @@ CREATE TABLE `gen_empresa` (
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `empresa` TEXT NOT NULL DEFAULT '',
-  `codigo` TEXT NOT NULL DEFAULT ''
+  `codigo` TEXT NOT NULL DEFAULT '',
+  `multiempresa` BOOLEAN NOT NULL DEFAULT 0
 );
 CREATE TABLE `gen_envioCorreo` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -2745,6 +2746,8 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 
 -- Seguridad, aplicación, terceros y taxonomía.
+-- Columnas de la grilla del buscador genérico (ordengrilla > 0 se muestra, en ese orden).
+INSERT INTO gen_columnaGrilla (tabla, columna, ordenGrilla) VALUES ('gen_empresa', 'codigo', 1), ('gen_empresa', 'empresa', 2);
 
 
 -- Notificaciones.

@@ -359,6 +359,45 @@ Public Class SeguridadAplicacion
         Assert.Equal(l_str_otro, New seg_usuario(l_int_usuario, 1).f_str_getEid())
         Assert.Equal(2, gen_config.f_dttgen_configes("eid='" & l_str_viejo & "' and active=0", "", "id", l_str_viejo).Rows.Count)
     End Sub
+    <Fact>
+    Public Sub APL_3_buscadorGenericoColumnasEtiquetasYFilas()
+        Dim l_str_codigo As String = "B" & f_str_marca().Substring(0, 8)
+        Dim l_int_sede As Integer = f_int_empresa(l_str_codigo, "Sede")
+        f_int_empresa(l_str_codigo & "01", "Planta")
+
+        ' Las columnas de la grilla: el id y las de ordengrilla > 0, en ese orden; la de
+        ' multiempresa va primero en la lista de la consulta.
+        Dim l_dtt_columnas As DataTable = Aplicacion.f_dtt_columnasGrilla("gen_empresa", True)
+        Assert.Equal({"id", "codigo", "empresa"}, l_dtt_columnas.Rows.Cast(Of DataRow).Select(Function(r) r("columna").ToString).ToArray())
+        Dim l_str_columnas As String = Aplicacion.f_str_todasColumnas("gen_empresa", True)
+        Assert.Equal("multiempresa, id , codigo , empresa ", l_str_columnas)
+        Assert.Equal({"Multiempresa", "Id", "Código", "Empresa"}, l_str_columnas.Split(","c).Select(Function(c) Aplicacion.f_str_textoRecursoColumna(c.Trim(), "gen_empresa")).ToArray())
+        Assert.Equal("Código de la empresa", Aplicacion.f_str_textoRecursoColumna("codigo", "gen_empresa", False))
+        Assert.Equal("Multiempresa", Aplicacion.f_str_textoRecurso("res_nombreColumna", "multiempresa"))
+        Assert.Equal("nombreColumna.sinTexto", Aplicacion.f_str_textoRecurso("res_nombreColumna", "sinTexto"))
+
+        ' Las filas, por reflexión sobre la clase de la tabla, de la empresa y las que cuelgan de ella.
+        Dim l_dtt As DataTable = Aplicacion.f_dtt_datosXtabla("gen_empresa", "empresa<>''", l_str_columnas, "codigo", l_str_codigo)
+        Assert.Equal({"Sede", "Planta"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("empresa").ToString).ToArray())
+        Assert.Equal(4, l_dtt.Columns.Count)
+        Assert.Equal(2, CInt(Aplicacion.f_dtt_datosXtablaAgrupados("gen_empresa", "active=1", "count(id) as total", l_str_codigo).Rows(0)("total")))
+        Dim l_bol_activo As Boolean = False
+        Assert.Equal("Sede", Aplicacion.f_str_campoxRegistro(l_int_sede, "gen_empresa", "empresa", l_bol_activo))
+        Assert.True(l_bol_activo)
+        Assert.Equal("codigo no existe", Aplicacion.f_str_campoxRegistro(l_int_sede, "gen_empresa", "codigo", l_bol_activo))
+        Assert.Null(Aplicacion.f_dtt_datosXtabla("gen_noExiste", "", "id", l_str_codigo))
+
+        ' Nombres de tablas y columnas.
+        Assert.True(Aplicacion.f_bol_tablaMultiempresa("gen_empresa"))
+        Assert.Equal("gen_empresa", Aplicacion.f_str_nombreTabla("empresa"))
+        Assert.Equal("ter_sucursal", Aplicacion.f_str_nombreTabla("sucursal_padre"))
+        Assert.Equal("", Aplicacion.f_str_nombreTabla("noexiste"))
+        Assert.True(Aplicacion.f_bol_existeColumna("gen_empresa", "codigo"))
+        Assert.False(Aplicacion.f_bol_existeColumna("gen_empresa", "nit"))
+        Assert.Equal("codigo", Aplicacion.f_str_nombreColumnaVista("codigo", "gen_empresa"))
+        Assert.Equal("doc_documento_ot_fecha_fh", Aplicacion.f_str_nombreColumnaVista("fecha_fh", "doc_documento.ot"))
+        Assert.Equal(" top 100 ", Aplicacion.f_str_topBusquedas("", 20))
+    End Sub
 #End Region
 
 End Class
