@@ -398,6 +398,57 @@ Public Class SeguridadAplicacion
         Assert.Equal("doc_documento_ot_fecha_fh", Aplicacion.f_str_nombreColumnaVista("fecha_fh", "doc_documento.ot"))
         Assert.Equal(" top 100 ", Aplicacion.f_str_topBusquedas("", 20))
     End Sub
+    <Fact>
+    Public Sub APL_4_eliminarRestaurarUnificarYCopiarIntermedias()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_origen As Integer = f_int_tercero("O" & l_str_marca)
+        Dim l_int_destino As Integer = f_int_tercero("D" & l_str_marca)
+        Dim l_int_copia As Integer = f_int_tercero("C" & l_str_marca)
+        Dim l_int_contacto As Integer = f_int_contacto(l_int_origen, 0, "Contacto " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_origen, "Sucursal " & l_str_marca)
+        Assert.Equal("", New Tercero().f_str_asignarListasTercero(l_int_origen, "7001,7002", 1, c_str_eid, c_str_uid))
+
+        Assert.False(Aplicacion.f_bln_puedeEliminarse("ter_tercero", l_int_origen))
+        Assert.True(Aplicacion.f_bln_puedeEliminarse("ter_tercero", l_int_copia))
+
+        ' Copia las listas de precios del origen a otro tercero (la tabla intermedia se duplica
+        ' desde el lado del tercero).
+        tablas.f_dtt_ejecutarcomando("update gen_tabla set duplicar=" & enu_claveDuplicar.si_no & " where tabla='ter_tercero_listaprecio'")
+        Assert.Equal("", Aplicacion.f_str_duplicarRegistroEnIntermedias("ter_tercero", l_int_origen, l_int_copia, 1, c_str_eid, c_str_uid))
+        Assert.Equal("7001,7002", f_str_listasTercero(l_int_copia))
+        Aplicacion.s_eliminarDatosDeIntermedias("ter_tercero", l_int_copia, 1, c_str_eid)
+        Assert.Equal("", f_str_listasTercero(l_int_copia))
+        Assert.Equal("7001,7002", f_str_listasTercero(l_int_origen))
+
+        ' Unifica el origen en el destino: todo lo que apuntaba al origen apunta al destino.
+        Assert.True(Aplicacion.f_bol_unificarRegistros("ter_tercero", l_int_origen, l_int_destino, True))
+        Assert.Equal(l_int_destino, New ter_contacto(l_int_contacto, 1).a_int_id_tercero)
+        Assert.Equal(l_int_destino, New ter_sucursal(l_int_sucursal, 1).a_int_id_tercero)
+        Assert.Equal("7001,7002", f_str_listasTercero(l_int_destino))
+        Assert.True(Aplicacion.f_bln_puedeEliminarse("ter_tercero", l_int_origen))
+
+        ' Borrado lógico y restauración por reflexión.
+        Assert.Equal("", Aplicacion.f_str_eliminarXtabla("ter_tercero", l_int_origen, 5))
+        Dim l_obj As New ter_tercero(l_int_origen, 1)
+        Assert.False(l_obj.a_bol_active)
+        Assert.Equal(5, l_obj.f_int_getIdUsuarioModifico())
+        Assert.Equal("", Aplicacion.f_str_restaurar(l_int_origen, "ter_tercero", c_str_eid, c_str_uid, 1))
+        Assert.True(New ter_tercero(l_int_origen, 1).a_bol_active)
+    End Sub
+
+    Private Shared Function f_int_contacto(ByVal p_int_idTercero As Integer, ByVal p_int_idUsuario As Integer, ByVal p_str_nombre As String) As Integer
+        Dim l_obj As New ter_contacto(1)
+        l_obj.a_int_id_tercero = p_int_idTercero
+        l_obj.a_int_id_usuario = p_int_idUsuario
+        l_obj.a_str_contacto = p_str_nombre
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Las listas de precios activas del tercero, en orden.</summary>
+    Private Shared Function f_str_listasTercero(ByVal p_int_idTercero As Integer) As String
+        Return String.Join(",", ter_tercero_listaprecio.f_dttter_tercero_listaprecios("active=1 and id_tercero=" & p_int_idTercero, "id_listaprecio", "id_listaprecio", "").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
+    End Function
 #End Region
 
 End Class
