@@ -449,6 +449,78 @@ Public Class SeguridadAplicacion
     Private Shared Function f_str_listasTercero(ByVal p_int_idTercero As Integer) As String
         Return String.Join(",", ter_tercero_listaprecio.f_dttter_tercero_listaprecios("active=1 and id_tercero=" & p_int_idTercero, "id_listaprecio", "id_listaprecio", "").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString))
     End Function
+    <Fact>
+    Public Sub APL_5_arbolDeArchivosDeUnaOT()
+        Dim l_str_marca As String = f_str_marca()
+        ' El modelo del equipo con dos temparios.
+        Dim l_obj_modelo As New cat_catalogo_equipo(1)
+        l_obj_modelo.a_str_catalogo_equipo = "Modelo " & l_str_marca
+        Assert.Equal("", l_obj_modelo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_intV_temparios(1) As Integer
+        For i As Integer = 0 To 1
+            Dim l_obj_tempario As New cat_catalogo_tempario(1)
+            Assert.Equal("", l_obj_tempario.f_strInsertar(c_str_uid, c_str_eid))
+            l_intV_temparios(i) = l_obj_tempario.a_int_id
+            tablas.f_dtt_ejecutarcomando("update [cat_catalogo.tempario] set [catalogo.tempario]='Rutina " & i & "' where id=" & l_obj_tempario.a_int_id)
+            tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_catalogo.tempario] (eid, [id_catalogo.equipo], [id_catalogo.tempario], active) values ('01', " & l_obj_modelo.a_int_id & ", " & l_obj_tempario.a_int_id & ", 1)")
+        Next
+        Dim l_obj_equipo As New equ_equipo(1)
+        l_obj_equipo.a_str_equipo = "Equipo " & l_str_marca
+        l_obj_equipo.a_int_id_catalogo_equipo = l_obj_modelo.a_int_id
+        Assert.Equal("", l_obj_equipo.f_strInsertar(c_str_uid, c_str_eid))
+
+        ' Solicitud -> OT -> requisición, un reporte técnico con dos programaciones y dos comentarios.
+        Dim l_int_solicitud As Integer = f_int_documento(enu_tipoDocumento.solicitud, 11)
+        tablas.f_dtt_ejecutarcomando("update doc_documento set prefijo='SOL', documento_numero=5, documento='Falla' where id=" & l_int_solicitud)
+        Dim l_obj_ot As New doc_documento_ot(1)
+        l_obj_ot.a_int_id_tipodocumento = enu_tipoDocumento.ot
+        l_obj_ot.a_int_id_documento = l_int_solicitud
+        l_obj_ot.a_int_id_equipo = l_obj_equipo.a_int_id
+        Assert.Equal("", l_obj_ot.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_requisicion As Integer = f_int_documento(enu_tipoDocumento.requisicion, 31)
+        tablas.f_dtt_ejecutarcomando("update doc_documento set prefijo='RQ', documento_numero=7, documento='Repuestos', id_documento=" & l_obj_ot.a_int_id & " where id=" & l_int_requisicion)
+        Dim l_obj_reporte As New ort_reporteTecnico(1)
+        l_obj_reporte.a_str_trabajos = "Cambio de filtro"
+        Assert.Equal("", l_obj_reporte.f_strInsertar(c_str_uid, c_str_eid))
+        For i As Integer = 1 To 2
+            Dim l_obj_programacion As New ort_programacion(1)
+            l_obj_programacion.a_int_id_documento_ot = l_obj_ot.a_int_id
+            l_obj_programacion.a_int_id_reporteTecnico = l_obj_reporte.a_int_id
+            Assert.Equal("", l_obj_programacion.f_strInsertar(c_str_uid, c_str_eid))
+        Next
+        Dim l_intV_comentarios(1) As Integer
+        Dim l_datV_fechas() As Date = {New Date(2024, 3, 2, 9, 30, 0), New Date(2024, 3, 1, 8, 0, 0)}
+        For i As Integer = 0 To 1
+            Dim l_obj_comentario As New doc_documentoComentario(1)
+            l_obj_comentario.a_int_id_documento = l_obj_ot.a_int_id
+            l_obj_comentario.a_str_documentoComentario = "Nota@" & i
+            l_obj_comentario.a_dat_fechaOriginal = l_datV_fechas(i)
+            Assert.Equal("", l_obj_comentario.f_strInsertar(c_str_uid, c_str_eid))
+            l_intV_comentarios(i) = l_obj_comentario.a_int_id
+        Next
+
+        Dim l_strV As String() = Aplicacion.f_strV_propiedadesArchivos("doc_documento_ot", l_obj_ot.a_int_id, c_str_eid)
+        Assert.Equal({"doc_documento_ot@" & l_obj_ot.a_int_id & "@1@@0",
+                      "ort_reporteTecnico@" & l_obj_reporte.a_int_id & "@0@Cambio de filtro@1",
+                      "equ_equipo@" & l_obj_equipo.a_int_id & "@0@Equipo " & l_str_marca & "@1",
+                      "cat_catalogo_equipo@" & l_obj_modelo.a_int_id & "@0@Modelo " & l_str_marca & "@1",
+                      "cat_catalogo_tempario@" & l_intV_temparios(0) & "@0@Rutina 0@1",
+                      "cat_catalogo_tempario@" & l_intV_temparios(1) & "@0@Rutina 1@1",
+                      "doc_documento_solicitud@" & l_int_solicitud & "@0@SOL-5 Falla@2",
+                      "doc_documento_requisicion@" & l_int_requisicion & "@0@RQ-7 Repuestos@3",
+                      "doc_documentoComentario@" & l_intV_comentarios(1) & "@0@Nota 1 (" & CStr(l_datV_fechas(1)) & ")@1",
+                      "doc_documentoComentario@" & l_intV_comentarios(0) & "@0@Nota 0 (" & CStr(l_datV_fechas(0)) & ")@1"}, l_strV)
+
+        ' Los comentarios del documento, del último cambio al primero.
+        Dim l_dtt_comentarios As DataTable = Aplicacion.f_dtt_comentarios(l_obj_ot.a_int_id, c_str_eid)
+        Assert.Equal(2, l_dtt_comentarios.Rows.Count)
+        Assert.Equal(l_intV_comentarios(1), CInt(l_dtt_comentarios.Rows(0)("id_documentocomentario")))
+
+        ' Un equipo lleva su modelo y sus temparios; otro documento, solo su genealogía.
+        Assert.Equal(4, Aplicacion.f_strV_propiedadesArchivos("equ_equipo", l_obj_equipo.a_int_id, c_str_eid).Length)
+        Assert.Equal({"doc_documento_requisicion@" & l_int_requisicion & "@1@@0", "doc_documento_ot@" & l_obj_ot.a_int_id & "@0@-0 @2", "doc_documento_solicitud@" & l_int_solicitud & "@0@SOL-5 Falla@2"},
+                     Aplicacion.f_strV_propiedadesArchivos("doc_documento_requisicion", l_int_requisicion, c_str_eid))
+    End Sub
 #End Region
 
 End Class
