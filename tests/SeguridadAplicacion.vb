@@ -521,6 +521,43 @@ Public Class SeguridadAplicacion
         Assert.Equal({"doc_documento_requisicion@" & l_int_requisicion & "@1@@0", "doc_documento_ot@" & l_obj_ot.a_int_id & "@0@-0 @2", "doc_documento_solicitud@" & l_int_solicitud & "@0@SOL-5 Falla@2"},
                      Aplicacion.f_strV_propiedadesArchivos("doc_documento_requisicion", l_int_requisicion, c_str_eid))
     End Sub
+    <Fact>
+    Public Sub APL_6_auditoriaDeCreadosEditadosYEliminados()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_creo As Integer = f_int_usuario("c" & l_str_marca, 2)
+        Dim l_int_edito As Integer = f_int_usuario("e" & l_str_marca, 2)
+        Dim l_intV_terceros(1) As Integer
+        For i As Integer = 0 To 1
+            Dim l_obj As New ter_tercero(l_int_creo)
+            l_obj.a_str_tercero = "Auditado " & i & " " & l_str_marca
+            l_obj.a_str_tercero_nit = "NIT" & i & l_str_marca
+            Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+            l_intV_terceros(i) = l_obj.a_int_id
+        Next
+        Dim l_obj_editado As New ter_tercero(l_intV_terceros(0), l_int_edito)
+        l_obj_editado.a_str_email = "auditado@correo.co"
+        Assert.Equal("", l_obj_editado.f_strActualizar())
+        Assert.Equal("", Aplicacion.f_str_eliminarXtabla("ter_tercero", l_intV_terceros(1), l_int_edito))
+
+        Dim l_str_desde As String = "fechac>='" & Now.AddDays(-1).ToString("yyyy-MM-dd") & "'"
+        ' Creados por el usuario, buscados por el nombre del tercero.
+        Dim l_dtt As DataTable = Auditoria.f_dtt_obtenerResultados(l_str_desde & " and idusuario=" & l_int_creo, "ter_tercero", 0, l_str_marca)
+        Assert.Equal({l_intV_terceros(1), l_intV_terceros(0)}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).ToArray())
+        Assert.Equal("Nombre c" & l_str_marca, l_dtt.Rows(0)("usuarioCreo"))
+        Assert.True(l_dtt.Columns.Contains("tipoOperacion"))
+
+        ' Editados (siguen activos) y eliminados, por quien los modificó; la descripción busca también el NIT.
+        l_dtt = Auditoria.f_dtt_obtenerResultados(l_str_desde & " and idusuario=" & l_int_edito, "ter_tercero", 1, "NIT0" & l_str_marca)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal("Auditado 0 " & l_str_marca, l_dtt.Rows(0)("registro"))
+        Assert.Equal("Nombre e" & l_str_marca, l_dtt.Rows(0)("usuarioModifico"))
+        l_dtt = Auditoria.f_dtt_obtenerResultados(l_str_desde & " and idusuario=" & l_int_edito, "ter_tercero", 2, l_str_marca)
+        Assert.Equal(l_intV_terceros(1), CInt(l_dtt.Rows.Cast(Of DataRow).Single()("id")))
+        Assert.False(CBool(l_dtt.Rows(0)("active")))
+
+        ' Quien no cambió nada no aparece.
+        Assert.Equal(0, Auditoria.f_dtt_obtenerResultados(l_str_desde & " and idusuario=" & l_int_creo, "ter_tercero", 1, l_str_marca).Rows.Count)
+    End Sub
 #End Region
 
 End Class
