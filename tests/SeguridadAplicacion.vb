@@ -558,6 +558,65 @@ Public Class SeguridadAplicacion
         ' Quien no cambió nada no aparece.
         Assert.Equal(0, Auditoria.f_dtt_obtenerResultados(l_str_desde & " and idusuario=" & l_int_creo, "ter_tercero", 1, l_str_marca).Rows.Count)
     End Sub
+    <Fact>
+    Public Sub APL_8_bloqueDelInicioConEnlaces()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_dat_principal As Date = Today.AddHours(12)
+        For Each l_obj In {({21, -2}), ({21, -3}), ({23, -30})}
+            Dim l_obj_ot As New doc_documento_ot(1)
+            l_obj_ot.a_int_id_tipodocumento = enu_tipoDocumento.ot
+            l_obj_ot.a_int_id_estadoTipoDocumento = l_obj(0)
+            l_obj_ot.a_str_documento = "H" & l_str_marca
+            l_obj_ot.a_dat_fecha_fh = l_dat_principal.AddHours(l_obj(1))
+            Assert.Equal("", l_obj_ot.f_strInsertar(c_str_uid, c_str_eid))
+        Next
+        Dim l_obj_bloque As New gui_bloqueHome(1)
+        l_obj_bloque.a_str_nombreControl = "doc_documento.ot"
+        Assert.Equal("", l_obj_bloque.f_strInsertar(c_str_uid, c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update gui_bloqueHome set colorModulo='color" & l_str_marca & "' where id=" & l_obj_bloque.a_int_id)
+        f_int_funcionalidad("Color", 0, 0, "#00AA00", "color" & l_str_marca)
+        Dim l_str_filtro As String = "documento='H" & l_str_marca & "'"
+
+        ' Bloque por estado: cantidades agrupadas, el mayor en rojo y los demás del color del módulo.
+        Dim l_obj_detalle As New gui_detalleBloqueHome(1)
+        l_obj_detalle.a_int_id_bloqueHome = l_obj_bloque.a_int_id
+        l_obj_detalle.a_int_tipoCampo = enu_tipoCampo.Estado
+        l_obj_detalle.a_int_ordenResultados = 3
+        Dim l_dtt_datos As DataTable = Aplicacion.f_dtt_datosXtablaAgrupados("doc_documento.ot", l_str_filtro & ") group by (id_estadoTipoDocumento", "id_estadoTipoDocumento, count(id) as cantidad", c_str_eid)
+        Dim l_dtt As DataTable = New Home().f_dtt_crearTablaConLinks(l_dtt_datos, "1=1 and " & l_str_filtro, l_obj_detalle, False, "id_estadoTipoDocumento", l_obj_bloque, "doc_documento.ot", True, "0", "id_usuario", c_str_eid)
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal("/forms/doc/doc_documento_ot.aspx?qry=documento=%27H" & l_str_marca & "%27%20and%20id_estadoTipoDocumento=21", l_dtt.Rows(0)("link"))
+        Assert.Equal({"21", "2", "100", "67", "#F80505"}, {"texto", "cantidad", "por", "porh", "color"}.Select(Function(c) l_dtt.Rows(0)(c).ToString).ToArray())
+        Assert.Equal({"23", "1", "50", "33", "#00AA00"}, {"texto", "cantidad", "por", "porh", "color"}.Select(Function(c) l_dtt.Rows(1)(c).ToString).ToArray())
+
+        ' Bloque por fechas: tramos de un día hacia atrás con lo que cae en cada uno.
+        Dim l_obj_home As New Home()
+        Dim l_dtv As New DataView(Aplicacion.f_dtt_datosXtabla("doc_documento.ot", l_str_filtro, "id,fecha_fh", c_str_eid))
+        l_dtv.Table.Locale = Globalization.CultureInfo.InvariantCulture
+        Dim l_dtt_fechas As DataTable = l_obj_home.f_dtt_acomodarFechas(l_dat_principal, 0, l_dtv, 1, 2, "fecha_fh", enu_estrategiaFecha.Dia)
+        Dim l_str_hoy As String = Format(l_dat_principal.AddHours(1), "MM/dd/yyyy HH:mm") & " * " & Format(l_dat_principal.AddDays(-1), "MM/dd/yyyy HH:mm")
+        Dim l_str_ayer As String = Format(l_dat_principal.AddDays(-1), "MM/dd/yyyy HH:mm") & " * " & Format(l_dat_principal.AddDays(-2), "MM/dd/yyyy HH:mm")
+        Assert.Equal({l_str_hoy & "=2", l_str_ayer & "=1"}, l_dtt_fechas.Rows.Cast(Of DataRow).Select(Function(r) r("fecha_fh").ToString & "=" & r("cantidad").ToString).ToArray())
+        l_obj_detalle.a_int_tipoCampo = enu_tipoCampo.datetime
+        l_obj_detalle.a_int_ordenResultados = 2
+        l_dtt = l_obj_home.f_dtt_crearTablaConLinks(l_dtt_fechas, "", l_obj_detalle, False, "fecha_fh", l_obj_bloque, "doc_documento.ot", False, "1", "id_usuario", c_str_eid)
+        Assert.Equal("/forms/doc/doc_documento_ot.aspx?qry=fecha_fh%3E=%27" & l_dat_principal.AddDays(-2).ToString("yyyyMMdd") & "%2012%3A00%3A00%27%20and%20fecha_fh%3C%27" & l_dat_principal.AddDays(-1).ToString("yyyyMMdd") & "%2012%3A00%3A00%27", l_dtt.Rows(0)("link"))
+        Assert.Equal(l_str_ayer.Substring(0, 15) & "...", l_dtt.Rows(0)("texto"))
+        Assert.Equal(l_str_ayer, l_dtt.Rows(0)("tooltip"))
+
+        ' Para mostrarlos, cada tramo lleva su texto (y una fila sin enlace cuando cambia el mes).
+        Dim l_cul_antes As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        Try
+            Dim l_dtt_formato As DataTable = l_obj_home.f_dtt_formatoAdecuado(l_dtt_fechas, "fecha_fh", enu_estrategiaFecha.Dia)
+            Dim l_dtr_hoy As DataRow = l_dtt_formato.Rows.Cast(Of DataRow).Single(Function(r) r("fecha_fh").ToString = l_str_hoy)
+            Assert.Equal(Format(l_dat_principal.AddDays(-1), "ddd dd hh:mm") & " - " & Format(l_dat_principal.AddHours(1), "ddd dd hh:mm"), l_dtr_hoy("textoP"))
+            Assert.True(CBool(l_dtr_hoy("creaLink")))
+            Assert.Equal(If(l_dat_principal.AddDays(-2).Month = l_dat_principal.Month, 2, 3), l_dtt_formato.Rows.Count)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_cul_antes
+        End Try
+    End Sub
 #End Region
 
 End Class
