@@ -401,7 +401,7 @@ Public Class Tercero
 		Dim l_obj_contacto As New ter_contacto(p_int_idUsuario)
 		Dim l_str_usuario As String
 		Dim l_obj_terceroServicio As ter_tercero
-		Dim l_obj_usuario As New seg_usuario(p_int_idUsuario, 0)
+		Dim l_obj_usuario As New seg_usuario(p_int_idUsuario)
 
 		l_obj_terceroServicio = New ter_tercero(p_int_terceroServicio, p_int_idUsuario)
 		l_str_usuario = ""

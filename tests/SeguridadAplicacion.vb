@@ -619,4 +619,99 @@ Public Class SeguridadAplicacion
     End Sub
 #End Region
 
+#Region "Terceros y taxonomía"
+    Private Shared Function f_int_cargo(ByVal p_bol_comercial As Boolean, Optional ByVal p_bol_administrativo As Boolean = False) As Integer
+        Dim l_obj As New seg_cargo(1)
+        l_obj.a_bol_esComercial = p_bol_comercial
+        l_obj.a_bol_esAdministrativo = p_bol_administrativo
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    <Fact>
+    Public Sub TER_1_registraUnClienteConSucursalYContactos()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_existente As Integer = f_int_tercero("Existente " & l_str_marca)
+        tablas.f_dtt_ejecutarcomando("update ter_tercero set tercero_nit='900" & l_str_marca & "' where id=" & l_int_existente)
+        ' El NIT repetido devuelve el tercero que ya lo tiene (su nombre o su id), salvo que sea él mismo.
+        Assert.Equal("Existente " & l_str_marca, Tercero.f_str_nitExistente(0, "900" & l_str_marca, c_str_eid))
+        Assert.Equal(l_int_existente.ToString, Tercero.f_str_nitExistente(0, "900" & l_str_marca, c_str_eid, True))
+        Assert.Equal("", Tercero.f_str_nitExistente(l_int_existente, "900" & l_str_marca, c_str_eid))
+        Assert.Equal("0", Tercero.f_str_nitExistente(0, "800" & l_str_marca, c_str_eid, True))
+
+        Dim l_obj_cliente As New ter_tercero(1)
+        With l_obj_cliente
+            .a_str_tercero = "Cliente " & l_str_marca
+            .a_str_tercero_nit = "800" & l_str_marca
+            .a_str_telefono = "6015550000"
+            .a_str_email = "cliente@correo.co"
+            .a_str_direccion = "Calle 1"
+            .a_str_contacto = "Ana"
+        End With
+        Assert.Equal("", l_obj_cliente.f_strInsertar(c_str_uid, c_str_eid))
+        Assert.Equal("", Tercero.f_str_crearSucursalParaCliente(l_obj_cliente, 1))
+        Dim l_dtr_sucursal As DataRow = ter_sucursal.f_dttter_sucursales("id_tercero=" & l_obj_cliente.a_int_id, "", "", "").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({"800" & l_str_marca & "-1", "Cliente " & l_str_marca, "6015550000", "cliente@correo.co", "Calle 1", "Ana", c_str_eid},
+                     {"sucursal_codigo", "sucursal", "Telefono", "Email", "Direccion", "contacto", "eid"}.Select(Function(c) l_dtr_sucursal(c).ToString).ToArray())
+
+        ' Contactos para el comercial y para los comerciales de su cadena de jefes (no para el que no lo es).
+        Dim l_int_comercial As Integer = f_int_cargo(True), l_int_otro As Integer = f_int_cargo(False)
+        Dim l_int_jefe3 As Integer = f_int_usuario("j3" & l_str_marca, 2, p_int_idCargo:=l_int_comercial)
+        Dim l_int_jefe2 As Integer = f_int_usuario("j2" & l_str_marca, 2, p_int_idCargo:=l_int_otro, p_int_idJefe:=l_int_jefe3)
+        Dim l_int_jefe1 As Integer = f_int_usuario("j1" & l_str_marca, 2, p_int_idCargo:=l_int_comercial, p_int_idJefe:=l_int_jefe2)
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca, 2, p_int_idCargo:=l_int_comercial, p_int_idJefe:=l_int_jefe1)
+        Dim l_arr_agregados As ArrayList = Nothing
+        Assert.Equal("", Tercero.f_str_crearContactoParaCliente(l_obj_cliente, New seg_usuario(l_int_usuario, 1), l_arr_agregados))
+        Dim l_dtt_contactos As DataTable = ter_contacto.f_dttter_contactos("id_tercero=" & l_obj_cliente.a_int_id, "id", "id,id_usuario,contacto", "")
+        Assert.Equal({l_int_usuario, l_int_jefe1, l_int_jefe3}, l_dtt_contactos.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_usuario"))).ToArray())
+        Assert.Equal("Nombre u" & l_str_marca, l_dtt_contactos.Rows(0)("contacto"))
+        Assert.Equal(3, l_arr_agregados.Count)
+
+        ' El contacto propio del cliente, sin usuario, y la edición de varios contactos a la vez.
+        Dim l_str_resultado As String = New Tercero().f_str_asignarcontactoAtercero(l_obj_cliente, 1, c_str_eid, c_str_uid)
+        Assert.StartsWith("ok|", l_str_resultado)
+        Dim l_obj_contacto As New ter_contacto(CInt(l_str_resultado.Split("|"c)(1)), 1)
+        Assert.Equal({"Ana", "cliente@correo.co", "0"}, {l_obj_contacto.a_str_contacto, l_obj_contacto.a_str_Email, l_obj_contacto.a_int_id_usuario.ToString})
+        Dim l_str_ids As String = l_dtt_contactos.Rows(0)("id").ToString & "," & l_obj_contacto.a_int_id
+        Assert.Equal("", Tercero.f_str_actualizardatosContacto(l_str_ids, "telefono='3001234567', Fax='1'", c_str_eid))
+        Assert.Equal(2, ter_contacto.f_dttter_contactos("id in (" & l_str_ids & ") and telefono='3001234567' and Fax='1'", "", "id", "").Rows.Count)
+        Assert.NotEqual("", Tercero.f_str_actualizardatosContacto(l_str_ids, "noExiste='1'", c_str_eid))
+    End Sub
+
+    <Fact>
+    Public Sub TER_2_usuarioTecnicoExternoDeUnProveedor()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_perfil As Integer = f_int_perfil("Técnico externo " & l_str_marca)
+        Dim l_int_cargo As Integer = f_int_cargo(False)
+        s_config("tecnicos", "perfilTecnicoExterno", l_int_perfil.ToString)
+        s_config("tecnicos", "cargoTecnicoExterno", l_int_cargo.ToString)
+        s_config("con", "crearusuariocon", "1")
+        Dim l_obj_proveedor As New ter_tercero(1)
+        l_obj_proveedor.a_str_tercero = "Proveedor " & l_str_marca
+        l_obj_proveedor.a_str_tercero_nit = "NIT" & l_str_marca
+        l_obj_proveedor.a_str_email = "proveedor@correo.co"
+        Assert.Equal("", l_obj_proveedor.f_strInsertar(c_str_uid, c_str_eid))
+        ' Quien lo crea tiene jefe y costo por hora: el usuario nuevo no los hereda.
+        Dim l_int_jefe As Integer = f_int_usuario("jefe" & l_str_marca, 2)
+        Dim l_int_creador As Integer = f_int_usuario("creador" & l_str_marca, 2, p_int_idJefe:=l_int_jefe)
+
+        Assert.Equal("NIT" & l_str_marca, Tercero.f_str_validarContacto(l_obj_proveedor.a_int_id, c_str_eid, c_str_uid, l_int_creador))
+        Dim l_dtr_usuario As DataRow = seg_usuario.f_dttseg_usuarios("usuario='NIT" & l_str_marca & "'", "", "", "").Rows.Cast(Of DataRow).Single()
+        Assert.Equal({l_int_perfil.ToString, l_int_cargo.ToString, "Proveedor " & l_str_marca, "proveedor@correo.co", "False", "0", "0"},
+                     {"id_perfil", "id_cargo", "nombre", "email", "accesoActivo", "id_usuario", "numeroIngresos"}.Select(Function(c) l_dtr_usuario(c).ToString).ToArray())
+        Dim l_dtr_contacto As DataRow = ter_contacto.f_dttter_contactos("id_tercero=" & l_obj_proveedor.a_int_id, "", "", "").Rows.Cast(Of DataRow).Single()
+        Assert.Equal(CInt(l_dtr_usuario("id")), CInt(l_dtr_contacto("id_usuario")))
+        Assert.Equal("Proveedor " & l_str_marca, l_dtr_contacto("contacto"))
+
+        ' Ya tiene su técnico externo: no se crea otro.
+        Assert.Equal("", Tercero.f_str_validarContacto(l_obj_proveedor.a_int_id, c_str_eid, c_str_uid, l_int_creador))
+        ' Sin el parámetro de la empresa no se crea; la creación directa no lo mira.
+        s_config("con", "crearusuariocon", "0")
+        Dim l_int_otro As Integer = f_int_tercero("Otro " & l_str_marca)
+        Assert.Equal("", Tercero.f_str_validarContacto(l_int_otro, c_str_eid, c_str_uid, l_int_creador))
+        Assert.Equal(0, ter_contacto.f_dttter_contactos("id_tercero=" & l_int_otro, "", "id", "").Rows.Count)
+        Assert.Equal("Otro " & l_str_marca, Tercero.f_str_crearContactoyUsuarios(l_int_otro, c_str_eid, c_str_uid, l_int_creador))
+        Assert.Equal(1, ter_contacto.f_dttter_contactos("id_tercero=" & l_int_otro, "", "id", "").Rows.Count)
+    End Sub
+#End Region
 End Class
