@@ -713,5 +713,40 @@ Public Class SeguridadAplicacion
         Assert.Equal("Otro " & l_str_marca, Tercero.f_str_crearContactoyUsuarios(l_int_otro, c_str_eid, c_str_uid, l_int_creador))
         Assert.Equal(1, ter_contacto.f_dttter_contactos("id_tercero=" & l_int_otro, "", "id", "").Rows.Count)
     End Sub
+    <Fact>
+    Public Sub TER_3_cotizacionDeProspectoParaUnTercero()
+        ' Una empresa propia para que la prioridad, su estrategia y el estado inicial sean solo de esta prueba.
+        Dim l_str_eid As String = "P" & f_str_marca().Substring(0, 8)
+        Dim l_obj_estrategia As New doc_estrategiaPrioridad(1)
+        Assert.Equal("", l_obj_estrategia.f_strInsertar(c_str_uid, l_str_eid))
+        Dim l_int_prioridad As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, id_tipoDocumento, tiempoRespuesta, id_estrategiaPrioridad, active) values ('" &
+                                                                         l_str_eid & "', 'Alta', 'ALTA', 4, 8, " & l_obj_estrategia.a_int_id & ", 1); select last_insert_id() as id").Rows(0)("id"))
+        tablas.f_dtt_ejecutarcomando("insert into doc_estadoTipoDocumento_subtipoDocumento (eid, id_estadoTipoDocumento, id_subtipoDocumento, active) values ('" & l_str_eid & "', 42, 4, 1), ('" & l_str_eid & "', 41, 4, 1)")
+        Dim l_obj_tercero As New ter_tercero(1)
+        l_obj_tercero.a_str_tercero = "Prospecto " & l_str_eid
+        l_obj_tercero.a_str_contacto = "Luis"
+        Assert.Equal("", l_obj_tercero.f_strInsertar(c_str_uid, l_str_eid))
+        Dim l_intV_sucursales(1) As Integer
+        For i As Integer = 0 To 1
+            Dim l_obj_sucursal As New ter_sucursal(1)
+            l_obj_sucursal.a_int_id_tercero = l_obj_tercero.a_int_id
+            Assert.Equal("", l_obj_sucursal.f_strInsertar(c_str_uid, l_str_eid))
+            l_intV_sucursales(i) = l_obj_sucursal.a_int_id
+        Next
+        Dim l_int_asesor As Integer = f_int_usuario("asesor" & l_str_eid, 2, l_str_eid)
+        Dim l_dat_antes As Date = Now.AddSeconds(-1)
+
+        Dim l_int_id As Integer = Tercero.f_str_crearDocumento(l_obj_tercero, "4", l_int_asesor, c_str_uid, l_str_eid)
+        Assert.True(l_int_id > 0)
+        Dim l_obj As New doc_documento_cotizacion(l_int_id, 1)
+        Assert.Equal({"Prospecto", "COT", "Luis", l_str_eid}, {l_obj.a_str_documento_cotizacion, l_obj.a_str_prefijo, l_obj.a_str_contacto, l_obj.f_str_getEid()})
+        Assert.Equal({4, 41, l_int_prioridad, 1, l_int_asesor, l_obj_tercero.a_int_id, l_intV_sucursales(0)},
+                     {l_obj.a_int_id_subtipoDocumento, l_obj.a_int_id_estadoTipoDocumento, l_obj.a_int_id_prioridadDocumento, l_obj.a_int_id_moneda, l_obj.a_int_id_usuario_asesor, l_obj.a_int_id_tercero_cliente, l_obj.a_int_id_sucursal})
+        Assert.True(l_obj.a_dat_fechaLimite_fh >= l_dat_antes AndAlso l_obj.a_dat_fechaLimite_fh <= Now)
+        Assert.True(l_obj.a_dat_fecha_fh >= l_dat_antes)
+
+        ' Un subtipo sin estados configurados no se puede crear.
+        Assert.Equal("ERROR: configurar estados de los subtipos de documentos", Assert.Throws(Of Exception)(Function() Tercero.f_str_crearDocumento(l_obj_tercero, "10", l_int_asesor, c_str_uid, l_str_eid)).Message)
+    End Sub
 #End Region
 End Class
