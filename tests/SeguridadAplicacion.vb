@@ -748,5 +748,25 @@ Public Class SeguridadAplicacion
         ' Un subtipo sin estados configurados no se puede crear.
         Assert.Equal("ERROR: configurar estados de los subtipos de documentos", Assert.Throws(Of Exception)(Function() Tercero.f_str_crearDocumento(l_obj_tercero, "10", l_int_asesor, c_str_uid, l_str_eid)).Message)
     End Sub
+    <Fact>
+    Public Sub TER_4_listasDePreciosDeUnTerceroYDeUnaSucursal()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_tercero As Integer = f_int_tercero("Listas " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_tercero, "Sucursal " & l_str_marca)
+        Dim l_obj_tercero As New Tercero()
+        Assert.Equal("", l_obj_tercero.f_str_asignarListasTercero(l_int_tercero, "11,12", 1, c_str_eid, c_str_uid))
+        ' Una nueva asignación deja solo las listas dadas; lo que no es número se salta.
+        Assert.Equal("", l_obj_tercero.f_str_asignarListasTercero(l_int_tercero, "12,x,13,", 1, c_str_eid, c_str_uid))
+        Assert.Equal("12,13", f_str_listasTercero(l_int_tercero))
+        Assert.Equal(2, ter_tercero_listaprecio.f_dttter_tercero_listaprecios("active=0 and id_tercero=" & l_int_tercero, "", "id", "").Rows.Count)
+        Assert.Equal("", l_obj_tercero.f_str_asignarListasTercero(l_int_tercero, Nothing, 1, c_str_eid, c_str_uid))
+        Assert.Equal("", f_str_listasTercero(l_int_tercero))
+
+        Dim l_obj_sucursal As New Sucursal()
+        Assert.Equal("", l_obj_sucursal.f_str_asignarListasSucursal(l_int_sucursal, "21,22", 1, c_str_eid, c_str_uid))
+        Assert.Equal("", l_obj_sucursal.f_str_asignarListasSucursal(l_int_sucursal, "22,,23", 1, c_str_eid, c_str_uid))
+        Dim l_dtt As DataTable = ter_sucursal_listaprecio.f_dttter_sucursal_listaprecios("id_sucursal=" & l_int_sucursal, "id", "id_listaprecio,active", "")
+        Assert.Equal({"21:False", "22:False", "22:True", "23:True"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & ":" & CBool(r(1)).ToString).OrderBy(Function(t) t).ToArray())
+    End Sub
 #End Region
 End Class
