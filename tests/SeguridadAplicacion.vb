@@ -768,5 +768,40 @@ Public Class SeguridadAplicacion
         Dim l_dtt As DataTable = ter_sucursal_listaprecio.f_dttter_sucursal_listaprecios("id_sucursal=" & l_int_sucursal, "id", "id_listaprecio,active", "")
         Assert.Equal({"21:False", "22:False", "22:True", "23:True"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString & ":" & CBool(r(1)).ToString).OrderBy(Function(t) t).ToArray())
     End Sub
+    <Fact>
+    Public Sub TER_5_contactosAlCambiarElJefe()
+        Dim l_str_eid As String = "J" & f_str_marca().Substring(0, 8)
+        tablas.f_dtt_ejecutarcomando("insert into gen_config (eid, modulo, config, valor, active) values ('" & l_str_eid & "', 'documentos', 'administrarContactosXJerarquia', '1', 1)")
+        Dim l_intV_terceros() As Integer = Enumerable.Range(1, 3).Select(Function(i)
+                                                                             Dim l_obj As New ter_tercero(1)
+                                                                             Assert.Equal("", l_obj.f_strInsertar(c_str_uid, l_str_eid))
+                                                                             Return l_obj.a_int_id
+                                                                         End Function).ToArray()
+        Dim l_int_a2 As Integer = f_int_usuario("a2" & l_str_eid, 2, l_str_eid)
+        Dim l_int_a As Integer = f_int_usuario("a" & l_str_eid, 2, l_str_eid, p_int_idJefe:=l_int_a2)
+        Dim l_int_b2 As Integer = f_int_usuario("b2" & l_str_eid, 2, l_str_eid)
+        Dim l_int_b As Integer = f_int_usuario("b" & l_str_eid, 2, l_str_eid, p_int_idJefe:=l_int_b2)
+        Dim l_int_u As Integer = f_int_usuario("u" & l_str_eid, 2, l_str_eid, p_int_idJefe:=l_int_a)
+        For Each l_par In {({l_int_u, 0}), ({l_int_u, 1}), ({l_int_a, 0}), ({l_int_a, 1}), ({l_int_a, 2}), ({l_int_a2, 0})}
+            Dim l_obj As New ter_contacto(1)
+            l_obj.a_int_id_usuario = l_par(0)
+            l_obj.a_int_id_tercero = l_intV_terceros(l_par(1))
+            Assert.Equal("", l_obj.f_strInsertar(c_str_uid, l_str_eid))
+        Next
+        Dim l_fun_terceros As Func(Of Integer, String) = Function(u) String.Join(",", ter_contacto.f_dttter_contactos("active=1 and id_usuario=" & u, "id_tercero", "id_tercero", l_str_eid).Rows.Cast(Of DataRow).Select(Function(r) Array.IndexOf(l_intV_terceros, CInt(r(0)))))
+
+        ' U pasa de A a B: la cadena de A deja los terceros de U y la de B los recibe.
+        Tercero.s_editarContactosDelJefe(l_int_u, l_int_b, l_int_a, l_str_eid, c_str_uid, 1)
+        Assert.Equal({"0,1", "2", "", "0,1", "0,1"}, {l_int_u, l_int_a, l_int_a2, l_int_b, l_int_b2}.Select(l_fun_terceros).ToArray())
+        Assert.Equal("Nombre b" & l_str_eid, ter_contacto.f_dttter_contactos("id_usuario=" & l_int_b, "", "contacto", l_str_eid).Rows(0)(0))
+
+        ' Sin el parámetro de jerarquía en la empresa no se toca nada.
+        Tercero.s_editarContactosDelJefe(l_int_u, l_int_a, l_int_b, c_str_eid, c_str_uid, 1)
+        Assert.Equal("0,1", l_fun_terceros(l_int_b))
+
+        ' Un jefe es válido si su cadena termina sin volver al usuario.
+        Assert.True(Tecnico.f_bol_jefeValido(l_int_u, l_int_b))
+        Assert.False(Tecnico.f_bol_jefeValido(l_int_a2, l_int_u))
+    End Sub
 #End Region
 End Class
