@@ -436,12 +436,12 @@ Public Class SeguridadAplicacion
         Assert.True(New ter_tercero(l_int_origen, 1).a_bol_active)
     End Sub
 
-    Private Shared Function f_int_contacto(ByVal p_int_idTercero As Integer, ByVal p_int_idUsuario As Integer, ByVal p_str_nombre As String) As Integer
+    Private Shared Function f_int_contacto(ByVal p_int_idTercero As Integer, ByVal p_int_idUsuario As Integer, ByVal p_str_nombre As String, Optional ByVal p_str_eid As String = c_str_eid) As Integer
         Dim l_obj As New ter_contacto(1)
         l_obj.a_int_id_tercero = p_int_idTercero
         l_obj.a_int_id_usuario = p_int_idUsuario
         l_obj.a_str_contacto = p_str_nombre
-        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, p_str_eid))
         Return l_obj.a_int_id
     End Function
 
@@ -802,6 +802,107 @@ Public Class SeguridadAplicacion
         ' Un jefe es válido si su cadena termina sin volver al usuario.
         Assert.True(Tecnico.f_bol_jefeValido(l_int_u, l_int_b))
         Assert.False(Tecnico.f_bol_jefeValido(l_int_a2, l_int_u))
+    End Sub
+    <Fact>
+    Public Sub TER_6_filtrosDeVisibilidadDeTercerosYUsuarios()
+        Dim l_str_eid As String = "V" & f_str_marca().Substring(0, 8)
+        For Each l_str_config As String In {"administrarContactosXJerarquia", "CotClientesAsociados"}
+            tablas.f_dtt_ejecutarcomando("insert into gen_config (eid, modulo, config, valor, active) values ('" & l_str_eid & "', 'documentos', '" & l_str_config & "', '1', 1)")
+        Next
+        Dim l_int_comercial As Integer = f_int_cargo(True), l_int_administrativo As Integer = f_int_cargo(False, True)
+        Dim l_int_jefe As Integer = f_int_usuario("j" & l_str_eid, 2, l_str_eid, p_int_idCargo:=l_int_comercial)
+        Dim l_int_h1 As Integer = f_int_usuario("h1" & l_str_eid, 2, l_str_eid, p_int_idCargo:=l_int_comercial, p_int_idJefe:=l_int_jefe)
+        Dim l_int_h2 As Integer = f_int_usuario("h2" & l_str_eid, 2, l_str_eid, p_int_idJefe:=l_int_jefe)
+        Dim l_int_nieto As Integer = f_int_usuario("n" & l_str_eid, 2, l_str_eid, p_int_idCargo:=l_int_comercial, p_int_idJefe:=l_int_h1)
+        Dim l_int_admin As Integer = f_int_usuario("ad" & l_str_eid, 2, l_str_eid, p_int_idCargo:=l_int_administrativo)
+        Dim l_intV_terceros(2) As Integer, l_intV_sucursales(2) As Integer
+        For i As Integer = 0 To 2
+            Dim l_obj As New ter_tercero(1)
+            l_obj.a_str_tercero = "T" & i
+            Assert.Equal("", l_obj.f_strInsertar(c_str_uid, l_str_eid))
+            l_intV_terceros(i) = l_obj.a_int_id
+            Dim l_obj_sucursal As New ter_sucursal(1)
+            l_obj_sucursal.a_int_id_tercero = l_obj.a_int_id
+            Assert.Equal("", l_obj_sucursal.f_strInsertar(c_str_uid, l_str_eid))
+            l_intV_sucursales(i) = l_obj_sucursal.a_int_id
+        Next
+        Dim l_int_contactoJefe As Integer = f_int_contacto(l_intV_terceros(0), l_int_jefe, "J", l_str_eid)
+        f_int_contacto(l_intV_terceros(1), l_int_h1, "H1", l_str_eid)
+        f_int_contacto(l_intV_terceros(2), 0, "Sin usuario", l_str_eid)
+        Dim l_fun_terceros As Func(Of String, String) = Function(f) String.Join(",", ter_tercero.f_dttter_terceros(f, "id", "id", l_str_eid).Rows.Cast(Of DataRow).Select(Function(r) Array.IndexOf(l_intV_terceros, CInt(r(0)))))
+
+        ' Los terceros de los contactos del usuario; con sucursales asociadas, los dueños de esas sucursales.
+        Assert.Equal("0", l_fun_terceros(Tercero.f_str_filtroXClientesAsociados1(l_int_jefe, "id")))
+        tablas.f_dtt_ejecutarcomando("insert into ter_contacto_sucursal (eid, id_contacto, id_sucursal, active) values ('" & l_str_eid & "', " & l_int_contactoJefe & ", " & l_intV_sucursales(2) & ", 1)")
+        Assert.Equal("2", l_fun_terceros(Tercero.f_str_filtroXClientesAsociados1(l_int_jefe, "id")))
+        Dim l_str_sucursales As String = Sucursal.f_str_filtroXSucursalesAsociadas(l_int_jefe, l_str_eid)
+        Assert.Equal(" and id in (" & l_intV_sucursales(2) & ")", l_str_sucursales)
+        Assert.Equal(1, ter_sucursal.f_dttter_sucursales("active=1" & l_str_sucursales, "", "id", l_str_eid).Rows.Count)
+        Assert.Equal("", Sucursal.f_str_filtroXSucursalesAsociadas(l_int_h1, l_str_eid))
+
+        ' Los usuarios que cuelgan del jefe (todos o solo los comerciales) y a quiénes puede asignar.
+        Assert.Equal({l_int_jefe, l_int_h1, l_int_nieto, l_int_h2}, Tercero.f_str_filtroUsuariosHijos(l_int_jefe, l_str_eid, "Hijos").Split(","c).Select(Function(t) CInt(t)).ToArray())
+        Dim l_str_comerciales As String = Tercero.f_str_filtroUsuariosHijos(l_int_jefe, l_str_eid, "HijosComerciales")
+        Assert.Equal({l_int_jefe, l_int_h1, l_int_nieto}, l_str_comerciales.Split(","c).Select(Function(t) CInt(t)).ToArray())
+        Assert.Equal(3, seg_usuario.f_dttseg_usuarios("id in (" & l_str_comerciales & ")", "", "id", l_str_eid).Rows.Count)
+        Assert.Equal(Tercero.f_str_filtroUsuariosHijos(l_int_jefe, l_str_eid, "Hijos"), Tercero.f_str_usuariosPermitidosAsignar(l_int_jefe, l_str_eid))
+        Assert.Equal("", Tercero.f_str_usuariosPermitidosAsignar(l_int_admin, l_str_eid))
+
+        ' Permisos sobre un tercero: por contacto, salvo el cargo administrativo.
+        Assert.True(Tercero.f_bln_usuarioAsignado(l_intV_terceros(0), l_int_jefe, l_str_eid))
+        Assert.False(Tercero.f_bln_usuarioAsignado(l_intV_terceros(1), l_int_jefe, l_str_eid))
+        Assert.True(Tercero.f_bln_usuarioAsignado(l_intV_terceros(1), l_int_admin, l_str_eid))
+        Assert.True(New Tercero().f_bol_tienePermisos(l_intV_terceros(1), l_int_h1, l_str_eid))
+        Assert.False(New Tercero().f_bol_tienePermisos(l_intV_terceros(0), l_int_h1, l_str_eid))
+        Assert.True(New Tercero().f_bol_tienePermisos(l_intV_terceros(0), l_int_admin, l_str_eid))
+        Assert.True(Sucursal.f_bol_esComercial_esCotClientesAsociados(l_int_jefe, l_str_eid))
+        Assert.False(Sucursal.f_bol_esComercial_esCotClientesAsociados(l_int_admin, l_str_eid))
+
+        ' Una OT tiene usuario asignado si el cliente tiene un contacto con usuario.
+        Dim l_intV_ots() As Integer = {0, 2}.Select(Function(i)
+                                                         Dim l_obj As New doc_documento(1)
+                                                         l_obj.a_int_id_tipodocumento = enu_tipoDocumento.ot
+                                                         l_obj.a_int_id_tercero_cliente = l_intV_terceros(i)
+                                                         Assert.Equal("", l_obj.f_strInsertar(c_str_uid, l_str_eid))
+                                                         Return l_obj.a_int_id
+                                                     End Function).ToArray()
+        Assert.True(Tercero.f_bol_tieneUsuarioAsignado(l_intV_ots(0), l_str_eid))
+        Assert.False(Tercero.f_bol_tieneUsuarioAsignado(l_intV_ots(1), l_str_eid))
+
+        ' La sucursal es de la empresa propia si su tercero lo es.
+        tablas.f_dtt_ejecutarcomando("update ter_tercero set esEmpresaPropia=1 where id=" & l_intV_terceros(1))
+        Assert.True(Sucursal.f_bol_sucursalEsEmpresaPropia(l_intV_sucursales(1), c_str_eid))
+        Assert.False(Sucursal.f_bol_sucursalEsEmpresaPropia(l_intV_sucursales(0), c_str_eid))
+    End Sub
+
+    <Fact>
+    Public Sub TER_6_terceroYSucursalesDelClienteAutenticado()
+        Dim l_str_eid As String = "A" & f_str_marca().Substring(0, 8)
+        Dim l_obj_perfil As New seg_perfil(1)
+        l_obj_perfil.a_bol_paraCliente = True
+        Assert.Equal("", l_obj_perfil.f_strInsertar(c_str_uid, l_str_eid))
+        Dim l_int_cliente As Integer = f_int_usuario("c" & l_str_eid, l_obj_perfil.a_int_id, l_str_eid)
+        Dim l_int_interno As Integer = f_int_usuario("i" & l_str_eid, 2, l_str_eid)
+        Dim l_int_tercero As Integer = f_int_tercero("Cliente " & l_str_eid)
+        Dim l_intV_sucursales() As Integer = {f_int_sucursal(l_int_tercero, "S1"), f_int_sucursal(l_int_tercero, "S2")}
+        Dim l_int_contacto As Integer = f_int_contacto(l_int_tercero, l_int_cliente, "Cliente")
+        f_int_contacto(l_int_tercero, l_int_interno, "Interno")
+        For Each l_int_sucursal As Integer In l_intV_sucursales
+            tablas.f_dtt_ejecutarcomando("insert into ter_contacto_sucursal (eid, id_contacto, id_sucursal, active) values ('01', " & l_int_contacto & ", " & l_int_sucursal & ", 1)")
+        Next
+
+        Assert.Equal(l_int_tercero, Perfil.f_int_terceroAutenticado(l_int_cliente.ToString, ""))
+        Assert.Equal(0, Perfil.f_int_terceroAutenticado(l_int_interno.ToString, ""))
+        Assert.Equal(l_int_tercero, Seguridad.f_int_terceroClienteAutenticado(l_int_cliente, ""))
+        Assert.Equal(0, Seguridad.f_int_terceroClienteAutenticado(l_int_interno, ""))
+        Dim l_str_lista As String = String.Join(",", l_intV_sucursales)
+        Assert.Equal(" id_sucursal in (" & l_str_lista & ")", Perfil.f_str_sucursalAutenticado(l_int_cliente.ToString, ""))
+        Dim l_str_filtro As String = Perfil.f_str_sucursalAutenticado(l_int_cliente.ToString, "", True)
+        Assert.Equal(" id in (" & l_str_lista & ")", l_str_filtro)
+        Assert.Equal(2, ter_sucursal.f_dttter_sucursales(l_str_filtro, "", "id", "").Rows.Count)
+        Assert.Equal("", Perfil.f_str_sucursalAutenticado(l_int_interno.ToString, ""))
+        Assert.True(Perfil.f_bool_esCliente(l_obj_perfil.a_int_id, l_str_eid))
+        Assert.False(Perfil.f_bool_esProveedor(l_obj_perfil.a_int_id, l_str_eid))
     End Sub
 #End Region
 End Class
