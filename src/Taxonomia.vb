@@ -166,7 +166,7 @@ Public Class Taxonomia
             ' callers pass in. An unclassified object returns just "0,0"; otherwise e.g.
             ' "0,0|3,17|5,42".
             Dim l_str_taxonomiaActual As String = "0,0"
-            Dim l_dtt_taxonomiaActual As DataTable = samm_datos.tax_objetoTax.f_dtttax_objetoTaxes("tabla='" & Replace(p_str_tabla, "'", "''") & "' and idTablaTax=" & p_int_idObjeto, , "id,idObjTax,id_nivelTax", p_str_eid)
+            Dim l_dtt_taxonomiaActual As DataTable = samm_datos.tax_objetoTax.f_dtttax_objetoTaxes("active=1 and tabla='" & Replace(p_str_tabla, "'", "''") & "' and idTablaTax=" & p_int_idObjeto, , "id,idObjTax,id_nivelTax", p_str_eid)
             Dim l_dtv_taxonomia As DataView = New DataView(l_dtt_taxonomiaActual)
             If l_dtt_taxonomiaActual.Rows.Count > 0 Then
                 For Each drw_nivel As DataRow In f_dtt_nivelesTaxonomia(p_str_eid).Rows

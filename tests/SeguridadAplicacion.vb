@@ -904,5 +904,66 @@ Public Class SeguridadAplicacion
         Assert.True(Perfil.f_bool_esCliente(l_obj_perfil.a_int_id, l_str_eid))
         Assert.False(Perfil.f_bool_esProveedor(l_obj_perfil.a_int_id, l_str_eid))
     End Sub
+    <Fact>
+    Public Sub TAX_1_clasificacionEnLaTaxonomia()
+        Dim l_str_eid As String = "X" & f_str_marca().Substring(0, 8)
+        Dim l_fun_nivel As Func(Of String, String, String, String, Integer, Boolean, Integer) =
+            Function(n, t, c, f, p, e) CInt(tablas.f_dtt_ejecutarcomando("insert into tax_nivelTax (eid, nivelTax, tabla, columnaPrincipal, filtro, id_nivelTax, esEquipo, active) values ('" &
+                                                                        l_str_eid & "', '" & n & "', '" & t & "', '" & c & "', '" & f & "', " & p & ", " & If(e, 1, 0) & ", 1); select last_insert_id() as id").Rows(0)("id"))
+        Dim l_int_n1 As Integer = l_fun_nivel("Familia", "gen_familia", "familia", "", 0, False)
+        Dim l_int_n2 As Integer = l_fun_nivel("Modelo", "cat_catalogo.equipo", "[catalogo.equipo]", "id_familia=[n" & l_int_n1 & "]", l_int_n1, False)
+        Dim l_int_n3 As Integer = l_fun_nivel("Equipo", "equ_equipo", "equipo", "[id_catalogo.equipo]=[n" & l_int_n2 & "]", l_int_n2, True)
+        Dim l_intV_familias() As Integer = {"Bombas", "Motores"}.Select(Function(n) CInt(tablas.f_dtt_ejecutarcomando("insert into gen_familia (eid, familia, active) values ('" & l_str_eid & "', '" & n & "', 1); select last_insert_id() as id").Rows(0)("id"))).ToArray()
+        Dim l_intV_modelos() As Integer = {0, 0, 1}.Select(Function(f, i)
+                                                                Dim l_obj As New cat_catalogo_equipo(1)
+                                                                l_obj.a_str_catalogo_equipo = "Modelo " & i
+                                                                l_obj.a_int_id_familia = l_intV_familias(f)
+                                                                Assert.Equal("", l_obj.f_strInsertar(c_str_uid, l_str_eid))
+                                                                Return l_obj.a_int_id
+                                                            End Function).ToArray()
+        Dim l_intV_equipos() As Integer = {0, 0}.Select(Function(m, i)
+                                                             Dim l_obj As New equ_equipo(1)
+                                                             l_obj.a_str_equipo = "Equipo " & i
+                                                             l_obj.a_int_id_catalogo_equipo = l_intV_modelos(m)
+                                                             Assert.Equal("", l_obj.f_strInsertar(c_str_uid, l_str_eid))
+                                                             Return l_obj.a_int_id
+                                                         End Function).ToArray()
+        Dim l_obj_taxonomia As New Taxonomia()
+        Dim l_fun_ids As Func(Of DataTable, String) = Function(d) String.Join(",", d.Rows.Cast(Of DataRow).Select(Function(r) r("id").ToString & ":" & r("nombre").ToString))
+
+        ' Los niveles en cascada y los individuos de cada nivel según lo escogido arriba.
+        Assert.Equal({"Familia", "Modelo", "Equipo"}, l_obj_taxonomia.f_dtt_nivelesTaxonomia(l_str_eid).Rows.Cast(Of DataRow).Select(Function(r) r("nivelTax").ToString).ToArray())
+        Assert.Equal(l_intV_familias(0) & ":Bombas," & l_intV_familias(1) & ":Motores", l_fun_ids(l_obj_taxonomia.f_dtt_retornarDatosNivel("", l_str_eid)))
+        Dim l_str_valor As String = "0,0|" & l_int_n1 & "," & l_intV_familias(0)
+        Dim l_dtt As DataTable = l_obj_taxonomia.f_dtt_retornarDatosNivel(l_str_valor, l_str_eid)
+        Assert.Equal(l_intV_modelos(0) & ":Modelo 0," & l_intV_modelos(1) & ":Modelo 1", l_fun_ids(l_dtt))
+        Assert.Equal(l_int_n2, CInt(l_dtt.Rows(0)("nivelTaxonomia")))
+        l_str_valor &= "|" & l_int_n2 & "," & l_intV_modelos(0)
+        Assert.Equal(l_intV_equipos(0) & ":Equipo 0," & l_intV_equipos(1) & ":Equipo 1", l_fun_ids(l_obj_taxonomia.f_dtt_retornarDatosNivel(l_str_valor, l_str_eid)))
+        Assert.Equal("Bombas_Modelo 0_Equipo 1", l_obj_taxonomia.f_str_retornarEtiquetaNivel(l_str_valor & "|" & l_int_n3 & "," & l_intV_equipos(1), 1, l_str_eid))
+
+        ' Guardar, leer, cambiar y borrar la clasificación de un documento.
+        Dim l_int_documento As Integer = f_int_documento(enu_tipoDocumento.ot, 21)
+        Dim l_str_primera As String = l_str_valor & "|" & l_int_n3 & "," & l_intV_equipos(0)
+        Assert.Equal("", l_obj_taxonomia.f_str_guardarTaxonomia(l_str_primera, "doc_documento", l_int_documento, 1, c_str_uid, l_str_eid))
+        Assert.Equal(l_str_primera, l_obj_taxonomia.f_str_devolverTaxonomia("doc_documento", l_int_documento, l_str_eid))
+        Assert.Equal("1,2,3", String.Join(",", tax_objetoTax.f_dtttax_objetoTaxes("active=1 and idTablaTax=" & l_int_documento, "orden", "orden", l_str_eid).Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+        Dim l_str_segunda As String = l_str_valor & "|" & l_int_n3 & "," & l_intV_equipos(1)
+        Assert.Equal("", l_obj_taxonomia.f_str_guardarTaxonomia(l_str_segunda, "doc_documento", l_int_documento, 1, c_str_uid, l_str_eid))
+        Assert.Equal(l_str_segunda, l_obj_taxonomia.f_str_devolverTaxonomia("doc_documento", l_int_documento, l_str_eid))
+        Assert.Equal("", l_obj_taxonomia.f_str_guardarTaxonomia(l_str_segunda, "doc_documento", l_int_documento, 1, c_str_uid, l_str_eid))
+        Assert.Equal(6, tax_objetoTax.f_dtttax_objetoTaxes("idTablaTax=" & l_int_documento, "", "id", l_str_eid).Rows.Count)
+        Assert.Equal("", l_obj_taxonomia.f_str_borrarTaxonomiaActual("doc_documento", l_int_documento, 1, l_str_eid))
+        Assert.Equal("0,0", l_obj_taxonomia.f_str_devolverTaxonomia("doc_documento", l_int_documento, l_str_eid))
+
+        ' La sugerida sube desde el equipo por los filtros de cada nivel; sin modelo no hay cadena.
+        Assert.Equal("0,0|" & l_int_n1 & "," & l_intV_familias(0) & "|" & l_int_n2 & "," & l_intV_modelos(0) & "|" & l_int_n3 & "," & l_intV_equipos(1),
+                     l_obj_taxonomia.f_str_retornarTaxonomiaSugerida(l_intV_equipos(1), 1, l_str_eid))
+        Dim l_obj_suelto As New equ_equipo(1)
+        Assert.Equal("", l_obj_suelto.f_strInsertar(c_str_uid, l_str_eid))
+        Assert.Equal("", l_obj_taxonomia.f_str_retornarTaxonomiaSugerida(l_obj_suelto.a_int_id, 1, l_str_eid))
+        ' Una etiqueta sin ningún individuo no se puede armar.
+        Assert.StartsWith("f_str_retornarEtiquetaNivel : ", Assert.Throws(Of Exception)(Function() l_obj_taxonomia.f_str_retornarEtiquetaNivel("0,0", 1, l_str_eid)).Message)
+    End Sub
 #End Region
 End Class
