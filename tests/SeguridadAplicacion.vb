@@ -11,6 +11,8 @@ Imports sellario
 Public Class SeguridadAplicacion
 
 #Region "Ayudas"
+    Private Const c_str_sesionCerrada As String = "ok"
+
     ''' <summary>La clave guardada: Base64 de una sal de 16 bytes seguida de SHA1(sal + texto UTF-8).</summary>
     Private Shared Function f_str_hashClave(ByVal p_str_clave As String) As String
         Dim l_bytV_sal(15) As Byte
@@ -83,6 +85,29 @@ Public Class SeguridadAplicacion
     End Sub
 
     <Fact>
+    Public Sub SEG_1_credencialesCifradasDelIngreso()
+        ' El sitio guarda la llave RSA en su carpeta; la página cifra "equipo\usuario\clave" (en Base64) y lo manda en hexadecimal.
+        Dim l_str_carpeta As String = IO.Path.Combine(IO.Path.GetTempPath(), "llave_" & f_str_marca())
+        IO.Directory.CreateDirectory(l_str_carpeta)
+        Assert.False(Seguridad.f_bol_hacerEncripcionLogin(l_str_carpeta))
+        Using l_rsa As New RSACryptoServiceProvider(1024)
+            IO.File.WriteAllText(Miscelanea.f_str_pathArchivoEncripcion(l_str_carpeta), l_rsa.ToXmlString(True))
+        End Using
+        Assert.True(Seguridad.f_bol_hacerEncripcionLogin(l_str_carpeta))
+        Dim l_obj_rsa As New Seguridad.RSACrypto()
+        l_obj_rsa.InitCrypto(Miscelanea.f_str_pathArchivoEncripcion(l_str_carpeta))
+        Dim l_str_texto As String = "PC01\" & Seguridad.StringHelper.ToBase64(Encoding.ASCII.GetBytes("ana")) & "\" & Seguridad.StringHelper.ToBase64(Encoding.ASCII.GetBytes("Clave.123"))
+        Dim l_str_posx As String = Seguridad.StringHelper.BytesToHexString(l_obj_rsa.Encrypt(l_str_texto))
+
+        Dim l_str_usuario As String = "", l_str_clave As String = ""
+        Assert.Equal("", Seguridad.f_str_desencriptarLogin(l_str_usuario, l_str_clave, l_obj_rsa, l_str_posx))
+        Assert.Equal({"ana", "Clave.123"}, {l_str_usuario, l_str_clave})
+        ' Un texto que no es hexadecimal no da credenciales.
+        Assert.StartsWith("Falla en la autenticación. No se encuentran las credenciales. [", Seguridad.f_str_desencriptarLogin(l_str_usuario, l_str_clave, l_obj_rsa, "ZZ"))
+        IO.Directory.Delete(l_str_carpeta, True)
+    End Sub
+
+    <Fact>
     Public Sub SEG_2_cierraLasSesionesInactivasYListaLasAbiertas()
         Dim l_str_marca As String = f_str_marca()
         Dim l_int_u1 As Integer = f_int_usuario("s1" & l_str_marca, 2)
@@ -118,8 +143,6 @@ Public Class SeguridadAplicacion
         l_dtv.RowFilter = "id_sesion in (" & l_int_s1 & "," & l_int_s2 & "," & l_int_s3 & ")"
         Assert.Equal(0, l_dtv.Count)
     End Sub
-
-    Private Const c_str_sesionCerrada As String = "ok"
 
     <Fact>
     Public Sub SEG_3_permisosDeUnPerfil()
