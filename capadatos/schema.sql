@@ -1631,7 +1631,8 @@ CREATE TABLE `gen_empresa` (
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `empresa` TEXT NOT NULL DEFAULT '',
-  `codigo` TEXT NOT NULL DEFAULT ''
+  `codigo` TEXT NOT NULL DEFAULT '',
+  `multiempresa` BOOLEAN NOT NULL DEFAULT 0
 );
 CREATE TABLE `gen_envioCorreo` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -1729,6 +1730,18 @@ CREATE TABLE `gen_moneda` (
   `moneda` TEXT NOT NULL DEFAULT '',
   `cambio` DOUBLE NOT NULL DEFAULT 0,
   `abreviatura` TEXT NOT NULL DEFAULT ''
+);
+CREATE TABLE `gen_presupuestoEmpresa` (
+  id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
+  eid VARCHAR(20) NOT NULL DEFAULT '',
+  uid VARCHAR(100) NOT NULL DEFAULT '',
+  active BOOLEAN NOT NULL DEFAULT 1,
+  fechaCreacion DATETIME(6) NOT NULL DEFAULT '1900-01-01',
+  fechaModificacion DATETIME(6) NOT NULL DEFAULT '1900-01-01',
+  id_usuario_creo INT NOT NULL DEFAULT 0,
+  id_usuario_modifico INT NOT NULL DEFAULT 0,
+  `presupuestoEmpresa` TEXT NOT NULL DEFAULT '',
+  `id_empresa` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `gen_registroEnvio` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -2013,7 +2026,8 @@ CREATE TABLE `seg_usuario` (
   `usuario` TEXT NOT NULL DEFAULT '',
   `usuario_codigo` TEXT NOT NULL DEFAULT '',
   `cargo` TEXT NOT NULL DEFAULT '',
-  `id_grupo` INT NOT NULL DEFAULT 0
+  `id_grupo` INT NOT NULL DEFAULT 0,
+  `clave` TEXT NOT NULL DEFAULT ''
 );
 CREATE TABLE `seg_usuario_catalogo.equipo` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -2570,6 +2584,7 @@ INSERT INTO gen_tabla (tabla) VALUES ('alq_detallealquiler_itemdocumento'),
   ('gen_localizacion'),
   ('gen_localizacion_itemDocumento'),
   ('gen_moneda'),
+  ('gen_presupuestoEmpresa'),
   ('gen_registroEnvio'),
   ('gen_remitenteCorreo'),
   ('gen_tipoServicio'),
@@ -2732,6 +2747,8 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 
 -- Seguridad, aplicación, terceros y taxonomía.
+-- Columnas de la grilla del buscador genérico (ordengrilla > 0 se muestra, en ese orden).
+INSERT INTO gen_columnaGrilla (tabla, columna, ordenGrilla) VALUES ('gen_empresa', 'codigo', 1), ('gen_empresa', 'empresa', 2);
 
 
 -- Notificaciones.
