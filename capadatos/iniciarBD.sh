@@ -18,7 +18,7 @@ mariadbd --no-defaults --user=mysql --datadir="$DATA/data" --socket="$DATA/mysql
   --port="$PUERTO" --bind-address=127.0.0.1 --pid-file="$DATA/mariadbd.pid" --log-error="$DATA/error.log" \
   --lower-case-table-names=1 --character-set-server=utf8mb4 --collation-server=utf8mb4_uca1400_spanish_as_ci \
   --sql-mode=MSSQL,NO_BACKSLASH_ESCAPES,STRICT_TRANS_TABLES,ERROR_FOR_DIVISION_BY_ZERO,NO_ENGINE_SUBSTITUTION \
-  --max-recursive-iterations=100 --skip-log-bin >/dev/null 2>&1 &
+  --tmpdir="$DATA" --max-recursive-iterations=100 --skip-log-bin >/dev/null 2>&1 &
 for i in $(seq 100); do mariadb-admin --socket="$DATA/mysqld.sock" -uroot ping >/dev/null 2>&1 && break; sleep 0.1; done
 mariadb --socket="$DATA/mysqld.sock" -uroot -e "CREATE DATABASE samm;
   CREATE USER 'samm'@'127.0.0.1' IDENTIFIED BY 'samm'; GRANT ALL ON samm.* TO 'samm'@'127.0.0.1';
