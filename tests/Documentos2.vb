@@ -1,0 +1,142 @@
+Imports sellario
+
+''' <summary>
+''' Documentos, parte 2: temparios, pendientes y recordatorios, comentarios, contactos, asociación
+''' al padre, costeo, gastos, configuración de estados y flujos, formularios, paneles de la OT,
+''' formato de impresión y búsqueda por número (DOC-17 a DOC-31).
+''' </summary>
+Public Class Documentos2
+
+#Region "Ayudas"
+    Private Const c_int_usuario As Integer = 1
+
+    ''' <summary>Una orden de trabajo (tipo 2, subtipo OT) en el estado dado.</summary>
+    Private Shared Function f_int_ot(ByVal p_str_marca As String, Optional ByVal p_int_estado As Integer = 21, Optional ByVal p_int_idPadre As Integer = 0, Optional ByVal p_int_idEquipo As Integer = 0) As Integer
+        Dim l_obj As New doc_documento_ot(c_int_usuario)
+        l_obj.a_str_documento = "OT " & p_str_marca
+        l_obj.a_str_prefijo = "OT"
+        l_obj.a_int_id_tipodocumento = 2
+        l_obj.a_int_id_subtipoDocumento = 2
+        l_obj.a_int_id_estadoTipoDocumento = p_int_estado
+        l_obj.a_int_id_documento = p_int_idPadre
+        l_obj.a_int_id_equipo = p_int_idEquipo
+        l_obj.a_int_id_moneda = 1
+        l_obj.a_dat_fecha_fh = Now
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Un catálogo del tipo y subtipo dados, con su precio de venta.</summary>
+    Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, ByVal p_int_tipo As Integer, ByVal p_int_subtipo As Integer, ByVal p_dbl_precio As Double) As Integer
+        Dim l_obj As New cat_catalogo(c_int_usuario)
+        l_obj.a_str_catalogo = p_str_nombre
+        l_obj.a_int_id_tipoCatalogo = p_int_tipo
+        l_obj.a_int_id_subTipoCatalogo = p_int_subtipo
+        l_obj.a_dbl_precioVenta = p_dbl_precio
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Los tipos y subtipos de catálogo de las enumeraciones que usan las pruebas (si otra prueba no los creó ya).</summary>
+    Private Shared Sub s_subtiposCatalogo()
+        f_dtt("insert ignore into cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) values (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0), (6, '01', 'Otros', 0)")
+        f_dtt("insert ignore into cat_subtipoCatalogo (id, eid, id_tipoCatalogo, subtipoCatalogo) values (3, '01', 2, 'Repuestos'), (5, '01', 3, 'Actividades'), (9, '01', 6, 'Otros gastos')")
+    End Sub
+
+    Private Shared Function f_dtt(ByVal p_str_sql As String) As DataTable
+        Return tablas.f_dtt_ejecutarcomando(p_str_sql)
+    End Function
+#End Region
+
+#Region "DOC-17 temparios y visitas de contrato"
+    ''' <summary>
+    ''' Un tempario de dos repuestos del mismo sistema: raíz, sistema, subtipo y dos detalles, con
+    ''' el precio del tempario repartido según el valor de lista de cada línea.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_17_agregaElTemparioComoArbolYLoEnlazaAlDocumento()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
+        l_obj_tempario.a_str_catalogo = "Tempario " & l_str_marca
+        l_obj_tempario.a_int_id_tipoCatalogo = 4
+        l_obj_tempario.a_int_id_subTipoCatalogo = 6
+        l_obj_tempario.a_dbl_precioVenta = 1000
+        l_obj_tempario.a_bol_facturaTodo = True
+        Assert.Equal("", l_obj_tempario.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_idSistema As Integer = CInt(f_dtt("insert into cat_sistema (eid, sistema) values ('01', 'Motor " & l_str_marca & "'); select last_insert_id() as id").Rows(0)(0))
+        Dim l_int_cat1 As Integer = f_int_catalogo("Filtro " & l_str_marca, 2, 3, 50)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Aceite " & l_str_marca, 2, 3, 100)
+        For Each l_par In {({l_int_cat1, 4}), ({l_int_cat2, 2})}
+            f_dtt("insert into cat_detalleTempario (eid, active, `id_catalogo.tempario`, id_catalogo, id_sistema, cantidadEstandar) values ('01', 1, " & l_obj_tempario.a_int_id & ", " & l_par(0) & ", " & l_int_idSistema & ", " & l_par(1) & ")")
+        Next
+        Dim l_int_idOT As Integer = f_int_ot(l_str_marca)
+
+        Dim l_str As String = New Documento().f_str_agregarItemsTempario(l_obj_tempario.a_int_id, l_int_idOT, 0, 2, 400, 1000, c_str_uid, c_str_eid, c_int_usuario)
+
+        Assert.Equal("", l_str)
+        Dim l_dtt As DataTable = f_dtt("select id, id_catalogo, itemDocumento, id_itemDocumento_superior, cantidadPlaneado, valorUnitarioPlaneado from doc_itemDocumento where id_documento=" & l_int_idOT & " order by id")
+        Assert.Equal(5, l_dtt.Rows.Count)
+        Assert.Equal("Tempario " & l_str_marca, l_dtt.Rows(0)("itemDocumento"))
+        Assert.Equal("Motor " & l_str_marca, l_dtt.Rows(1)("itemDocumento"))
+        Assert.Equal(l_dtt.Rows(0)("id"), l_dtt.Rows(1)("id_itemDocumento_superior"))
+        Assert.Equal(l_dtt.Rows(1)("id"), l_dtt.Rows(2)("id_itemDocumento_superior"))
+        ' 1000 * (50 * 4) / 400 = 500 para 4 unidades: 125; 1000 * (100 * 2) / 400 = 500 para 2: 250.
+        Assert.Equal(125.0, CDbl(l_dtt.Select("id_catalogo=" & l_int_cat1)(0)("valorUnitarioPlaneado")))
+        Assert.Equal(250.0, CDbl(l_dtt.Select("id_catalogo=" & l_int_cat2)(0)("valorUnitarioPlaneado")))
+        Assert.Equal(l_dtt.Rows(2)("id"), l_dtt.Select("id_catalogo=" & l_int_cat2)(0)("id_itemDocumento_superior"))
+        Dim l_dtt_enlace As DataTable = doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("id_documento=" & l_int_idOT, "", "id, id_itemDocumento", c_str_eid)
+        Assert.Equal(1, l_dtt_enlace.Rows.Count)
+        Assert.Equal(l_dtt.Rows(0)("id"), l_dtt_enlace.Rows(0)("id_itemDocumento"))
+    End Sub
+
+    ''' <summary>
+    ''' La visita de contrato trae su tempario (un repuesto) y dos catálogos propios a la OT; el
+    ''' enlace del tempario desactivado se reactiva en vez de duplicarse.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_17_agregaLasLineasDeLaVisitaDeContratoYReactivaElEnlace()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
+        l_obj_tempario.a_str_catalogo = "Tempario " & l_str_marca
+        l_obj_tempario.a_int_id_tipoCatalogo = 4
+        l_obj_tempario.a_dbl_precioVenta = 300
+        l_obj_tempario.a_bol_facturaTodo = True
+        Assert.Equal("", l_obj_tempario.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_cat As Integer = f_int_catalogo("Correa " & l_str_marca, 2, 3, 60)
+        f_dtt("insert into cat_detalleTempario (eid, `id_catalogo.tempario`, id_catalogo, cantidadEstandar) values ('01', " & l_obj_tempario.a_int_id & ", " & l_int_cat & ", 2)")
+        Dim l_obj_visita As New cnt_visitaFija(c_int_usuario)
+        l_obj_visita.a_str_visitaFija = "Visita " & l_str_marca
+        l_obj_visita.a_int_id_catalogo_tempario = l_obj_tempario.a_int_id
+        Assert.Equal("", l_obj_visita.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_intV_otros() As Integer = {f_int_catalogo("Limpieza " & l_str_marca, 6, 9, 10), f_int_catalogo("Viaje " & l_str_marca, 6, 9, 20)}
+        For Each l_int_otro As Integer In l_intV_otros
+            f_dtt("insert into cnt_visitaFija_catalogo (eid, id_visitaFija, id_catalogo) values ('01', " & l_obj_visita.a_int_id & ", " & l_int_otro & ")")
+        Next
+        Dim l_int_idOT As Integer = f_int_ot(l_str_marca)
+
+        Assert.Equal("", New Documento().f_str_insertarItemContrato(l_obj_visita, New doc_documento_ot(l_int_idOT, c_int_usuario), c_str_uid, c_str_eid, c_int_usuario))
+
+        Dim l_dtt As DataTable = f_dtt("select id, id_catalogo, id_itemDocumento_superior, cantidadPlaneado, valorUnitarioPlaneado from doc_itemDocumento where id_documento=" & l_int_idOT & " order by id")
+        ' Raíz, subtipo (sin sistema), el repuesto y los dos catálogos de la visita.
+        Assert.Equal(5, l_dtt.Rows.Count)
+        ' Todo el precio del tempario va a su única línea: 300 / 2 unidades.
+        Assert.Equal(150.0, CDbl(l_dtt.Select("id_catalogo=" & l_int_cat)(0)("valorUnitarioPlaneado")))
+        For Each l_int_otro As Integer In l_intV_otros
+            Assert.Equal(0, CInt(l_dtt.Select("id_catalogo=" & l_int_otro)(0)("id_itemDocumento_superior")))
+        Next
+        Dim l_int_idRaiz As Integer = CInt(l_dtt.Rows(0)("id"))
+        Dim l_dtt_enlace As DataTable = doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("id_documento=" & l_int_idOT, "", "id", c_str_eid)
+        Assert.Equal(1, l_dtt_enlace.Rows.Count)
+        Assert.Equal("", doc_documento_catalogo_tempario.f_strActivarXID(l_dtt_enlace.Rows(0)("id").ToString, "0", c_int_usuario))
+
+        Assert.Equal("", Documento.f_str_actualizarCatalogoTempario_Documento(l_int_idOT, l_obj_tempario.a_int_id, l_int_idRaiz, c_str_uid, c_str_eid, c_int_usuario))
+
+        l_dtt_enlace = doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("id_documento=" & l_int_idOT, "", "id, active", c_str_eid)
+        Assert.Equal(1, l_dtt_enlace.Rows.Count)
+        Assert.True(CBool(l_dtt_enlace.Rows(0)("active")))
+    End Sub
+#End Region
+
+End Class
