@@ -1039,7 +1039,10 @@ CREATE TABLE `doc_pendienteDocumento` (
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `pendienteDocumento` TEXT NOT NULL DEFAULT '',
-  `id_documento` INT NOT NULL DEFAULT 0
+  `id_documento` INT NOT NULL DEFAULT 0,
+  `olvidar` BOOLEAN NOT NULL DEFAULT 0,
+  `cantidad` DOUBLE NOT NULL DEFAULT 0,
+  `id_catalogo` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `doc_pendienteDocumento_doc_itemDocumento` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

@@ -307,6 +307,7 @@ Partial Public Class Documento
                 End With
             End If
         Next
+        Return l_str_resultado = ""
     End Function
     ''' <summary>
     ''' Deactivates the first active contact linked to the document. Returns the update message, or

@@ -139,4 +139,55 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-18 pendientes y sugeridos"
+    ''' <summary>
+    ''' Los pendientes y recordatorios de otra OT y de una solicitud del mismo equipo avisan en la
+    ''' OT nueva; los dos sugeridos pasan a ser líneas de la OT, enlazadas a su pendiente.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_18_avisaPendientesDelEquipoYAgregaLosSugeridos()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Dim l_int_idEquipo As Integer = f_int_equipo(f_int_sucursal(f_int_tercero("Cliente " & l_str_marca), "Sede " & l_str_marca), l_str_marca)
+        Dim l_int_idOTAnterior As Integer = f_int_ot(l_str_marca, 24, 0, l_int_idEquipo)
+        Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
+        l_obj_sol.a_int_id_tipodocumento = 1
+        l_obj_sol.a_int_id_subtipoDocumento = 1
+        l_obj_sol.a_int_id_equipo = l_int_idEquipo
+        Assert.Equal("", l_obj_sol.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Filtro " & l_str_marca, 2, 3, 40), f_int_catalogo("Manguera " & l_str_marca, 2, 3, 70)}
+        Dim l_strL_pendientes As New List(Of String)
+        For l_int_i As Integer = 0 To 1
+            l_strL_pendientes.Add(f_dtt("insert into doc_pendienteDocumento (eid, id_documento, pendienteDocumento, olvidar, cantidad, id_catalogo) values ('01', " & l_int_idOTAnterior & ", 'Cambiar " & l_int_i & "', 0, " & (l_int_i + 2) & ", " & l_intV_cat(l_int_i) & "); select last_insert_id()").Rows(0)(0).ToString)
+        Next
+        Dim l_obj_comentario As New doc_documentoComentario(c_int_usuario)
+        l_obj_comentario.a_int_id_documento = l_obj_sol.a_int_id
+        l_obj_comentario.a_str_comentario = "Revisar la placa " & l_str_marca
+        l_obj_comentario.a_bol_recordar = True
+        Assert.Equal("", l_obj_comentario.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_idOT As Integer = f_int_ot(l_str_marca & "b", 21, 0, l_int_idEquipo)
+        ' Sin equipo se miran los del cliente, que no tiene ninguno.
+        Dim l_obj_otSinEquipo As New doc_documento_ot(f_int_ot(l_str_marca & "c"), c_int_usuario)
+        l_obj_otSinEquipo.a_int_id_tercero_cliente = f_int_tercero("Otro " & l_str_marca)
+        Assert.Equal("", l_obj_otSinEquipo.f_strActualizar())
+        Datos.s_config("documentos", "usarRecordatorio", "1")
+
+        Assert.True(Documento.f_bol_usarRecordatorios(c_str_eid))
+        Assert.True(Documento.f_bol_documentosPendientes(l_int_idOT, c_str_eid))
+        Assert.True(Documento.f_bol_comentariosPendientes(l_int_idOT, c_str_eid))
+        Assert.False(Documento.f_bol_documentosPendientes(l_obj_otSinEquipo.a_int_id, c_str_eid))
+        Assert.False(Documento.f_bol_comentariosPendientes(l_obj_otSinEquipo.a_int_id, c_str_eid))
+        Assert.True(Documento.f_bol_agregarSugeridosADocumento("(" & String.Join(",", l_strL_pendientes) & ")", l_int_idOT, c_int_usuario, c_str_eid, c_str_uid))
+
+        Dim l_dtt As DataTable = f_dtt("select i.id_catalogo, i.cantidadPlaneado, i.detalle, p.id_pendienteDocumento from doc_itemDocumento i join doc_pendienteDocumento_doc_itemDocumento p on p.id_itemDocumento = i.id where i.id_documento=" & l_int_idOT & " order by i.id")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal(l_intV_cat(1), CInt(l_dtt.Rows(1)("id_catalogo")))
+        Assert.Equal(3.0, CDbl(l_dtt.Rows(1)("cantidadPlaneado")))
+        Assert.Equal("Cambiar 1", l_dtt.Rows(1)("detalle"))
+        Assert.Equal(l_strL_pendientes(0), l_dtt.Rows(0)("id_pendienteDocumento").ToString)
+        ' Una lista con otra cosa que números no se consulta.
+        Assert.False(Documento.f_bol_agregarSugeridosADocumento("(1) or 1=1", l_int_idOT, c_int_usuario, c_str_eid, c_str_uid))
+    End Sub
+#End Region
+
 End Class
