@@ -43,6 +43,34 @@ Public Class Documentos2
         f_dtt("insert ignore into cat_subtipoCatalogo (id, eid, id_tipoCatalogo, subtipoCatalogo) values (3, '01', 2, 'Repuestos'), (5, '01', 3, 'Actividades'), (9, '01', 6, 'Otros gastos')")
     End Sub
 
+    ''' <summary>Un documento sin subtipo de tabla (solo doc_documento), con prefijo y número.</summary>
+    Private Shared Function f_int_documento(ByVal p_int_tipo As Integer, ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer, ByVal p_str_prefijo As String, ByVal p_int_numero As Integer, Optional ByVal p_int_idPadre As Integer = 0) As Integer
+        Dim l_obj As New doc_documento(c_int_usuario)
+        l_obj.a_int_id_tipodocumento = p_int_tipo
+        l_obj.a_int_id_subtipoDocumento = p_int_subtipo
+        l_obj.a_int_id_estadoTipoDocumento = p_int_estado
+        l_obj.a_str_prefijo = p_str_prefijo
+        l_obj.a_int_documento_numero = p_int_numero
+        l_obj.a_int_id_documento = p_int_idPadre
+        l_obj.a_int_id_moneda = 1
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Un comentario del documento escrito por el usuario, con su fecha de recordatorio.</summary>
+    Private Shared Function f_int_comentario(ByVal p_int_idDocumento As Integer, ByVal p_int_idUsuario As Integer, ByVal p_bol_cerrada As Boolean, Optional ByVal p_int_idRaiz As Integer = 0, Optional ByVal p_dat_recordar As Date = Nothing) As Integer
+        Dim l_obj As New doc_documentoComentario(p_int_idUsuario)
+        l_obj.a_int_id_documento = p_int_idDocumento
+        l_obj.a_int_id_usuario = p_int_idUsuario
+        l_obj.a_int_id_usuarioOriginal = p_int_idUsuario
+        l_obj.a_int_id_documentoComentario = p_int_idRaiz
+        l_obj.a_bol_cerrada = p_bol_cerrada
+        l_obj.a_dat_fechaRecordar_fh = p_dat_recordar
+        l_obj.a_str_comentario = "Comentario"
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
     Private Shared Function f_dtt(ByVal p_str_sql As String) As DataTable
         Return tablas.f_dtt_ejecutarcomando(p_str_sql)
     End Function
@@ -187,6 +215,87 @@ Public Class Documentos2
         Assert.Equal(l_strL_pendientes(0), l_dtt.Rows(0)("id_pendienteDocumento").ToString)
         ' Una lista con otra cosa que números no se consulta.
         Assert.False(Documento.f_bol_agregarSugeridosADocumento("(1) or 1=1", l_int_idOT, c_int_usuario, c_str_eid, c_str_uid))
+    End Sub
+#End Region
+
+#Region "DOC-19 hilos de comentarios y recordatorios"
+    ''' <summary>
+    ''' Un hilo cerrado se finaliza entero desde la respuesta; uno con un comentario abierto de un
+    ''' usuario no se finaliza y devuelve el texto del recurso.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_19_finalizaElHiloCerradoYNoElAbierto()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_idUsuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_idDoc As Integer = f_int_ot(l_str_marca)
+        Dim l_int_idRaiz As Integer = f_int_comentario(l_int_idDoc, l_int_idUsuario, True)
+        Dim l_int_idRespuesta As Integer = f_int_comentario(l_int_idDoc, l_int_idUsuario, True, l_int_idRaiz)
+        Dim l_int_idAbierto As Integer = f_int_comentario(l_int_idDoc, l_int_idUsuario, True)
+        f_int_comentario(l_int_idDoc, l_int_idUsuario, False, l_int_idAbierto)
+
+        Assert.Equal("", New Documento().f_str_finalizarComentarios(l_int_idRespuesta, "True", l_int_idUsuario, c_str_eid, c_str_uid))
+        Assert.Equal("No se pueden finalizar los comentarios: hay comentarios de usuarios sin cerrar", New Documento().f_str_finalizarComentarios(l_int_idAbierto, "True", l_int_idUsuario, c_str_eid, c_str_uid))
+
+        Dim l_dtt As DataTable = f_dtt("select id, finalizado from doc_documentoComentario where id_documento=" & l_int_idDoc & " order by id")
+        Assert.Equal({1, 1, 0, 0}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("finalizado"))).ToArray())
+    End Sub
+
+    ''' <summary>
+    ''' La cadena de padres de un documento, las versiones anteriores de una cotización, quién
+    ''' puede ver un comentario y el siguiente, anterior o vencido de los recordatorios del usuario.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_19_padresVersionesAutorYRecordatorios()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_sol As Integer = f_int_documento(1, 1, 11, "SOL", 501)
+        Dim l_int_ot As Integer = f_int_documento(2, 2, 21, "OT", 502, l_int_sol)
+        Dim l_int_rq As Integer = f_int_documento(3, 3, 31, "RQ", 503, l_int_ot)
+        Dim l_dtt As DataTable = Documento.f_dtt_comentariosPadres(l_int_rq, c_str_eid)
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal({l_int_rq.ToString, l_int_ot.ToString, "OT_502"}, {l_dtt.Rows(0)("id"), l_dtt.Rows(0)("padre"), l_dtt.Rows(0)("item")})
+        Assert.Equal({l_int_ot.ToString, l_int_sol.ToString, "SOL_501"}, {l_dtt.Rows(1)("id"), l_dtt.Rows(1)("padre"), l_dtt.Rows(1)("item")})
+
+        Dim l_intL_versiones As New List(Of Integer)
+        For l_int_version As Integer = 1 To 3
+            Dim l_obj_cot As New doc_documento_cotizacion(c_int_usuario)
+            l_obj_cot.a_int_id_tipodocumento = 4
+            l_obj_cot.a_int_id_subtipoDocumento = 4
+            l_obj_cot.a_str_prefijo = "COT"
+            l_obj_cot.a_int_documento_numero = 77
+            l_obj_cot.a_int_id_documento = l_int_ot
+            l_obj_cot.a_int_version = l_int_version
+            Assert.Equal("", l_obj_cot.f_strInsertar(c_str_uid, c_str_eid))
+            l_intL_versiones.Add(l_obj_cot.a_int_id)
+        Next
+        l_dtt = Documento.f_dtt_comentariosVersionesAnteriores(l_intL_versiones(2), c_str_eid)
+        Assert.Equal({l_intL_versiones(1).ToString, l_intL_versiones(0).ToString}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("padre").ToString).ToArray())
+        Assert.Equal("COT - 77 (2)", l_dtt.Rows(0)("item"))
+        Assert.Null(Documento.f_dtt_comentariosVersionesAnteriores(l_int_ot, c_str_eid))
+
+        Dim l_int_autor As Integer = f_int_usuario("a" & l_str_marca)
+        Dim l_int_otro As Integer = f_int_usuario("o" & l_str_marca)
+        Dim l_int_admin As Integer = f_int_usuario("s" & l_str_marca, 1)
+        Dim l_dat_hoy As Date = Now
+        Dim l_intV() As Integer = {f_int_comentario(l_int_ot, l_int_autor, False, 0, l_dat_hoy.AddDays(-1)),
+                                   f_int_comentario(l_int_ot, l_int_autor, False, 0, l_dat_hoy.AddDays(1)),
+                                   f_int_comentario(l_int_ot, l_int_autor, False, 0, l_dat_hoy.AddDays(2))}
+        Assert.True(Documento.f_bol_creadoporusuarioActual(l_intV(0), l_int_autor, c_str_eid))
+        Assert.False(Documento.f_bol_creadoporusuarioActual(l_intV(0), l_int_otro, c_str_eid))
+        Assert.True(Documento.f_bol_creadoporusuarioActual(l_intV(0), l_int_admin, c_str_eid))
+
+        Dim l_obj_medio As New doc_documentoComentario(l_intV(1), l_int_autor)
+        Dim l_str_filtro As String = "id=" & l_int_ot
+        Assert.Equal(l_intV(2), Documento.f_int_calcularID(l_obj_medio, True, l_str_filtro, l_int_autor, c_str_eid, False))
+        Assert.Equal(l_intV(0), Documento.f_int_calcularID(l_obj_medio, False, l_str_filtro, l_int_autor, c_str_eid, False))
+        Assert.Equal(0, Documento.f_int_calcularID(New doc_documentoComentario(l_intV(2), l_int_autor), True, l_str_filtro, l_int_autor, c_str_eid, False))
+        ' El vencido se busca con la fecha en el formato de la página (día/mes/año).
+        Dim l_cul As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        Try
+            Assert.Equal(l_intV(0), Documento.f_int_calcularID(Nothing, True, l_str_filtro, l_int_autor, c_str_eid, True))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_cul
+        End Try
     End Sub
 #End Region
 
