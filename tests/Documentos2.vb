@@ -299,4 +299,23 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-20 contactos"
+    ''' <summary>Con dos contactos activos se desactiva solo el primero; sin contactos no hay nada que hacer.</summary>
+    <Fact>
+    Public Sub DOC_20_desactivaElPrimerContactoActivo()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_idDoc As Integer = f_int_ot(l_str_marca)
+        For Each l_int_contacto As Integer In {11, 12}
+            f_dtt("insert into doc_documento_contacto (eid, id_documento, id_contacto) values ('01', " & l_int_idDoc & ", " & l_int_contacto & ")")
+        Next
+
+        Assert.Equal("", New Documento().f_str_InhabilitarContacto(l_int_idDoc, c_int_usuario, c_str_eid, c_str_uid))
+
+        Dim l_dtt As DataTable = f_dtt("select id_contacto, active from doc_documento_contacto where id_documento=" & l_int_idDoc & " order by id")
+        Assert.False(CBool(l_dtt.Rows(0)("active")))
+        Assert.True(CBool(l_dtt.Rows(1)("active")))
+        Assert.Equal("", New Documento().f_str_InhabilitarContacto(f_int_ot(l_str_marca & "b"), c_int_usuario, c_str_eid, c_str_uid))
+    End Sub
+#End Region
+
 End Class
