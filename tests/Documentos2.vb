@@ -71,6 +71,26 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
+    ''' <summary>Un subtipo de documento propio de la prueba, para que sus flujos no se crucen con los de otras.</summary>
+    Private Shared Function f_int_subtipo(ByVal p_int_tipo As Integer, ByVal p_str_prefijo As String) As Integer
+        Dim l_obj As New doc_subtipoDocumento(c_int_usuario)
+        l_obj.a_int_id_tipoDocumento = p_int_tipo
+        l_obj.a_str_prefijo = p_str_prefijo
+        l_obj.a_str_subtipoDocumento = p_str_prefijo
+        l_obj.a_str_subtipoDocumento_codigo = p_str_prefijo
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Sub s_flujo(ByVal p_int_subtipoOrigen As Integer, ByVal p_int_estadoOrigen As Integer, ByVal p_int_subtipoDestino As Integer, ByVal p_int_estadoResultado As Integer)
+        f_dtt("insert into doc_flujoDocumento (eid, id_subtipoDocumento_origen, id_estadoTipoDocumento_origen, id_subTipoDocumento_destino, id_estadoTipoDocumento_resultado) values ('01', " &
+              p_int_subtipoOrigen & ", " & p_int_estadoOrigen & ", " & p_int_subtipoDestino & ", " & p_int_estadoResultado & ")")
+    End Sub
+
+    Private Shared Function f_int_id(ByVal p_str_insert As String) As Integer
+        Return CInt(f_dtt(p_str_insert & "; select last_insert_id()").Rows(0)(0))
+    End Function
+
     Private Shared Function f_dtt(ByVal p_str_sql As String) As DataTable
         Return tablas.f_dtt_ejecutarcomando(p_str_sql)
     End Function
@@ -315,6 +335,66 @@ Public Class Documentos2
         Assert.False(CBool(l_dtt.Rows(0)("active")))
         Assert.True(CBool(l_dtt.Rows(1)("active")))
         Assert.Equal("", New Documento().f_str_InhabilitarContacto(f_int_ot(l_str_marca & "b"), c_int_usuario, c_str_eid, c_str_uid))
+    End Sub
+#End Region
+
+#Region "DOC-21 asociar al documento padre"
+    ''' <summary>
+    ''' Una OT sin historia se asocia a una solicitud nueva: la solicitud pasa al estado del flujo y
+    ''' las dos quedan con su nota en la historia; después se desasocia. Sin flujo desde el estado
+    ''' del padre y sin permiso en la barra se rechaza con los dos códigos.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_21_asociaYDesasociaElPadreSegunFlujoYPermiso()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_subSol As Integer = f_int_subtipo(1, "S" & l_str_marca)
+        Dim l_int_subOT As Integer = f_int_subtipo(2, "O" & l_str_marca)
+        ' El padre se mueve antes de validar: la validación mira el flujo desde el estado nuevo.
+        s_flujo(l_int_subSol, 11, l_int_subOT, 13)
+        s_flujo(l_int_subSol, 13, l_int_subOT, 13)
+        Dim l_int_perfil As Integer = f_int_id("insert into seg_perfil (eid, perfil) values ('01', 'P" & l_str_marca & "')")
+        Dim l_int_funcionalidad As Integer = f_int_id("insert into gui_funcionalidad (eid, funcionalidad, id_tipoFuncionalidad, nombrecomando) values ('01', 'Generar OT', 2, 'genOT')")
+        f_dtt("insert into seg_perfil_funcionalidad (eid, id_perfil, id_funcionalidad, controlPadre) values ('01', " & l_int_perfil & ", " & l_int_funcionalidad & ", 'doc_documento_solicitud')")
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca, l_int_perfil)
+        Dim l_int_sol As Integer = f_int_documento(1, l_int_subSol, 11, "SOL", 1)
+        Dim l_int_ot As Integer = f_int_documento(2, l_int_subOT, 21, "OT", 1)
+
+        Assert.Equal("", Documento.f_str_AsociarDesasociarDOCPADRE(l_int_ot, l_int_sol, l_int_usuario, c_str_eid, c_str_uid, True, "Asociado por"))
+
+        Assert.Equal(l_int_sol, New doc_documento(l_int_ot, 1).a_int_id_documento)
+        Assert.Equal(13, New doc_documento(l_int_sol, 1).a_int_id_estadoTipoDocumento)
+        Dim l_dtt As DataTable = f_dtt("select id_documento, id_estadoTipoDocumento, notas from doc_documento_estadoTipoDocumento where id_documento in (" & l_int_sol & "," & l_int_ot & ") order by id")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal({l_int_sol, 13}, {CInt(l_dtt.Rows(0)("id_documento")), CInt(l_dtt.Rows(0)("id_estadoTipoDocumento"))})
+        Assert.Equal({l_int_ot, 21}, {CInt(l_dtt.Rows(1)("id_documento")), CInt(l_dtt.Rows(1)("id_estadoTipoDocumento"))})
+        Assert.StartsWith("Asociado por u" & l_str_marca & " el ", l_dtt.Rows(1)("notas").ToString)
+
+        ' La OT ya tiene historia: desasociarla sobrescribe su nota y no mueve al padre.
+        Assert.Equal("", Documento.f_str_AsociarDesasociarDOCPADRE(l_int_ot, 0, l_int_usuario, c_str_eid, c_str_uid, False, "Desasociado por"))
+        Assert.Equal(0, New doc_documento(l_int_ot, 1).a_int_id_documento)
+        Assert.StartsWith("Desasociado por", f_dtt("select notas from doc_documento_estadoTipoDocumento where id_documento=" & l_int_ot).Rows(0)(0).ToString)
+
+        ' Una solicitud cerrada no tiene flujo y el otro usuario no tiene genOT.
+        Dim l_int_otro As Integer = f_int_usuario("o" & l_str_marca, f_int_id("insert into seg_perfil (eid, perfil) values ('01', 'Q" & l_str_marca & "')"))
+        Dim l_int_solCerrada As Integer = f_int_documento(1, l_int_subSol, 14, "SOL", 2)
+        Assert.Equal("flujoInvalido|permisoInvalido", Documento.f_str_AsociarDesasociarDOCPADRE(l_int_ot, l_int_solCerrada, l_int_otro, c_str_eid, c_str_uid, True, "Asociado por"))
+        Assert.Equal(0, New doc_documento(l_int_ot, 1).a_int_id_documento)
+    End Sub
+
+    ''' <summary>El padre y el hijo no pueden tener líneas los dos; sin padre dado se compara con el actual.</summary>
+    <Fact>
+    Public Sub DOC_21_rechazaLineasEnAmbosDocumentos()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_sol As Integer = f_int_documento(1, 1, 11, "SOL", 2)
+        Dim l_int_ot As Integer = f_int_documento(2, 2, 21, "OT", 2, l_int_sol)
+        For Each l_int_doc As Integer In {l_int_ot, l_int_ot}
+            f_dtt("insert into doc_itemDocumento (eid, id_documento, itemDocumento) values ('01', " & l_int_doc & ", 'Linea')")
+        Next
+        Assert.Equal("", Documento.f_str_docvalidoItemsAsociacion(l_int_ot, 0, c_str_eid))
+        f_dtt("insert into doc_itemDocumento (eid, id_documento, itemDocumento) values ('01', " & l_int_sol & ", 'Linea')")
+        Assert.Equal("|itemsInvalido", Documento.f_str_docvalidoItemsAsociacion(l_int_ot, 0, c_str_eid))
+        Assert.Equal("|itemsInvalido", Documento.f_str_docvalidoItemsAsociacion(l_int_ot, l_int_sol, c_str_eid))
+        Assert.Equal("", Documento.f_str_docvalidoItemsAsociacion(l_int_ot, f_int_documento(1, 1, 11, "SOL", 3), c_str_eid))
     End Sub
 #End Region
 
