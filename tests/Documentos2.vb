@@ -398,4 +398,88 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-22 recostear y ponderar"
+    ''' <summary>Una línea del documento que se totaliza (costear), con sus valores planeados y ejecutados.</summary>
+    Private Shared Function f_int_item(ByVal p_int_idDoc As Integer, ByVal p_int_idCatalogo As Integer, ByVal p_dbl_cantidad As Double, ByVal p_dbl_valor As Double,
+                                       Optional ByVal p_int_idBodega As Integer = 0, Optional ByVal p_int_idItemPadre As Integer = 0) As Integer
+        Dim l_obj As New doc_itemDocumento(c_int_usuario)
+        l_obj.a_int_id_documento = p_int_idDoc
+        l_obj.a_int_id_catalogo = p_int_idCatalogo
+        l_obj.a_str_itemDocumento = "Linea"
+        l_obj.a_int_id_bodega = p_int_idBodega
+        l_obj.a_int_id_itemDocumento = p_int_idItemPadre
+        l_obj.a_bol_costear = True
+        l_obj.a_dbl_cantidadPlaneado = p_dbl_cantidad
+        l_obj.a_dbl_cantidadEjecutado = p_dbl_cantidad
+        l_obj.a_dbl_valorUnitarioPlaneado = p_dbl_valor
+        l_obj.a_dbl_subtotalPlaneado = p_dbl_cantidad * p_dbl_valor
+        l_obj.a_dbl_ivaPlaneado = l_obj.a_dbl_subtotalPlaneado * 0.19
+        l_obj.a_dbl_totalPlaneado = l_obj.a_dbl_subtotalPlaneado + l_obj.a_dbl_ivaPlaneado
+        l_obj.a_dbl_subtotalEjecutado = l_obj.a_dbl_subtotalPlaneado
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>
+    ''' Los repuestos toman el costo de inventario de su bodega y las líneas compradas el de las
+    ''' órdenes de compra hijas (sumado por línea); los totales se rehacen. Las actividades no se
+    ''' recostean.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_22_recosteaRepuestosYOrdenesDeCompra()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Dim l_int_idOT As Integer = f_int_ot(l_str_marca)
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Rodamiento " & l_str_marca, 2, 3, 30), f_int_catalogo("Sello " & l_str_marca, 2, 3, 40)}
+        Dim l_int_bodega As Integer = 900
+        For Each l_par In {({l_intV_cat(0), 12.5}), ({l_intV_cat(1), 20.0})}
+            f_dtt("insert into cat_catalogo_bodega (eid, id_catalogo, id_bodega, costo) values ('01', " & l_par(0) & ", " & l_int_bodega & ", " & l_par(1).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
+        Next
+        Dim l_int_item1 As Integer = f_int_item(l_int_idOT, l_intV_cat(0), 3, 30, l_int_bodega)
+        Dim l_int_item2 As Integer = f_int_item(l_int_idOT, l_intV_cat(1), 2, 40, l_int_bodega)
+
+        Assert.Equal("", Documento.f_str_recostear(l_int_idOT, False, True, False, False, c_int_usuario, c_str_eid))
+
+        Assert.Equal(37.5, New doc_itemDocumento(l_int_item1, 1).a_dbl_costoEjecutado)
+        Assert.Equal(40.0, New doc_itemDocumento(l_int_item2, 1).a_dbl_costoEjecutado)
+        Assert.Equal(77.5, New doc_documento(l_int_idOT, 1).a_dbl_costo)
+
+        ' Dos líneas de una orden de compra (subtipo OC) y una de otra compran la primera línea.
+        Dim l_int_oc1 As Integer = f_int_documento(7, 8, 71, "OC", 1, l_int_idOT)
+        Dim l_int_oc2 As Integer = f_int_documento(7, 8, 71, "OC", 2, l_int_idOT)
+        For Each l_int_oc As Integer In {l_int_oc1, l_int_oc1, l_int_oc2}
+            f_int_item(l_int_oc, l_intV_cat(0), 1, 11, 0, l_int_item1)
+        Next
+
+        Assert.Equal("", Documento.f_str_recostear(l_int_idOT, False, False, True, False, c_int_usuario, c_str_eid))
+
+        Dim l_obj_item As New doc_itemDocumento(l_int_item1, 1)
+        Assert.Equal(33.0, l_obj_item.a_dbl_costoEjecutado)
+        Assert.Equal(3.0, l_obj_item.a_dbl_cantidadEjecutado)
+        Assert.Equal(73.0, New doc_documento(l_int_idOT, 1).a_dbl_costo)
+        Assert.Equal("noImplementado", Documento.f_str_recostear(l_int_idOT, True, False, False, False, c_int_usuario, c_str_eid))
+    End Sub
+
+    ''' <summary>Los valores ejecutados de cada línea se escalan al nuevo total del documento.</summary>
+    <Fact>
+    Public Sub DOC_22_ponderaLasLineasAlNuevoTotal()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_idOT As Integer = f_int_ot(l_str_marca)
+        Dim l_int_item1 As Integer = f_int_item(l_int_idOT, 0, 1, 100)
+        Dim l_int_item2 As Integer = f_int_item(l_int_idOT, 0, 3, 100)
+        Assert.Equal("", Documento.f_str_totalizarDocumento(l_int_idOT, True, c_str_eid, c_int_usuario))
+        Dim l_obj_doc As doc_documento = New doc_documento(l_int_idOT, c_int_usuario)
+        Assert.Equal(476.0, l_obj_doc.a_dbl_totalPlaneado, 6)
+
+        Assert.Equal("", Documento.f_str_ponderarItems(l_obj_doc, 952, c_int_usuario, c_str_eid, c_str_uid))
+
+        Dim l_obj_item As New doc_itemDocumento(l_int_item2, 1)
+        Assert.Equal(714.0, l_obj_item.a_dbl_totalEjecutado, 6)
+        Assert.Equal(600.0, l_obj_item.a_dbl_subtotalEjecutado, 6)
+        Assert.Equal(200.0, l_obj_item.a_dbl_valorUnitarioEjecutado, 6)
+        Assert.Equal(238.0, New doc_itemDocumento(l_int_item1, 1).a_dbl_totalEjecutado, 6)
+        Assert.Equal(952.0, New doc_documento(l_int_idOT, 1).a_dbl_total, 6)
+    End Sub
+#End Region
+
 End Class
