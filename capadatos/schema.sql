@@ -2720,6 +2720,11 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 -- Documentos.
 
+-- Documentos (2).
+-- El tipo de gasto que Gasto.s_crearGasto da a los gastos registrados (id_tipogasto 2); su código
+-- REG es el que mira f_str_ajustarGastosOtsReporte para crear las líneas en las OT.
+INSERT INTO gas_tipoGasto (id, eid, tipoGasto, tipoGasto_codigo) VALUES (2, '01', 'Gastos registrados', 'REG');
+
 
 -- Alquileres y préstamos.
 

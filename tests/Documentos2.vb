@@ -482,4 +482,97 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-23 a DOC-25 gastos"
+    ''' <summary>Las líneas de un gasto como las arma la página: idCatalogo, cantidad, valor, detalleGasto.</summary>
+    Private Shared Function f_dtt_lineasGasto(ByVal ParamArray p_objV_lineas()() As Object) As DataTable
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("idCatalogo", GetType(Integer))
+        l_dtt.Columns.Add("cantidad", GetType(Double))
+        l_dtt.Columns.Add("valor", GetType(Double))
+        l_dtt.Columns.Add("detalleGasto", GetType(String))
+        For Each l_objV As Object() In p_objV_lineas
+            l_dtt.Rows.Add(l_objV)
+        Next
+        Return l_dtt
+    End Function
+
+    ''' <summary>
+    ''' Un gasto de dos líneas repartido sobre dos OT: el gasto queda NUE y registrado, cada línea
+    ''' enlazada a las dos OT y cada OT con una línea por detalle bajo la categoría de gastos.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_23_registraElGastoYLoRepartePorLasOTs()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Hotel " & l_str_marca, 6, 9, 80), f_int_catalogo("Taxi " & l_str_marca, 6, 9, 15)}
+        Dim l_dat_fecha As New Date(2026, 3, 10)
+        Dim l_int_numero As Integer = Gasto.f_int_siguenteGasto(c_str_eid)
+        Dim l_dtt_lineas As DataTable = f_dtt_lineasGasto({l_intV_cat(0), 2.0, 100.0, "Noche en Cali"}, {l_intV_cat(1), 4.0, 12.0, "Taxi aeropuerto"})
+
+        Dim l_int_idGasto As Integer = Gasto.s_crearGasto(l_dtt_lineas, "Viaje " & l_str_marca, l_dat_fecha, l_intV_ot(0) & "," & l_intV_ot(1), c_int_usuario, c_str_uid, c_str_eid)
+
+        Assert.True(l_int_idGasto > 0)
+        Dim l_obj_gasto As New gas_gasto(l_int_idGasto, c_int_usuario)
+        Assert.Equal(1, l_obj_gasto.a_int_id_estadoTipoDocumento)
+        Assert.Equal(2, l_obj_gasto.a_int_id_tipogasto)
+        Assert.Equal(l_int_idGasto, l_obj_gasto.a_int_numero)
+        Assert.True(l_int_numero <= l_obj_gasto.a_int_numero)
+        Assert.Equal(l_obj_gasto.a_int_numero + 1, Gasto.f_int_siguenteGasto(c_str_eid))
+        Dim l_dtt_enlaces As DataTable = f_dtt("select e.`id_documento.ot` as ot, e.id_itemDocumento, d.id_catalogo from `gas_documento.ot_detalleGasto` e join gas_detalleGasto d on d.id = e.id_detalleGasto where d.id_gasto=" & l_int_idGasto)
+        Assert.Equal(4, l_dtt_enlaces.Rows.Count)
+        For Each l_int_ot As Integer In l_intV_ot
+            Dim l_dtt_items As DataTable = f_dtt("select id, id_catalogo, itemDocumento, id_itemDocumento_superior, cantidadPlaneado, valorUnitarioPlaneado from doc_itemDocumento where active=1 and id_documento=" & l_int_ot & " order by id")
+            Assert.Equal(3, l_dtt_items.Rows.Count)
+            Dim l_dtr_categoria As DataRow = l_dtt_items.Select("id_catalogo=0")(0)
+            Assert.Equal("Relación de gastos", l_dtr_categoria("itemDocumento"))
+            Dim l_dtr_hotel As DataRow = l_dtt_items.Select("id_catalogo=" & l_intV_cat(0))(0)
+            Assert.Equal({"Noche en Cali", "2", "80"}, {l_dtr_hotel("itemDocumento").ToString, l_dtr_hotel("cantidadPlaneado").ToString, l_dtr_hotel("valorUnitarioPlaneado").ToString})
+            Assert.Equal(l_dtr_categoria("id"), l_dtr_hotel("id_itemDocumento_superior"))
+            Assert.Equal(l_dtr_categoria("id"), l_dtt_items.Select("id_catalogo=" & l_intV_cat(1))(0)("id_itemDocumento_superior"))
+            For Each l_dtr_enlace As DataRow In l_dtt_enlaces.Select("ot=" & l_int_ot)
+                Assert.Equal(l_dtt_items.Select("id_catalogo=" & l_dtr_enlace("id_catalogo"))(0)("id"), l_dtr_enlace("id_itemDocumento"))
+            Next
+        Next
+    End Sub
+
+    ''' <summary>
+    ''' Una línea más entra bajo la categoría que ya tiene la OT, una repetida (mismo gasto, fecha y
+    ''' catálogo) no se crea, y al cambiar el catálogo de la línea su ítem en la OT lo sigue. Sin
+    ''' líneas no se crea el gasto.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_23_agregaLineasYReacomodaLaOTCuandoCambiaLaLinea()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Dim l_int_ot As Integer = f_int_ot(l_str_marca)
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Peaje " & l_str_marca, 6, 9, 10), f_int_catalogo("Comida " & l_str_marca, 6, 9, 20), f_int_catalogo("Cena " & l_str_marca, 6, 9, 30)}
+        Dim l_dat_fecha As New Date(2026, 3, 11)
+        Dim l_int_idGasto As Integer = Gasto.s_crearGasto(f_dtt_lineasGasto({l_intV_cat(0), 1.0, 9.0, "Peaje"}), "Ruta " & l_str_marca, l_dat_fecha, l_int_ot.ToString, c_int_usuario, c_str_uid, c_str_eid)
+        Assert.Equal(0, Gasto.s_crearGasto(f_dtt_lineasGasto(), "Vacío", l_dat_fecha, l_int_ot.ToString, c_int_usuario, c_str_uid, c_str_eid))
+
+        For l_int_vez As Integer = 1 To 2
+            Gasto.s_crearDetalleGasto(l_int_idGasto, 3, 18, l_intV_cat(1), l_dat_fecha, l_int_ot.ToString, "Almuerzo", c_int_usuario, c_str_uid, c_str_eid)
+        Next
+
+        Dim l_dtt_lineas As DataTable = f_dtt("select id from gas_detalleGasto where id_gasto=" & l_int_idGasto & " order by id")
+        Assert.Equal(2, l_dtt_lineas.Rows.Count)
+        Dim l_dtt_items As DataTable = f_dtt("select id, id_catalogo, id_itemDocumento_superior from doc_itemDocumento where active=1 and id_documento=" & l_int_ot & " order by id")
+        Assert.Equal(3, l_dtt_items.Rows.Count)
+        Assert.Equal(l_dtt_items.Select("id_catalogo=0")(0)("id"), l_dtt_items.Select("id_catalogo=" & l_intV_cat(1))(0)("id_itemDocumento_superior"))
+
+        Dim l_int_idLinea As Integer = CInt(l_dtt_lineas.Rows(1)("id"))
+        Dim l_obj_linea As New gas_detalleGasto(l_int_idLinea, c_int_usuario)
+        l_obj_linea.a_int_id_catalogo = l_intV_cat(2)
+        l_obj_linea.a_str_detalleGasto = "Cena de trabajo"
+        Assert.Equal("", l_obj_linea.f_strActualizar())
+
+        Assert.Equal("", New Gasto().f_str_ajustarGastosOtsReporte(0, l_int_idLinea, l_int_idGasto, c_int_usuario, c_str_eid, c_str_uid))
+
+        Dim l_obj_item As New doc_itemDocumento(CInt(f_dtt("select id_itemDocumento from `gas_documento.ot_detalleGasto` where id_detalleGasto=" & l_int_idLinea).Rows(0)(0)), c_int_usuario)
+        Assert.Equal(l_intV_cat(2), l_obj_item.a_int_id_catalogo)
+        Assert.Equal("Cena de trabajo", l_obj_item.a_str_itemDocumento)
+    End Sub
+#End Region
+
 End Class
