@@ -573,6 +573,72 @@ Public Class Documentos2
         Assert.Equal(l_intV_cat(2), l_obj_item.a_int_id_catalogo)
         Assert.Equal("Cena de trabajo", l_obj_item.a_str_itemDocumento)
     End Sub
+
+    ''' <summary>Un gasto en el estado dado, del tipo dado, con sus líneas enlazadas a las OT (sin ítem todavía).</summary>
+    Private Shared Function f_obj_gasto(ByVal p_int_tipo As Integer, ByVal p_int_estado As Integer, ByVal ParamArray p_objV_lineas()() As Object) As gas_gasto
+        Dim l_obj_gasto As New gas_gasto(c_int_usuario)
+        l_obj_gasto.a_int_id_tipogasto = p_int_tipo
+        l_obj_gasto.a_int_id_estadoTipoDocumento = p_int_estado
+        l_obj_gasto.a_str_gasto = "Gasto"
+        l_obj_gasto.a_dat_fecha_ff = Today
+        Assert.Equal("", l_obj_gasto.f_strInsertar(c_str_uid, c_str_eid))
+        l_obj_gasto.a_int_numero = l_obj_gasto.a_int_id
+        Assert.Equal("", l_obj_gasto.f_strActualizar())
+        ' Cada línea: catálogo, cantidad, valor, detalle y las OT que la llevan.
+        For Each l_objV As Object() In p_objV_lineas
+            Dim l_obj_linea As New gas_detalleGasto(c_int_usuario)
+            l_obj_linea.a_int_id_gasto = l_obj_gasto.a_int_id
+            l_obj_linea.a_int_id_catalogo = CInt(l_objV(0))
+            l_obj_linea.a_dbl_cantidad = CDbl(l_objV(1))
+            l_obj_linea.a_dbl_valor = CDbl(l_objV(2))
+            l_obj_linea.a_str_detalleGasto = l_objV(3).ToString
+            l_obj_linea.a_dat_fecha_ff = Today
+            Assert.Equal("", l_obj_linea.f_strInsertar(c_str_uid, c_str_eid))
+            Assert.Equal("", New gas_documento_ot_detalleGasto(c_int_usuario).f_str_actualizarXdetalleGasto(CType(l_objV(4), Integer()), l_obj_linea.a_int_id, c_str_eid, c_str_uid))
+        Next
+        Return l_obj_gasto
+    End Function
+
+    ''' <summary>
+    ''' Aprobar el adelanto deja el gasto APR con su aprobador y planea en cada OT las líneas bajo la
+    ''' categoría del tipo de gasto: la cantidad de la línea se reparte entre sus OT y la línea que ya
+    ''' estaba en la OT suma su parte.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_24_apruebaElAdelantoYPlaneaLasLineasEnLasOTs()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
+        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 9, 80)
+        Dim l_int_taxi As Integer = f_int_catalogo("Taxi " & l_str_marca, 9, 9, 15)
+        Dim l_int_taxiOT As Integer = f_int_item(l_intV_ot(0), l_int_taxi, 1, 15)
+        Dim l_int_tipo As Integer = f_int_id("insert into gas_tipoGasto (eid, tipoGasto, tipoGasto_codigo) values ('01', 'Adelanto " & l_str_marca & "', 'ADG')")
+        Dim l_int_aprobador As Integer = f_int_usuario("a" & l_str_marca)
+        Dim l_obj_gasto As gas_gasto = f_obj_gasto(l_int_tipo, 1, New Object() {l_int_hotel, 4, 100, "Hotel", l_intV_ot}, New Object() {l_int_taxi, 2, 12, "Taxi", New Integer() {l_intV_ot(0)}})
+
+        Assert.Equal("", Gasto.f_str_aprobarAdelantoDeFondos(l_obj_gasto, c_str_uid, c_str_eid, l_int_aprobador))
+
+        l_obj_gasto = New gas_gasto(l_obj_gasto.a_int_id, 1)
+        Assert.Equal(2, l_obj_gasto.a_int_id_estadoTipoDocumento)
+        Assert.Equal(l_int_aprobador, l_obj_gasto.a_int_id_usuario_aprobo)
+        Assert.Equal(0, CInt(f_dtt("select count(*) from `gas_documento.ot_detalleGasto` e join gas_detalleGasto d on d.id=e.id_detalleGasto where e.id_itemDocumento=0 and d.id_gasto=" & l_obj_gasto.a_int_id).Rows(0)(0)))
+        For Each l_int_ot As Integer In l_intV_ot
+            Dim l_dtt As DataTable = f_dtt("select id, id_catalogo, itemDocumento, id_itemDocumento_superior, cantidadPlaneado, valorUnitarioPlaneado, totalPlaneado from doc_itemDocumento where id_documento=" & l_int_ot & " order by id")
+            Dim l_dtr_categoria As DataRow = l_dtt.Select("id_catalogo=0")(0)
+            Assert.Equal("Adelanto " & l_str_marca, l_dtr_categoria("itemDocumento"))
+            Dim l_dtr_hotel As DataRow = l_dtt.Select("id_catalogo=" & l_int_hotel)(0)
+            Assert.Equal(2.0, CDbl(l_dtr_hotel("cantidadPlaneado")))
+            Assert.Equal(80.0, CDbl(l_dtr_hotel("valorUnitarioPlaneado")))
+            Assert.Equal(l_dtr_categoria("id"), l_dtr_hotel("id_itemDocumento_superior"))
+        Next
+        Dim l_obj_taxi As New doc_itemDocumento(l_int_taxiOT, 1)
+        Assert.Equal(3.0, l_obj_taxi.a_dbl_cantidadPlaneado)
+        Assert.Equal(CInt(f_dtt("select id from doc_itemDocumento where id_catalogo=0 and id_documento=" & l_intV_ot(0)).Rows(0)(0)), l_obj_taxi.a_int_id_itemDocumento_superior)
+        ' La categoría suma sus líneas (3 x 15 + 2 x 80) y la OT la totaliza; la otra OT solo tiene el hotel.
+        Assert.Equal(205.0, New doc_documento(l_intV_ot(0), 1).a_dbl_totalPlaneado)
+        Assert.Equal(205.0, New doc_itemDocumento(l_obj_taxi.a_int_id_itemDocumento_superior, 1).a_dbl_totalPlaneado)
+        Assert.Equal(160.0, New doc_documento(l_intV_ot(1), 1).a_dbl_totalPlaneado)
+    End Sub
 #End Region
 
 End Class
