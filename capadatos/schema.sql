@@ -2724,6 +2724,9 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 -- El tipo de gasto que Gasto.s_crearGasto da a los gastos registrados (id_tipogasto 2); su código
 -- REG es el que mira f_str_ajustarGastosOtsReporte para crear las líneas en las OT.
 INSERT INTO gas_tipoGasto (id, eid, tipoGasto, tipoGasto_codigo) VALUES (2, '01', 'Gastos registrados', 'REG');
+-- Las cantidades de una OT no están atadas a las de su documento padre (f_str_guardarItems compara
+-- con la cantidad del ítem padre solo cuando el tipo no deja que sea mayor ni menor).
+UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1 WHERE id = 2;
 
 
 -- Alquileres y préstamos.

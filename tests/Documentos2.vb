@@ -639,6 +639,81 @@ Public Class Documentos2
         Assert.Equal(205.0, New doc_itemDocumento(l_obj_taxi.a_int_id_itemDocumento_superior, 1).a_dbl_totalPlaneado)
         Assert.Equal(160.0, New doc_documento(l_intV_ot(1), 1).a_dbl_totalPlaneado)
     End Sub
+
+    ''' <summary>
+    ''' Legalizar directo (costeoGastos 1): cada OT ejecuta su parte de cada línea del gasto, con
+    ''' el costo del gasto, y el gasto queda CER con quien legaliza como aprobador. Un gasto sin
+    ''' líneas no se legaliza.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_25_legalizaElGastoEnSusOTs()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Datos.s_config("ots", "costeoGastos", "1")
+        Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
+        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 9, 80)
+        Dim l_int_taxi As Integer = f_int_catalogo("Taxi " & l_str_marca, 9, 9, 15)
+        Dim l_int_idGasto As Integer = Gasto.s_crearGasto(f_dtt_lineasGasto({l_int_hotel, 4.0, 100.0, "Hotel"}, {l_int_taxi, 2.0, 12.0, "Taxi"}), "Viaje", Today, l_intV_ot(0) & "," & l_intV_ot(1), c_int_usuario, c_str_uid, c_str_eid)
+        Dim l_int_usuario As Integer = f_int_usuario("l" & l_str_marca)
+        Assert.True(Gasto.f_bol_tieneDetalleGasto(l_int_idGasto))
+        Assert.False(Gasto.f_bol_gastoEstadoLegalizado(l_int_idGasto, c_int_usuario, c_str_eid))
+
+        Assert.Equal("", Gasto.f_str_legalizarGasto(New gas_gasto(l_int_idGasto, l_int_usuario), c_str_uid, c_str_eid, l_int_usuario))
+
+        Assert.True(Gasto.f_bol_gastoEstadoLegalizado(l_int_idGasto, c_int_usuario, c_str_eid))
+        Assert.Equal(l_int_usuario, New gas_gasto(l_int_idGasto, 1).a_int_id_usuario_aprobo)
+        For Each l_int_ot As Integer In l_intV_ot
+            Dim l_dtt As DataTable = f_dtt("select id_catalogo, cantidadEjecutado, valorUnitarioEjecutado, costoEjecutado from doc_itemDocumento where active=1 and id_catalogo>0 and id_documento=" & l_int_ot)
+            Dim l_dtr_hotel As DataRow = l_dtt.Select("id_catalogo=" & l_int_hotel)(0)
+            ' 4 noches entre 2 OT a 100: 2 noches y 200 de costo en cada una.
+            Assert.Equal({2.0, 80.0, 200.0}, {CDbl(l_dtr_hotel("cantidadEjecutado")), CDbl(l_dtr_hotel("valorUnitarioEjecutado")), CDbl(l_dtr_hotel("costoEjecutado"))})
+            Assert.Equal(12.0, CDbl(l_dtt.Select("id_catalogo=" & l_int_taxi)(0)("costoEjecutado")))
+        Next
+        ' DOC-22: recostear desde los gastos rehace el costo de las líneas del gasto.
+        f_dtt("update doc_itemDocumento set costoEjecutado=999 where id_catalogo=" & l_int_hotel)
+        Assert.Equal("", Documento.f_str_recostear(l_intV_ot(0), False, False, False, True, l_int_usuario, c_str_eid))
+        Assert.Equal(200.0, CDbl(f_dtt("select costoEjecutado from doc_itemDocumento where id_catalogo=" & l_int_hotel & " and id_documento=" & l_intV_ot(0)).Rows(0)(0)))
+
+        Dim l_int_vacio As Integer = f_obj_gasto(2, 1).a_int_id
+        Assert.False(Gasto.f_bol_tieneDetalleGasto(l_int_vacio))
+        Assert.Equal("noDetalleGasto", Gasto.f_str_legalizarGasto(New gas_gasto(l_int_vacio, 1), c_str_uid, c_str_eid, 1))
+        Assert.Equal(1, New gas_gasto(l_int_vacio, 1).a_int_id_estadoTipoDocumento)
+    End Sub
+
+    ''' <summary>
+    ''' Legalizar por prorrateo (costeoGastos 2): el costo de la línea se reparte según las horas
+    ''' reportadas por cada OT; si sus OT no tienen horas no se legaliza y las OT reciben la nota.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_25_legalizaPorHorasReportadas()
+        Dim l_str_marca As String = f_str_marca()
+        s_subtiposCatalogo()
+        Datos.s_config("ots", "costeoGastos", "2")
+        Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
+        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 9, 80)
+        Dim l_int_idGasto As Integer = Gasto.s_crearGasto(f_dtt_lineasGasto({l_int_hotel, 4.0, 50.0, "Hotel"}), "Viaje", Today, l_intV_ot(0) & "," & l_intV_ot(1), c_int_usuario, c_str_uid, c_str_eid)
+        Dim l_obj_gasto As New gas_gasto(l_int_idGasto, c_int_usuario)
+
+        Assert.Equal("Las OT del gasto deben tener al menos una hora reportada en el calendario de actividades", Gasto.f_str_legalizarGasto(l_obj_gasto, c_str_uid, c_str_eid, c_int_usuario))
+
+        Assert.Equal(1, New gas_gasto(l_int_idGasto, 1).a_int_id_estadoTipoDocumento)
+        Assert.StartsWith("Legalizacion de gasto No " & l_int_idGasto & "  no se puede legalizar: ", f_dtt("select notas from doc_documento_estadoTipoDocumento where id_documento=" & l_intV_ot(1)).Rows(0)(0).ToString)
+
+        For Each l_par In {({l_intV_ot(0), 6}), ({l_intV_ot(1), 18})}
+            f_dtt("insert into ort_programacion (eid, `id_documento.ot`, id_tipoProgramacion, duracion, desde_fh) values ('01', " & l_par(0) & ", 6, " & l_par(1) & ", now())")
+        Next
+        Dim l_int_usuario As Integer = f_int_usuario("l" & l_str_marca)
+        Assert.Equal("", Gasto.f_str_legalizarGasto(New gas_gasto(l_int_idGasto, l_int_usuario), c_str_uid, c_str_eid, l_int_usuario))
+
+        Assert.Equal(4, New gas_gasto(l_int_idGasto, 1).a_int_id_estadoTipoDocumento)
+        ' 50 x 4 = 200 repartido 6 h / 24 h y 18 h / 24 h; la cantidad ejecutada es la parte del gasto de cada OT.
+        For Each l_par In {({l_intV_ot(0), 50.0}), ({l_intV_ot(1), 150.0})}
+            Dim l_obj_item As New doc_itemDocumento(CInt(f_dtt("select id from doc_itemDocumento where id_catalogo=" & l_int_hotel & " and id_documento=" & l_par(0)).Rows(0)(0)), 1)
+            Assert.Equal(l_par(1), l_obj_item.a_dbl_costoEjecutado)
+            Assert.Equal(2.0, l_obj_item.a_dbl_cantidadEjecutado)
+            Assert.EndsWith("Exitosa", f_dtt("select notas from doc_documento_estadoTipoDocumento where id_documento=" & CInt(l_par(0)) & " order by id desc").Rows(0)(0).ToString)
+        Next
+    End Sub
 #End Region
 
 End Class
