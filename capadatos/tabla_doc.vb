@@ -568,6 +568,15 @@ Namespace samm_datos
         Inherits registro
 
         Public Property a_int_id_estadoTipoDocumento_origen As Integer
+        ' Las demás columnas de la regla, para que copiarla (s_copiarReglasDeFlujoDocumento) la copie entera.
+        Public Property a_int_id_estadoTipoDocumento_resultado As Integer
+        Public Property a_int_id_subtipoDocumento_origen As Integer
+        Public Property a_int_id_subTipoDocumento_destino As Integer
+        Public Property a_int_replicarAtributos As Integer
+        Public Property a_int_replicarItems As Integer
+        Public Property a_int_replicarItemsActividades As Integer
+        Public Property a_str_flujoDocumento As String
+        Public Property a_str_flujoDocumento_codigo As String
 
         Public Sub New(ByVal p_int_idUsuario As Integer)
             MyBase.New(p_int_idUsuario)

@@ -716,4 +716,89 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-26 configuración de estados, flujos, motivos y consecutivos"
+    ''' <summary>Un tipo de documento propio de la prueba, con id alto, para no tocar los estados de los tipos de referencia.</summary>
+    Private Shared Function f_int_tipoDocumento(ByVal p_str_marca As String) As Integer
+        f_dtt("insert into doc_tipoDocumento (id, eid, tipoDocumento) select greatest(max(id), 1000) + 1, '01', 'Tipo " & p_str_marca & "' from doc_tipoDocumento")
+        Return CInt(f_dtt("select id from doc_tipoDocumento where tipoDocumento='Tipo " & p_str_marca & "'").Rows(0)(0))
+    End Function
+
+    Private Shared Function f_obj_estado(ByVal p_int_tipo As Integer, ByVal p_str_codigo As String, ByVal p_int_orden As Integer, Optional ByVal p_bol_insertar As Boolean = True) As doc_estadoTipoDocumento
+        Dim l_obj As New doc_estadoTipoDocumento(c_int_usuario)
+        l_obj.a_int_id_tipoDocumento = p_int_tipo
+        l_obj.a_str_estadoTipoDocumento = p_str_codigo
+        l_obj.a_str_estadoTipoDocumento_codigo = p_str_codigo
+        l_obj.a_int_orden = p_int_orden
+        If p_bol_insertar Then Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj
+    End Function
+
+    ''' <summary>
+    ''' Un estado nuevo en el segundo lugar corre los siguientes; uno más allá del último va al
+    ''' final; las reglas de flujo que salen de NUE se copian enteras para el estado nuevo.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_26_ordenaElEstadoNuevoYLeCopiaLasReglasDeFlujo()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_tipo As Integer = f_int_tipoDocumento(l_str_marca)
+        Dim l_obj_nue As doc_estadoTipoDocumento = f_obj_estado(l_int_tipo, "NUE", 1)
+        Dim l_obj_cur As doc_estadoTipoDocumento = f_obj_estado(l_int_tipo, "CUR", 2)
+        Dim l_obj_cer As doc_estadoTipoDocumento = f_obj_estado(l_int_tipo, "CER", 3)
+        Dim l_obj_rev As doc_estadoTipoDocumento = f_obj_estado(l_int_tipo, "REV", 2, False)
+
+        Assert.Equal("", Documento.f_str_establecerOrdenIns(l_obj_rev, c_str_eid, c_int_usuario))
+
+        Assert.Equal(3, New doc_estadoTipoDocumento(l_obj_cur.a_int_id, 1).a_int_orden)
+        Assert.Equal(4, New doc_estadoTipoDocumento(l_obj_cer.a_int_id, 1).a_int_orden)
+        Assert.Equal(1, New doc_estadoTipoDocumento(l_obj_nue.a_int_id, 1).a_int_orden)
+        Assert.Equal("", l_obj_rev.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_ultimo As doc_estadoTipoDocumento = f_obj_estado(l_int_tipo, "ANU", 9, False)
+        Assert.Equal("", Documento.f_str_establecerOrdenIns(l_obj_ultimo, c_str_eid, c_int_usuario))
+        Assert.Equal(5, l_obj_ultimo.a_int_orden)
+        ' Subir el estado de lugar no cambia los demás.
+        l_obj_rev.a_int_orden = 1
+        Assert.Equal("", Documento.f_str_establecerOrdenUpd(l_obj_rev, 2, c_str_eid, c_int_usuario))
+        Assert.Equal(1, l_obj_rev.a_int_orden)
+        Assert.Equal(3, New doc_estadoTipoDocumento(l_obj_cur.a_int_id, 1).a_int_orden)
+
+        Dim l_int_sub As Integer = f_int_subtipo(l_int_tipo, "T" & l_str_marca)
+        For Each l_int_destino As Integer In {2, 3}
+            f_dtt("insert into doc_flujoDocumento (eid, flujoDocumento_codigo, id_subtipoDocumento_origen, id_estadoTipoDocumento_origen, id_subTipoDocumento_destino, id_estadoTipoDocumento_resultado, replicarItems) values ('01', 'F" & l_int_destino & "', " &
+                  l_int_sub & ", " & l_obj_nue.a_int_id & ", " & l_int_destino & ", " & l_obj_cur.a_int_id & ", 1)")
+        Next
+
+        Documento.s_copiarReglasDeFlujoDocumento(New doc_estadoTipoDocumento(l_obj_rev.a_int_id, 1), "NUE", c_int_usuario)
+
+        Dim l_dtt As DataTable = f_dtt("select flujoDocumento_codigo, id_subtipoDocumento_origen, id_subTipoDocumento_destino, id_estadoTipoDocumento_resultado, replicarItems from doc_flujoDocumento where id_estadoTipoDocumento_origen=" & l_obj_rev.a_int_id & " order by id")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal("F3", l_dtt.Rows(1)("flujoDocumento_codigo"))
+        Assert.Equal({l_int_sub, 3, l_obj_cur.a_int_id, 1}, {CInt(l_dtt.Rows(1)("id_subtipoDocumento_origen")), CInt(l_dtt.Rows(1)("id_subTipoDocumento_destino")), CInt(l_dtt.Rows(1)("id_estadoTipoDocumento_resultado")), Convert.ToInt32(l_dtt.Rows(1)("replicarItems"))})
+        Assert.Equal(2, CInt(f_dtt("select count(*) from doc_flujoDocumento where id_estadoTipoDocumento_origen=" & l_obj_nue.a_int_id).Rows(0)(0)))
+    End Sub
+
+    ''' <summary>Un motivo de cambio de estado se desactiva; el consecutivo no puede quedar por debajo de otro subtipo con el mismo prefijo.</summary>
+    <Fact>
+    Public Sub DOC_26_eliminaMotivosYValidaConsecutivos()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_motivo As Integer = f_int_id("insert into doc_motivoestado (eid, motivoestado, id_estadoTipoDocumento) values ('01', 'Motivo " & l_str_marca & "', 21)")
+        Assert.Equal("", Documento.f_str_eliminarMotivoCambioEstado(l_int_motivo, c_int_usuario))
+        Assert.False(New doc_motivoestado(l_int_motivo, 1).a_bol_active)
+
+        Dim l_str_prefijo As String = "C" & l_str_marca
+        Dim l_obj_existente As New doc_subtipoDocumento(f_int_subtipo(2, l_str_prefijo), c_int_usuario)
+        l_obj_existente.a_int_consecutivo = 50
+        Assert.Equal("", l_obj_existente.f_strActualizar())
+        Dim l_obj As New doc_subtipoDocumento(c_int_usuario)
+        l_obj.a_int_id_tipoDocumento = 2
+        l_obj.a_str_prefijo = l_str_prefijo
+        l_obj.a_int_consecutivo = 40
+        Assert.False(Documento.f_bol_consecutivoValido(l_obj, c_str_eid))
+        l_obj.a_int_consecutivo = 50
+        Assert.True(Documento.f_bol_consecutivoValido(l_obj, c_str_eid))
+        l_obj.a_int_consecutivo = 40
+        l_obj.a_int_id_tipoDocumento = 3
+        Assert.True(Documento.f_bol_consecutivoValido(l_obj, c_str_eid))
+    End Sub
+#End Region
+
 End Class
