@@ -801,4 +801,110 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-27 qué se puede hacer con un documento"
+    Private Shared Sub s_transicion(ByVal p_int_subtipo As Integer, ByVal p_int_origen As Integer, ByVal p_int_destino As Integer, Optional ByVal p_bol_activa As Boolean = True)
+        f_dtt("insert into doc_estadoTipoDocumento_subtipoDocumento (eid, active, id_subtipoDocumento, id_estadoTipoDocumento, id_estadoTipoDocumento_destino) values ('01', " & If(p_bol_activa, 1, 0) & ", " & p_int_subtipo & ", " & p_int_origen & ", " & p_int_destino & ")")
+    End Sub
+
+    Private Shared Function f_int_perfil(ByVal p_str_nombre As String, ParamArray p_intV_estados() As Integer) As Integer
+        Dim l_int_perfil As Integer = f_int_id("insert into seg_perfil (eid, perfil) values ('01', '" & p_str_nombre & "')")
+        For Each l_int_estado As Integer In p_intV_estados
+            f_dtt("insert into doc_estadoTipoDocumento_perfil (eid, id_perfil, id_estadoTipoDocumento) values ('01', " & l_int_perfil & ", " & l_int_estado & ")")
+        Next
+        Return l_int_perfil
+    End Function
+
+    ''' <summary>
+    ''' Los estados siguientes de una OT según las transiciones activas de su subtipo (y los que
+    ''' el perfil tiene), y si puede cerrarse por transición, por flujo y por perfil.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_27_estadosSiguientesYSiPuedeCerrarse()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_sub As Integer = f_int_subtipo(2, "E" & l_str_marca)
+        For Each l_int_destino As Integer In {25, 23, 24}
+            s_transicion(l_int_sub, 21, l_int_destino)
+        Next
+        s_transicion(l_int_sub, 21, 22, False)
+        s_flujo(l_int_sub, 21, 0, 24)
+        Dim l_int_conCierre As Integer = f_int_perfil("P" & l_str_marca, 24, 23)
+        Dim l_int_sinCierre As Integer = f_int_perfil("Q" & l_str_marca, 23)
+        Dim l_int_doc As Integer = f_int_documento(2, l_int_sub, 21, "OT", 1)
+
+        Dim l_dtt As DataTable = Documento.f_dtt_estadosDocumentoActual(l_int_doc, c_int_usuario, c_str_eid)
+        Assert.Equal({"CUR", "CER", "CAN"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("codigo").ToString).ToArray())
+        Assert.Equal({"id", "estado", "codigo", "color", "orden"}, l_dtt.Columns.Cast(Of DataColumn).Take(5).Select(Function(c) c.ColumnName).ToArray())
+        Assert.Equal({23, 24}, Documento.f_dtt_estadosDocumentoActual(l_int_doc, c_int_usuario, c_str_eid, l_int_conCierre).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).ToArray())
+        Assert.Contains(21, Documento.f_dtt_estadosDisponiblesParaCerrar(24, c_int_usuario, c_str_eid).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))))
+
+        Assert.True(Documento.f_bln_puedeCerrar(l_int_sub, 21, 0, c_str_eid))
+        Assert.True(Documento.f_bln_puedeCerrar(l_int_sub, 21, 0, c_str_eid, l_int_conCierre))
+        Assert.False(Documento.f_bln_puedeCerrar(l_int_sub, 21, 0, c_str_eid, l_int_sinCierre))
+        Assert.False(Documento.f_bln_puedeCerrar(l_int_sub, 23, 0, c_str_eid))
+        Dim l_obj_doc As New doc_documento(l_int_doc, 1)
+        Assert.True(Documento.f_bln_puedeCerrarXreglasEstado(l_obj_doc, l_int_conCierre, c_str_eid))
+        Assert.True(Documento.f_bln_puedeCerrarXreglasEstado(l_obj_doc, 1, c_str_eid))
+        Assert.False(Documento.f_bln_puedeCerrarXreglasEstado(l_obj_doc, l_int_sinCierre, c_str_eid))
+        Assert.False(Documento.f_bln_puedeCerrarXreglasEstado(New doc_documento(f_int_documento(2, l_int_sub, 23, "OT", 2), 1), 1, c_str_eid))
+        ' La transición inactiva también cuenta como válida.
+        Assert.True(Documento.f_bln_estadoValido(l_int_sub, 21, 22, c_str_eid))
+        Assert.False(Documento.f_bln_estadoValido(l_int_sub, 22, 21, c_str_eid))
+    End Sub
+
+    ''' <summary>
+    ''' Qué documentos se pueden crear desde una OT según los flujos, qué subtipos nacen sin estado
+    ''' previo, y si se puede editar, cancelar (ella o la solicitud padre) o borrar.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_27_crearEditarCancelarYBorrar()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_sub As Integer = f_int_subtipo(2, "E" & l_str_marca)
+        Dim l_intV_rq() As Integer = {f_int_subtipo(3, "R" & l_str_marca), f_int_subtipo(3, "S" & l_str_marca), f_int_subtipo(3, "T" & l_str_marca)}
+        s_flujo(l_int_sub, 21, l_intV_rq(0), 21)
+        s_flujo(l_int_sub, 0, l_intV_rq(1), 21)
+        f_dtt("insert into doc_flujoDocumento (eid, flujoDocumento_codigo, id_subtipoDocumento_origen, id_subTipoDocumento_destino) values ('01', 'N" & l_str_marca & "', 0, " & l_intV_rq(2) & ")")
+        s_transicion(l_intV_rq(2), 31, 32)
+        Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
+        l_obj_sol.a_int_id_tipodocumento = 1
+        l_obj_sol.a_int_id_subtipoDocumento = 1
+        l_obj_sol.a_int_id_estadoTipoDocumento = 11
+        Assert.Equal("", l_obj_sol.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_doc As New doc_documento(f_int_documento(2, l_int_sub, 21, "OT", 1, l_obj_sol.a_int_id), 1)
+
+        Assert.Equal(2, Documento.f_dtt_estadosDestinoEnFlujoDocumento(l_int_sub, 21, 3, c_str_eid).Rows.Count)
+        Assert.True(Documento.f_bln_puedeCrear(l_obj_doc, enu_tipoDocumento.requisicion, c_str_eid))
+        Assert.False(Documento.f_bln_puedeCrear(l_obj_doc, enu_tipoDocumento.alquiler, c_str_eid))
+        Assert.True(New Documento().f_bol_puedeCreardocumento(l_int_sub, "x, " & l_intV_rq(0), 21))
+        Assert.False(New Documento().f_bol_puedeCreardocumento(l_int_sub, "x", 21))
+        Dim l_strV_validos() As String = Documento.f_str_subtiposValidos(3).Split(","c)
+        Assert.Equal("-1", l_strV_validos(0))
+        Assert.Contains(l_intV_rq(2).ToString, l_strV_validos)
+        Assert.DoesNotContain(l_intV_rq(0).ToString, l_strV_validos)
+        Assert.True(Documento.f_bol_CreaDocumentoSinEstadoInicial("N" & l_str_marca))
+        Assert.False(Documento.f_bol_CreaDocumentoSinEstadoInicial("x" & l_str_marca))
+        Assert.True(Documento.f_bln_existeDocumentoXsubtipoDoc(l_int_sub, c_str_eid))
+        Assert.False(Documento.f_bln_existeDocumentoXsubtipoDoc(l_intV_rq(0), c_str_eid))
+
+        Assert.True(Documento.f_bln_puedeEditar(l_obj_doc))
+        Assert.False(Documento.f_bln_puedeEditar(f_int_documento(2, l_int_sub, 24, "OT", 2)))
+
+        ' Cancelar: todas las hijas (y sus hijas) canceladas.
+        Dim l_int_hija As Integer = f_int_documento(3, l_intV_rq(0), 35, "RQ", 1, l_obj_doc.a_int_id)
+        f_int_documento(3, l_intV_rq(0), 35, "RQ", 2, l_int_hija)
+        Assert.True(Documento.f_bln_puedeCancelar(l_obj_doc))
+        Dim l_int_nieta As Integer = f_int_documento(3, l_intV_rq(0), 31, "RQ", 3, l_int_hija)
+        Assert.False(Documento.f_bln_puedeCancelar(l_obj_doc))
+        ' La solicitud padre se puede cancelar si sus demás hijas están canceladas.
+        Assert.True(Documento.f_bol_puedeCancelarPadre(l_obj_doc.a_int_id))
+        Dim l_int_otraOT As Integer = f_int_documento(2, l_int_sub, 21, "OT", 3, l_obj_sol.a_int_id)
+        Assert.False(Documento.f_bol_puedeCancelarPadre(l_obj_doc.a_int_id))
+        Assert.False(Documento.f_bol_puedeCancelarPadre(l_int_nieta))
+
+        ' Borrar: un movimiento incluido en una liquidación de alquiler no se borra.
+        Assert.Equal("", New Documento().f_str_validarDocumento(l_obj_doc))
+        f_dtt("insert into alq_detalleLiquidacion (eid, id_documento_movimiento) values ('01', " & l_obj_doc.a_int_id & ")")
+        Assert.Equal("val_El documento tiene movimientos incluidos en una liquidación de alquiler y no se puede eliminar", New Documento().f_str_validarDocumento(l_obj_doc))
+    End Sub
+#End Region
+
 End Class
