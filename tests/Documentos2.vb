@@ -907,4 +907,119 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-28 formulario del documento"
+    ''' <summary>
+    ''' Los datos del padre según su tipo, el solicitante que carga el subtipo, el estado inicial
+    ''' del subtipo (sin estados configurados lanza), el estado por código, las columnas del tipo,
+    ''' el subtipo por prefijo y si el subtipo lee de otros documentos.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_28_datosDelPadreSolicitanteYEstadoInicial()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_ot As Integer = f_int_ot(l_str_marca)
+        Assert.Equal("OT " & l_str_marca, Documento.f_dtt_datosDocPadre(l_int_ot, c_int_usuario, c_str_eid).Rows(0)("documento"))
+        Dim l_int_traslado As Integer = f_int_documento(8, 11, 81, "TR", 1)
+        f_dtt("insert into `doc_documento.traslado` (id, eid, id_bodega_origen) values (" & l_int_traslado & ", '01', 3)")
+        Dim l_dtt As DataTable = Documento.f_dtt_datosDocPadre(l_int_traslado, c_int_usuario, c_str_eid)
+        Assert.Equal({"3", "0", ""}, {l_dtt.Rows(0)("id_bodega_origen").ToString, l_dtt.Rows(0)("id_sucursal").ToString, l_dtt.Rows(0)("ter_sucursal_sucursal").ToString})
+        Assert.Null(Documento.f_dtt_datosDocPadre(f_int_documento(11, 0, 1, "G", 1), c_int_usuario, c_str_eid))
+
+        Dim l_obj_sub As New doc_subtipoDocumento(f_int_subtipo(3, "R" & l_str_marca), c_int_usuario)
+        l_obj_sub.a_bol_cargarSolicitante = True
+        Assert.Equal("", l_obj_sub.f_strActualizar())
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        l_dtt = Documento.f_str_cargarSolicitante(0, l_obj_sub.a_int_id, l_int_usuario, c_str_eid)
+        Assert.Equal("u" & l_str_marca, l_dtt.Rows(0)("nombre"))
+        Assert.Equal("#ERROR - Usuario No identificado", Documento.f_str_cargarSolicitante(0, l_obj_sub.a_int_id, -5, c_str_eid).Rows(0)("nombre"))
+        Assert.Equal(0, Documento.f_str_cargarSolicitante(0, 3, l_int_usuario, c_str_eid).Columns.Count)
+
+        s_transicion(l_obj_sub.a_int_id, 32, 33)
+        s_transicion(l_obj_sub.a_int_id, 31, 32)
+        Assert.Equal(31, Documento.f_int_estadoInicial(l_obj_sub.a_int_id, c_str_eid))
+        Dim l_int_sinEstados As Integer = f_int_subtipo(3, "V" & l_str_marca)
+        Assert.Equal("ERROR: configurar estados de los subtipos de documentos", Assert.Throws(Of Exception)(Function() Documento.f_int_estadoInicial(l_int_sinEstados, c_str_eid)).Message)
+        Assert.Equal(24, Documento.f_int_estadoDocumento("CER", 2, c_str_eid))
+        Assert.Equal(0, Documento.f_int_estadoDocumento("X'Y", 2, c_str_eid))
+
+        ' La página ya cargó las columnas de las tablas cuando arma el formulario.
+        Aplicacion.f_dtt_columnas("doc_documento.ot")
+        Assert.True(Documento.f_bol_tieneSucursal(2))
+        Assert.True(Documento.f_bol_tieneEquipo(2))
+        Assert.False(Documento.f_bol_tieneEquipo(3))
+        Assert.Equal(l_int_sinEstados, New Documento().f_int_obtener_subtipoXprefijo("V" & l_str_marca, 3))
+        Assert.Contains(l_int_sinEstados, New Documento().f_dtt_obtenerSubtipodocumento(enu_tipoDocumento.requisicion).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))))
+
+        Dim l_int_rq As Integer = f_int_documento(3, l_obj_sub.a_int_id, 31, "RQ", 1)
+        Assert.Equal(0.0, Documento.f_dbl_DocHabilitados(l_int_rq, c_str_uid, c_str_eid, c_int_usuario))
+        f_dtt("insert into doc_subtipolectura (eid, id_subtipoDocumento, id_subtipoDocumento_origen) values ('01', " & l_obj_sub.a_int_id & ", 8)")
+        Assert.Equal(-1.0, Documento.f_dbl_DocHabilitados(l_int_rq, c_str_uid, c_str_eid, c_int_usuario))
+    End Sub
+
+    ''' <summary>
+    ''' La fecha límite suma las horas de respuesta de la prioridad dentro del horario de su
+    ''' estrategia: 10 horas desde el lunes a las 10:00, de 8:00 a 17:00, vencen el martes a las 11:00.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_28_fechaLimiteSegunLaEstrategiaDeLaPrioridad()
+        Dim l_str_marca As String = f_str_marca()
+        ' La fecha límite solo se calcula con el horario de programación configurado (sin borrar el que haya).
+        For Each l_par In {({"horaInicioProgramacion", "08:00"}), ({"horaFinProgramacion", "18:00"})}
+            If gen_config.f_dttgen_configes("config='" & l_par(0) & "'", "", "id", c_str_eid).Rows.Count = 0 Then Datos.s_config("ots", l_par(0), l_par(1))
+        Next
+        Dim l_obj_estrategia As New doc_estrategiaPrioridad(c_int_usuario)
+        For Each l_str_dia As String In {"lunes", "martes", "miercoles", "jueves", "viernes", "sabado", "domingo", "festivo"}
+            l_obj_estrategia.GetType().GetProperty("a_dat_" & l_str_dia & "Ini_hh").SetValue(l_obj_estrategia, New Date(1900, 1, 1, 8, 0, 0))
+            l_obj_estrategia.GetType().GetProperty("a_dat_" & l_str_dia & "Fin_hh").SetValue(l_obj_estrategia, New Date(1900, 1, 1, 17, 0, 0))
+        Next
+        Assert.Equal("", l_obj_estrategia.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_prioridad As Integer = f_int_id("insert into doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_estrategiaPrioridad) values ('01', 'P', 'P" & l_str_marca & "', 10, " & l_obj_estrategia.a_int_id & ")")
+        Dim l_cul As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        Try
+            Assert.Equal(New Date(2026, 3, 10, 11, 0, 0), Documento.f_dat_fechaLimite(l_int_prioridad, New Date(2026, 3, 9, 10, 0, 0), New equ_equipo(c_int_usuario)))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_cul
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Los atributos del subtipo con el encabezado de su sección y el último valor guardado en el
+    ''' documento; los obligatorios piden crearse con atributos; los campos que no están en la
+    ''' lista de la configuración se ocultan.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_28_atributosDelSubtipoYCamposOcultos()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_seccion As Integer = f_int_id("insert into cat_seccionAtributo (eid, seccionAtributo, orden) values ('01', 'Sección " & l_str_marca & "', 1)")
+        Dim l_int_sub As Integer = f_int_subtipo(2, "A" & l_str_marca)
+        Dim l_intV_atributos(1) As Integer
+        For l_int_i As Integer = 0 To 1
+            l_intV_atributos(l_int_i) = f_int_id("insert into cat_atributo (eid, atributo, id_tipoAtributo, id_seccionAtributo, esObligatorio) values ('01', 'Atributo " & l_int_i & "', 1, " & l_int_seccion & ", " & l_int_i & ")")
+            f_dtt("insert into doc_subtipoDocumento_atributo (eid, id_subtipoDocumento, id_atributo, orden, subtipoDocumento_atributo) values ('01', " & l_int_sub & ", " & l_intV_atributos(l_int_i) & ", " & (2 - l_int_i) & ", 'def')")
+        Next
+        Dim l_int_doc As Integer = f_int_documento(2, l_int_sub, 21, "OT", 1)
+        For Each l_par In {({"Azul", "1"}), ({"Rojo", "0"})}
+            f_dtt("insert into doc_documentoAtributo (eid, id_documento, id_atributo, documentoAtributo, fechaModificacion) values ('01', " & l_int_doc & ", " & l_intV_atributos(0) & ", '" & l_par(0) & "', now() - interval " & l_par(1) & " day)")
+        Next
+
+        Dim l_dtt As DataTable = Documento.f_dtt_caracteristicas(l_int_doc, c_str_eid)
+
+        Assert.Equal({"Sección " & l_str_marca, "Atributo 1", "Atributo 0"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("cat_atributo_atributo").ToString).ToArray())
+        Assert.Equal("Rojo", l_dtt.Rows(2)("valor"))
+        Assert.Equal("", l_dtt.Rows(1)("valor"))
+        Assert.Equal(3, Documento.f_dtt_caracteristicasXSubtipo(l_int_sub, c_str_eid).Rows.Count)
+        Datos.s_config("documentos", "crearDocAtributoObligatorio", "1")
+        Assert.True(Documento.f_bol_documentoConAtributosObligatorios(l_int_sub, c_str_eid))
+        Assert.False(Documento.f_bol_documentoConAtributosObligatorios(2, c_str_eid))
+
+        ' Se muestran todos los campos menos el número de la solicitud (2) y, en la OT, el estado (3).
+        Datos.s_config("param", "camposSolicitud", "1,3,4,5,6,7,8,9,10,11")
+        Datos.s_config("param", "camposOT", "1,2,4,5,6,7,8,9,10,11,12,13")
+        Assert.Equal("doc_documento_solicitud_doc_estadoTipoDocumento_estadoTipoDocumento_codigo, doc_documento_solicitud_documento_codigo, ", Documento.f_str_camposOcultosSolicitud(c_str_eid))
+        Assert.Equal("doc_documento_ot_doc_estadoTipoDocumento_estadoTipoDocumento_codigo, ", OT.f_str_camposOcultos(c_str_eid))
+        Datos.s_config("param", "camposOT", "")
+        Assert.Equal("", OT.f_str_camposOcultos(c_str_eid))
+    End Sub
+#End Region
+
 End Class
