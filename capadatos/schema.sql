@@ -2608,7 +2608,12 @@ INSERT INTO gen_tabla (tabla) VALUES ('alq_detallealquiler_itemdocumento'),
 -- <tabla>[_<calidad>]_<columna> (una foránea a la propia tabla tiene la calidad "padre"); si esa
 -- tabla es un subtipo (cat_catalogo.equipo) también las de su padre como cat_catalogo_equipo_<columna>;
 -- y un subtipo (doc_documento.ot) lleva las columnas de su padre y las de la vista del padre como
--- doc_documento_ot_<columna>. Los nombres se cortan a 64 caracteres.
+-- doc_documento_ot_<columna>. Los nombres de más de 64 caracteres se acortan con nombre_vista.
+-- Un nombre de más de 64 caracteres queda en sus 55 primeros, "_" y 8 cifras del MD5 del nombre
+-- en minúsculas, para que dos nombres largos que empiezan igual no den la misma columna
+-- (traductorSQL acorta igual los nombres que escribe el código).
+CREATE FUNCTION nombre_vista(p_nombre VARCHAR(300)) RETURNS VARCHAR(64) DETERMINISTIC
+  RETURN IF(CHAR_LENGTH(p_nombre) > 64, CONCAT(LEFT(p_nombre, 55), '_', LEFT(MD5(LOWER(p_nombre)), 8)), p_nombre);
 DELIMITER //
 CREATE PROCEDURE crear_vistas()
 BEGIN
@@ -2639,7 +2644,7 @@ BEGIN
         SELECT column_name, CONCAT('p.`', column_name, '`') FROM information_schema.columns
         WHERE table_schema = DATABASE() AND table_name = LOWER(v_padre) AND column_name NOT IN (SELECT columna FROM tmp_estandar) ORDER BY ordinal_position;
       INSERT IGNORE INTO tmp_columna (alias, expr)
-        SELECT LEFT(CONCAT(REPLACE(v_tabla, '.', '_'), '_', column_name), 64), CONCAT('pv.`', column_name, '`') FROM information_schema.columns
+        SELECT nombre_vista(CONCAT(REPLACE(v_tabla, '.', '_'), '_', column_name)), CONCAT('pv.`', column_name, '`') FROM information_schema.columns
         WHERE table_schema = DATABASE() AND table_name = LOWER(CONCAT('view_', v_padre)) AND column_name <> 'id' ORDER BY ordinal_position;
     END IF;
     -- Las foráneas: id_<x> (o la propia tabla con calidad padre) e id_<x>_<calidad>.
@@ -2667,7 +2672,7 @@ BEGIN
       WHERE u.prefijo NOT LIKE '%\_padre' ORDER BY u.n;
     UPDATE tmp_union SET alias = CONCAT('f', n);
     INSERT IGNORE INTO tmp_columna (alias, expr)
-      SELECT LEFT(CONCAT(u.prefijo, '_', c.column_name), 64), CONCAT(u.alias, '.`', c.column_name, '`')
+      SELECT nombre_vista(CONCAT(u.prefijo, '_', c.column_name)), CONCAT(u.alias, '.`', c.column_name, '`')
       FROM tmp_union u JOIN information_schema.columns c ON c.table_schema = DATABASE() AND c.table_name = LOWER(u.tabla)
       WHERE (c.column_name = 'id' AND NOT u.sinPrincipal)
          OR (c.column_name NOT IN (SELECT columna FROM tmp_estandar) AND NOT (u.sinPrincipal AND LOWER(c.column_name) = LOWER(SUBSTRING(u.tabla, 5))))

@@ -76,8 +76,8 @@ Namespace samm_datos
             s = r_dbo.Replace(s, "")
             ' 12. "--" pegado al texto es comentario en T-SQL.
             s = r_comentario.Replace(s, "-- ")
-            ' 13. Los nombres de más de 64 caracteres se cortan como los define el esquema.
-            s = r_nombreLargo.Replace(s, Function(m As Match) m.Value.Substring(0, 64))
+            ' 13. Los nombres de más de 64 caracteres se acortan como los define el esquema.
+            s = r_nombreLargo.Replace(s, Function(m As Match) f_str_nombreCorto(m.Value))
             ' 14. Los literales 'm/d/aaaa' comparados con una fecha pasan a 'aaaa-mm-dd'.
             For Each l_mtc As Match In r_comparaLiteral.Matches(s)
                 Dim l_int_i As Integer = CInt(l_mtc.Groups(2).Value)
@@ -88,6 +88,17 @@ Namespace samm_datos
                 End If
             Next
             Return r_marca.Replace(s, Function(m As Match) l_strL_literales(CInt(m.Groups(1).Value)))
+        End Function
+
+        ''' <summary>
+        ''' Un nombre de más de 64 caracteres como lo acorta el esquema (nombre_vista): sus 55
+        ''' primeros, "_" y 8 cifras del MD5 del nombre en minúsculas.
+        ''' </summary>
+        Private Shared Function f_str_nombreCorto(ByVal p_str_nombre As String) As String
+            Using l_md5 As Security.Cryptography.MD5 = Security.Cryptography.MD5.Create()
+                Dim l_bytV() As Byte = l_md5.ComputeHash(Text.Encoding.UTF8.GetBytes(p_str_nombre.ToLowerInvariant()))
+                Return p_str_nombre.Substring(0, 55) & "_" & BitConverter.ToString(l_bytV, 0, 4).Replace("-", "").ToLowerInvariant()
+            End Using
         End Function
 
         ''' <summary>

@@ -15,7 +15,7 @@ Public Class Proyecto
         ' constructor.
         l_dtt_tareasProyecto = capadatos.samm_datos.doc_tarea.f_dttdoc_tareas("id_documento=" & m_obj_documento.a_int_id,
                                                                              "",
-                                                                             "tarea,tarea_codigo,catalogo,cargo,fechaPlaneada_fh,porcentajeAvance,",
+                                                                             "tarea,tarea_codigo,catalogo,cargo,fechaPlaneada_fh,porcentajeAvance",
                                                                              m_obj_documento.f_str_getEid)
 
         Return l_dtt_tareasProyecto

@@ -1022,4 +1022,115 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-29 paneles de la OT y del proyecto"
+    Private Shared Function f_int_traza(ByVal p_int_idEquipo As Integer, ByVal p_int_idDoc As Integer, ByVal p_int_tipo As Integer, ByVal p_dbl_horometro As Double, ByVal p_dat_fecha As Date, Optional ByVal p_int_idTercero As Integer = 0, Optional ByVal p_int_idSucursal As Integer = 0) As Integer
+        Dim l_obj As New equ_trazabilidad(c_int_usuario)
+        l_obj.a_int_id_equipo = p_int_idEquipo
+        l_obj.a_int_id_documento = p_int_idDoc
+        l_obj.a_int_id_tipoTrazabilidad = p_int_tipo
+        l_obj.a_dbl_horometro = p_dbl_horometro
+        l_obj.a_dat_fecha_ff = p_dat_fecha
+        l_obj.a_int_id_tercero = p_int_idTercero
+        l_obj.a_int_id_sucursal = p_int_idSucursal
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>
+    ''' La garantía, el último horómetro, los soportes (salidas a taller con su entrada), los
+    ''' traslados del equipo con su destino, la duración de los temparios y las OT y solicitudes en
+    ''' curso del equipo.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_29_panelesDeLaOT()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sede As Integer = f_int_sucursal(l_int_cliente, "Sede " & l_str_marca)
+        Dim l_int_equipo As Integer = f_int_equipo(l_int_sede, l_str_marca)
+        Dim l_int_tipoServicio As Integer = f_int_id("insert into gen_tipoServicio (eid, tipoServicio, diasGarantia) values ('01', 'Correctivo', 30)")
+        Dim l_obj_ot As New doc_documento_ot(f_int_ot(l_str_marca, 21, 0, l_int_equipo), c_int_usuario)
+        l_obj_ot.a_int_id_tipoServicio = l_int_tipoServicio
+        Assert.Equal("", l_obj_ot.f_strActualizar())
+
+        Assert.Equal(Today.AddDays(30), OT.f_dat_fechaGarantia(l_obj_ot).Date)
+        Assert.Equal(Date.MinValue, OT.f_dat_fechaGarantia(New doc_documento_ot(f_int_ot(l_str_marca & "b"), 1)))
+        Assert.Null(OT.f_obj_trazaHorometro(l_obj_ot))
+        f_int_traza(l_int_equipo, l_obj_ot.a_int_id, 12, 100, Today)
+        Dim l_int_ultima As Integer = f_int_traza(l_int_equipo, l_obj_ot.a_int_id, 12, 150, Today)
+        Assert.Equal(l_int_ultima, OT.f_obj_trazaHorometro(l_obj_ot).a_int_id)
+
+        ' Dos salidas a taller y una entrada de vuelta.
+        For l_int_i As Integer = 1 To 2
+            f_int_traza(l_int_equipo, f_int_documento(6, 15, 61, "ST", l_int_i, l_obj_ot.a_int_id), 11, 0, Today)
+        Next
+        f_int_documento(5, 14, 51, "ET", 7, l_obj_ot.a_int_id)
+        Dim l_dtt As DataTable = OT.f_dtt_soportes(l_obj_ot)
+        Assert.Equal({"ST-1", "ST-2"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("documentosalida").ToString).ToArray())
+        Assert.Equal({"ET-7", ""}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("documentoentrada").ToString).ToArray())
+        Assert.Equal(-1, CInt(l_dtt.Rows(1)("id_documentoentrada")))
+
+        ' Dos traslados del equipo en una salida de la OT: el destino de cada uno es el origen del siguiente.
+        Dim l_obj_salida As New doc_documento_salida(c_int_usuario)
+        l_obj_salida.a_int_id_tipodocumento = 6
+        l_obj_salida.a_int_id_subtipoDocumento = 7
+        l_obj_salida.a_int_id_documento = l_obj_ot.a_int_id
+        Assert.Equal("", l_obj_salida.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_taller As Integer = f_int_tercero("Taller " & l_str_marca)
+        f_int_traza(l_int_equipo, l_obj_salida.a_int_id, 15, 0, Today, l_int_taller, f_int_sucursal(l_int_taller, "Bodega " & l_str_marca))
+        f_int_traza(l_int_equipo, l_obj_salida.a_int_id, 14, 0, Today.AddDays(-1), l_int_cliente, l_int_sede)
+        l_dtt = OT.f_dtt_trasladosOT(l_obj_ot)
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal({"Cliente " & l_str_marca, "Taller " & l_str_marca, "Bodega " & l_str_marca}, {l_dtt.Rows(0)("terceroorigen").ToString, l_dtt.Rows(0)("tercerodestino").ToString, l_dtt.Rows(0)("sucursaldestino").ToString})
+        Assert.Equal({"Cliente " & l_str_marca, "Sede " & l_str_marca}, {l_dtt.Rows(1)("tercerodestino").ToString, l_dtt.Rows(1)("sucursaldestino").ToString})
+
+        For Each l_dbl_duracion As Double In {1.5, 2}
+            Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
+            l_obj_tempario.a_int_id_tipoCatalogo = 4
+            l_obj_tempario.a_dbl_duracionEstimada = l_dbl_duracion
+            Assert.Equal("", l_obj_tempario.f_strInsertar(c_str_uid, c_str_eid))
+            Assert.Equal("", Documento.f_str_actualizarCatalogoTempario_Documento(l_obj_ot.a_int_id, l_obj_tempario.a_int_id, 0, c_str_uid, c_str_eid, c_int_usuario))
+        Next
+        Assert.Equal(3.5, OT.f_dbl_duracionOT(l_obj_ot.a_int_id, c_str_eid))
+
+        f_int_ot(l_str_marca & "c", 24, 0, l_int_equipo)
+        f_int_ot(l_str_marca & "d", 25, 0, l_int_equipo)
+        Assert.Equal(1, Documento.f_str_numeroDocumentosOTCurso(l_int_equipo, c_str_eid))
+        For Each l_int_estado As Integer In {11, 13, 14}
+            Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
+            l_obj_sol.a_int_id_tipodocumento = 1
+            l_obj_sol.a_int_id_estadoTipoDocumento = l_int_estado
+            l_obj_sol.a_int_id_equipo = l_int_equipo
+            Assert.Equal("", l_obj_sol.f_strInsertar(c_str_uid, c_str_eid))
+        Next
+        Assert.Equal(2, Documento.f_str_numeroDocumentosSOLCurso(l_int_equipo, c_str_eid))
+    End Sub
+
+    ''' <summary>
+    ''' Las tareas del proyecto, y lo que ya piden los documentos hermanos (sin los cancelados) de
+    ''' lo que planeó el padre.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_29_tareasDelProyectoYCantidadesSolicitadas()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_ot As Integer = f_int_ot(l_str_marca)
+        For Each l_str_tarea As String In {"Diseño", "Montaje"}
+            f_dtt("insert into doc_tarea (eid, id_documento, tarea, porcentajeAvance) values ('01', " & l_int_ot & ", '" & l_str_tarea & "', 50)")
+        Next
+        Dim l_dtt As DataTable = New Proyecto(l_int_ot).f_dtt_tareas()
+        Assert.Equal({"Diseño", "Montaje"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("tarea").ToString).ToArray())
+
+        Dim l_int_cat As Integer = f_int_catalogo("Tubo " & l_str_marca, 2, 3, 10)
+        Dim l_int_itemPadre As Integer = f_int_item(l_int_ot, l_int_cat, 10, 10)
+        Dim l_intL_items As New List(Of Integer)
+        For Each l_par In {({31, 2}), ({32, 3}), ({35, 4})}
+            l_intL_items.Add(f_int_item(f_int_documento(3, 3, l_par(0), "RQ", l_par(0), l_int_ot), l_int_cat, l_par(1), 10, 0, l_int_itemPadre))
+        Next
+        Dim l_int_rq As Integer = New doc_itemDocumento(l_intL_items(0), 1).a_int_id_documento
+
+        Assert.Equal("5/10", Documento.f_str_calcularCantidadSolicitada(l_int_rq, l_intL_items(0), c_str_eid))
+        Assert.Equal(5.0, Documento.f_dbl_cantidadSolicitadaItemsHermanos(l_int_rq, l_int_itemPadre, c_int_usuario, c_str_eid))
+        Assert.Equal("0/0", Documento.f_str_calcularCantidadSolicitada(l_int_ot, l_int_itemPadre, c_str_eid))
+    End Sub
+#End Region
+
 End Class
