@@ -1133,4 +1133,45 @@ Public Class Documentos2
     End Sub
 #End Region
 
+#Region "DOC-30 y DOC-31 formato de impresión y búsqueda por número"
+    ''' <summary>
+    ''' El formato de impresión del subtipo de menor orden; un perfil que no es administrador solo
+    ''' ve los formatos de sus funcionalidades; un documento inactivo no tiene formato.
+    ''' </summary>
+    <Fact>
+    Public Sub DOC_30_buscaElFormatoDeImpresionDelSubtipo()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_sub As Integer = f_int_subtipo(2, "F" & l_str_marca)
+        Dim l_intL_reportes As New List(Of Integer)
+        For Each l_objV As Object() In {New Object() {1, 2, 501}, New Object() {1, 1, 502}, New Object() {0, 0, 503}}
+            Dim l_int_reporte As Integer = f_int_id("insert into rep_reporte (eid, reporte, esformato, orden, id_funcionalidad) values ('01', 'Formato', " & l_objV(0) & ", " & l_objV(1) & ", " & l_objV(2) & ")")
+            f_dtt("insert into rep_reporte_categoria (eid, reporte_categoria, id_reporte) values ('01', 'F" & l_str_marca & "', " & l_int_reporte & ")")
+            l_intL_reportes.Add(l_int_reporte)
+        Next
+        Dim l_int_perfil As Integer = f_int_id("insert into seg_perfil (eid, perfil) values ('01', 'P" & l_str_marca & "')")
+        f_dtt("insert into seg_perfil_funcionalidad (eid, id_perfil, id_funcionalidad) values ('01', " & l_int_perfil & ", 501)")
+        Dim l_int_doc As Integer = f_int_documento(2, l_int_sub, 21, "OT", 1)
+
+        Assert.Equal(l_intL_reportes(1), Documento.f_int_obtener_idReporte(l_int_doc, f_int_usuario("a" & l_str_marca, 1), c_str_eid))
+        Assert.Equal(l_intL_reportes(0), Documento.f_int_obtener_idReporte(l_int_doc, f_int_usuario("p" & l_str_marca, l_int_perfil), c_str_eid))
+        Assert.Equal(0, Documento.f_int_obtener_idReporte(l_int_doc, f_int_usuario("q" & l_str_marca), c_str_eid))
+        f_dtt("update doc_documento set active=0 where id=" & l_int_doc)
+        Assert.Equal(0, Documento.f_int_obtener_idReporte(l_int_doc, f_int_usuario("b" & l_str_marca, 1), c_str_eid))
+    End Sub
+
+    ''' <summary>"PREFIJO-123" da el documento; repetido, sin número o sin guion da 0.</summary>
+    <Fact>
+    Public Sub DOC_31_buscaElDocumentoPorPrefijoYNumero()
+        Dim l_str_prefijo As String = "N" & f_str_marca()
+        Dim l_int_doc As Integer = f_int_documento(2, 2, 21, l_str_prefijo, 123)
+        f_int_documento(2, 2, 21, l_str_prefijo, 124)
+        f_int_documento(2, 2, 21, l_str_prefijo, 124)
+
+        Assert.Equal(l_int_doc, Documento.f_int_idDocXnumero(l_str_prefijo & "-123", c_str_eid))
+        Assert.Equal(0, Documento.f_int_idDocXnumero(l_str_prefijo & "-124", c_str_eid))
+        Assert.Equal(0, Documento.f_int_idDocXnumero(l_str_prefijo & "-12x", c_str_eid))
+        Assert.Equal(0, Documento.f_int_idDocXnumero(l_str_prefijo & "123", c_str_eid))
+    End Sub
+#End Region
+
 End Class
