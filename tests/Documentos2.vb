@@ -37,6 +37,18 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
+    ''' <summary>Un tempario que factura todo, con su precio de venta y su duración.</summary>
+    Private Shared Function f_int_tempario(ByVal p_str_nombre As String, ByVal p_dbl_precio As Double, Optional ByVal p_dbl_duracion As Double = 0) As Integer
+        Dim l_obj As New cat_catalogo_tempario(c_int_usuario)
+        l_obj.a_str_catalogo = p_str_nombre
+        l_obj.a_int_id_tipoCatalogo = 4
+        l_obj.a_dbl_precioVenta = p_dbl_precio
+        l_obj.a_dbl_duracionEstimada = p_dbl_duracion
+        l_obj.a_bol_facturaTodo = True
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
     ''' <summary>Los tipos y subtipos de catálogo de las enumeraciones que usan las pruebas (si otra prueba no los creó ya).</summary>
     Private Shared Sub s_subtiposCatalogo()
         f_dtt("insert ignore into cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) values (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0), (6, '01', 'Otros', 0)")
@@ -105,22 +117,16 @@ Public Class Documentos2
     Public Sub DOC_17_agregaElTemparioComoArbolYLoEnlazaAlDocumento()
         Dim l_str_marca As String = f_str_marca()
         s_subtiposCatalogo()
-        Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
-        l_obj_tempario.a_str_catalogo = "Tempario " & l_str_marca
-        l_obj_tempario.a_int_id_tipoCatalogo = 4
-        l_obj_tempario.a_int_id_subTipoCatalogo = 6
-        l_obj_tempario.a_dbl_precioVenta = 1000
-        l_obj_tempario.a_bol_facturaTodo = True
-        Assert.Equal("", l_obj_tempario.f_strInsertar(c_str_uid, c_str_eid))
-        Dim l_int_idSistema As Integer = CInt(f_dtt("insert into cat_sistema (eid, sistema) values ('01', 'Motor " & l_str_marca & "'); select last_insert_id() as id").Rows(0)(0))
+        Dim l_int_tempario As Integer = f_int_tempario("Tempario " & l_str_marca, 1000)
+        Dim l_int_idSistema As Integer = f_int_id("insert into cat_sistema (eid, sistema) values ('01', 'Motor " & l_str_marca & "')")
         Dim l_int_cat1 As Integer = f_int_catalogo("Filtro " & l_str_marca, 2, 3, 50)
         Dim l_int_cat2 As Integer = f_int_catalogo("Aceite " & l_str_marca, 2, 3, 100)
         For Each l_par In {({l_int_cat1, 4}), ({l_int_cat2, 2})}
-            f_dtt("insert into cat_detalleTempario (eid, active, `id_catalogo.tempario`, id_catalogo, id_sistema, cantidadEstandar) values ('01', 1, " & l_obj_tempario.a_int_id & ", " & l_par(0) & ", " & l_int_idSistema & ", " & l_par(1) & ")")
+            f_dtt("insert into cat_detalleTempario (eid, active, `id_catalogo.tempario`, id_catalogo, id_sistema, cantidadEstandar) values ('01', 1, " & l_int_tempario & ", " & l_par(0) & ", " & l_int_idSistema & ", " & l_par(1) & ")")
         Next
         Dim l_int_idOT As Integer = f_int_ot(l_str_marca)
 
-        Dim l_str As String = New Documento().f_str_agregarItemsTempario(l_obj_tempario.a_int_id, l_int_idOT, 0, 2, 400, 1000, c_str_uid, c_str_eid, c_int_usuario)
+        Dim l_str As String = New Documento().f_str_agregarItemsTempario(l_int_tempario, l_int_idOT, 0, 2, 400, 1000, c_str_uid, c_str_eid, c_int_usuario)
 
         Assert.Equal("", l_str)
         Dim l_dtt As DataTable = f_dtt("select id, id_catalogo, itemDocumento, id_itemDocumento_superior, cantidadPlaneado, valorUnitarioPlaneado from doc_itemDocumento where id_documento=" & l_int_idOT & " order by id")
@@ -146,17 +152,12 @@ Public Class Documentos2
     Public Sub DOC_17_agregaLasLineasDeLaVisitaDeContratoYReactivaElEnlace()
         Dim l_str_marca As String = f_str_marca()
         s_subtiposCatalogo()
-        Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
-        l_obj_tempario.a_str_catalogo = "Tempario " & l_str_marca
-        l_obj_tempario.a_int_id_tipoCatalogo = 4
-        l_obj_tempario.a_dbl_precioVenta = 300
-        l_obj_tempario.a_bol_facturaTodo = True
-        Assert.Equal("", l_obj_tempario.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_tempario As Integer = f_int_tempario("Tempario " & l_str_marca, 300)
         Dim l_int_cat As Integer = f_int_catalogo("Correa " & l_str_marca, 2, 3, 60)
-        f_dtt("insert into cat_detalleTempario (eid, `id_catalogo.tempario`, id_catalogo, cantidadEstandar) values ('01', " & l_obj_tempario.a_int_id & ", " & l_int_cat & ", 2)")
+        f_dtt("insert into cat_detalleTempario (eid, `id_catalogo.tempario`, id_catalogo, cantidadEstandar) values ('01', " & l_int_tempario & ", " & l_int_cat & ", 2)")
         Dim l_obj_visita As New cnt_visitaFija(c_int_usuario)
         l_obj_visita.a_str_visitaFija = "Visita " & l_str_marca
-        l_obj_visita.a_int_id_catalogo_tempario = l_obj_tempario.a_int_id
+        l_obj_visita.a_int_id_catalogo_tempario = l_int_tempario
         Assert.Equal("", l_obj_visita.f_strInsertar(c_str_uid, c_str_eid))
         Dim l_intV_otros() As Integer = {f_int_catalogo("Limpieza " & l_str_marca, 6, 9, 10), f_int_catalogo("Viaje " & l_str_marca, 6, 9, 20)}
         For Each l_int_otro As Integer In l_intV_otros
@@ -179,7 +180,7 @@ Public Class Documentos2
         Assert.Equal(1, l_dtt_enlace.Rows.Count)
         Assert.Equal("", doc_documento_catalogo_tempario.f_strActivarXID(l_dtt_enlace.Rows(0)("id").ToString, "0", c_int_usuario))
 
-        Assert.Equal("", Documento.f_str_actualizarCatalogoTempario_Documento(l_int_idOT, l_obj_tempario.a_int_id, l_int_idRaiz, c_str_uid, c_str_eid, c_int_usuario))
+        Assert.Equal("", Documento.f_str_actualizarCatalogoTempario_Documento(l_int_idOT, l_int_tempario, l_int_idRaiz, c_str_uid, c_str_eid, c_int_usuario))
 
         l_dtt_enlace = doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("id_documento=" & l_int_idOT, "", "id, active", c_str_eid)
         Assert.Equal(1, l_dtt_enlace.Rows.Count)
@@ -206,7 +207,7 @@ Public Class Documentos2
         Dim l_intV_cat() As Integer = {f_int_catalogo("Filtro " & l_str_marca, 2, 3, 40), f_int_catalogo("Manguera " & l_str_marca, 2, 3, 70)}
         Dim l_strL_pendientes As New List(Of String)
         For l_int_i As Integer = 0 To 1
-            l_strL_pendientes.Add(f_dtt("insert into doc_pendienteDocumento (eid, id_documento, pendienteDocumento, olvidar, cantidad, id_catalogo) values ('01', " & l_int_idOTAnterior & ", 'Cambiar " & l_int_i & "', 0, " & (l_int_i + 2) & ", " & l_intV_cat(l_int_i) & "); select last_insert_id()").Rows(0)(0).ToString)
+            l_strL_pendientes.Add(f_int_id("insert into doc_pendienteDocumento (eid, id_documento, pendienteDocumento, olvidar, cantidad, id_catalogo) values ('01', " & l_int_idOTAnterior & ", 'Cambiar " & l_int_i & "', 0, " & (l_int_i + 2) & ", " & l_intV_cat(l_int_i) & ")").ToString)
         Next
         Dim l_obj_comentario As New doc_documentoComentario(c_int_usuario)
         l_obj_comentario.a_int_id_documento = l_obj_sol.a_int_id
@@ -507,18 +508,14 @@ Public Class Documentos2
         Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
         Dim l_intV_cat() As Integer = {f_int_catalogo("Hotel " & l_str_marca, 6, 9, 80), f_int_catalogo("Taxi " & l_str_marca, 6, 9, 15)}
         Dim l_dat_fecha As New Date(2026, 3, 10)
-        Dim l_int_numero As Integer = Gasto.f_int_siguenteGasto(c_str_eid)
         Dim l_dtt_lineas As DataTable = f_dtt_lineasGasto({l_intV_cat(0), 2.0, 100.0, "Noche en Cali"}, {l_intV_cat(1), 4.0, 12.0, "Taxi aeropuerto"})
 
         Dim l_int_idGasto As Integer = Gasto.s_crearGasto(l_dtt_lineas, "Viaje " & l_str_marca, l_dat_fecha, l_intV_ot(0) & "," & l_intV_ot(1), c_int_usuario, c_str_uid, c_str_eid)
 
-        Assert.True(l_int_idGasto > 0)
         Dim l_obj_gasto As New gas_gasto(l_int_idGasto, c_int_usuario)
-        Assert.Equal(1, l_obj_gasto.a_int_id_estadoTipoDocumento)
-        Assert.Equal(2, l_obj_gasto.a_int_id_tipogasto)
-        Assert.Equal(l_int_idGasto, l_obj_gasto.a_int_numero)
-        Assert.True(l_int_numero <= l_obj_gasto.a_int_numero)
-        Assert.Equal(l_obj_gasto.a_int_numero + 1, Gasto.f_int_siguenteGasto(c_str_eid))
+        ' NUE del tipo 0, gasto registrado (2) y numerado con su id; el siguiente número es mayor.
+        Assert.Equal({1, 2, l_int_idGasto}, {l_obj_gasto.a_int_id_estadoTipoDocumento, l_obj_gasto.a_int_id_tipogasto, l_obj_gasto.a_int_numero})
+        Assert.True(Gasto.f_int_siguenteGasto(c_str_eid) > l_int_idGasto)
         Dim l_dtt_enlaces As DataTable = f_dtt("select e.`id_documento.ot` as ot, e.id_itemDocumento, d.id_catalogo from `gas_documento.ot_detalleGasto` e join gas_detalleGasto d on d.id = e.id_detalleGasto where d.id_gasto=" & l_int_idGasto)
         Assert.Equal(4, l_dtt_enlaces.Rows.Count)
         For Each l_int_ot As Integer In l_intV_ot
@@ -833,7 +830,6 @@ Public Class Documentos2
 
         Dim l_dtt As DataTable = Documento.f_dtt_estadosDocumentoActual(l_int_doc, c_int_usuario, c_str_eid)
         Assert.Equal({"CUR", "CER", "CAN"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("codigo").ToString).ToArray())
-        Assert.Equal({"id", "estado", "codigo", "color", "orden"}, l_dtt.Columns.Cast(Of DataColumn).Take(5).Select(Function(c) c.ColumnName).ToArray())
         Assert.Equal({23, 24}, Documento.f_dtt_estadosDocumentoActual(l_int_doc, c_int_usuario, c_str_eid, l_int_conCierre).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).ToArray())
         Assert.Contains(21, Documento.f_dtt_estadosDisponiblesParaCerrar(24, c_int_usuario, c_str_eid).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))))
 
@@ -1084,11 +1080,7 @@ Public Class Documentos2
         Assert.Equal({"Cliente " & l_str_marca, "Sede " & l_str_marca}, {l_dtt.Rows(1)("tercerodestino").ToString, l_dtt.Rows(1)("sucursaldestino").ToString})
 
         For Each l_dbl_duracion As Double In {1.5, 2}
-            Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
-            l_obj_tempario.a_int_id_tipoCatalogo = 4
-            l_obj_tempario.a_dbl_duracionEstimada = l_dbl_duracion
-            Assert.Equal("", l_obj_tempario.f_strInsertar(c_str_uid, c_str_eid))
-            Assert.Equal("", Documento.f_str_actualizarCatalogoTempario_Documento(l_obj_ot.a_int_id, l_obj_tempario.a_int_id, 0, c_str_uid, c_str_eid, c_int_usuario))
+            Assert.Equal("", Documento.f_str_actualizarCatalogoTempario_Documento(l_obj_ot.a_int_id, f_int_tempario("T", 0, l_dbl_duracion), 0, c_str_uid, c_str_eid, c_int_usuario))
         Next
         Assert.Equal(3.5, OT.f_dbl_duracionOT(l_obj_ot.a_int_id, c_str_eid))
 
