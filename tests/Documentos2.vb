@@ -49,11 +49,19 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
-    ''' <summary>Los tipos y subtipos de catálogo de las enumeraciones que usan las pruebas (si otra prueba no los creó ya).</summary>
-    Private Shared Sub s_subtiposCatalogo()
-        f_dtt("insert ignore into cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) values (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0), (6, '01', 'Otros', 0)")
-        f_dtt("insert ignore into cat_subtipoCatalogo (id, eid, id_tipoCatalogo, subtipoCatalogo) values (3, '01', 2, 'Repuestos'), (5, '01', 3, 'Actividades'), (9, '01', 6, 'Otros gastos')")
-    End Sub
+    ''' <summary>
+    ''' Un tipo (que afecta inventario) o un subtipo de catálogo propios de la prueba, con id alto
+    ''' para no chocar con los ids de las enumeraciones.
+    ''' </summary>
+    Private Shared Function f_int_tipoCatalogo(ByVal p_str_tabla As String, ByVal p_str_columnas As String, ByVal p_str_valores As String) As Integer
+        Dim l_int_id As Integer = CInt(f_dtt("select greatest(max(id), 1000) + 1 from " & p_str_tabla).Rows(0)(0))
+        f_dtt("insert into " & p_str_tabla & " (id, eid, " & p_str_columnas & ") values (" & l_int_id & ", '01', " & p_str_valores & ")")
+        Return l_int_id
+    End Function
+
+    Private Shared Function f_int_subtipoCatalogo(ByVal p_int_tipo As Integer) As Integer
+        Return f_int_tipoCatalogo("cat_subtipoCatalogo", "id_tipoCatalogo, subtipoCatalogo", p_int_tipo & ", 'Subtipo'")
+    End Function
 
     ''' <summary>Un documento sin subtipo de tabla (solo doc_documento), con prefijo y número.</summary>
     Private Shared Function f_int_documento(ByVal p_int_tipo As Integer, ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer, ByVal p_str_prefijo As String, ByVal p_int_numero As Integer, Optional ByVal p_int_idPadre As Integer = 0) As Integer
@@ -116,11 +124,12 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_17_agregaElTemparioComoArbolYLoEnlazaAlDocumento()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
+        Dim l_int_tipo As Integer = f_int_tipoCatalogo("cat_tipoCatalogo", "tipoCatalogo, afectaInventario", "'Repuestos', 1")
+        Dim l_int_sub As Integer = f_int_subtipoCatalogo(l_int_tipo)
         Dim l_int_tempario As Integer = f_int_tempario("Tempario " & l_str_marca, 1000)
         Dim l_int_idSistema As Integer = f_int_id("insert into cat_sistema (eid, sistema) values ('01', 'Motor " & l_str_marca & "')")
-        Dim l_int_cat1 As Integer = f_int_catalogo("Filtro " & l_str_marca, 2, 3, 50)
-        Dim l_int_cat2 As Integer = f_int_catalogo("Aceite " & l_str_marca, 2, 3, 100)
+        Dim l_int_cat1 As Integer = f_int_catalogo("Filtro " & l_str_marca, l_int_tipo, l_int_sub, 50)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Aceite " & l_str_marca, l_int_tipo, l_int_sub, 100)
         For Each l_par In {({l_int_cat1, 4}), ({l_int_cat2, 2})}
             f_dtt("insert into cat_detalleTempario (eid, active, `id_catalogo.tempario`, id_catalogo, id_sistema, cantidadEstandar) values ('01', 1, " & l_int_tempario & ", " & l_par(0) & ", " & l_int_idSistema & ", " & l_par(1) & ")")
         Next
@@ -151,15 +160,15 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_17_agregaLasLineasDeLaVisitaDeContratoYReactivaElEnlace()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
+        Dim l_int_tipo As Integer = f_int_tipoCatalogo("cat_tipoCatalogo", "tipoCatalogo, afectaInventario", "'Repuestos', 1")
         Dim l_int_tempario As Integer = f_int_tempario("Tempario " & l_str_marca, 300)
-        Dim l_int_cat As Integer = f_int_catalogo("Correa " & l_str_marca, 2, 3, 60)
+        Dim l_int_cat As Integer = f_int_catalogo("Correa " & l_str_marca, l_int_tipo, f_int_subtipoCatalogo(l_int_tipo), 60)
         f_dtt("insert into cat_detalleTempario (eid, `id_catalogo.tempario`, id_catalogo, cantidadEstandar) values ('01', " & l_int_tempario & ", " & l_int_cat & ", 2)")
         Dim l_obj_visita As New cnt_visitaFija(c_int_usuario)
         l_obj_visita.a_str_visitaFija = "Visita " & l_str_marca
         l_obj_visita.a_int_id_catalogo_tempario = l_int_tempario
         Assert.Equal("", l_obj_visita.f_strInsertar(c_str_uid, c_str_eid))
-        Dim l_intV_otros() As Integer = {f_int_catalogo("Limpieza " & l_str_marca, 6, 9, 10), f_int_catalogo("Viaje " & l_str_marca, 6, 9, 20)}
+        Dim l_intV_otros() As Integer = {f_int_catalogo("Limpieza " & l_str_marca, 6, 0, 10), f_int_catalogo("Viaje " & l_str_marca, 6, 0, 20)}
         For Each l_int_otro As Integer In l_intV_otros
             f_dtt("insert into cnt_visitaFija_catalogo (eid, id_visitaFija, id_catalogo) values ('01', " & l_obj_visita.a_int_id & ", " & l_int_otro & ")")
         Next
@@ -196,7 +205,6 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_18_avisaPendientesDelEquipoYAgregaLosSugeridos()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
         Dim l_int_idEquipo As Integer = f_int_equipo(f_int_sucursal(f_int_tercero("Cliente " & l_str_marca), "Sede " & l_str_marca), l_str_marca)
         Dim l_int_idOTAnterior As Integer = f_int_ot(l_str_marca, 24, 0, l_int_idEquipo)
         Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
@@ -204,7 +212,7 @@ Public Class Documentos2
         l_obj_sol.a_int_id_subtipoDocumento = 1
         l_obj_sol.a_int_id_equipo = l_int_idEquipo
         Assert.Equal("", l_obj_sol.f_strInsertar(c_str_uid, c_str_eid))
-        Dim l_intV_cat() As Integer = {f_int_catalogo("Filtro " & l_str_marca, 2, 3, 40), f_int_catalogo("Manguera " & l_str_marca, 2, 3, 70)}
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Filtro " & l_str_marca, 2, 0, 40), f_int_catalogo("Manguera " & l_str_marca, 2, 0, 70)}
         Dim l_strL_pendientes As New List(Of String)
         For l_int_i As Integer = 0 To 1
             l_strL_pendientes.Add(f_int_id("insert into doc_pendienteDocumento (eid, id_documento, pendienteDocumento, olvidar, cantidad, id_catalogo) values ('01', " & l_int_idOTAnterior & ", 'Cambiar " & l_int_i & "', 0, " & (l_int_i + 2) & ", " & l_intV_cat(l_int_i) & ")").ToString)
@@ -429,9 +437,9 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_22_recosteaRepuestosYOrdenesDeCompra()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
+        Dim l_int_sub As Integer = f_int_subtipoCatalogo(2)
         Dim l_int_idOT As Integer = f_int_ot(l_str_marca)
-        Dim l_intV_cat() As Integer = {f_int_catalogo("Rodamiento " & l_str_marca, 2, 3, 30), f_int_catalogo("Sello " & l_str_marca, 2, 3, 40)}
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Rodamiento " & l_str_marca, 2, l_int_sub, 30), f_int_catalogo("Sello " & l_str_marca, 2, l_int_sub, 40)}
         Dim l_int_bodega As Integer = 900
         For Each l_par In {({l_intV_cat(0), 12.5}), ({l_intV_cat(1), 20.0})}
             f_dtt("insert into cat_catalogo_bodega (eid, id_catalogo, id_bodega, costo) values ('01', " & l_par(0) & ", " & l_int_bodega & ", " & l_par(1).ToString(Globalization.CultureInfo.InvariantCulture) & ")")
@@ -504,9 +512,8 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_23_registraElGastoYLoRepartePorLasOTs()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
         Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
-        Dim l_intV_cat() As Integer = {f_int_catalogo("Hotel " & l_str_marca, 6, 9, 80), f_int_catalogo("Taxi " & l_str_marca, 6, 9, 15)}
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Hotel " & l_str_marca, 6, 0, 80), f_int_catalogo("Taxi " & l_str_marca, 6, 0, 15)}
         Dim l_dat_fecha As New Date(2026, 3, 10)
         Dim l_dtt_lineas As DataTable = f_dtt_lineasGasto({l_intV_cat(0), 2.0, 100.0, "Noche en Cali"}, {l_intV_cat(1), 4.0, 12.0, "Taxi aeropuerto"})
 
@@ -541,9 +548,8 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_23_agregaLineasYReacomodaLaOTCuandoCambiaLaLinea()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
         Dim l_int_ot As Integer = f_int_ot(l_str_marca)
-        Dim l_intV_cat() As Integer = {f_int_catalogo("Peaje " & l_str_marca, 6, 9, 10), f_int_catalogo("Comida " & l_str_marca, 6, 9, 20), f_int_catalogo("Cena " & l_str_marca, 6, 9, 30)}
+        Dim l_intV_cat() As Integer = {f_int_catalogo("Peaje " & l_str_marca, 6, 0, 10), f_int_catalogo("Comida " & l_str_marca, 6, 0, 20), f_int_catalogo("Cena " & l_str_marca, 6, 0, 30)}
         Dim l_dat_fecha As New Date(2026, 3, 11)
         Dim l_int_idGasto As Integer = Gasto.s_crearGasto(f_dtt_lineasGasto({l_intV_cat(0), 1.0, 9.0, "Peaje"}), "Ruta " & l_str_marca, l_dat_fecha, l_int_ot.ToString, c_int_usuario, c_str_uid, c_str_eid)
         Assert.Equal(0, Gasto.s_crearGasto(f_dtt_lineasGasto(), "Vacío", l_dat_fecha, l_int_ot.ToString, c_int_usuario, c_str_uid, c_str_eid))
@@ -604,10 +610,11 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_24_apruebaElAdelantoYPlaneaLasLineasEnLasOTs()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
+        ' La categoría de gastos la marca un subtipo de catálogo del tipo 6.
+        Dim l_int_sub As Integer = f_int_subtipoCatalogo(6)
         Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
-        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 9, 80)
-        Dim l_int_taxi As Integer = f_int_catalogo("Taxi " & l_str_marca, 9, 9, 15)
+        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, l_int_sub, 80)
+        Dim l_int_taxi As Integer = f_int_catalogo("Taxi " & l_str_marca, 9, l_int_sub, 15)
         Dim l_int_taxiOT As Integer = f_int_item(l_intV_ot(0), l_int_taxi, 1, 15)
         Dim l_int_tipo As Integer = f_int_id("insert into gas_tipoGasto (eid, tipoGasto, tipoGasto_codigo) values ('01', 'Adelanto " & l_str_marca & "', 'ADG')")
         Dim l_int_aprobador As Integer = f_int_usuario("a" & l_str_marca)
@@ -645,11 +652,10 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_25_legalizaElGastoEnSusOTs()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
         Datos.s_config("ots", "costeoGastos", "1")
         Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
-        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 9, 80)
-        Dim l_int_taxi As Integer = f_int_catalogo("Taxi " & l_str_marca, 9, 9, 15)
+        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 0, 80)
+        Dim l_int_taxi As Integer = f_int_catalogo("Taxi " & l_str_marca, 9, 0, 15)
         Dim l_int_idGasto As Integer = Gasto.s_crearGasto(f_dtt_lineasGasto({l_int_hotel, 4.0, 100.0, "Hotel"}, {l_int_taxi, 2.0, 12.0, "Taxi"}), "Viaje", Today, l_intV_ot(0) & "," & l_intV_ot(1), c_int_usuario, c_str_uid, c_str_eid)
         Dim l_int_usuario As Integer = f_int_usuario("l" & l_str_marca)
         Assert.True(Gasto.f_bol_tieneDetalleGasto(l_int_idGasto))
@@ -684,10 +690,9 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_25_legalizaPorHorasReportadas()
         Dim l_str_marca As String = f_str_marca()
-        s_subtiposCatalogo()
         Datos.s_config("ots", "costeoGastos", "2")
         Dim l_intV_ot() As Integer = {f_int_ot(l_str_marca), f_int_ot(l_str_marca & "b")}
-        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 9, 80)
+        Dim l_int_hotel As Integer = f_int_catalogo("Hotel " & l_str_marca, 9, 0, 80)
         Dim l_int_idGasto As Integer = Gasto.s_crearGasto(f_dtt_lineasGasto({l_int_hotel, 4.0, 50.0, "Hotel"}), "Viaje", Today, l_intV_ot(0) & "," & l_intV_ot(1), c_int_usuario, c_str_uid, c_str_eid)
         Dim l_obj_gasto As New gas_gasto(l_int_idGasto, c_int_usuario)
 
@@ -1111,7 +1116,7 @@ Public Class Documentos2
         Dim l_dtt As DataTable = New Proyecto(l_int_ot).f_dtt_tareas()
         Assert.Equal({"Diseño", "Montaje"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("tarea").ToString).ToArray())
 
-        Dim l_int_cat As Integer = f_int_catalogo("Tubo " & l_str_marca, 2, 3, 10)
+        Dim l_int_cat As Integer = f_int_catalogo("Tubo " & l_str_marca, 2, 0, 10)
         Dim l_int_itemPadre As Integer = f_int_item(l_int_ot, l_int_cat, 10, 10)
         Dim l_intL_items As New List(Of Integer)
         For Each l_par In {({31, 2}), ({32, 3}), ({35, 4})}
