@@ -10,7 +10,6 @@ Public Class Documentos2
 #Region "Ayudas"
     Private Const c_int_usuario As Integer = 1
 
-    ''' <summary>Una orden de trabajo (tipo 2, subtipo OT) en el estado dado.</summary>
     Private Shared Function f_int_ot(ByVal p_str_marca As String, Optional ByVal p_int_estado As Integer = 21, Optional ByVal p_int_idPadre As Integer = 0, Optional ByVal p_int_idEquipo As Integer = 0) As Integer
         Dim l_obj As New doc_documento_ot(c_int_usuario)
         l_obj.a_str_documento = "OT " & p_str_marca
@@ -26,7 +25,6 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
-    ''' <summary>Un catálogo del tipo y subtipo dados, con su precio de venta.</summary>
     Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, ByVal p_int_tipo As Integer, ByVal p_int_subtipo As Integer, ByVal p_dbl_precio As Double) As Integer
         Dim l_obj As New cat_catalogo(c_int_usuario)
         l_obj.a_str_catalogo = p_str_nombre
@@ -37,7 +35,6 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
-    ''' <summary>Un tempario que factura todo, con su precio de venta y su duración.</summary>
     Private Shared Function f_int_tempario(ByVal p_str_nombre As String, ByVal p_dbl_precio As Double, Optional ByVal p_dbl_duracion As Double = 0) As Integer
         Dim l_obj As New cat_catalogo_tempario(c_int_usuario)
         l_obj.a_str_catalogo = p_str_nombre
@@ -49,10 +46,7 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
-    ''' <summary>
-    ''' Un tipo (que afecta inventario) o un subtipo de catálogo propios de la prueba, con id alto
-    ''' para no chocar con los ids de las enumeraciones.
-    ''' </summary>
+    ' Tipos y subtipos de catálogo con id alto, para no chocar con los ids de las enumeraciones.
     Private Shared Function f_int_tipoCatalogo(ByVal p_str_tabla As String, ByVal p_str_columnas As String, ByVal p_str_valores As String) As Integer
         Dim l_int_id As Integer = CInt(f_dtt("select greatest(max(id), 1000) + 1 from " & p_str_tabla).Rows(0)(0))
         f_dtt("insert into " & p_str_tabla & " (id, eid, " & p_str_columnas & ") values (" & l_int_id & ", '01', " & p_str_valores & ")")
@@ -63,7 +57,7 @@ Public Class Documentos2
         Return f_int_tipoCatalogo("cat_subtipoCatalogo", "id_tipoCatalogo, subtipoCatalogo", p_int_tipo & ", 'Subtipo'")
     End Function
 
-    ''' <summary>Un documento sin subtipo de tabla (solo doc_documento), con prefijo y número.</summary>
+    ' Los subtipos, tipos y perfiles de cada prueba son propios, para que sus flujos y permisos no se crucen con los de otras.
     Private Shared Function f_int_documento(ByVal p_int_tipo As Integer, ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer, ByVal p_str_prefijo As String, ByVal p_int_numero As Integer, Optional ByVal p_int_idPadre As Integer = 0) As Integer
         Dim l_obj As New doc_documento(c_int_usuario)
         l_obj.a_int_id_tipodocumento = p_int_tipo
@@ -77,7 +71,6 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
-    ''' <summary>Un comentario del documento escrito por el usuario, con su fecha de recordatorio.</summary>
     Private Shared Function f_int_comentario(ByVal p_int_idDocumento As Integer, ByVal p_int_idUsuario As Integer, ByVal p_bol_cerrada As Boolean, Optional ByVal p_int_idRaiz As Integer = 0, Optional ByVal p_dat_recordar As Date = Nothing) As Integer
         Dim l_obj As New doc_documentoComentario(p_int_idUsuario)
         l_obj.a_int_id_documento = p_int_idDocumento
@@ -91,7 +84,6 @@ Public Class Documentos2
         Return l_obj.a_int_id
     End Function
 
-    ''' <summary>Un subtipo de documento propio de la prueba, para que sus flujos no se crucen con los de otras.</summary>
     Private Shared Function f_int_subtipo(ByVal p_int_tipo As Integer, ByVal p_str_prefijo As String) As Integer
         Dim l_obj As New doc_subtipoDocumento(c_int_usuario)
         l_obj.a_int_id_tipoDocumento = p_int_tipo
@@ -408,7 +400,6 @@ Public Class Documentos2
 #End Region
 
 #Region "DOC-22 recostear y ponderar"
-    ''' <summary>Una línea del documento que se totaliza (costear), con sus valores planeados y ejecutados.</summary>
     Private Shared Function f_int_item(ByVal p_int_idDoc As Integer, ByVal p_int_idCatalogo As Integer, ByVal p_dbl_cantidad As Double, ByVal p_dbl_valor As Double,
                                        Optional ByVal p_int_idBodega As Integer = 0, Optional ByVal p_int_idItemPadre As Integer = 0) As Integer
         Dim l_obj As New doc_itemDocumento(c_int_usuario)
@@ -603,9 +594,8 @@ Public Class Documentos2
     End Function
 
     ''' <summary>
-    ''' Aprobar el adelanto deja el gasto APR con su aprobador y planea en cada OT las líneas bajo la
-    ''' categoría del tipo de gasto: la cantidad de la línea se reparte entre sus OT y la línea que ya
-    ''' estaba en la OT suma su parte.
+    ''' El adelanto aprobado (APR, con aprobador) planea en cada OT las líneas bajo la categoría del
+    ''' tipo de gasto, repartidas entre sus OT; la línea que ya estaba suma su parte.
     ''' </summary>
     <Fact>
     Public Sub DOC_24_apruebaElAdelantoYPlaneaLasLineasEnLasOTs()
@@ -719,7 +709,7 @@ Public Class Documentos2
 #End Region
 
 #Region "DOC-26 configuración de estados, flujos, motivos y consecutivos"
-    ''' <summary>Un tipo de documento propio de la prueba, con id alto, para no tocar los estados de los tipos de referencia.</summary>
+    ' Un tipo de documento propio, con id alto, para no tocar los estados de los tipos de referencia.
     Private Shared Function f_int_tipoDocumento(ByVal p_str_marca As String) As Integer
         f_dtt("insert into doc_tipoDocumento (id, eid, tipoDocumento) select greatest(max(id), 1000) + 1, '01', 'Tipo " & p_str_marca & "' from doc_tipoDocumento")
         Return CInt(f_dtt("select id from doc_tipoDocumento where tipoDocumento='Tipo " & p_str_marca & "'").Rows(0)(0))
@@ -910,9 +900,8 @@ Public Class Documentos2
 
 #Region "DOC-28 formulario del documento"
     ''' <summary>
-    ''' Los datos del padre según su tipo, el solicitante que carga el subtipo, el estado inicial
-    ''' del subtipo (sin estados configurados lanza), el estado por código, las columnas del tipo,
-    ''' el subtipo por prefijo y si el subtipo lee de otros documentos.
+    ''' Datos del padre, solicitante, estado inicial (sin estados lanza), estado por código,
+    ''' columnas del tipo, subtipo por prefijo y si el subtipo lee de otros documentos.
     ''' </summary>
     <Fact>
     Public Sub DOC_28_datosDelPadreSolicitanteYEstadoInicial()
@@ -984,9 +973,8 @@ Public Class Documentos2
     End Sub
 
     ''' <summary>
-    ''' Los atributos del subtipo con el encabezado de su sección y el último valor guardado en el
-    ''' documento; los obligatorios piden crearse con atributos; los campos que no están en la
-    ''' lista de la configuración se ocultan.
+    ''' Atributos del subtipo bajo su sección con el último valor del documento; los obligatorios;
+    ''' los campos que no están en la lista de la configuración se ocultan.
     ''' </summary>
     <Fact>
     Public Sub DOC_28_atributosDelSubtipoYCamposOcultos()
@@ -1038,9 +1026,8 @@ Public Class Documentos2
     End Function
 
     ''' <summary>
-    ''' La garantía, el último horómetro, los soportes (salidas a taller con su entrada), los
-    ''' traslados del equipo con su destino, la duración de los temparios y las OT y solicitudes en
-    ''' curso del equipo.
+    ''' Garantía, último horómetro, soportes (salidas a taller y su entrada), traslados con su
+    ''' destino, duración de los temparios y OT y solicitudes en curso del equipo.
     ''' </summary>
     <Fact>
     Public Sub DOC_29_panelesDeLaOT()
