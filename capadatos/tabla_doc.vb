@@ -568,6 +568,15 @@ Namespace samm_datos
         Inherits registro
 
         Public Property a_int_id_estadoTipoDocumento_origen As Integer
+        ' Las demás columnas de la regla, para que copiarla (s_copiarReglasDeFlujoDocumento) la copie entera.
+        Public Property a_int_id_estadoTipoDocumento_resultado As Integer
+        Public Property a_int_id_subtipoDocumento_origen As Integer
+        Public Property a_int_id_subTipoDocumento_destino As Integer
+        Public Property a_int_replicarAtributos As Integer
+        Public Property a_int_replicarItems As Integer
+        Public Property a_int_replicarItemsActividades As Integer
+        Public Property a_str_flujoDocumento As String
+        Public Property a_str_flujoDocumento_codigo As String
 
         Public Sub New(ByVal p_int_idUsuario As Integer)
             MyBase.New(p_int_idUsuario)
@@ -586,10 +595,10 @@ Namespace samm_datos
         Inherits registro
 
         Public Property a_bol_afectoInventario As Boolean
-        Public Property a_bol_costear As Boolean
+        Public Property a_bol_costear As Boolean = True
         Public Property a_bol_esUrgente As Boolean
         Public Property a_dat_vencimientoGarantia_ff As Date
-        Public Property a_dbl_cantAuxiliar As Double
+        Public Property a_dbl_cantAuxiliar As Double = 1
         Public Property a_dbl_cantidadEjecutado As Double
         Public Property a_dbl_cantidadPlaneado As Double
         Public Property a_dbl_costoEjecutado As Double
