@@ -48,7 +48,7 @@ Public Class Documentos2
 
     ' Tipos y subtipos de catálogo con id alto, para no chocar con los ids de las enumeraciones.
     Private Shared Function f_int_tipoCatalogo(ByVal p_str_tabla As String, ByVal p_str_columnas As String, ByVal p_str_valores As String) As Integer
-        Dim l_int_id As Integer = CInt(f_dtt("select greatest(max(id), 1000) + 1 from " & p_str_tabla).Rows(0)(0))
+        Dim l_int_id As Integer = CInt(f_dtt("select greatest(coalesce(max(id), 0), 1000) + 1 from " & p_str_tabla).Rows(0)(0))
         f_dtt("insert into " & p_str_tabla & " (id, eid, " & p_str_columnas & ") values (" & l_int_id & ", '01', " & p_str_valores & ")")
         Return l_int_id
     End Function
