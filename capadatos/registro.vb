@@ -16,6 +16,7 @@ Namespace samm_datos
     Public MustInherit Class registro
 
         Private Const c_str_fechaVacia As String = "1900-01-01"
+        Private Shared ReadOnly s_strV_estandar As String() = {"id", "eid", "uid", "active", "fechacreacion", "fechamodificacion", "id_usuario_creo", "id_usuario_modifico"}
         Private Shared ReadOnly s_dat_fechaVacia As New Date(1900, 1, 1)
         Private Shared ReadOnly s_objV_bloqueo As New Object
         Private Shared s_dic_tablas As Dictionary(Of String, String)
@@ -27,6 +28,9 @@ Namespace samm_datos
         Private m_str_eid As String = ""
         Private m_str_uid As String = ""
         Private m_int_idUsuarioModifico As Integer
+        ' Las columnas de la fila cargada que la clase no tiene como propiedad, por tabla: se
+        ' vuelven a escribir, de modo que cargar una fila e insertarla la copia entera.
+        Private ReadOnly m_dic_otrasColumnas As New Dictionary(Of String, Dictionary(Of String, Object))
 
         Public Property a_int_id As Integer
         Public Property a_bol_active As Boolean = True
@@ -46,6 +50,13 @@ Namespace samm_datos
                 For Each l_par As KeyValuePair(Of PropertyInfo, String) In l_obj_mapa.propiedades
                     l_par.Key.SetValue(Me, f_obj_valor(l_dtr(l_par.Value), l_par.Key.PropertyType))
                 Next
+                Dim l_dic_otras As New Dictionary(Of String, Object)
+                For Each l_str_columna As String In s_dic_columnas(l_obj_mapa.tabla)
+                    If Not s_strV_estandar.Contains(l_str_columna.ToLowerInvariant()) AndAlso Not l_obj_mapa.propiedades.Any(Function(p) p.Value = l_str_columna) Then
+                        l_dic_otras(l_str_columna) = l_dtr(l_str_columna)
+                    End If
+                Next
+                m_dic_otrasColumnas(l_obj_mapa.tabla) = l_dic_otras
                 a_int_id = CInt(l_dtr("id"))
                 a_bol_active = CBool(l_dtr("active"))
                 m_str_eid = l_dtr("eid").ToString
@@ -173,6 +184,11 @@ Namespace samm_datos
                 p_strL_columnas.Add(l_par.Value)
                 p_objL_valores.Add(f_obj_valorBD(l_par.Key.GetValue(Me)))
             Next
+            Dim l_dic_otras As Dictionary(Of String, Object) = Nothing
+            If m_dic_otrasColumnas.TryGetValue(p_obj_mapa.tabla, l_dic_otras) Then
+                p_strL_columnas.AddRange(l_dic_otras.Keys)
+                p_objL_valores.AddRange(l_dic_otras.Values)
+            End If
             Dim l_dat_ahora As Date = Now
             If p_bol_nuevo Then
                 p_strL_columnas.AddRange({"eid", "fechaCreacion", "id_usuario_creo"})

@@ -961,8 +961,9 @@ CREATE TABLE `doc_flujoDocumento` (
   `id_subTipoDocumento_destino` INT NOT NULL DEFAULT 0,
   `id_subtipoDocumento_origen` INT NOT NULL DEFAULT 0,
   `replicarAtributos` BOOLEAN NOT NULL DEFAULT 0,
-  `replicarItems` BOOLEAN NOT NULL DEFAULT 0,
-  `replicarItemsActividades` BOOLEAN NOT NULL DEFAULT 0
+  `replicarItems` INT NOT NULL DEFAULT 0,
+  `replicarItemsActividades` INT NOT NULL DEFAULT 0,
+  `replicarcomentario` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `doc_itemDocumento` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -977,7 +978,7 @@ CREATE TABLE `doc_itemDocumento` (
   `costear` BOOLEAN NOT NULL DEFAULT 0,
   `esUrgente` BOOLEAN NOT NULL DEFAULT 0,
   `vencimientoGarantia_ff` DATETIME NOT NULL DEFAULT '1900-01-01',
-  `cantAuxiliar` DOUBLE NOT NULL DEFAULT 0,
+  `cantAuxiliar` DOUBLE NOT NULL DEFAULT 1,
   `cantidadEjecutado` DOUBLE NOT NULL DEFAULT 0,
   `cantidadPlaneado` DOUBLE NOT NULL DEFAULT 0,
   `costoEjecutado` DOUBLE NOT NULL DEFAULT 0,
@@ -2719,6 +2720,33 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 
 -- Alquileres y préstamos.
+
+DELIMITER //
+-- Procedimiento final de la preliquidación que se crea con un alquiler de mes anticipado
+-- (Alquiler.s_crearPreliquiDesdeCotizacion): la preliquidación cobra por adelantado el primer
+-- periodo, así que sus líneas activas pasan lo planeado a ejecutado y el documento toma como
+-- totales ejecutados la suma de sus líneas de primer nivel que se costean (como
+-- Documento.f_str_totalizarDocumento). Devuelve una fila con mensaje: '' o por qué no se hizo.
+CREATE PROCEDURE ejf_creaPreliDeAlquiler(IN p_id INT, IN p_eid VARCHAR(20), IN p_idUsuario INT, IN p_tiempo INT)
+BEGIN
+  IF NOT EXISTS (SELECT 1 FROM doc_documento d JOIN `doc_documento.cotizacion` c ON c.id = d.id
+                 JOIN `doc_documento.alquiler` a ON a.id = d.id_documento WHERE d.id = p_id AND d.active = 1) THEN
+    SELECT 'El documento no es una preliquidación de un alquiler' AS mensaje;
+  ELSE
+    UPDATE doc_itemDocumento SET cantidadEjecutado = cantidadPlaneado, valorUnitarioEjecutado = valorUnitarioPlaneado,
+      dtoEjecutado = dtoPlaneado, subtotalEjecutado = subtotalPlaneado, ivaEjecutado = ivaPlaneado, totalEjecutado = totalPlaneado,
+      costoEjecutado = costoPlaneado, fechaModificacion = NOW(6), id_usuario_modifico = p_idUsuario
+    WHERE id_documento = p_id AND active = 1;
+    UPDATE doc_documento d JOIN (SELECT IFNULL(SUM(totalEjecutado), 0) AS total, IFNULL(SUM(subtotalEjecutado), 0) AS subtotal,
+        IFNULL(SUM(dtoEjecutado), 0) AS descuento, IFNULL(SUM(costoEjecutado), 0) AS costo, IFNULL(SUM(ivaEjecutado), 0) AS iva
+        FROM doc_itemDocumento WHERE id_documento = p_id AND active = 1 AND id_itemDocumento_superior = 0 AND costear = 1) i
+      SET d.total = i.total, d.subtotal = i.subtotal, d.descuento = i.descuento, d.costo = i.costo, d.iva = i.iva,
+        d.fechaModificacion = NOW(6), d.id_usuario_modifico = p_idUsuario
+    WHERE d.id = p_id;
+    SELECT '' AS mensaje;
+  END IF;
+END//
+DELIMITER ;
 
 
 -- Equipos.

@@ -589,7 +589,7 @@ Namespace samm_datos
         Public Property a_bol_costear As Boolean
         Public Property a_bol_esUrgente As Boolean
         Public Property a_dat_vencimientoGarantia_ff As Date
-        Public Property a_dbl_cantAuxiliar As Double
+        Public Property a_dbl_cantAuxiliar As Double = 1
         Public Property a_dbl_cantidadEjecutado As Double
         Public Property a_dbl_cantidadPlaneado As Double
         Public Property a_dbl_costoEjecutado As Double

@@ -6,9 +6,21 @@ Imports sellario
 ''' </summary>
 Public Class Alquileres
 
-    Private Const c_int_usuario As Integer = 1
+    ''' <summary>El usuario que trabaja (perfil 2), uno para todas las pruebas de la clase.</summary>
+    Private Shared ReadOnly s_lzy_usuario As New Lazy(Of Integer)(Function() Datos.f_int_usuario("alquileres" & Datos.f_str_marca()))
+
+    Private Shared ReadOnly Property c_int_usuario As Integer
+        Get
+            Return s_lzy_usuario.Value
+        End Get
+    End Property
     Private Const c_str_uid As String = Datos.c_str_uid
     Private Const c_str_eid As String = Datos.c_str_eid
+
+    ''' <summary>Las páginas corren en español de Colombia (fechas dd/MM/yyyy).</summary>
+    Public Sub New()
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+    End Sub
 
 #Region "Datos"
     ''' <summary>Un cliente con una sucursal; devuelve la sucursal y deja el cliente en p_int_tercero.</summary>
@@ -209,6 +221,154 @@ Public Class Alquileres
         Assert.Equal(0, CInt(f_obj_valor("select count(*) from equ_pagoAlquiler where active=1 and `id_documento.alquiler`=" & l_int_alquiler)))
         Assert.Equal(0, CInt(f_obj_valor("select count(*) from equ_detallePagoAlquiler where active=1 and id_pagoAlquiler in (" & String.Join(",", l_intV_pagos) & ")")))
         Assert.Equal(4, CInt(f_obj_valor("select count(*) from equ_detallePagoAlquiler where active=0 and id_pagoAlquiler in (" & String.Join(",", l_intV_pagos) & ")")))
+    End Sub
+#End Region
+
+#Region "ALQ-1: alquiler desde una cotización aprobada"
+    ''' <summary>El estado inicial de un subtipo (doc_estadoTipoDocumento_subtipoDocumento), si no lo tiene ya.</summary>
+    Private Shared Sub s_estadoInicial(ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer)
+        tablas.f_dtt_ejecutarcomando("insert into doc_estadoTipoDocumento_subtipoDocumento (eid, id_subtipoDocumento, id_estadoTipoDocumento, active) select '01', " & p_int_subtipo & ", " & p_int_estado &
+                                     ", 1 from dual where not exists (select 1 from doc_estadoTipoDocumento_subtipoDocumento where active=1 and id_subtipoDocumento=" & p_int_subtipo & ")")
+    End Sub
+
+    ''' <summary>Un flujo de documentos que copia ítems, atributos y comentarios.</summary>
+    Private Shared Sub s_flujo(ByVal p_int_subtipoOrigen As Integer, ByVal p_int_estadoOrigen As Integer, ByVal p_int_subtipoDestino As Integer, Optional ByVal p_int_estadoResultado As Integer = 0)
+        tablas.f_dtt_ejecutarcomando("insert into doc_flujoDocumento (eid, active, id_subtipoDocumento_origen, id_estadoTipoDocumento_origen, id_subTipoDocumento_destino, id_estadoTipoDocumento_resultado, replicarItems, replicarItemsActividades, replicarAtributos, replicarcomentario) " &
+                                     "select '01', 1, " & p_int_subtipoOrigen & ", " & p_int_estadoOrigen & ", " & p_int_subtipoDestino & ", " & p_int_estadoResultado & ", 1, 1, 1, 1 from dual where not exists (select 1 from doc_flujoDocumento where id_subtipoDocumento_origen=" &
+                                     p_int_subtipoOrigen & " and id_estadoTipoDocumento_origen=" & p_int_estadoOrigen & " and id_subTipoDocumento_destino=" & p_int_subtipoDestino & ")")
+    End Sub
+
+    ''' <summary>Un ítem de catálogo que mueve inventario.</summary>
+    Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, ByVal p_dbl_precio As Double, Optional ByVal p_int_periodoAlquiler As Integer = 0) As Integer
+        Dim l_obj_tipo As New cat_tipoCatalogo(c_int_usuario) With {.a_bol_afectaInventario = True}
+        Assert.Equal("", l_obj_tipo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj As New cat_catalogo_otro(c_int_usuario) With {.a_str_catalogo = p_str_nombre, .a_dbl_precioVenta = p_dbl_precio, .a_int_id_tipoCatalogo = l_obj_tipo.a_int_id, .a_int_periodoAlquiler = p_int_periodoAlquiler}
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_int_item(ByVal p_int_documento As Integer, ByVal p_int_catalogo As Integer, ByVal p_dbl_cantidad As Double, ByVal p_dbl_valor As Double) As Integer
+        Dim l_obj As New doc_itemDocumento(c_int_usuario)
+        With l_obj
+            .a_int_id_documento = p_int_documento
+            .a_int_id_catalogo = p_int_catalogo
+            .a_str_itemDocumento = "Item " & p_int_catalogo
+            .a_dbl_cantidadPlaneado = p_dbl_cantidad
+            .a_dbl_valorUnitarioPlaneado = p_dbl_valor
+            .a_dbl_subtotalPlaneado = p_dbl_cantidad * p_dbl_valor
+            .a_dbl_totalPlaneado = p_dbl_cantidad * p_dbl_valor
+            .a_bol_afectoInventario = True
+            .a_bol_costear = True
+        End With
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Una cotización aprobada del cliente con dos líneas (2 x 100 y 1 x 300), un atributo y un comentario.</summary>
+    Private Shared Function f_obj_cotizacion(ByVal p_str_marca As String, ByVal p_int_tercero As Integer, ByVal p_int_sucursal As Integer, ByVal p_int_atributo As Integer) As doc_documento_cotizacion
+        Dim l_obj As New doc_documento_cotizacion(c_int_usuario)
+        With l_obj
+            .a_int_id_subtipoDocumento = 4
+            .a_int_id_tipodocumento = 4
+            .a_int_id_estadoTipoDocumento = 42
+            .a_int_id_tercero_cliente = p_int_tercero
+            .a_int_id_sucursal = p_int_sucursal
+            .a_int_id_moneda = 1
+            .a_int_id_prioridadDocumento = CInt(f_obj_valor("select id from doc_prioridadDocumento where prioridadDocumento_codigo='MEDIA'"))
+            .a_int_id_usuario_asesor = 7
+            .a_str_prefijo = "COT"
+            .a_str_documento = "Cot " & p_str_marca
+            .a_str_notas = "Notas " & p_str_marca
+            .a_str_contacto = "Contacto " & p_str_marca
+            .a_dat_fecha_fh = Now
+            .a_dbl_totalPlaneado = 500
+            .a_dbl_descuentoPlaneado = 50
+        End With
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        f_int_item(l_obj.a_int_id, f_int_catalogo("Andamio " & p_str_marca, 100), 2, 100)
+        f_int_item(l_obj.a_int_id, f_int_catalogo("Grua " & p_str_marca, 300), 1, 300)
+        tablas.f_dtt_ejecutarcomando("insert into doc_documentoAtributo (eid, active, id_documento, id_atributo, documentoAtributo) values ('01', 1, " & l_obj.a_int_id & ", " & p_int_atributo & ", 'obra " & p_str_marca & "')")
+        Dim l_obj_comentario As New doc_documentoComentario(c_int_usuario) With {.a_int_id_documento = l_obj.a_int_id, .a_str_comentario = "Entregar en obra", .a_bol_recordar = True, .a_dat_fechaOriginal = Now}
+        Assert.Equal("", l_obj_comentario.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj
+    End Function
+
+    ''' <summary>Un atributo (no variable) que los subtipos dados llevan.</summary>
+    Private Shared Function f_int_atributo(ByVal p_str_marca As String, ByVal ParamArray p_intV_subtipos() As Integer) As Integer
+        Dim l_int_atributo As Integer = CInt(f_obj_valor("insert into cat_atributo (eid, active, atributo, esVariable) values ('01', 1, 'Obra " & p_str_marca & "', 0); select last_insert_id()"))
+        For Each l_int_subtipo As Integer In p_intV_subtipos
+            tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento_atributo (eid, active, id_subtipoDocumento, id_atributo) values ('01', 1, " & l_int_subtipo & ", " & l_int_atributo & ")")
+        Next
+        Return l_int_atributo
+    End Function
+
+    <Fact>
+    Public Sub ALQ_1_creaElAlquilerDesdeLaCotizacionAprobada()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        s_flujo(4, 42, 16)
+        Dim l_obj_cot As doc_documento_cotizacion = f_obj_cotizacion(l_str_marca, l_int_tercero, l_int_sucursal, f_int_atributo(l_str_marca, 16))
+        Dim l_int_prioridad As Integer = CInt(f_obj_valor("select id from doc_prioridadDocumento where prioridadDocumento_codigo='ALTA'"))
+
+        Dim l_str_id As String = Alquiler.f_str_crearAlquiler("0", "5", 42, New Date(2025, 3, 1), 16, 1, l_obj_cot.a_int_id, c_int_usuario, c_str_eid, c_str_uid, l_obj_cot, l_int_prioridad, True, True, "Aprobada por el cliente")
+
+        Dim l_obj_alquiler As New doc_documento_alquiler(CInt(l_str_id), c_int_usuario)
+        Assert.Equal(16, l_obj_alquiler.a_int_id_subtipoDocumento)
+        Assert.Equal(91, l_obj_alquiler.a_int_id_estadoTipoDocumento)
+        Assert.Equal(l_obj_cot.a_int_id, l_obj_alquiler.a_int_id_documento)
+        Assert.Equal(l_int_tercero, l_obj_alquiler.a_int_id_tercero_cliente)
+        Assert.Equal("Cot " & l_str_marca, l_obj_alquiler.a_str_documento_alquiler)
+        Assert.Equal("Notas " & l_str_marca, l_obj_alquiler.a_str_observaciones)
+        Assert.True(l_obj_alquiler.a_bol_mesVencido)
+        Assert.Equal(New Date(2025, 3, 1), l_obj_alquiler.a_dat_fechaSugerida_fh)
+        Assert.Equal(1, CInt(f_obj_valor("select count(*) from doc_documento_estadoTipoDocumento where id_documento=" & l_str_id & " and id_estadoTipoDocumento=91")))
+        ' Las líneas, el atributo y el comentario de la cotización; el comentario de aprobación.
+        Assert.Equal(500.0, l_obj_alquiler.a_dbl_totalPlaneado)
+        Assert.Equal(2, CInt(f_obj_valor("select count(*) from doc_itemDocumento where active=1 and id_itemDocumento>0 and id_documento=" & l_str_id)))
+        Assert.Equal("obra " & l_str_marca, f_obj_valor("select min(documentoAtributo) from doc_documentoAtributo where id_documento=" & l_str_id))
+        Assert.Equal(1, CInt(f_obj_valor("select count(*) from doc_documentoComentario where comentario='Aprobada por el cliente' and id_documento=" & l_str_id)))
+        ' La cotización queda en el estado dado con su total neto de descuento.
+        Dim l_obj_cotGuardada As New doc_documento_cotizacion(l_obj_cot.a_int_id, c_int_usuario)
+        Assert.Equal(42, l_obj_cotGuardada.a_int_id_estadoTipoDocumento)
+        Assert.Equal(450.0, l_obj_cotGuardada.a_dbl_totalPlaneado)
+        ' Sin preliquidación.
+        Assert.Equal(0, CInt(f_obj_valor("select count(*) from doc_documento where id_documento=" & l_str_id)))
+
+        ' Un subtipo de alquiler que no existe no crea nada.
+        Assert.Equal("", Alquiler.f_str_crearAlquiler("0", "5", 42, Now, 99999, 1, l_obj_cot.a_int_id, c_int_usuario, c_str_eid, c_str_uid, l_obj_cot, l_int_prioridad, False))
+        Assert.Equal(1, CInt(f_obj_valor("select count(*) from doc_documento where id_documento=" & l_obj_cot.a_int_id)))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_1_creaElAlquilerConSuPreliquidacionDeMesAnticipado()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        s_flujo(4, 42, 16)
+        s_flujo(16, 91, 5)
+        s_estadoInicial(5, 41)
+        Dim l_obj_cot As doc_documento_cotizacion = f_obj_cotizacion(l_str_marca, l_int_tercero, l_int_sucursal, f_int_atributo(l_str_marca, 16, 5))
+
+        Dim l_str_id As String = Alquiler.f_str_crearAlquiler("1", "5", 42, New Date(2025, 3, 1), 16, 2, l_obj_cot.a_int_id, c_int_usuario, c_str_eid, c_str_uid, l_obj_cot, 0, False)
+
+        Assert.False(New doc_documento_alquiler(CInt(l_str_id), c_int_usuario).a_bol_mesVencido)
+        Dim l_dtt As DataTable = doc_documento_cotizacion.f_dttdoc_documento_cotizaciones("id_documento=" & l_str_id, "", "id", c_str_eid)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Dim l_obj_pre As New doc_documento_cotizacion(CInt(l_dtt.Rows(0)("id")), c_int_usuario)
+        Assert.Equal(5, l_obj_pre.a_int_id_subtipoDocumento)
+        Assert.Equal(41, l_obj_pre.a_int_id_estadoTipoDocumento)
+        Assert.Equal(l_int_sucursal, l_obj_pre.a_int_id_sucursal)
+        Assert.Equal(7, l_obj_pre.a_int_id_usuario_asesor)
+        Assert.Equal("Cot " & l_str_marca, l_obj_pre.a_str_documento_cotizacion)
+        ' Las líneas y el atributo vienen del alquiler.
+        Assert.Equal(2, CInt(f_obj_valor("select count(*) from doc_itemDocumento i join doc_itemDocumento a on a.id=i.id_itemDocumento where i.active=1 and i.id_documento=" & l_obj_pre.a_int_id & " and a.id_documento=" & l_str_id)))
+        ' ejf_creaPreliDeAlquiler: la preliquidación cobra ya lo planeado del primer periodo.
+        Assert.Equal(500.0, l_obj_pre.a_dbl_totalPlaneado)
+        Assert.Equal(500.0, l_obj_pre.a_dbl_total)
+        Assert.Equal(3.0, CDbl(f_obj_valor("select sum(cantidadEjecutado) from doc_itemDocumento where active=1 and id_documento=" & l_obj_pre.a_int_id)))
+        Assert.Equal("obra " & l_str_marca, f_obj_valor("select min(documentoAtributo) from doc_documentoAtributo where id_documento=" & l_obj_pre.a_int_id))
+        Assert.Equal(1, CInt(f_obj_valor("select count(*) from doc_documento_estadoTipoDocumento where id_documento=" & l_obj_pre.a_int_id & " and id_estadoTipoDocumento=41")))
     End Sub
 #End Region
 
