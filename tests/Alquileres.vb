@@ -67,6 +67,12 @@ Public Class Alquileres
         Return l_obj.a_int_id
     End Function
 
+    ''' <summary>Los parámetros generales que el cambio de estado de un documento lee siempre.</summary>
+    Private Shared Sub s_configCambioEstado()
+        Datos.s_config("documentos", "devolverElementosOT", "0")
+        Datos.s_config("otros", "correoCertificado", "0")
+    End Sub
+
     Private Shared Function f_dtt(ByVal p_str_sql As String) As DataTable
         Return tablas.f_dtt_ejecutarcomando(p_str_sql)
     End Function
@@ -369,6 +375,136 @@ Public Class Alquileres
         Assert.Equal(3.0, CDbl(f_obj_valor("select sum(cantidadEjecutado) from doc_itemDocumento where active=1 and id_documento=" & l_obj_pre.a_int_id)))
         Assert.Equal("obra " & l_str_marca, f_obj_valor("select min(documentoAtributo) from doc_documentoAtributo where id_documento=" & l_obj_pre.a_int_id))
         Assert.Equal(1, CInt(f_obj_valor("select count(*) from doc_documento_estadoTipoDocumento where id_documento=" & l_obj_pre.a_int_id & " and id_estadoTipoDocumento=41")))
+    End Sub
+#End Region
+
+#Region "ALQ-5: reservar y quitar la reserva"
+    ''' <summary>Un modelo de equipo (con o sin horómetro) y un equipo de ese modelo en la sucursal.</summary>
+    Private Shared Function f_int_equipoModelo(ByVal p_int_sucursal As Integer, ByVal p_str_serial As String, ByVal p_dbl_horometro As Double, Optional ByVal p_bol_horometro As Boolean = True, Optional ByVal p_int_padre As Integer = 0) As Integer
+        Dim l_obj_modelo As New cat_catalogo_equipo(c_int_usuario) With {.a_bol_manejaHorometro = p_bol_horometro, .a_str_catalogo_equipo = "Modelo " & p_str_serial}
+        Assert.Equal("", l_obj_modelo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_equipo As Integer = Datos.f_int_equipo(p_int_sucursal, p_str_serial, p_dbl_horometro)
+        tablas.f_dtt_ejecutarcomando("update equ_equipo set `id_catalogo.equipo`=" & l_obj_modelo.a_int_id & ", id_equipo=" & p_int_padre & ", ultimaLectura_fh='2024-01-01' where id=" & l_int_equipo)
+        Return l_int_equipo
+    End Function
+
+    ''' <summary>Una OT (NUE) del equipo bajo el documento dado.</summary>
+    Private Shared Function f_int_ot(ByVal p_int_equipo As Integer, ByVal p_int_padre As Integer, ByVal p_int_tercero As Integer) As Integer
+        Dim l_obj As New doc_documento_ot(c_int_usuario)
+        With l_obj
+            .a_int_id_subtipoDocumento = 2
+            .a_int_id_tipodocumento = 2
+            .a_int_id_estadoTipoDocumento = 21
+            .a_int_id_documento = p_int_padre
+            .a_int_id_equipo = p_int_equipo
+            .a_int_id_tercero_cliente = p_int_tercero
+            .a_str_prefijo = "OT"
+            .a_dat_fecha_fh = Now
+        End With
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>La tabla de equipos que arman las páginas de despacho, una fila por equipo.</summary>
+    Private Shared Function f_dtt_equipos(ByVal p_int_sucursal As Integer, ByVal p_dat_despacho As Date, ByVal ParamArray p_objV_equipos() As Object) As DataTable
+        Dim l_dtt As New DataTable
+        For Each l_str As String In {"id_equipo", "id_sucursal", "ot", "id_equipoDes", "id"}
+            l_dtt.Columns.Add(l_str, GetType(Integer))
+        Next
+        l_dtt.Columns.Add("horometro", GetType(Double))
+        l_dtt.Columns.Add("ultimaLectura", GetType(Date))
+        l_dtt.Columns.Add("fechaDespacho", GetType(Date))
+        l_dtt.Columns.Add("fechaDev", GetType(Date))
+        l_dtt.Columns.Add("chkcomp", GetType(Boolean))
+        l_dtt.Columns.Add("id_itemdocumento", GetType(String))
+        For i As Integer = 0 To p_objV_equipos.Length - 1 Step 2
+            l_dtt.Rows.Add(p_objV_equipos(i), p_int_sucursal, 0, 0, 0, p_objV_equipos(i + 1), p_dat_despacho, p_dat_despacho, p_dat_despacho, False, "")
+        Next
+        Return l_dtt
+    End Function
+
+    <Fact>
+    Public Sub ALQ_5_reservaLosEquiposDeLasOTsEnLasDosClases()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_dat_despacho As New Date(2025, 5, 2)
+        For Each l_bol_doc As Boolean In {False, True}
+            Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, "R1" & l_bol_doc & l_str_marca, 100)
+            Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, "R2" & l_bol_doc & l_str_marca, 0, False)
+            Dim l_int_ot1 As Integer = f_int_ot(l_int_eq1, l_obj_doc.a_int_id, l_int_tercero)
+            Dim l_int_ot2 As Integer = f_int_ot(l_int_eq2, l_obj_doc.a_int_id, l_int_tercero)
+            Dim l_dtt As DataTable = f_dtt_equipos(l_int_sucursal, l_dat_despacho, l_int_eq1, 150.0, l_int_eq2, 0.0)
+            Dim l_obj_alquiler As New equ_alquiler(c_int_usuario) With {.a_int_id = l_obj_doc.a_int_id, .a_dat_fechaCompromiso_ff = New Date(2025, 5, 1)}
+
+            If l_bol_doc Then
+                Assert.Equal("", doc_Alquiler.f_str_reservarEquipos(l_dtt, l_obj_alquiler, c_int_usuario, c_str_eid, c_str_uid, l_int_ot1 & "," & l_int_ot2, c_str_eid, c_int_usuario.ToString, ""))
+            Else
+                Assert.Equal("", Alquiler.f_str_reservarEquipos(l_dtt, l_obj_alquiler, enu_periodoAlquiler.mes, c_int_usuario, c_str_eid, c_str_uid, l_int_ot1 & "," & l_int_ot2, c_str_eid, c_int_usuario.ToString, ""))
+            End If
+
+            For Each l_intV As Integer() In {New Integer() {l_int_eq1, l_int_ot1}, New Integer() {l_int_eq2, l_int_ot2}}
+                ' La traza de salida para alquiler, el serial en la OT y la línea reservada.
+                Dim l_dtr As DataRow = f_dtt("select id_tipoTrazabilidad, id_documento, `id_documento.alquiler` as alq, fecha_ff, horometro from equ_trazabilidad where id_equipo=" & l_intV(0)).Rows(0)
+                Assert.Equal(16, CInt(l_dtr("id_tipoTrazabilidad")))
+                Assert.Equal(l_intV(1), CInt(l_dtr("id_documento")))
+                Assert.Equal(If(l_bol_doc, l_obj_doc.a_int_id, 0), CInt(l_dtr("alq")))
+                Assert.Equal(l_dat_despacho, CDate(l_dtr("fecha_ff")))
+                Assert.Equal(1, CInt(f_obj_valor("select count(*) from doc_itemDocumento where id_documento=" & l_intV(1) & " and itemDocumento_codigo=(select equipo_serial from equ_equipo where id=" & l_intV(0) & ")")))
+                l_dtr = f_dtt("select `id_documento.alquiler` as alq, fechaDespacho_ff, fechaInicioFactura_fh, id_sucursal, id_tercero, valorPeriodo from equ_detalleAlquiler where id_equipo=" & l_intV(0)).Rows(0)
+                Assert.Equal(If(l_bol_doc, l_obj_doc.a_int_id, 0), CInt(l_dtr("alq")))
+                Assert.Equal(New Date(2025, 5, 1), CDate(l_dtr("fechaInicioFactura_fh")))
+                Assert.Equal(l_int_tercero, CInt(l_dtr("id_tercero")))
+                Assert.Equal(If(l_bol_doc, 0.0, 3.0), CDbl(l_dtr("valorPeriodo")))
+            Next
+            ' La lectura nueva queda en la traza del equipo con horómetro.
+            Assert.Equal(150.0, CDbl(f_obj_valor("select horometro from equ_trazabilidad where id_equipo=" & l_int_eq1)))
+        Next
+        ' Sin OTs no se reserva nada.
+        Assert.Equal("", doc_Alquiler.f_str_reservarEquipos(New DataTable, New equ_alquiler(c_int_usuario), c_int_usuario, c_str_eid, c_str_uid, "0", c_str_eid, "1", ""))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_5_validaReservaYQuitaLaReservaDelAlquiler()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, "V1" & l_str_marca, 100)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, "V2" & l_str_marca, 200)
+        Dim l_int_ot1 As Integer = f_int_ot(l_int_eq1, l_obj_doc.a_int_id, l_int_tercero)
+        Dim l_dtt As DataTable = f_dtt_equipos(l_int_sucursal, New Date(2025, 6, 1), l_int_eq1, 120.0, l_int_eq2, 210.0)
+        l_dtt.Rows(0)("ot") = l_int_ot1
+
+        ' Lecturas válidas y equipos libres.
+        Assert.Equal("", doc_Alquiler.f_str_validaralquileres(l_dtt, l_obj_doc.a_int_id, c_str_eid))
+        Assert.Equal("", doc_Alquiler.f_str_reservarEquipos_alq(l_dtt, l_obj_doc, c_int_usuario, c_str_eid, c_str_uid, "", c_str_eid, c_int_usuario.ToString, ""))
+        Dim l_dtt_lineas As DataTable = f_dtt("select id_equipo, estadoalquiler, detalleAlquiler_codigo, fechaDespacho_ff, fechaInicioFactura_fh from equ_detalleAlquiler where active=1 and `id_documento.alquiler`=" & l_obj_doc.a_int_id & " order by id_equipo")
+        Assert.Equal(2, l_dtt_lineas.Rows.Count)
+        For Each l_dtr As DataRow In l_dtt_lineas.Rows
+            Assert.Equal(1, CInt(l_dtr("estadoalquiler")))
+            Assert.Equal("RES", l_dtr("detalleAlquiler_codigo"))
+            Assert.Equal(New Date(2025, 6, 1), CDate(l_dtr("fechaDespacho_ff")))
+            Assert.Equal(l_obj_doc.a_dat_fecha_fh, CDate(l_dtr("fechaInicioFactura_fh")))
+        Next
+
+        ' El segundo equipo está alquilado en otro alquiler; una lectura futura no vale.
+        Dim l_obj_otro As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, "otro" & l_str_marca)
+        f_int_linea(l_obj_otro.a_int_id, l_int_eq2, 10, New Date(2025, 1, 1))
+        l_dtt.Rows(0)("ultimaLectura") = Now.AddDays(2)
+        Assert.Equal("fechaInvalidaParaHorometro equipo: V1" & l_str_marca & "</br> Tiene alquileres sin devolver ALQ-Alquiler otro" & l_str_marca & " equipo: V2" & l_str_marca & "</br>",
+                     doc_Alquiler.f_str_validaralquileres(l_dtt, l_obj_doc.a_int_id, c_str_eid))
+
+        ' Quitar la reserva cancela la OT del equipo y desactiva sus líneas.
+        s_configCambioEstado()
+        Assert.Equal("", doc_Alquiler.f_str_eliminarEquipoReservado(l_int_eq1, l_obj_doc.a_int_id, True, c_str_eid, c_int_usuario, c_str_uid))
+        Assert.Equal(25, New doc_documento(l_int_ot1, c_int_usuario).a_int_id_estadoTipoDocumento)
+        Assert.Equal(0, CInt(f_obj_valor("select count(*) from equ_detalleAlquiler where active=1 and id_equipo=" & l_int_eq1)))
+        ' Un equipo con movimientos en el alquiler ya no se quita.
+        tablas.f_dtt_ejecutarcomando("insert into equ_trazabilidad (eid, active, id_equipo, `id_documento.alquiler`) values ('01', 1, " & l_int_eq2 & ", " & l_obj_doc.a_int_id & ")")
+        Assert.Equal("equipoalquilado", doc_Alquiler.f_str_eliminarEquipoReservado(l_int_eq2, l_obj_doc.a_int_id, True, c_str_eid, c_int_usuario, c_str_uid))
+        Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_detalleAlquiler where active=1 and id_equipo=" & l_int_eq2 & " and `id_documento.alquiler`=" & l_obj_doc.a_int_id)))
     End Sub
 #End Region
 
