@@ -454,8 +454,8 @@ Public Class doc_Alquiler
                 detallealquiler.a_int_id_tercero = obj_equipo.a_int_id_tercero
                 detallealquiler.a_str_detalleAlquiler = obj_equipo.a_str_equipo
                 detallealquiler.a_dbl_ValorHoraStandBy = 0
-                str_mensaje = str_mensaje & Alquiler.f_str_insertarSerialADocumento(obj_equipo, obj_doc_documento_salida.a_int_id, 0, 0, p_int_idUsuario, detallealquiler.a_int_id, p_str_eid, p_str_uid, 0)
                 str_mensaje = str_mensaje & detallealquiler.f_strInsertar(p_str_uid, p_str_eid)
+                str_mensaje = str_mensaje & Alquiler.f_str_insertarSerialADocumento(obj_equipo, obj_doc_documento_salida.a_int_id, 0, 0, p_int_idUsuario, detallealquiler.a_int_id, p_str_eid, p_str_uid, 0)
                 Documento.f_str_totalizarDocumento(obj_doc_documento_salida.a_int_id, True, p_str_eid, p_int_idUsuario)
             Next row_equipo
         End If
@@ -574,7 +574,7 @@ Public Class doc_Alquiler
                 detallealquiler.a_str_detalleAlquiler_codigo = enu_estadosAlquiler.ALQ.ToString
                 detallealquiler.a_int_estadoalquiler = enu_estadoEquipo.alquilado
                 str_mensaje = str_mensaje & detallealquiler.f_strInsertar(p_str_uid, p_str_eid)
-                str_mensaje = str_mensaje & Alquiler.f_str_insertarSerialADocumento(obj_equipo, obj_doc_documento_salida.a_int_id, 0, 0, p_int_idUsuario, detallealquiler.a_int_id, p_str_eid, p_str_uid, 0)
+                str_mensaje = str_mensaje & Alquiler.f_str_insertarSerialADocumento(obj_equipo, If(row_equipo.Item("ot") > 0, row_equipo.Item("ot"), obj_doc_documento_salida.a_int_id), 0, 0, p_int_idUsuario, detallealquiler.a_int_id, p_str_eid, p_str_uid, 0)
                 ' id_itemdocumento holds tariff entries separated by "-", each entry written as
                 ' item|tariff type|included hours. Example: "15|2|8-16|3|0" gives two rows: item
                 ' 15, type 2, 8 hours, and item 16, type 3, 0 hours. Every entry needs all three

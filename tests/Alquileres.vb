@@ -508,4 +508,157 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "ALQ-6: despachar equipos"
+    <Fact>
+    Public Sub ALQ_6_despachaConRemisionComponentesYTarifas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_bodega As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Bodega " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_estadoInicial(15, 61)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_bodega, "D1" & l_str_marca, 100)
+        Dim l_int_componente As Integer = f_int_equipoModelo(l_int_bodega, "D1C" & l_str_marca, 40, True, l_int_eq1)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_bodega, "D2" & l_str_marca, 0, False)
+        Dim l_int_item As Integer = f_int_item(l_obj_doc.a_int_id, f_int_catalogo("Tarifa mes " & l_str_marca, 900), 1, 900)
+        Dim l_dat_despacho As Date = Today.AddDays(-3)
+        Dim l_dtt As DataTable = f_dtt_equipos(l_int_sucursal, l_dat_despacho, l_int_eq1, 150.0, l_int_eq2, 0.0)
+        l_dtt.Rows(0)("chkcomp") = True
+        l_dtt.Rows(0)("id_itemdocumento") = l_int_item & "|" & CInt(enu_tipoTarifa.ElementoAlquilado) & "|8"
+
+        Assert.Equal("", doc_Alquiler.f_afiliarEquipo_alq(l_dtt, l_obj_doc, c_int_usuario, c_str_eid, c_str_uid, New conexion().f_str_cadenaConexion(), c_str_eid, c_int_usuario.ToString, c_str_uid))
+
+        ' Una remisión por equipo, a la primera sucursal del cliente, con el serial enlazado a la línea del alquiler.
+        Dim l_dtt_rs As DataTable = f_dtt("select d.id, d.id_subtipoDocumento, d.id_estadoTipoDocumento, s.id_sucursal from doc_documento d join `doc_documento.salida` s on s.id=d.id where d.id_documento=" & l_obj_doc.a_int_id & " order by d.id")
+        Assert.Equal(2, l_dtt_rs.Rows.Count)
+        For Each l_intV As Integer() In {New Integer() {l_int_eq1, CInt(l_dtt_rs.Rows(0)("id"))}, New Integer() {l_int_eq2, CInt(l_dtt_rs.Rows(1)("id"))}}
+            Assert.Equal(15, CInt(l_dtt_rs.Rows(0)("id_subtipoDocumento")))
+            Assert.Equal(61, CInt(l_dtt_rs.Rows(0)("id_estadoTipoDocumento")))
+            Assert.Equal(l_int_sucursal, CInt(l_dtt_rs.Rows(0)("id_sucursal")))
+            Dim l_dtr As DataRow = f_dtt("select d.id, d.estadoalquiler, d.detalleAlquiler_codigo, d.fechaDespacho_ff, d.id_sucursal, d.id_tercero, i.itemDocumento_codigo from equ_detalleAlquiler d join alq_detallealquiler_itemdocumento x on x.id_detallealquiler=d.id join doc_itemDocumento i on i.id=x.id_itemdocumento where i.id_documento=" & l_intV(1) & " and d.id_equipo=" & l_intV(0)).Rows(0)
+            Assert.Equal(2, CInt(l_dtr("estadoalquiler")))
+            Assert.Equal("ALQ", l_dtr("detalleAlquiler_codigo"))
+            Assert.Equal(l_dat_despacho, CDate(l_dtr("fechaDespacho_ff")))
+            Assert.Equal(l_int_tercero, CInt(l_dtr("id_tercero")))
+            Assert.Equal(New equ_equipo(l_intV(0), c_int_usuario).a_str_equipo_serial, l_dtr("itemDocumento_codigo"))
+            ' El equipo queda en la sucursal del cliente, con su traza hacia la remisión.
+            Dim l_obj_equipo As New equ_equipo(l_intV(0), c_int_usuario)
+            Assert.Equal(l_int_sucursal, l_obj_equipo.a_int_id_sucursal)
+            Assert.Equal("Calle " & l_str_marca, l_obj_equipo.a_str_ubicacion)
+            Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_trazabilidad where id_equipo=" & l_intV(0) & " and id_documento=" & l_intV(1) & " and `id_documento.alquiler`=" & l_obj_doc.a_int_id & " and id_sucursal=" & l_int_sucursal)))
+        Next
+        Assert.Equal(150.0, New equ_equipo(l_int_eq1, c_int_usuario).a_dbl_horometroActual)
+        ' El componente se mueve con su equipo.
+        Assert.Equal(l_int_sucursal, New equ_equipo(l_int_componente, c_int_usuario).a_int_id_sucursal)
+        Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_trazabilidad where id_equipo=" & l_int_componente & " and id_documento=" & l_dtt_rs.Rows(0)("id") & " and id_sucursal=" & l_int_sucursal)))
+        ' La tarifa del equipo.
+        Dim l_dtr_tarifa As DataRow = f_dtt("select t.horasIncluidas, t.id_tipoTarifa, t.tarifa from alq_tarifa t join equ_detalleAlquiler d on d.id=t.id_detalleAlquiler where t.id_itemDocumento=" & l_int_item & " and d.id_equipo=" & l_int_eq1).Rows(0)
+        Assert.Equal(8.0, CDbl(l_dtr_tarifa("horasIncluidas")))
+        Assert.Equal(1, CInt(l_dtr_tarifa("id_tipoTarifa")))
+        Assert.Equal("Item " & New doc_itemDocumento(l_int_item, c_int_usuario).a_int_id_catalogo, l_dtr_tarifa("tarifa"))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_6_despachaPorOTYValidaLasLecturasAntes()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_configCambioEstado()
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, "O1" & l_str_marca, 100)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, "O2" & l_str_marca, 300)
+        Dim l_int_ot1 As Integer = f_int_ot(l_int_eq1, l_obj_doc.a_int_id, l_int_tercero)
+        Dim l_int_ot2 As Integer = f_int_ot(l_int_eq2, l_obj_doc.a_int_id, l_int_tercero)
+        Dim l_dtt As DataTable = f_dtt_equipos(l_int_sucursal, Today.AddDays(-1), l_int_eq1, 120.0, l_int_eq2, 310.0)
+        l_dtt.Rows(0)("ot") = l_int_ot1
+        l_dtt.Rows(1)("ot") = l_int_ot2
+        ' Una lectura con fecha futura detiene todo el despacho.
+        l_dtt.Rows(1)("ultimaLectura") = Today.AddDays(3)
+        Assert.Equal("fechaInvalidaParaHorometro equipo: O2" & l_str_marca & "</br>", doc_Alquiler.f_afiliarEquipo_alq(l_dtt, l_obj_doc, c_int_usuario, c_str_eid, c_str_uid, New conexion().f_str_cadenaConexion(), c_str_eid, c_int_usuario.ToString, c_str_uid))
+        Assert.Equal(0, CInt(f_obj_valor("select count(*) from equ_detalleAlquiler where `id_documento.alquiler`=" & l_obj_doc.a_int_id)))
+
+        l_dtt.Rows(1)("ultimaLectura") = Today.AddDays(-1)
+        Assert.Equal("", doc_Alquiler.f_afiliarEquipo_alq(l_dtt, l_obj_doc, c_int_usuario, c_str_eid, c_str_uid, New conexion().f_str_cadenaConexion(), c_str_eid, c_int_usuario.ToString, c_str_uid))
+        ' Las OT pasan a aprobadas; no hay remisiones; cada equipo queda alquilado con su traza en la OT.
+        For Each l_intV As Integer() In {New Integer() {l_int_eq1, l_int_ot1}, New Integer() {l_int_eq2, l_int_ot2}}
+            Assert.Equal(22, New doc_documento(l_intV(1), c_int_usuario).a_int_id_estadoTipoDocumento)
+            Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_detalleAlquiler where estadoalquiler=2 and id_equipo=" & l_intV(0) & " and `id_documento.alquiler`=" & l_obj_doc.a_int_id)))
+            Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_trazabilidad where id_equipo=" & l_intV(0) & " and id_documento=" & l_intV(1) & " and `id_documento.alquiler`=" & l_obj_doc.a_int_id)))
+            ' El serial va en la OT, enlazado a la línea del alquiler.
+            Assert.Equal(1, CInt(f_obj_valor("select count(*) from alq_detallealquiler_itemdocumento x join doc_itemDocumento i on i.id=x.id_itemdocumento join equ_detalleAlquiler d on d.id=x.id_detallealquiler where i.id_documento=" & l_intV(1) & " and d.id_equipo=" & l_intV(0))))
+        Next
+        Assert.Equal(0, CInt(f_obj_valor("select count(*) from doc_documento where id_subtipoDocumento=15 and id_documento=" & l_obj_doc.a_int_id)))
+        Assert.Equal(310.0, New equ_equipo(l_int_eq2, c_int_usuario).a_dbl_horometroActual)
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_6_despachaConRemisionPorEquipoEnLasDosClases()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_bodega As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Bodega " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_estadoInicial(15, 61)
+        Dim l_dat_despacho As Date = Today.AddDays(-2)
+        For Each l_bol_doc As Boolean In {False, True}
+            Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_bodega, "S1" & l_bol_doc & l_str_marca, 100)
+            Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_bodega, "S2" & l_bol_doc & l_str_marca, 0, False)
+            Dim l_dtt As DataTable = f_dtt_equipos(l_int_sucursal, l_dat_despacho, l_int_eq1, 160.0, l_int_eq2, 0.0)
+            Dim l_int_desde As Integer = f_int_ultimo("doc_documento")
+            If l_bol_doc Then
+                Assert.Equal("", doc_Alquiler.f_afiliarEquipo(l_dtt, l_obj_doc, c_int_usuario, c_str_eid, c_str_uid, "0", c_str_eid, c_int_usuario.ToString, c_str_uid))
+            Else
+                Dim l_obj_alquiler As New equ_alquiler(c_int_usuario) With {.a_str_alquiler = "Alq " & l_str_marca, .a_dat_fechaCompromiso_ff = New Date(2025, 7, 1)}
+                Assert.Equal("", Alquiler.f_afiliarEquipo(l_dtt, l_obj_alquiler, enu_periodoAlquiler.dia, c_int_usuario, c_str_eid, c_str_uid, "0", c_str_eid, c_int_usuario.ToString, c_str_uid))
+            End If
+            For Each l_int_equipo As Integer In {l_int_eq1, l_int_eq2}
+                ' La remisión nueva del equipo, su serial enlazado a la línea y la traza.
+                Dim l_dtr As DataRow = f_dtt("select d.id_documento as padre, d.id_subtipoDocumento, s.id_sucursal, l.estadoalquiler, l.`id_documento.alquiler` as alq, l.fechaDespacho_ff, l.valorPeriodo from equ_detalleAlquiler l " &
+                                             "join alq_detallealquiler_itemdocumento x on x.id_detallealquiler=l.id join doc_itemDocumento i on i.id=x.id_itemdocumento join doc_documento d on d.id=i.id_documento " &
+                                             "join `doc_documento.salida` s on s.id=d.id where d.id>" & l_int_desde & " and l.id_equipo=" & l_int_equipo).Rows(0)
+                Assert.Equal(If(l_bol_doc, l_obj_doc.a_int_id, 0), CInt(l_dtr("padre")))
+                Assert.Equal(If(l_bol_doc, l_obj_doc.a_int_id, 0), CInt(l_dtr("alq")))
+                Assert.Equal(15, CInt(l_dtr("id_subtipoDocumento")))
+                Assert.Equal(l_int_sucursal, CInt(l_dtr("id_sucursal")))
+                Assert.Equal(l_dat_despacho, CDate(l_dtr("fechaDespacho_ff")))
+                Assert.Equal(If(l_bol_doc, 0.0, 2.0), CDbl(l_dtr("valorPeriodo")))
+                Assert.Equal(l_int_sucursal, New equ_equipo(l_int_equipo, c_int_usuario).a_int_id_sucursal)
+                Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_trazabilidad where id_documento>" & l_int_desde & " and id_equipo=" & l_int_equipo & " and id_sucursal=" & l_int_sucursal)))
+            Next
+            Assert.Equal(160.0, New equ_equipo(l_int_eq1, c_int_usuario).a_dbl_horometroActual)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_6_despachaLosEquiposDeLasOTsEnLasDosClases()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_bodega As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Bodega " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        For Each l_bol_doc As Boolean In {False, True}
+            Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_bodega, "T1" & l_bol_doc & l_str_marca, 100)
+            Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_bodega, "T2" & l_bol_doc & l_str_marca, 0, False)
+            Dim l_int_ot1 As Integer = f_int_ot(l_int_eq1, l_obj_doc.a_int_id, l_int_tercero)
+            Dim l_int_ot2 As Integer = f_int_ot(l_int_eq2, l_obj_doc.a_int_id, l_int_tercero)
+            Dim l_dtt As DataTable = f_dtt_equipos(l_int_sucursal, New Date(2025, 8, 1), l_int_eq1, 130.0, l_int_eq2, 0.0)
+            If l_bol_doc Then
+                Assert.Equal("", doc_Alquiler.f_afiliarEquipo(l_dtt, l_obj_doc, c_int_usuario, c_str_eid, c_str_uid, l_int_ot1 & "," & l_int_ot2, c_str_eid, c_int_usuario.ToString, c_str_uid))
+            Else
+                Dim l_obj_alquiler As New equ_alquiler(c_int_usuario) With {.a_int_id = l_obj_doc.a_int_id}
+                Assert.Equal("", Alquiler.f_afiliarEquipo(l_dtt, l_obj_alquiler, enu_periodoAlquiler.mes, c_int_usuario, c_str_eid, c_str_uid, l_int_ot1 & "," & l_int_ot2, c_str_eid, c_int_usuario.ToString, c_str_uid))
+            End If
+            For Each l_intV As Integer() In {New Integer() {l_int_eq1, l_int_ot1}, New Integer() {l_int_eq2, l_int_ot2}}
+                Assert.Equal(l_int_sucursal, New equ_equipo(l_intV(0), c_int_usuario).a_int_id_sucursal)
+                Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_trazabilidad where id_tipoTrazabilidad=16 and id_equipo=" & l_intV(0) & " and id_documento=" & l_intV(1))))
+                Assert.Equal(1, CInt(f_obj_valor("select count(*) from doc_itemDocumento where id_documento=" & l_intV(1) & " and itemDocumento_codigo=(select equipo_serial from equ_equipo where id=" & l_intV(0) & ")")))
+                Dim l_dtr As DataRow = f_dtt("select `id_documento.alquiler` as alq, fechaDespacho_ff, fechaInicioFactura_fh from equ_detalleAlquiler where id_equipo=" & l_intV(0)).Rows(0)
+                Assert.Equal(If(l_bol_doc, l_obj_doc.a_int_id, 0), CInt(l_dtr("alq")))
+                Assert.Equal(New Date(2025, 8, 1), CDate(l_dtr("fechaInicioFactura_fh")))
+            Next
+            Assert.Equal(130.0, New equ_equipo(l_int_eq1, c_int_usuario).a_dbl_horometroActual)
+        Next
+    End Sub
+#End Region
+
 End Class
