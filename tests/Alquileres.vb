@@ -661,4 +661,128 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "ALQ-7: devolver equipos"
+    ''' <summary>Una línea alquilada (ALQ) del equipo, despachada a la sucursal del cliente.</summary>
+    Private Shared Function f_int_lineaAlquilada(ByVal p_int_alquiler As Integer, ByVal p_int_equipo As Integer, ByVal p_int_sucursal As Integer, ByVal p_dat_despacho As Date) As Integer
+        Dim l_int_linea As Integer = f_int_linea(p_int_alquiler, p_int_equipo, 100, p_dat_despacho, 2, p_int_sucursal)
+        tablas.f_dtt_ejecutarcomando("update equ_equipo set id_sucursal=" & p_int_sucursal & " where id=" & p_int_equipo)
+        Return l_int_linea
+    End Function
+
+    <Fact>
+    Public Sub ALQ_7_devuelveConEntradaPorEquipoYSusComponentes()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_tercero2 As Integer
+        Dim l_int_patio As Integer = f_int_cliente("P" & l_str_marca, l_int_tercero2)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_estadoInicial(6, 51)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, "E1" & l_str_marca, 100)
+        Dim l_int_componente As Integer = f_int_equipoModelo(l_int_sucursal, "E1C" & l_str_marca, 10, True, l_int_eq1)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, "E2" & l_str_marca, 0, False)
+        Dim l_dat_devolucion As Date = Today.AddDays(-1)
+        Dim l_dtt As DataTable = f_dtt_equipos(l_int_patio, l_dat_devolucion, l_int_eq1, 180.0, l_int_eq2, 0.0)
+        l_dtt.Rows(0)("id") = f_int_lineaAlquilada(l_obj_doc.a_int_id, l_int_eq1, l_int_sucursal, New Date(2025, 1, 5))
+        l_dtt.Rows(1)("id") = f_int_lineaAlquilada(l_obj_doc.a_int_id, l_int_eq2, l_int_sucursal, New Date(2025, 1, 5))
+        l_dtt.Rows(0)("chkcomp") = True
+
+        Assert.Equal("", doc_Alquiler.f_str_devolverEquipos(l_dtt, l_obj_doc, c_str_eid, c_str_uid, c_int_usuario, New conexion().f_str_cadenaConexion(), c_str_eid, c_int_usuario.ToString, c_str_uid))
+
+        For Each l_dtr_fila As DataRow In l_dtt.Rows
+            ' La entrada del equipo con su serial enlazado a la línea, que queda devuelta.
+            Dim l_dtr As DataRow = f_dtt("select d.id, d.id_subtipoDocumento, d.id_estadoTipoDocumento, e.id_sucursal, d.id_documento from doc_documento d join `doc_documento.entrada` e on e.id=d.id " &
+                                         "join doc_itemDocumento i on i.id_documento=d.id join alq_detallealquiler_itemdocumento x on x.id_itemdocumento=i.id where x.id_detallealquiler=" & l_dtr_fila("id")).Rows(0)
+            Assert.Equal(6, CInt(l_dtr("id_subtipoDocumento")))
+            Assert.Equal(51, CInt(l_dtr("id_estadoTipoDocumento")))
+            Assert.Equal(l_int_patio, CInt(l_dtr("id_sucursal")))
+            Dim l_obj_linea As New equ_detalleAlquiler(CInt(l_dtr_fila("id")), c_int_usuario)
+            Assert.Equal("DEV", l_obj_linea.a_str_detalleAlquiler_codigo)
+            Assert.Equal(3, l_obj_linea.a_int_estadoalquiler)
+            Assert.Equal(l_dat_devolucion, l_obj_linea.a_dat_fechaDevolucion_ff)
+            Assert.Equal(l_int_patio, New equ_equipo(CInt(l_dtr_fila("id_equipo")), c_int_usuario).a_int_id_sucursal)
+            Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_trazabilidad where id_equipo=" & l_dtr_fila("id_equipo") & " and id_documento=" & l_dtr("id") & " and id_sucursal=" & l_int_patio)))
+        Next
+        Assert.Equal(180.0, New equ_equipo(l_int_eq1, c_int_usuario).a_dbl_horometroActual)
+        ' El componente vuelve con su equipo.
+        Assert.Equal(l_int_patio, New equ_equipo(l_int_componente, c_int_usuario).a_int_id_sucursal)
+
+        ' Las fechas de devolución antes del despacho o futuras se señalan.
+        Dim l_dtt_fechas As New DataTable
+        l_dtt_fechas.Columns.Add("id", GetType(Integer))
+        l_dtt_fechas.Columns.Add("fechaDev", GetType(Date))
+        l_dtt_fechas.Rows.Add(l_dtt.Rows(0)("id"), New Date(2025, 1, 1))
+        l_dtt_fechas.Rows.Add(l_dtt.Rows(1)("id"), Today.AddDays(5))
+        l_dtt_fechas.Rows.Add(l_dtt.Rows(1)("id"), New Date(2025, 2, 1))
+        Dim l_strV_errores As String() = doc_Alquiler.f_dtt_evaluarfechasNOserializados(l_dtt_fechas).Rows.Cast(Of DataRow).Select(Function(r) r("error").ToString).ToArray()
+        Assert.Equal({"fechaMenorDespacho", "fechaMayorActual", ""}, l_strV_errores)
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_7_devuelveLosEquiposDeUnaEntradaDelAlquiler()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_tercero2 As Integer
+        Dim l_int_patio As Integer = f_int_cliente("P" & l_str_marca, l_int_tercero2)
+        Dim l_obj_bodega As New gen_bodega(c_int_usuario) With {.a_int_id_sucursal = l_int_patio, .a_str_bodega = "Patio " & l_str_marca}
+        Assert.Equal("", l_obj_bodega.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_obj_entrada As New doc_documento_entrada(c_int_usuario) With {.a_int_id_documento = l_obj_doc.a_int_id, .a_int_id_subtipoDocumento = 6, .a_int_id_sucursal = l_int_patio, .a_dat_fechaCierre_ff = Today.AddDays(-1)}
+        Assert.Equal("", l_obj_entrada.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_intV_equipos As Integer() = {f_int_equipoModelo(l_int_sucursal, "N1" & l_str_marca, 100), f_int_equipoModelo(l_int_sucursal, "N2" & l_str_marca, 0, False)}
+        Dim l_intV_lineas As New List(Of Integer)
+        For Each l_int_equipo As Integer In l_intV_equipos
+            l_intV_lineas.Add(f_int_lineaAlquilada(l_obj_doc.a_int_id, l_int_equipo, l_int_sucursal, New Date(2025, 1, 5)))
+            Dim l_obj_item As New doc_itemDocumento(c_int_usuario) With {.a_int_id_documento = l_obj_entrada.a_int_id, .a_int_id_bodega = l_obj_bodega.a_int_id, .a_dbl_cantidadPlaneado = 1}
+            Assert.Equal("", l_obj_item.f_strInsertar(c_str_uid, c_str_eid))
+            Dim l_obj_enlace As New alq_detallealquiler_itemdocumento(c_int_usuario) With {.a_int_id_detallealquiler = l_intV_lineas.Last, .a_int_id_itemdocumento = l_obj_item.a_int_id}
+            Assert.Equal("", l_obj_enlace.f_strInsertar(c_str_uid, c_str_eid))
+        Next
+
+        Assert.Equal("", Alquiler.f_str_devolverEquipos(l_obj_doc, l_obj_entrada.a_int_id, New Date(2025, 9, 1), c_str_eid, c_str_uid, c_int_usuario))
+
+        For i As Integer = 0 To 1
+            Dim l_obj_linea As New equ_detalleAlquiler(l_intV_lineas(i), c_int_usuario)
+            Assert.Equal("DEV", l_obj_linea.a_str_detalleAlquiler_codigo)
+            Assert.Equal(New Date(2025, 9, 1), l_obj_linea.a_dat_fechaDevolucion_ff)
+            Dim l_obj_equipo As New equ_equipo(l_intV_equipos(i), c_int_usuario)
+            Assert.Equal(l_int_patio, l_obj_equipo.a_int_id_sucursal)
+            Assert.Equal("Ana", l_obj_equipo.a_str_nombreContacto)
+            ' El movimiento va fechado al cierre de la entrada.
+            Assert.Equal(Today.AddDays(-1), CDate(f_obj_valor("select fecha_ff from equ_trazabilidad where id_equipo=" & l_intV_equipos(i) & " and `id_documento.alquiler`=" & l_obj_doc.a_int_id & " and id_sucursal=" & l_int_patio)))
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_7_fechaLaDevolucionDeLosEquiposDeLasOTsEnLasDosClases()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        For Each l_bol_doc As Boolean In {False, True}
+            Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, "F1" & l_bol_doc & l_str_marca, 100)
+            Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, "F2" & l_bol_doc & l_str_marca, 0, False)
+            Dim l_int_ot1 As Integer = f_int_ot(l_int_eq1, l_obj_doc.a_int_id, l_int_tercero)
+            Dim l_int_ot2 As Integer = f_int_ot(l_int_eq2, l_obj_doc.a_int_id, l_int_tercero)
+            Dim l_dtt As DataTable = f_dtt_equipos(l_int_sucursal, New Date(2025, 10, 1), l_int_eq1, 140.0, l_int_eq2, 0.0)
+            l_dtt.Rows(0)("id") = f_int_lineaAlquilada(l_obj_doc.a_int_id, l_int_eq1, l_int_sucursal, New Date(2025, 1, 5))
+            l_dtt.Rows(1)("id") = f_int_lineaAlquilada(l_obj_doc.a_int_id, l_int_eq2, l_int_sucursal, New Date(2025, 1, 5))
+            l_dtt.Rows(0)("ot") = l_int_ot1
+            l_dtt.Rows(1)("ot") = l_int_ot2
+            If l_bol_doc Then
+                Assert.Equal("", doc_Alquiler.f_str_reservaDevolverEquipos(l_dtt, l_obj_doc, c_str_eid, c_str_uid, c_int_usuario, "", c_str_eid, c_int_usuario.ToString, c_str_uid))
+            Else
+                Assert.Equal("", Alquiler.f_str_reservaDevolverEquipos(l_dtt, New equ_alquiler(c_int_usuario), c_str_eid, c_str_uid, c_int_usuario, l_int_ot1 & "," & l_int_ot2, c_str_eid, c_int_usuario.ToString, c_str_uid))
+                ' Alquiler registra además el movimiento hacia cada OT.
+                Assert.Equal(1, CInt(f_obj_valor("select count(*) from equ_trazabilidad where id_tipoTrazabilidad=16 and id_equipo=" & l_int_eq1 & " and id_documento=" & l_int_ot1 & " and horometro=140")))
+                Assert.Equal(140.0, New equ_equipo(l_int_eq1, c_int_usuario).a_dbl_horometroActual)
+            End If
+            For Each l_dtr As DataRow In l_dtt.Rows
+                Assert.Equal(New Date(2025, 10, 1), New equ_detalleAlquiler(CInt(l_dtr("id")), c_int_usuario).a_dat_fechaDevolucion_ff)
+            Next
+        Next
+    End Sub
+#End Region
+
 End Class
