@@ -785,4 +785,73 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "ALQ-8: OT de un equipo alquilado"
+    <Fact>
+    Public Sub ALQ_8_creaLaOTDeServicioBajoElAlquilerSegunElFlujo()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_flujo(16, 0, 2)
+        s_estadoInicial(2, 21)
+        For Each l_str_serial As String In {"M1", "M2"}
+            Dim l_int_equipo As Integer = f_int_equipoModelo(l_int_sucursal, l_str_serial & l_str_marca, 0)
+            tablas.f_dtt_ejecutarcomando("update equ_equipo set nombreContacto='Luis', telefonoContacto='321', ubicacion='Bodega 2' where id=" & l_int_equipo)
+            Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+
+            Assert.Equal("", doc_Alquiler.f_str_crearOT_alquiler(l_obj_ot, l_obj_doc, New Date(2025, 11, 3), "Revisión " & l_str_serial, c_str_eid, c_str_uid, l_int_equipo, l_int_sucursal, True))
+
+            Dim l_obj_guardada As New doc_documento_ot(l_obj_ot.a_int_id, c_int_usuario)
+            Assert.Equal(l_obj_doc.a_int_id, l_obj_guardada.a_int_id_documento)
+            Assert.Equal(2, l_obj_guardada.a_int_id_subtipoDocumento)
+            Assert.Equal(21, l_obj_guardada.a_int_id_estadoTipoDocumento)
+            Assert.Equal(l_int_sucursal, l_obj_guardada.a_int_id_sucursal)
+            Assert.Equal(l_int_tercero, l_obj_guardada.a_int_id_tercero_cliente)
+            Assert.Equal(l_int_equipo, l_obj_guardada.a_int_id_equipo)
+            Assert.Equal("Revisión " & l_str_serial, l_obj_guardada.a_str_motivoServicio)
+            Assert.Equal("Luis", l_obj_guardada.a_str_contacto)
+            Assert.Equal("Bodega 2", l_obj_guardada.a_str_direccionUbicacion)
+            Assert.Equal(New Date(2025, 11, 3), l_obj_guardada.a_dat_fechaCompromiso_fh)
+            Assert.Equal("Alquiler " & l_str_marca, l_obj_guardada.a_str_documento)
+        Next
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_8_creaLaOTDelEquipoDesdeElAlquilerEnLasDosClases()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_tercero2 As Integer
+        Dim l_int_sucursal2 As Integer = f_int_cliente("Z" & l_str_marca, l_int_tercero2)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_estadoInicial(16, 91)
+        s_estadoInicial(2, 21)
+        Dim l_int_equipo As Integer = f_int_equipoModelo(l_int_sucursal2, "Q1" & l_str_marca, 0)
+        For Each l_bol_ejecutar As Boolean In {True, False}
+            ' doc_Alquiler: la OT toma el subtipo del alquiler y, al ejecutar el alquiler, su cliente.
+            Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+            Assert.Equal("", doc_Alquiler.f_str_crearOT(l_obj_ot, l_obj_doc, New Date(2025, 12, 1), "Cambio de aceite", c_str_eid, c_str_uid, l_int_equipo, l_bol_ejecutar))
+            Dim l_obj_guardada As New doc_documento_ot(l_obj_ot.a_int_id, c_int_usuario)
+            Assert.Equal(0, l_obj_guardada.a_int_id_documento)
+            Assert.Equal(16, l_obj_guardada.a_int_id_subtipoDocumento)
+            Assert.Equal(91, l_obj_guardada.a_int_id_estadoTipoDocumento)
+            Assert.Equal(If(l_bol_ejecutar, l_int_tercero, l_int_tercero2), l_obj_guardada.a_int_id_tercero_cliente)
+            Assert.Equal(If(l_bol_ejecutar, 0, l_int_sucursal2), l_obj_guardada.a_int_id_sucursal)
+            Assert.Equal(l_int_equipo, l_obj_guardada.a_int_id_equipo)
+
+            ' Alquiler: el subtipo y, al ejecutar el alquiler, la sucursal y el cliente del alquiler.
+            Dim l_obj_alquiler As New equ_alquiler(c_int_usuario) With {.a_int_id_subtipoDocumento = 2, .a_int_id_sucursal = l_int_sucursal, .a_int_id_tercero = l_int_tercero, .a_str_alquiler = "Alq " & l_str_marca}
+            l_obj_ot = New doc_documento_ot(c_int_usuario)
+            Assert.Equal("", Alquiler.f_str_crearOT(l_obj_ot, l_obj_alquiler, New Date(2025, 12, 2), "Cambio de llantas", c_str_eid, c_str_uid, l_int_equipo, l_bol_ejecutar))
+            l_obj_guardada = New doc_documento_ot(l_obj_ot.a_int_id, c_int_usuario)
+            Assert.Equal(2, l_obj_guardada.a_int_id_subtipoDocumento)
+            Assert.Equal(21, l_obj_guardada.a_int_id_estadoTipoDocumento)
+            Assert.Equal(If(l_bol_ejecutar, l_int_sucursal, l_int_sucursal2), l_obj_guardada.a_int_id_sucursal)
+            Assert.Equal(If(l_bol_ejecutar, l_int_tercero, l_int_tercero2), l_obj_guardada.a_int_id_tercero_cliente)
+            Assert.Equal("Cambio de llantas", l_obj_guardada.a_str_motivoServicio)
+            Assert.Equal("Alq " & l_str_marca, l_obj_guardada.a_str_documento)
+        Next
+    End Sub
+#End Region
+
 End Class
