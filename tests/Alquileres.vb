@@ -854,4 +854,123 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "ALQ-9: facturar un periodo"
+    ''' <summary>Una línea de pago del periodo para el equipo.</summary>
+    Private Shared Function f_obj_lineaPago(ByVal p_int_equipo As Integer) As equ_detallePagoAlquiler
+        Dim l_obj As New equ_detallePagoAlquiler(c_int_usuario) With {.a_int_id_equipo = p_int_equipo, .a_dat_fechaInicial_ff = New Date(2025, 3, 1), .a_dat_fechaFin_ff = New Date(2025, 3, 31), .a_dbl_valor = 500}
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj
+    End Function
+
+    ''' <summary>Una programación de OT del equipo que empieza a la hora dada y dura las horas dadas.</summary>
+    Private Shared Sub s_programacion(ByVal p_int_ot As Integer, ByVal p_dat_desde As Date, ByVal p_dbl_horas As Double)
+        Dim l_obj As New ort_programacion(c_int_usuario) With {.a_int_id_documento_ot = p_int_ot, .a_dat_desde_fh = p_dat_desde, .a_dbl_duracion = p_dbl_horas, .a_int_id_tipoProgramacion = 3, .a_int_id_usuario = c_int_usuario}
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_9_facturaElPeriodoPorEquipoYPorElemento()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_estadoInicial(5, 41)
+
+        Dim l_int_pre As Integer = doc_Alquiler.f_int_crearPRE(l_obj_doc, c_int_usuario, l_int_sucursal, c_str_eid, c_str_uid)
+
+        Dim l_obj_pre As New doc_documento_cotizacion(l_int_pre, c_int_usuario)
+        Assert.Equal(l_obj_doc.a_int_id, l_obj_pre.a_int_id_documento)
+        Assert.True(l_obj_pre.a_int_id_subtipoDocumento = 5)
+        Assert.Equal(41, l_obj_pre.a_int_id_estadoTipoDocumento)
+        Assert.Equal(l_int_sucursal, l_obj_pre.a_int_id_sucursal)
+        Assert.Equal(l_int_tercero, l_obj_pre.a_int_id_tercero_cliente)
+        Assert.Equal(c_int_usuario, l_obj_pre.a_int_id_usuario_asesor)
+        ' Una línea por equipo con el precio del periodo y el descuento de lo cotizado.
+        Dim l_int_catalogo As Integer = f_int_catalogo("Montacargas " & l_str_marca, 500)
+        Dim l_int_cotizado As Integer = f_int_item(l_obj_doc.a_int_id, l_int_catalogo, 1, 500)
+        tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set porcdto=10 where id=" & l_int_cotizado)
+        For Each l_str_serial As String In {"P1", "P2"}
+            Dim l_obj_equipo As New equ_equipo(f_int_equipoModelo(l_int_sucursal, l_str_serial & l_str_marca, 0), c_int_usuario)
+            tablas.f_dtt_ejecutarcomando("update equ_equipo set `id_catalogo.equipo`=" & l_int_catalogo & " where id=" & l_obj_equipo.a_int_id)
+            l_obj_equipo = New equ_equipo(l_obj_equipo.a_int_id, c_int_usuario)
+            Dim l_obj_pago As equ_detallePagoAlquiler = f_obj_lineaPago(l_obj_equipo.a_int_id)
+            Assert.Equal("", doc_Alquiler.f_str_insertarSerialADocumento(l_obj_equipo, l_int_pre, 500, l_obj_pago, "", l_int_cotizado, c_int_usuario, c_str_eid, c_str_uid))
+            Dim l_obj_item As New doc_itemDocumento(New equ_detallePagoAlquiler(l_obj_pago.a_int_id, c_int_usuario).a_int_id_itemDocumento, c_int_usuario)
+            Assert.Equal(l_int_pre, l_obj_item.a_int_id_documento)
+            Assert.Equal(450.0, l_obj_item.a_dbl_totalPlaneado)
+            Assert.StartsWith("Alquiler - Montacargas " & l_str_marca & " " & l_str_serial & l_str_marca & " desde ", l_obj_item.a_str_itemDocumento)
+        Next
+        ' Un elemento no serializado con su cantidad, y la copia de un elemento con lo ejecutado.
+        Dim l_obj_noSerial As New doc_itemDocumento(f_int_item(l_obj_doc.a_int_id, f_int_catalogo("Andamio " & l_str_marca, 40), 5, 40), c_int_usuario)
+        Assert.Equal("", doc_Alquiler.f_str_insertarNOSerialADocumento(l_obj_noSerial, l_int_pre, 40, "Andamios de marzo", 0, c_int_usuario, c_str_eid, c_str_uid))
+        Assert.Equal(200.0, CDbl(f_obj_valor("select totalPlaneado from doc_itemDocumento where itemDocumento='Andamios de marzo' and id_documento=" & l_int_pre)))
+        Dim l_obj_elemento As New doc_itemDocumento(f_int_item(l_obj_doc.a_int_id, f_int_catalogo("Operador " & l_str_marca, 30), 3, 30), c_int_usuario) With {.a_dbl_cantidadEjecutado = 2}
+        Assert.Equal("", doc_Alquiler.f_str_insertarElementoADocumento(l_obj_elemento, l_int_pre, c_int_usuario, c_str_eid, c_str_uid))
+        Assert.Equal("", Alquiler.f_str_insertarElementoADocumento(l_obj_elemento, l_int_pre, c_int_usuario, c_str_eid, c_str_uid))
+        Dim l_dtt As DataTable = f_dtt("select totalPlaneado, cantidadEjecutado from doc_itemDocumento where id_itemDocumento=" & l_obj_elemento.a_int_id & " and id_documento=" & l_int_pre)
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal(90.0, CDbl(l_dtt.Rows(1)("totalPlaneado")))
+        Assert.Equal(2.0, CDbl(l_dtt.Rows(1)("cantidadEjecutado")))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_9_cobraLasHorasIncluidasYLasExtraDelHorometro()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        s_estadoInicial(5, 41)
+        Dim l_int_pre As Integer = Alquiler.f_int_crearPRE(l_int_tercero, l_int_sucursal, "Pre " & l_str_marca, c_int_usuario, c_str_eid, c_str_uid)
+        Dim l_obj_pre As New doc_documento_cotizacion(l_int_pre, c_int_usuario)
+        Assert.Equal(5, l_obj_pre.a_int_id_subtipoDocumento)
+        Assert.Equal(41, l_obj_pre.a_int_id_estadoTipoDocumento)
+        Assert.Equal("Pre " & l_str_marca, l_obj_pre.a_str_documento)
+
+        ' Tarifa por horas: 100 incluidas a 50 y la hora extra a 70.
+        Dim l_int_horas As Integer = f_int_item(l_obj_doc.a_int_id, f_int_catalogo("Hora grua " & l_str_marca, 50, 1), 1, 50)
+        Dim l_int_extra As Integer = f_int_item(l_obj_doc.a_int_id, f_int_catalogo("Hora extra " & l_str_marca, 70, 1), 1, 70)
+        Dim l_obj_equipo As New equ_equipo(f_int_equipoModelo(l_int_sucursal, "H1" & l_str_marca, 1150), c_int_usuario)
+        Dim l_int_linea As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, l_obj_equipo.a_int_id, l_int_sucursal, New Date(2025, 3, 1))
+        Dim l_obj_tarifa As New alq_tarifa(c_int_usuario) With {.a_int_id_detalleAlquiler = l_int_linea, .a_int_id_itemDocumento = l_int_horas, .a_int_id_tipoTarifa = 1, .a_dbl_horasIncluidas = 100}
+        Assert.Equal("", l_obj_tarifa.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_tarifaExtra As New alq_tarifa(c_int_usuario) With {.a_int_id_detalleAlquiler = l_int_linea, .a_int_id_itemDocumento = l_int_extra, .a_int_id_tipoTarifa = CInt(enu_tipoTarifa.PeriodoExtra)}
+        Assert.Equal("", l_obj_tarifaExtra.f_strInsertar(c_str_uid, c_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into equ_trazabilidad (eid, active, id_equipo, fecha_ff, horometro, id_tipoTrazabilidad) values ('01', 1, " & l_obj_equipo.a_int_id & ", '2025-02-28', 1000, 7)")
+        Dim l_obj_pago As equ_detallePagoAlquiler = f_obj_lineaPago(l_obj_equipo.a_int_id)
+
+        ' 1150 - 1000 - 10 de standby = 140 horas: 100 incluidas y 40 extra.
+        Assert.Equal("", Alquiler.f_str_insertarSerialADocumento(l_obj_equipo, l_int_pre, 0, l_obj_pago, "Marzo ", l_int_horas, l_int_linea, 10, 1150, 50, New Date(2025, 3, 1), c_int_usuario, c_str_eid, c_str_uid))
+
+        Dim l_dtt As DataTable = f_dtt("select i.cantidadPlaneado, i.valorUnitarioPlaneado, i.totalPlaneado, i.itemDocumento_codigo from equ_detallePagoAlquiler p join doc_itemDocumento i on i.id=p.id_itemDocumento where p.id_equipo=" & l_obj_equipo.a_int_id & " order by p.id")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal(5000.0, CDbl(l_dtt.Rows(0)("totalPlaneado")))
+        Assert.Equal(40.0, CDbl(l_dtt.Rows(1)("cantidadPlaneado")))
+        Assert.Equal(2800.0, CDbl(l_dtt.Rows(1)("totalPlaneado")))
+        Assert.Equal("H1" & l_str_marca, l_dtt.Rows(1)("itemDocumento_codigo"))
+
+        ' Un elemento que no es por horas se cobra por unidad.
+        Dim l_obj_pagoUnidad As equ_detallePagoAlquiler = f_obj_lineaPago(l_obj_equipo.a_int_id)
+        Assert.Equal("", Alquiler.f_str_insertarSerialADocumento(l_obj_equipo, l_int_pre, 650, l_obj_pagoUnidad, "Marzo ", f_int_item(l_obj_doc.a_int_id, f_int_catalogo("Mes " & l_str_marca, 650), 1, 650), l_int_linea, 0, 0, 0, Now, c_int_usuario, c_str_eid, c_str_uid))
+        Dim l_obj_item As New doc_itemDocumento(New equ_detallePagoAlquiler(l_obj_pagoUnidad.a_int_id, c_int_usuario).a_int_id_itemDocumento, c_int_usuario)
+        Assert.Equal(650.0, l_obj_item.a_dbl_totalPlaneado)
+        Assert.Equal("Marzo H1" & l_str_marca & " entre " & CStr(New Date(2025, 3, 1)) & " y " & CStr(New Date(2025, 3, 31)), l_obj_item.a_str_itemDocumento)
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_9_cuentaLosDiasDeStandByDelEquipo()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_equipo As Integer = f_int_equipoModelo(l_int_sucursal, "B1" & l_str_marca, 0)
+        tablas.f_dtt_ejecutarcomando("update equ_equipo set promedioHoras=8 where id=" & l_int_equipo)
+        Dim l_int_ot As Integer = f_int_ot(l_int_equipo, 0, l_int_tercero)
+        ' Más de la mitad del promedio (4 h) el 2 de marzo; menos el 3; nada el 4.
+        s_programacion(l_int_ot, New Date(2025, 3, 2, 8, 0, 0), 5)
+        s_programacion(l_int_ot, New Date(2025, 3, 3, 8, 0, 0), 2)
+        s_programacion(l_int_ot, New Date(2025, 3, 6, 9, 0, 0), 6)
+        Assert.Equal(1, doc_Alquiler.f_int_diasStandByXEquipo(l_int_equipo, New Date(2025, 3, 1, 15, 0, 0), New Date(2025, 3, 6, 9, 0, 0), c_str_eid))
+        Assert.Equal(2, Alquiler.f_int_diasStandByXEquipo(l_int_equipo, New Date(2025, 3, 1), New Date(2025, 3, 7), c_str_eid))
+    End Sub
+#End Region
+
 End Class
