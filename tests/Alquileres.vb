@@ -973,4 +973,86 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "ALQ-10: tarifas de las líneas del alquiler"
+    <Fact>
+    Public Sub ALQ_10_tarificaLasLineasConLasListasDePrecioDelAlquiler()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_int_linea1 As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "K1" & l_str_marca, 0), l_int_sucursal, New Date(2025, 4, 1))
+        Dim l_int_linea2 As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "K2" & l_str_marca, 0), l_int_sucursal, New Date(2025, 4, 1))
+        ' La lista de la sucursal: precio propio para un catálogo y 15% de descuento para un tipo.
+        Dim l_int_conPrecio As Integer = f_int_catalogo("Grua " & l_str_marca, 1000)
+        Dim l_int_conDescuento As Integer = f_int_catalogo("Andamio " & l_str_marca, 300)
+        Dim l_int_lista As Integer = CInt(f_obj_valor("insert into cat_listaPrecio (eid, active, listaPrecio) values ('01', 1, 'Lista " & l_str_marca & "'); select last_insert_id()"))
+        tablas.f_dtt_ejecutarcomando("insert into ter_sucursal_listaprecio (eid, active, id_sucursal, id_listaprecio) values ('01', 1, " & l_int_sucursal & ", " & l_int_lista & ")")
+        tablas.f_dtt_ejecutarcomando("insert into cat_catalogo_listaPrecio (eid, active, id_listaPrecio, id_catalogo, precioventa) values ('01', 1, " & l_int_lista & ", " & l_int_conPrecio & ", 800)")
+        tablas.f_dtt_ejecutarcomando("insert into cat_tipoCatalogo_listaPrecio (eid, active, id_listaprecio, id_tipocatalogo, porcentaje) values ('01', 1, " & l_int_lista & ", " & New cat_catalogo(l_int_conDescuento, c_int_usuario).a_int_id_tipoCatalogo & ", 15)")
+        Dim l_int_item As Integer = f_int_item(l_obj_doc.a_int_id, l_int_conDescuento, 1, 300)
+        Dim l_obj_tarifa As New alq_tarifa(c_int_usuario) With {.a_int_id_detalleAlquiler = l_int_linea2, .a_int_id_itemDocumento = l_int_item, .a_int_id_tipoTarifa = 1, .a_dbl_horasIncluidas = 4}
+        Assert.Equal("", l_obj_tarifa.f_strInsertar(c_str_uid, c_str_eid))
+
+        Dim l_dtt As New DataTable
+        For Each l_str As String In {"id", "id_itemdocumento", "id_catalogo", "id_detalle", "id_tipotarifa", "cantidadincluida"}
+            l_dtt.Columns.Add(l_str, GetType(Integer))
+        Next
+        l_dtt.Columns.Add("horasincluida", GetType(Double))
+        l_dtt.Rows.Add(0, 0, l_int_conPrecio, l_int_linea1, 1, 2, 8.0)
+        l_dtt.Rows.Add(0, l_int_item, l_int_conDescuento, l_int_linea1, 2, 1, 0.0)
+        l_dtt.Rows.Add(l_obj_tarifa.a_int_id, l_int_item, l_int_conDescuento, l_int_linea2, 1, 3, 6.0)
+
+        Dim l_dtt_resultado As DataTable = doc_Alquiler.f_dtt_crearTarifas(l_dtt, l_obj_doc.a_int_id, c_int_usuario, c_str_eid, c_str_uid)
+
+        Assert.All(l_dtt_resultado.Rows.Cast(Of DataRow), Sub(r) Assert.Equal("", r("error").ToString))
+        ' La línea nueva con el precio de la lista y su tarifa.
+        Dim l_dtr As DataRow = f_dtt("select i.valorUnitarioPlaneado, t.horasIncluidas, t.cantidadIncluida, t.tarifa from alq_tarifa t join doc_itemDocumento i on i.id=t.id_itemDocumento where i.id_documento=" & l_obj_doc.a_int_id & " and i.id_catalogo=" & l_int_conPrecio).Rows(0)
+        Assert.Equal(800.0, CDbl(l_dtr("valorUnitarioPlaneado")))
+        Assert.Equal(8.0, CDbl(l_dtr("horasIncluidas")))
+        Assert.Equal(2, CInt(l_dtr("cantidadIncluida")))
+        Assert.Equal("Grua " & l_str_marca, l_dtr("tarifa"))
+        ' La línea existente toma el descuento del tipo; su tarifa se agrega a una línea y se actualiza en la otra.
+        Assert.Equal(15.0, New doc_itemDocumento(l_int_item, c_int_usuario).a_dbl_porcdto)
+        Assert.Equal(1, CInt(f_obj_valor("select count(*) from alq_tarifa where id_tipoTarifa=2 and id_itemDocumento=" & l_int_item & " and id_detalleAlquiler=" & l_int_linea1)))
+        Dim l_obj_tarifaGuardada As New alq_tarifa(l_obj_tarifa.a_int_id, c_int_usuario)
+        Assert.Equal(6.0, l_obj_tarifaGuardada.a_dbl_horasIncluidas)
+        Assert.Equal(3, l_obj_tarifaGuardada.a_int_cantidadIncluida)
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_10_registraLasTarifasDeLasLineasDespachadas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_int_linea As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "G1" & l_str_marca, 0), l_int_sucursal, New Date(2025, 4, 1))
+        Dim l_int_item As Integer = f_int_item(l_obj_doc.a_int_id, f_int_catalogo("Mes " & l_str_marca, 900), 1, 900)
+        Dim l_int_catalogo As Integer = f_int_catalogo("Operador " & l_str_marca, 120)
+        Dim l_int_ajeno As Integer = f_int_item(f_obj_alquiler(l_int_tercero, "otro" & l_str_marca).a_int_id, l_int_catalogo, 1, 120)
+        Dim l_dtt As New DataTable
+        For Each l_str As String In {"id_itemdocumento", "id_detallealquiler", "id_tipotarifa", "horasincluida", "id_catalogo", "error"}
+            l_dtt.Columns.Add(l_str)
+        Next
+        l_dtt.Rows.Add(l_int_item, l_int_linea, 1, 8, 0)
+        l_dtt.Rows.Add(l_int_ajeno, l_int_linea, 2, 0, l_int_catalogo)
+
+        ' Con una fila sin ítem no se registra ninguna.
+        l_dtt.Rows.Add(0, l_int_linea, 3, 0, 0)
+        doc_Alquiler.f_dtt_registrartarifas(l_dtt, l_obj_doc.a_int_id, c_int_usuario, c_str_eid, c_str_uid)
+        Assert.Equal(0, CInt(f_obj_valor("select count(*) from alq_tarifa where id_detalleAlquiler=" & l_int_linea)))
+
+        l_dtt.Rows.RemoveAt(2)
+        Dim l_dtt_resultado As DataTable = doc_Alquiler.f_dtt_registrartarifas(l_dtt, l_obj_doc.a_int_id, c_int_usuario, c_str_eid, c_str_uid)
+        Assert.All(l_dtt_resultado.Rows.Cast(Of DataRow), Sub(r) Assert.Equal("", r("error").ToString))
+        Dim l_dtt_tarifas As DataTable = f_dtt("select id_itemDocumento, id_tipoTarifa, horasIncluidas, tarifa from alq_tarifa where id_detalleAlquiler=" & l_int_linea & " order by id_tipoTarifa")
+        Assert.Equal(2, l_dtt_tarifas.Rows.Count)
+        Assert.Equal(l_int_item, CInt(l_dtt_tarifas.Rows(0)("id_itemDocumento")))
+        Assert.Equal(8.0, CDbl(l_dtt_tarifas.Rows(0)("horasIncluidas")))
+        Assert.Equal("Item " & New doc_itemDocumento(l_int_item, c_int_usuario).a_int_id_catalogo, l_dtt_tarifas.Rows(0)("tarifa"))
+        ' Un ítem que no es del alquiler se agrega al alquiler con el precio del catálogo.
+        Assert.Equal("Operador " & l_str_marca, l_dtt_tarifas.Rows(1)("tarifa"))
+        Assert.Equal(120.0, CDbl(f_obj_valor("select valorUnitarioPlaneado from doc_itemDocumento where id_catalogo=" & l_int_catalogo & " and id_documento=" & l_obj_doc.a_int_id)))
+    End Sub
+#End Region
+
 End Class
