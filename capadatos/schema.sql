@@ -2722,6 +2722,13 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 -- Alquileres y préstamos.
 
 DELIMITER //
+-- El tipo de un documento es el de su subtipo: el código solo escribe id_subtipoDocumento y lee
+-- id_tipodocumento (qué documentos son remisiones o entradas de un alquiler, al cerrarlos).
+CREATE TRIGGER doc_documento_tipoDelSubtipo_ins BEFORE INSERT ON doc_documento FOR EACH ROW
+  SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento)//
+CREATE TRIGGER doc_documento_tipoDelSubtipo_upd BEFORE UPDATE ON doc_documento FOR EACH ROW
+  SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento)//
+
 -- Procedimiento final de la preliquidación que se crea con un alquiler de mes anticipado
 -- (Alquiler.s_crearPreliquiDesdeCotizacion): la preliquidación cobra por adelantado el primer
 -- periodo, así que sus líneas activas pasan lo planeado a ejecutado y el documento toma como

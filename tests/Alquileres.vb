@@ -1055,4 +1055,82 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "ALQ-11: consultas de documentos del alquiler"
+    ''' <summary>Una remisión (RS) o una entrada (EN) del alquiler en la sucursal, cerrada en la fecha, con una línea del catálogo.</summary>
+    Private Shared Function f_int_movimiento(ByVal p_bol_salida As Boolean, ByVal p_int_padre As Integer, ByVal p_int_sucursal As Integer, ByVal p_dat_cierre As Date, ByVal p_int_catalogo As Integer, ByVal p_dbl_cantidad As Double) As Integer
+        Dim l_int_id As Integer
+        If p_bol_salida Then
+            Dim l_obj As New doc_documento_salida(c_int_usuario) With {.a_int_id_subtipoDocumento = 7, .a_int_id_documento = p_int_padre, .a_int_id_sucursal = p_int_sucursal, .a_dat_fechaCierre_ff = p_dat_cierre, .a_int_id_estadoTipoDocumento = 64, .a_str_prefijo = "RS"}
+            Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+            l_int_id = l_obj.a_int_id
+        Else
+            Dim l_obj As New doc_documento_entrada(c_int_usuario) With {.a_int_id_subtipoDocumento = 6, .a_int_id_documento = p_int_padre, .a_int_id_sucursal = p_int_sucursal, .a_dat_fechaCierre_ff = p_dat_cierre, .a_int_id_estadoTipoDocumento = 54, .a_str_prefijo = "EN"}
+            Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+            l_int_id = l_obj.a_int_id
+        End If
+        If p_int_catalogo > 0 Then
+            Dim l_int_item As Integer = f_int_item(l_int_id, p_int_catalogo, p_dbl_cantidad, 10)
+            tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado=" & p_dbl_cantidad & " where id=" & l_int_item)
+        End If
+        Return l_int_id
+    End Function
+
+    <Fact>
+    Public Sub ALQ_11_consultaLoFacturadoYLosDocumentosDelAlquiler()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_int_catalogo As Integer = f_int_catalogo("Andamio " & l_str_marca, 10)
+        ' Dos equipos facturados, uno sin facturar y un elemento no serializado facturado.
+        Dim l_intV_lineas As Integer() = {f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "I1" & l_str_marca, 0), l_int_sucursal, New Date(2025, 1, 2)),
+                                          f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "I2" & l_str_marca, 0), l_int_sucursal, New Date(2025, 1, 2)),
+                                          f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "I3" & l_str_marca, 0), l_int_sucursal, New Date(2025, 1, 2)),
+                                          f_int_linea(l_obj_doc.a_int_id, 0, 5, New Date(2025, 1, 2))}
+        tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set fechaUltimaFactura_fh='2025-02-01' where id in (" & l_intV_lineas(0) & "," & l_intV_lineas(3) & ")")
+        tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set fechaUltimaFactura_fh='2025-03-01' where id=" & l_intV_lineas(1))
+        tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set id_catalogo=" & l_int_catalogo & " where id=" & l_intV_lineas(3))
+
+        Assert.Equal({l_intV_lineas(1), l_intV_lineas(0)}, doc_Alquiler.f_dtt_facturasAlquilerEquipo(l_obj_doc.a_int_id, c_str_eid).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).ToArray())
+        Assert.Equal({l_intV_lineas(3)}, doc_Alquiler.f_dtt_facturasAlquilerNoSerializado(l_obj_doc.a_int_id, c_str_eid).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).ToArray())
+
+        ' Los documentos que cuelgan del alquiler.
+        Dim l_int_rs As Integer = f_int_movimiento(True, l_obj_doc.a_int_id, l_int_sucursal, New Date(2025, 2, 1), l_int_catalogo, 10)
+        Dim l_int_en As Integer = f_int_movimiento(False, l_obj_doc.a_int_id, l_int_sucursal, New Date(2025, 2, 10), l_int_catalogo, 4)
+        Dim l_int_ot As Integer = f_int_ot(0, l_obj_doc.a_int_id, l_int_tercero)
+        Assert.Equal(4, doc_Alquiler.f_dtt_docsEnAlquiler(l_int_rs, c_str_eid).Rows.Count)
+        Assert.Equal(0, doc_Alquiler.f_dtt_docsEnAlquiler(l_int_ot, c_str_eid).Rows.Count)
+        Dim l_int_alquiler As Integer = -1
+        Assert.True(doc_Alquiler.f_bol_perteneceAUnAlquiler(l_int_rs, l_int_alquiler))
+        Assert.Equal(l_obj_doc.a_int_id, l_int_alquiler)
+        Assert.False(doc_Alquiler.f_bol_perteneceAUnAlquiler(l_int_ot, l_int_alquiler))
+        Assert.Equal(0, l_int_alquiler)
+        Assert.True(doc_Alquiler.f_bol_docHijoALQ(New doc_documento(l_int_en, c_int_usuario)))
+        Assert.False(doc_Alquiler.f_bol_docHijoALQ(New doc_documento(l_obj_doc.a_int_id, c_int_usuario)))
+        ' Solo la remisión tiene movimiento de equipos en el alquiler.
+        tablas.f_dtt_ejecutarcomando("insert into equ_trazabilidad (eid, active, id_equipo, id_documento, `id_documento.alquiler`) values ('01', 1, 1, " & l_int_rs & ", " & l_obj_doc.a_int_id & ")")
+        Assert.True(New doc_Alquiler().f_bol_registroTraza(l_int_rs))
+        Assert.False(New doc_Alquiler().f_bol_registroTraza(l_int_en))
+
+        ' Saldo de un elemento no serializado en la sucursal: lo despachado menos lo devuelto a la fecha.
+        Assert.Equal(10.0, New doc_Alquiler().f_dbl_obtenerSaldohistorico(New Date(2025, 2, 5), l_obj_doc.a_int_id, l_int_catalogo, l_int_sucursal, 0))
+        Assert.Equal(6.0, New doc_Alquiler().f_dbl_obtenerSaldohistorico(New Date(2025, 3, 1), l_obj_doc.a_int_id, l_int_catalogo, l_int_sucursal, 0))
+        Assert.Equal(10.0, New doc_Alquiler().f_dbl_obtenerSaldohistorico(New Date(2025, 3, 1), l_obj_doc.a_int_id, l_int_catalogo, l_int_sucursal, l_int_en))
+        Assert.Equal(0.0, New doc_Alquiler().f_dbl_obtenerSaldohistorico(New Date(2025, 3, 1), l_obj_doc.a_int_id, l_int_catalogo, l_int_sucursal + 1, 0))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_11_sucursalesYSubtipoDeAlquiler()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Assert.False(doc_Alquiler.f_bol_sucursalParaAlquiler(l_int_sucursal, c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update ter_sucursal set paraAlquiler=1 where id=" & l_int_sucursal)
+        Assert.True(doc_Alquiler.f_bol_sucursalParaAlquiler(l_int_sucursal, c_str_eid))
+        Assert.Equal(16, doc_Alquiler.f_int_subtipoAlquiler(c_str_eid))
+        Assert.Equal(16, Alquiler.f_int_subtipoAlquiler(c_str_eid))
+        Assert.Equal(0, Alquiler.f_int_subtipoAlquiler("99"))
+    End Sub
+#End Region
+
 End Class
