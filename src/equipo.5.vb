@@ -395,9 +395,9 @@ Partial Public Class Equipo
                     Dim docsPorEquipo As String = arrayDoc(index)
                     ' One equipment's open rentals are separated by ".".
                     For Each doc As String In docsPorEquipo.Split(".")
-                        If doc.Contains("") Then
-                            miRegistro("id_alquilerEquipo") = doc.Split("")(0) ' id del documento de alquiler del equipo componente
-                            miRegistro("detalleAlquilerEquipo") &= "," & doc.Split("")(1) 'detalle del documento
+                        If doc.Contains("$") Then
+                            miRegistro("id_alquilerEquipo") = doc.Split("$")(0) ' id del documento de alquiler del equipo componente
+                            miRegistro("detalleAlquilerEquipo") &= "," & doc.Split("$")(1) 'detalle del documento
                         Else
                             miRegistro("id_alquilerEquipo") = 0
                             miRegistro("detalleAlquilerEquipo") = ""

@@ -58,6 +58,7 @@ Public Class Alquileres
             .a_int_id_documento_alquiler = p_int_alquiler
             .a_int_id_equipo = p_int_equipo
             .a_int_id_sucursal = p_int_sucursal
+            .a_int_id_tercero = New ter_sucursal(p_int_sucursal, c_int_usuario).a_int_id_tercero
             .a_dbl_valorPeriodo = p_dbl_valor
             .a_dat_fechaDespacho_ff = p_dat_despacho
             .a_int_estadoalquiler = p_int_estado
@@ -1130,6 +1131,79 @@ Public Class Alquileres
         Assert.Equal(16, doc_Alquiler.f_int_subtipoAlquiler(c_str_eid))
         Assert.Equal(16, Alquiler.f_int_subtipoAlquiler(c_str_eid))
         Assert.Equal(0, Alquiler.f_int_subtipoAlquiler("99"))
+    End Sub
+#End Region
+
+#Region "ALQ-12: estado de alquiler y reserva de los equipos"
+    <Fact>
+    Public Sub ALQ_12_diceEnQueAlquilerEstaOQuienReservaCadaEquipo()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_patio As Integer = Datos.f_int_sucursal(l_int_tercero, "Patio " & l_str_marca)
+        tablas.f_dtt_ejecutarcomando("update ter_sucursal set paraAlquiler=1 where id=" & l_int_patio)
+        Dim l_int_alq1 As Integer = f_obj_alquiler(l_int_tercero, "1" & l_str_marca).a_int_id
+        Dim l_int_alq2 As Integer = f_obj_alquiler(l_int_tercero, "2" & l_str_marca).a_int_id
+        Dim l_int_alquilado As Integer = f_int_equipoModelo(l_int_sucursal, "A1" & l_str_marca, 0)
+        Dim l_int_doble As Integer = f_int_equipoModelo(l_int_sucursal, "A2" & l_str_marca, 0)
+        Dim l_int_libre As Integer = f_int_equipoModelo(l_int_sucursal, "A3" & l_str_marca, 0)
+        Dim l_int_reservado As Integer = f_int_equipoModelo(l_int_patio, "A4" & l_str_marca, 0)
+        f_int_lineaAlquilada(l_int_alq1, l_int_alquilado, l_int_sucursal, New Date(2025, 1, 5))
+        f_int_lineaAlquilada(l_int_alq1, l_int_doble, l_int_sucursal, New Date(2025, 1, 5))
+        f_int_lineaAlquilada(l_int_alq2, l_int_doble, l_int_sucursal, New Date(2025, 1, 6))
+        f_int_linea(l_int_alq2, l_int_reservado, 10, Today.AddDays(10), 1, l_int_patio)
+        ' Una línea ya devuelta no cuenta.
+        Dim l_int_devuelta As Integer = f_int_lineaAlquilada(l_int_alq2, l_int_libre, l_int_sucursal, New Date(2025, 1, 5))
+        tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set fechaDevolucion_ff='2025-02-01' where id=" & l_int_devuelta)
+        Dim l_str_equipos As String = l_int_alquilado & "," & l_int_doble & "," & l_int_libre & "," & l_int_reservado
+
+        Assert.Equal(l_int_alq1 & ",-1,0,0", Equipo.f_str_alquilerDeEquipos(l_str_equipos, c_str_eid))
+        Assert.Equal(l_int_alq1.ToString, Equipo.f_int_alquilerDelEquipo(l_int_alquilado, c_str_eid))
+        Assert.Equal("0,0,0," & l_int_alq2, Equipo.f_str_EquiposReservados(l_str_equipos, c_str_eid))
+        Assert.Equal(l_int_alq2, Equipo.f_int_equipoReservado(l_int_reservado, c_str_eid))
+        Assert.Equal(doc_Alquiler.enu_estadoEquipo.alquilado, Equipo.f_enu_estadoAlquilerEquipo(l_int_alquilado, l_int_alq1))
+        Assert.Equal(doc_Alquiler.enu_estadoEquipo.reservado, Equipo.f_enu_estadoAlquilerEquipo(l_int_reservado, l_int_alq2))
+        Assert.Equal(doc_Alquiler.enu_estadoEquipo.duplicado, Equipo.f_enu_estadoAlquilerEquipo(l_int_libre, l_int_alq1))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_12_detallaLosAlquileresAbiertosYElAlquilerActualDelEquipo()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        tablas.f_dtt_ejecutarcomando("update ter_tercero set tercero_nombreCorto='Cli" & l_str_marca & "' where id=" & l_int_tercero)
+        Dim l_int_alquilado As Integer = f_int_equipoModelo(l_int_sucursal, "W1" & l_str_marca, 0)
+        Dim l_int_reservado As Integer = f_int_equipoModelo(l_int_sucursal, "W2" & l_str_marca, 0)
+        Dim l_int_libre As Integer = f_int_equipoModelo(l_int_sucursal, "W3" & l_str_marca, 0)
+        Dim l_int_linea1 As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, l_int_alquilado, l_int_sucursal, New Date(2025, 1, 5))
+        Dim l_int_linea2 As Integer = f_int_linea(l_obj_doc.a_int_id, l_int_reservado, 10, Today.AddDays(10), 1, l_int_sucursal)
+        Dim l_str_alquilado As String = "al Cli" & l_str_marca & " " & FormatDateTime(New Date(2025, 1, 5), DateFormat.ShortDate)
+        Dim l_str_reservado As String = "re Cli" & l_str_marca & " " & FormatDateTime(Today.AddDays(10), DateFormat.ShortDate)
+
+        Assert.Equal(l_int_linea1 & "$" & l_str_alquilado & ",0," & l_int_linea2 & "$" & l_str_reservado,
+                     Equipo.f_str_alquilerDeEquiposDetalle(l_int_alquilado & "," & l_int_libre & "," & l_int_reservado, c_str_eid))
+
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id_equipo", GetType(Integer))
+        l_dtt.Columns.Add("equipo_serial", GetType(String))
+        l_dtt.Rows.Add(l_int_alquilado, "W1" & l_str_marca)
+        l_dtt.Rows.Add(l_int_libre, "W3" & l_str_marca)
+        l_dtt = Equipo.f_dtt_alquilerDeEquipos(l_dtt, c_str_eid)
+        Assert.Equal(l_int_linea1.ToString, l_dtt.Rows(0)("id_alquilerEquipo"))
+        Assert.Equal(l_str_alquilado, l_dtt.Rows(0)("detalleAlquilerEquipo"))
+        Assert.Equal("0", l_dtt.Rows(1)("id_alquilerEquipo"))
+        Assert.Equal("", l_dtt.Rows(1)("detalleAlquilerEquipo"))
+
+        ' El alquiler actual es aquel con un número impar de movimientos del equipo.
+        Dim l_int_rs As Integer = f_int_movimiento(True, l_obj_doc.a_int_id, l_int_sucursal, New Date(2025, 1, 5), 0, 0)
+        tablas.f_dtt_ejecutarcomando("insert into equ_trazabilidad (eid, active, id_equipo, id_documento, `id_documento.alquiler`) values ('01', 1, " & l_int_alquilado & ", " & l_int_rs & ", " & l_obj_doc.a_int_id & ")")
+        Assert.Equal(l_obj_doc.a_int_id, New doc_Alquiler().f_int_obtenerAlquilerActualEquipo(l_int_alquilado))
+        tablas.f_dtt_ejecutarcomando("insert into equ_trazabilidad (eid, active, id_equipo, `id_documento.alquiler`) values ('01', 1, " & l_int_alquilado & ", " & l_obj_doc.a_int_id & ")")
+        Assert.Equal(0, New doc_Alquiler().f_int_obtenerAlquilerActualEquipo(l_int_alquilado))
+        ' Un equipo del cliente del alquiler del documento.
+        Assert.True(New doc_Alquiler().f_bol_equipoEstaAlquiler(l_int_alquilado, l_int_rs))
+        Assert.False(New doc_Alquiler().f_bol_equipoEstaAlquiler(f_int_equipoModelo(Datos.f_int_sucursal(Datos.f_int_tercero("Otro " & l_str_marca), "Otra"), "W4" & l_str_marca, 0), l_int_rs))
     End Sub
 #End Region
 
