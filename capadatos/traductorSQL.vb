@@ -23,6 +23,7 @@ Namespace samm_datos
         Private Shared ReadOnly r_with As New Regex("^\s*with\s+(?!recursive\b)", RegexOptions.IgnoreCase)
         Private Shared ReadOnly r_exec As New Regex("^\s*exec(?:ute)?\s+([\w.]+)\s*(.*?)\s*;?\s*$", RegexOptions.IgnoreCase Or RegexOptions.Singleline)
         Private Shared ReadOnly r_fechaSinComillas As New Regex("(=|<|>)\s*\d{1,2}/\d{1,2}/\d{4}\b")
+        Private Shared ReadOnly r_fechaCero As New Regex("\b(\w+_f[fh])\s*(=|<>|<=|>=|<|>)\s*0(?![\d.])", RegexOptions.IgnoreCase)
         Private Shared ReadOnly r_sumaDias As New Regex("\b(getdate\s*\(\s*\)|\w+_f[fh])\s*([-+])\s*(\d+|\((?:[^()]|\([^()]*\))*\))", RegexOptions.IgnoreCase)
         Private Shared ReadOnly r_dbo As New Regex("\bdbo\.", RegexOptions.IgnoreCase)
         Private Shared ReadOnly r_comentario As New Regex("--(?=\S)")
@@ -70,6 +71,8 @@ Namespace samm_datos
             End If
             ' 9. Una fecha sin comillas (1/1/1900) vale 0 en T-SQL, es decir 1900-01-01.
             s = r_fechaSinComillas.Replace(s, "$1'1900-01-01'")
+            ' 9b. Una fecha comparada con el número 0 se compara con 1900-01-01 (la fecha 0 de T-SQL).
+            s = r_fechaCero.Replace(s, "$1 $2 '1900-01-01'")
             ' 10. fecha +/- número de días.
             s = r_sumaDias.Replace(s, "($1 $2 INTERVAL $3 DAY)")
             ' 11. dbo.f(...) -> f(...)

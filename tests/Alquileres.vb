@@ -1207,4 +1207,173 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "ALQ-13: el alquiler al cerrar o cancelar despachos y devoluciones"
+    ''' <summary>Enlaza la línea del alquiler con un ítem nuevo del documento (el serial o el elemento despachado).</summary>
+    Private Shared Function f_int_enlace(ByVal p_int_documento As Integer, ByVal p_int_linea As Integer, ByVal p_int_catalogo As Integer, ByVal p_dbl_cantidad As Double) As Integer
+        Dim l_int_item As Integer = f_int_item(p_int_documento, p_int_catalogo, p_dbl_cantidad, 10)
+        tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado=" & p_dbl_cantidad & " where id=" & l_int_item)
+        Dim l_obj As New alq_detallealquiler_itemdocumento(c_int_usuario) With {.a_int_id_detallealquiler = p_int_linea, .a_int_id_itemdocumento = l_int_item}
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_int_item
+    End Function
+
+    Private Shared Sub s_traza(ByVal p_int_equipo As Integer, ByVal p_int_documento As Integer, ByVal p_int_alquiler As Integer)
+        tablas.f_dtt_ejecutarcomando("insert into equ_trazabilidad (eid, active, id_equipo, id_documento, `id_documento.alquiler`, fecha_ff) values ('01', 1, " & p_int_equipo & ", " & p_int_documento & ", " & p_int_alquiler & ", '2025-01-01')")
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_13_alCerrarLaRemisionLasLineasQuedanAlquiladas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_obj_otro As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, "otro" & l_str_marca)
+        Dim l_int_catalogo As Integer = f_int_catalogo("Andamio " & l_str_marca, 10)
+        Dim l_dat_cierre As New Date(2025, 5, 20)
+        Dim l_int_rs As Integer = f_int_movimiento(True, l_obj_doc.a_int_id, l_int_sucursal, l_dat_cierre, 0, 0)
+        ' Dos equipos reservados en este alquiler; uno de ellos también reservado en otro.
+        Dim l_intV_equipos As Integer() = {f_int_equipoModelo(l_int_sucursal, "C1" & l_str_marca, 0), f_int_equipoModelo(l_int_sucursal, "C2" & l_str_marca, 0)}
+        Dim l_intV_lineas As New List(Of Integer)
+        For Each l_int_equipo As Integer In l_intV_equipos
+            l_intV_lineas.Add(f_int_linea(l_obj_doc.a_int_id, l_int_equipo, 100, New Date(1900, 1, 1), 1, l_int_sucursal))
+            f_int_enlace(l_int_rs, l_intV_lineas.Last, l_int_catalogo + 1000000, 1)
+            s_traza(l_int_equipo, l_int_rs, l_obj_doc.a_int_id)
+        Next
+        Dim l_int_reservaOtro As Integer = f_int_linea(l_obj_otro.a_int_id, l_intV_equipos(0), 100, New Date(1900, 1, 1), 1, l_int_sucursal)
+        ' Un elemento no serializado reservado para la sucursal.
+        Dim l_int_lineaElemento As Integer = f_int_linea(l_obj_doc.a_int_id, 0, 5, New Date(1900, 1, 1), 1, l_int_sucursal)
+        tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set id_catalogo=" & l_int_catalogo & " where id=" & l_int_lineaElemento)
+        f_int_enlace(l_int_rs, l_int_lineaElemento, l_int_catalogo, 10)
+
+        Assert.Equal("", doc_Alquiler.f_str_EjecReservarNoserializados(New doc_documento(l_int_rs, c_int_usuario), l_obj_doc.a_int_id, c_str_uid, l_dat_cierre, c_str_eid, c_int_usuario))
+
+        For Each l_int_linea As Integer In l_intV_lineas
+            Dim l_obj_linea As New equ_detalleAlquiler(l_int_linea, c_int_usuario)
+            Assert.Equal(2, l_obj_linea.a_int_estadoalquiler)
+            Assert.Equal("ALQ", l_obj_linea.a_str_detalleAlquiler_codigo)
+            Assert.Equal(l_dat_cierre, l_obj_linea.a_dat_fechaDespacho_ff)
+        Next
+        Dim l_obj_elemento As New equ_detalleAlquiler(l_int_lineaElemento, c_int_usuario)
+        Assert.Equal(10, l_obj_elemento.a_int_cantidadAlquilada)
+        Assert.Equal(2, l_obj_elemento.a_int_estadoalquiler)
+        Assert.Equal(l_dat_cierre, l_obj_elemento.a_dat_fechaDespacho_ff)
+        ' La reserva del mismo equipo en el otro alquiler queda perdida.
+        Dim l_obj_perdida As New equ_detalleAlquiler(l_int_reservaOtro, c_int_usuario)
+        Assert.Equal(4, l_obj_perdida.a_int_estadoalquiler)
+        Assert.Equal("PER", l_obj_perdida.a_str_detalleAlquiler_codigo)
+        Assert.Contains("Reserva perdida por: RS-", l_obj_perdida.a_str_detalleAlquiler)
+
+        ' Las trazas del despacho toman la fecha de cierre.
+        Assert.Equal("", Equipo.f_str_actualizarTrazasEquipoAlquiler(New doc_documento(l_int_rs, c_int_usuario), l_dat_cierre, c_int_usuario))
+        Assert.Equal(2, CInt(f_obj_valor("select count(*) from equ_trazabilidad where fecha_ff='2025-05-20' and id_documento=" & l_int_rs)))
+
+        ' Un despacho no serializado a una sucursal sin línea propia es un error de lógica.
+        Dim l_int_sucursal2 As Integer = Datos.f_int_sucursal(l_int_tercero, "Otra " & l_str_marca)
+        Dim l_int_rs2 As Integer = f_int_movimiento(True, l_obj_doc.a_int_id, l_int_sucursal2, l_dat_cierre, 0, 0)
+        f_int_enlace(l_int_rs2, l_int_lineaElemento, l_int_catalogo, 3)
+        Dim l_exc As Exception = Assert.ThrowsAny(Of Exception)(Function() doc_Alquiler.f_str_EjecReservarNoserializados(New doc_documento(l_int_rs2, c_int_usuario), l_obj_doc.a_int_id, c_str_uid, l_dat_cierre, c_str_eid, c_int_usuario))
+        Assert.StartsWith("Error de LOGICA en SAMM", l_exc.Message)
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_13_alCerrarLasEntradasLasLineasQuedanDevueltas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_int_catalogo As Integer = f_int_catalogo("Andamio " & l_str_marca, 10)
+        ' Despachados: un equipo y 10 andamios.
+        f_int_movimiento(True, l_obj_doc.a_int_id, l_int_sucursal, New Date(2025, 5, 1), l_int_catalogo, 10)
+        Dim l_int_equipo As Integer = f_int_equipoModelo(l_int_sucursal, "U1" & l_str_marca, 0)
+        Dim l_int_linea As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, l_int_equipo, l_int_sucursal, New Date(2025, 5, 1))
+        Dim l_int_lineaElemento As Integer = f_int_linea(l_obj_doc.a_int_id, 0, 5, New Date(2025, 5, 1), 2, l_int_sucursal)
+        tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set id_catalogo=" & l_int_catalogo & ", cantidadAlquilada=10 where id=" & l_int_lineaElemento)
+
+        ' Primera entrada: el equipo (ya devuelto por la página) y 4 andamios.
+        tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set estadoalquiler=3, detalleAlquiler_codigo='DEV', fechaDevolucion_ff='2025-05-30' where id=" & l_int_linea)
+        Dim l_int_en1 As Integer = f_int_movimiento(False, l_obj_doc.a_int_id, l_int_sucursal, New Date(2025, 6, 1), 0, 0)
+        f_int_enlace(l_int_en1, l_int_linea, l_int_catalogo + 1000000, 1)
+        s_traza(l_int_equipo, l_int_en1, l_obj_doc.a_int_id)
+        f_int_enlace(l_int_en1, l_int_lineaElemento, l_int_catalogo, 4)
+        Assert.Equal("", doc_Alquiler.f_str_EjecReservarNoserializados(New doc_documento(l_int_en1, c_int_usuario), l_obj_doc.a_int_id, c_str_uid, New Date(2025, 6, 1), c_str_eid, c_int_usuario))
+        Dim l_obj_linea As New equ_detalleAlquiler(l_int_linea, c_int_usuario)
+        Assert.Equal(3, l_obj_linea.a_int_estadoalquiler)
+        Assert.Equal("DEV", l_obj_linea.a_str_detalleAlquiler_codigo)
+        Assert.Equal(New Date(2025, 6, 1), l_obj_linea.a_dat_fechaDevolucion_ff)
+        Dim l_obj_elemento As New equ_detalleAlquiler(l_int_lineaElemento, c_int_usuario)
+        Assert.Equal(6, l_obj_elemento.a_int_cantidadAlquilada)
+        Assert.Equal(2, l_obj_elemento.a_int_estadoalquiler)
+        Assert.Equal(New Date(2025, 6, 1), l_obj_elemento.a_dat_fechaDevolucion_ff)
+
+        ' Segunda entrada con los 6 restantes: el elemento queda devuelto.
+        Dim l_int_en2 As Integer = f_int_movimiento(False, l_obj_doc.a_int_id, l_int_sucursal, New Date(2025, 6, 15), 0, 0)
+        f_int_enlace(l_int_en2, l_int_lineaElemento, l_int_catalogo, 6)
+        Assert.Equal("", doc_Alquiler.f_str_EjecReservarNoserializados(New doc_documento(l_int_en2, c_int_usuario), l_obj_doc.a_int_id, c_str_uid, New Date(2025, 6, 15), c_str_eid, c_int_usuario))
+        l_obj_elemento = New equ_detalleAlquiler(l_int_lineaElemento, c_int_usuario)
+        Assert.Equal(0, l_obj_elemento.a_int_cantidadAlquilada)
+        Assert.Equal(3, l_obj_elemento.a_int_estadoalquiler)
+        Assert.Equal(New Date(2025, 6, 15), l_obj_elemento.a_dat_fechaDevolucion_ff)
+
+        ' Si se cancela la primera entrada, la cantidad se rehace con los documentos cerrados restantes.
+        tablas.f_dtt_ejecutarcomando("update doc_documento set id_estadoTipoDocumento=55 where id=" & l_int_en1)
+        Assert.Equal("", doc_Alquiler.f_str_ajustarItemscancelados(New doc_documento(l_int_en1, c_int_usuario), c_int_usuario))
+        l_obj_elemento = New equ_detalleAlquiler(l_int_lineaElemento, c_int_usuario)
+        Assert.Equal(4, l_obj_elemento.a_int_cantidadAlquilada)
+        Assert.Equal("ALQ", l_obj_elemento.a_str_detalleAlquiler_codigo)
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_13_noCierraConMovimientosFacturadosDespuesDeLaFechaDeCorte()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca, True)
+        tablas.f_dtt_ejecutarcomando("update doc_documento set documento_numero=77 where id=" & l_obj_doc.a_int_id)
+        Dim l_int_rs As Integer = f_int_movimiento(True, l_obj_doc.a_int_id, l_int_sucursal, New Date(1900, 1, 1), 0, 0)
+        For Each l_str_serial As String In {"Y1", "Y2"}
+            Dim l_int_linea As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, l_str_serial & l_str_marca, 0), l_int_sucursal, New Date(2025, 5, 1))
+            tablas.f_dtt_ejecutarcomando("update equ_detalleAlquiler set fechaUltimaFactura_fh='2025-06-30' where id=" & l_int_linea)
+            f_int_enlace(l_int_rs, l_int_linea, f_int_catalogo("Serial " & l_str_serial, 0), 1)
+        Next
+
+        ' Antes del último corte facturado no se cierra y queda el comentario.
+        Assert.Equal("No se puede cerrar el documento: existen movimientos del alquiler posteriores a la fecha de cierre",
+                     doc_Alquiler.f_str_puedecerrarDOCALQ(l_int_rs, l_obj_doc.a_int_id, New Date(2025, 6, 10), c_int_usuario, c_str_eid, c_str_uid))
+        Dim l_dtr As DataRow = f_dtt("select documentoComentario, comentario, cerrada from doc_documentoComentario where id_documento=" & l_int_rs).Rows(0)
+        Assert.Equal("Cierre con movimientos de alquiler posteriores", l_dtr("documentoComentario"))
+        Assert.StartsWith("Existen movimientos con fecha posterior a la fecha de corte: ALQ-77 (", l_dtr("comentario").ToString)
+        Assert.True(CBool(l_dtr("cerrada")))
+        ' Después del corte sí.
+        Assert.Equal("", doc_Alquiler.f_str_puedecerrarDOCALQ(l_int_rs, l_obj_doc.a_int_id, New Date(2025, 7, 1), c_int_usuario, c_str_eid, c_str_uid))
+
+        ' Con preliquidaciones del alquiler fechadas después del corte tampoco.
+        Datos.s_config("ots", "subtipoPreliquidacionCliente", "5")
+        Dim l_obj_pre As New doc_documento_cotizacion(c_int_usuario) With {.a_int_id_subtipoDocumento = 5, .a_int_id_documento = l_obj_doc.a_int_id, .a_dat_fecha_fh = New Date(2025, 6, 20)}
+        Assert.Equal("", l_obj_pre.f_strInsertar(c_str_uid, c_str_eid))
+        Assert.Equal("val_No se puede cerrar el documento: existen movimientos del alquiler posteriores a la fecha de cierre",
+                     doc_Alquiler.f_str_puedecerrarDOCOCALQ(l_int_rs, l_obj_doc.a_int_id, New Date(2025, 6, 10), c_int_usuario, c_str_eid, c_str_uid))
+        Assert.Equal(2, CInt(f_obj_valor("select count(*) from doc_documentoComentario where cerrada=1 and id_documento=" & l_int_rs)))
+        Assert.Equal("", doc_Alquiler.f_str_puedecerrarDOCOCALQ(l_int_rs, l_obj_doc.a_int_id, New Date(2025, 6, 25), c_int_usuario, c_str_eid, c_str_uid))
+    End Sub
+
+    <Fact>
+    Public Sub ALQ_13_alCerrarLaOTDeEntregaLasLineasTomanLaFecha()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_obj_doc As doc_documento_alquiler = f_obj_alquiler(l_int_tercero, l_str_marca)
+        Dim l_int_ot As Integer = f_int_ot(0, l_obj_doc.a_int_id, l_int_tercero)
+        Dim l_int_alquilada As Integer = f_int_lineaAlquilada(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "J1" & l_str_marca, 0), l_int_sucursal, New Date(2025, 5, 1))
+        Dim l_int_devuelta As Integer = f_int_linea(l_obj_doc.a_int_id, f_int_equipoModelo(l_int_sucursal, "J2" & l_str_marca, 0), 10, New Date(2025, 5, 1), 3, l_int_sucursal)
+        f_int_enlace(l_int_ot, l_int_alquilada, f_int_catalogo("J1", 0), 1)
+        f_int_enlace(l_int_ot, l_int_devuelta, f_int_catalogo("J2", 0), 1)
+
+        Assert.Equal("", doc_Alquiler.f_str_actualizarFechasDetalleAlquiler(New doc_documento(l_int_ot, c_int_usuario), l_obj_doc.a_int_id, c_str_uid, New Date(2025, 7, 2), c_str_eid, c_int_usuario))
+
+        Assert.Equal(New Date(2025, 7, 2), New equ_detalleAlquiler(l_int_alquilada, c_int_usuario).a_dat_fechaDespacho_ff)
+        Assert.Equal(New Date(2025, 7, 2), New equ_detalleAlquiler(l_int_devuelta, c_int_usuario).a_dat_fechaDevolucion_ff)
+        Assert.Equal(New Date(2025, 5, 1), New equ_detalleAlquiler(l_int_devuelta, c_int_usuario).a_dat_fechaDespacho_ff)
+    End Sub
+#End Region
+
 End Class
