@@ -2753,6 +2753,22 @@ BEGIN
     SELECT '' AS mensaje;
   END IF;
 END//
+
+-- Las características de un equipo prestado (prestamo.f_dttHerramientas las muestra como sus
+-- observaciones): cada característica del equipo (atributo no variable) con el último valor
+-- registrado hasta la fecha del préstamo (el texto de la opción si es de lista), como
+-- "atributo: valor", separadas por comas y en orden de atributo; '' si no tiene.
+CREATE FUNCTION f_caracterisiticasEquipoPrestado(p_idEquipo INT, p_idPrestamo INT) RETURNS TEXT READS SQL DATA
+BEGIN
+  DECLARE v_fecha DATETIME DEFAULT NULL;
+  SELECT fechaPrestamo_ff INTO v_fecha FROM equ_prestamo WHERE id = p_idPrestamo;
+  RETURN IFNULL((SELECT GROUP_CONCAT(CONCAT(a.atributo, ': ', IF(ea.id_opcionAtributo > 0, IFNULL(o.opcionAtributo, ea.equipoAtributo), ea.equipoAtributo)) ORDER BY a.atributo SEPARATOR ', ')
+    FROM equ_equipoAtributo ea JOIN cat_atributo a ON a.id = ea.id_atributo AND a.esVariable = 0
+    LEFT JOIN equ_opcionAtributo o ON o.id = ea.id_opcionAtributo
+    WHERE ea.active = 1 AND ea.id_equipo = p_idEquipo
+      AND ea.id = (SELECT x.id FROM equ_equipoAtributo x WHERE x.active = 1 AND x.id_equipo = ea.id_equipo AND x.id_atributo = ea.id_atributo
+                   AND (v_fecha IS NULL OR x.fecha_ff <= v_fecha) ORDER BY x.fecha_ff DESC, x.id DESC LIMIT 1)), '');
+END//
 DELIMITER ;
 
 

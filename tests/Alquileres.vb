@@ -1376,4 +1376,125 @@ Public Class Alquileres
     End Sub
 #End Region
 
+#Region "PRE-1 y PRE-2: préstamos"
+    ''' <summary>Un préstamo hecho en la fecha dada por un usuario que entrega, con los equipos dados.</summary>
+    Private Shared Function f_obj_prestamo(ByVal p_str_marca As String, ByVal p_dat_fecha As Date, ByVal ParamArray p_intV_equipos() As Integer) As equ_prestamo
+        Dim l_obj_usuario As New seg_usuario(Datos.f_int_usuario("Entrega " & p_str_marca), c_int_usuario)
+        l_obj_usuario.a_str_telefono = "300" & p_str_marca.Substring(0, 4)
+        Assert.Equal("", l_obj_usuario.f_strActualizar())
+        Dim l_obj As New equ_prestamo(c_int_usuario) With {.a_dat_fechaPrestamo_ff = p_dat_fecha, .a_int_id_usuario_entrego = l_obj_usuario.a_int_id, .a_int_id_estadoPrestamo = 1}
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        For Each l_int_equipo As Integer In p_intV_equipos
+            tablas.f_dtt_ejecutarcomando("insert into equ_prestamo_equipo (eid, active, id_prestamo, id_equipo) values ('01', 1, " & l_obj.a_int_id & ", " & l_int_equipo & ")")
+        Next
+        Return l_obj
+    End Function
+
+    Private Shared Function f_dtt_lecturas(ByVal ParamArray p_objV() As Object) As DataTable
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id", GetType(Integer))
+        l_dtt.Columns.Add("horometro", GetType(Double))
+        l_dtt.Columns.Add("fecha", GetType(Date))
+        For i As Integer = 0 To p_objV.Length - 1 Step 3
+            l_dtt.Rows.Add(p_objV(i), p_objV(i + 1), p_objV(i + 2))
+        Next
+        Return l_dtt
+    End Function
+
+    <Fact>
+    Public Sub PRE_1_prestaLosEquiposALaSucursalDelCliente()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_bodega As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Taller " & l_str_marca), "Taller " & l_str_marca)
+        Dim l_int_conHorometro As Integer = f_int_equipoModelo(l_int_bodega, "L1" & l_str_marca, 100)
+        Dim l_int_sinHorometro As Integer = f_int_equipoModelo(l_int_bodega, "L2" & l_str_marca, 0, False)
+        Dim l_int_movido As Integer = f_int_equipoModelo(l_int_bodega, "L3" & l_str_marca, 0, False)
+        ' Este equipo ya tiene un movimiento posterior al préstamo.
+        tablas.f_dtt_ejecutarcomando("insert into equ_trazabilidad (eid, active, id_equipo, fecha_ff, id_sucursal) values ('01', 1, " & l_int_movido & ", '2025-04-10', " & l_int_bodega & ")")
+        Dim l_dat_prestamo As New Date(2025, 4, 1)
+        Dim l_obj_prestamo As equ_prestamo = f_obj_prestamo(l_str_marca, l_dat_prestamo, l_int_conHorometro, l_int_sinHorometro, l_int_movido)
+        Dim l_obj_entrega As New seg_usuario(l_obj_prestamo.a_int_id_usuario_entrego, c_int_usuario)
+
+        Assert.Equal("", prestamo.f_str_prestar(l_obj_prestamo, l_int_tercero, l_int_sucursal, f_dtt_lecturas(l_int_conHorometro, 120.0, Now, l_int_sinHorometro, 7.0, Now, l_int_movido, 0.0, Now), c_str_eid, c_str_uid, c_int_usuario))
+
+        For Each l_int_equipo As Integer In {l_int_conHorometro, l_int_sinHorometro, l_int_movido}
+            Dim l_dtr As DataRow = f_dtt("select fecha_ff, id_sucursal, id_tercero from equ_trazabilidad where id_tipoTrazabilidad=4 and id_prestamo=" & l_obj_prestamo.a_int_id & " and id_equipo=" & l_int_equipo).Rows(0)
+            Assert.Equal(l_dat_prestamo, CDate(l_dtr("fecha_ff")))
+            Assert.Equal(l_int_sucursal, CInt(l_dtr("id_sucursal")))
+            Assert.Equal(l_int_tercero, CInt(l_dtr("id_tercero")))
+        Next
+        ' El equipo queda en la sucursal con el contacto de quien lo entregó; la lectura solo en el que lleva horómetro.
+        Dim l_obj_equipo As New equ_equipo(l_int_conHorometro, c_int_usuario)
+        Assert.Equal(l_int_sucursal, l_obj_equipo.a_int_id_sucursal)
+        Assert.Equal(l_int_tercero, l_obj_equipo.a_int_id_tercero)
+        Assert.Equal("Calle " & l_str_marca, l_obj_equipo.a_str_ubicacion)
+        Assert.Equal(l_obj_entrega.a_str_nombre, l_obj_equipo.a_str_nombreContacto)
+        Assert.Equal(l_obj_entrega.a_str_telefono, l_obj_equipo.a_str_telefonoContacto)
+        Assert.Equal(120.0, l_obj_equipo.a_dbl_horometroActual)
+        Assert.Equal(l_dat_prestamo, l_obj_equipo.a_dat_ultimaLectura_fh)
+        Assert.Equal(0.0, New equ_equipo(l_int_sinHorometro, c_int_usuario).a_dbl_horometroActual)
+        Assert.Equal(l_int_bodega, New equ_equipo(l_int_movido, c_int_usuario).a_int_id_sucursal)
+        ' El horómetro no retrocede.
+        Assert.Equal("", prestamo.f_str_prestar(l_obj_prestamo, l_int_tercero, l_int_sucursal, f_dtt_lecturas(l_int_conHorometro, 90.0, Now), c_str_eid, c_str_uid, c_int_usuario))
+        Assert.Equal(120.0, New equ_equipo(l_int_conHorometro, c_int_usuario).a_dbl_horometroActual)
+
+        Assert.Equal("errorGuardar", prestamo.f_str_prestar(l_obj_prestamo, l_int_tercero, l_int_sucursal, Nothing, c_str_eid, c_str_uid, c_int_usuario))
+    End Sub
+
+    <Fact>
+    Public Sub PRE_2_recibeElPrestamoYListaSusHerramientas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer
+        Dim l_int_sucursal As Integer = f_int_cliente(l_str_marca, l_int_tercero)
+        Dim l_int_tercero2 As Integer
+        Dim l_int_taller As Integer = f_int_cliente("T" & l_str_marca, l_int_tercero2)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, "H1" & l_str_marca, 500)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, "H2" & l_str_marca, 0, False)
+        Dim l_obj_prestamo As equ_prestamo = f_obj_prestamo(l_str_marca, New Date(2025, 4, 1), l_int_eq1, l_int_eq2)
+        ' Características del primer equipo: color (cambió después del préstamo) y estado (de lista); una variable no cuenta.
+        Dim l_int_color As Integer = CInt(f_obj_valor("insert into cat_atributo (eid, active, atributo, esVariable) values ('01', 1, 'Color', 0); select last_insert_id()"))
+        Dim l_int_estado As Integer = CInt(f_obj_valor("insert into cat_atributo (eid, active, atributo, esVariable) values ('01', 1, 'Estado', 0); select last_insert_id()"))
+        Dim l_int_presion As Integer = CInt(f_obj_valor("insert into cat_atributo (eid, active, atributo, esVariable) values ('01', 1, 'Presion', 1); select last_insert_id()"))
+        Dim l_obj_opcion As New equ_opcionAtributo(c_int_usuario) With {.a_int_id_atributo = l_int_estado, .a_str_opcionAtributo = "Bueno"}
+        Assert.Equal("", l_obj_opcion.f_strInsertar(c_str_uid, c_str_eid))
+        For Each l_objV As Object() In {New Object() {l_int_color, "Rojo", 0, New Date(2025, 3, 1)}, New Object() {l_int_color, "Azul", 0, New Date(2025, 5, 1)},
+                                        New Object() {l_int_estado, "", l_obj_opcion.a_int_id, New Date(2025, 3, 2)}, New Object() {l_int_presion, "30", 0, New Date(2025, 3, 3)}}
+            Dim l_obj_atributo As New equ_equipoAtributo(c_int_usuario) With {.a_int_id_equipo = l_int_eq1, .a_int_id_atributo = CInt(l_objV(0)), .a_str_equipoAtributo = l_objV(1).ToString, .a_int_id_opcionAtributo = CInt(l_objV(2)), .a_dat_fecha_ff = CDate(l_objV(3))}
+            Assert.Equal("", l_obj_atributo.f_strInsertar(c_str_uid, c_str_eid))
+        Next
+
+        ' Sin sucursal de destino o sin equipos no se recibe.
+        Assert.Equal("sucursalVacia", prestamo.f_str_devolver(l_obj_prestamo, 0, f_dtt_lecturas(l_int_eq1, 450.0, New Date(2025, 5, 2)), c_str_eid, c_str_uid, c_int_usuario))
+        Assert.Equal("noEquipos", prestamo.f_str_devolver(l_obj_prestamo, l_int_taller, Nothing, c_str_eid, c_str_uid, c_int_usuario))
+        ' Vuelve el primero: el préstamo sigue abierto.
+        Assert.Equal("", prestamo.f_str_devolver(l_obj_prestamo, l_int_taller, f_dtt_lecturas(l_int_eq1, 450.0, New Date(2025, 5, 2)), c_str_eid, c_str_uid, c_int_usuario))
+        Assert.Equal(1, New equ_prestamo(l_obj_prestamo.a_int_id, c_int_usuario).a_int_id_estadoPrestamo)
+        Dim l_obj_equipo As New equ_equipo(l_int_eq1, c_int_usuario)
+        Assert.Equal(450.0, l_obj_equipo.a_dbl_horometroActual)
+        Assert.Equal(l_int_taller, l_obj_equipo.a_int_id_sucursal)
+        Assert.Equal(l_int_tercero2, l_obj_equipo.a_int_id_tercero)
+        Assert.Equal("Ana", l_obj_equipo.a_str_nombreContacto)
+        Assert.Equal("555", l_obj_equipo.a_str_telefonoContacto)
+        Dim l_dtr As DataRow = f_dtt("select id_tipoTrazabilidad, trazabilidad, horometro, fecha_ff, id_sucursal from equ_trazabilidad where id_tipoTrazabilidad=5 and id_equipo=" & l_int_eq1).Rows(0)
+        Assert.Equal("Devuelto por préstamo", l_dtr("trazabilidad"))
+        Assert.Equal(New Date(2025, 5, 2), CDate(l_dtr("fecha_ff")))
+        ' Vuelve el segundo: el préstamo queda devuelto.
+        Assert.Equal("", prestamo.f_str_devolver(l_obj_prestamo, l_int_taller, f_dtt_lecturas(l_int_eq2, 0.0, New Date(2025, 5, 3)), c_str_eid, c_str_uid, c_int_usuario))
+        Assert.Equal(3, New equ_prestamo(l_obj_prestamo.a_int_id, c_int_usuario).a_int_id_estadoPrestamo)
+
+        ' Las herramientas del préstamo, con su sucursal actual y sus características al prestarlas.
+        Dim l_dtt As DataTable = New prestamo(l_obj_prestamo.a_int_id).f_dttHerramientas(c_str_eid)
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Dim l_dtr_h1 As DataRow = l_dtt.Select("id_equipo=" & l_int_eq1)(0)
+        Assert.Equal("H1" & l_str_marca, l_dtr_h1("equ_equipo_equipo_serial"))
+        Assert.Equal(450.0, CDbl(l_dtr_h1("equ_equipo_horometroActual")))
+        Assert.Equal(New Date(2025, 5, 2), CDate(l_dtr_h1("equ_prestamo_equipo_fechadevolucion_fh")))
+        Assert.Equal("Sucursal T" & l_str_marca, l_dtr_h1("ter_sucursal_sucursal"))
+        Assert.Equal("Color: Rojo, Estado: Bueno", l_dtr_h1("equ_equipo_observaciones"))
+        Assert.Equal("", l_dtt.Select("id_equipo=" & l_int_eq2)(0)("equ_equipo_observaciones"))
+        Assert.Equal(0, New prestamo(0).f_dttHerramientas(c_str_eid).Rows.Count)
+    End Sub
+#End Region
+
 End Class
