@@ -961,8 +961,9 @@ CREATE TABLE `doc_flujoDocumento` (
   `id_subTipoDocumento_destino` INT NOT NULL DEFAULT 0,
   `id_subtipoDocumento_origen` INT NOT NULL DEFAULT 0,
   `replicarAtributos` BOOLEAN NOT NULL DEFAULT 0,
-  `replicarItems` BOOLEAN NOT NULL DEFAULT 0,
-  `replicarItemsActividades` BOOLEAN NOT NULL DEFAULT 0
+  `replicarItems` INT NOT NULL DEFAULT 0,
+  `replicarItemsActividades` INT NOT NULL DEFAULT 0,
+  `replicarcomentario` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `doc_itemDocumento` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -977,7 +978,7 @@ CREATE TABLE `doc_itemDocumento` (
   `costear` BOOLEAN NOT NULL DEFAULT 0,
   `esUrgente` BOOLEAN NOT NULL DEFAULT 0,
   `vencimientoGarantia_ff` DATETIME NOT NULL DEFAULT '1900-01-01',
-  `cantAuxiliar` DOUBLE NOT NULL DEFAULT 0,
+  `cantAuxiliar` DOUBLE NOT NULL DEFAULT 1,
   `cantidadEjecutado` DOUBLE NOT NULL DEFAULT 0,
   `cantidadPlaneado` DOUBLE NOT NULL DEFAULT 0,
   `costoEjecutado` DOUBLE NOT NULL DEFAULT 0,
@@ -2751,6 +2752,56 @@ UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1 WHERE id = 2;
 
 
 -- Alquileres y préstamos.
+
+DELIMITER //
+-- El tipo de un documento es el de su subtipo: el código solo escribe id_subtipoDocumento y lee
+-- id_tipodocumento (qué documentos son remisiones o entradas de un alquiler, al cerrarlos).
+CREATE TRIGGER doc_documento_tipoDelSubtipo_ins BEFORE INSERT ON doc_documento FOR EACH ROW
+  SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento)//
+CREATE TRIGGER doc_documento_tipoDelSubtipo_upd BEFORE UPDATE ON doc_documento FOR EACH ROW
+  SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento)//
+
+-- Procedimiento final de la preliquidación que se crea con un alquiler de mes anticipado
+-- (Alquiler.s_crearPreliquiDesdeCotizacion): la preliquidación cobra por adelantado el primer
+-- periodo, así que sus líneas activas pasan lo planeado a ejecutado y el documento toma como
+-- totales ejecutados la suma de sus líneas de primer nivel que se costean (como
+-- Documento.f_str_totalizarDocumento). Devuelve una fila con mensaje: '' o por qué no se hizo.
+CREATE PROCEDURE ejf_creaPreliDeAlquiler(IN p_id INT, IN p_eid VARCHAR(20), IN p_idUsuario INT, IN p_tiempo INT)
+BEGIN
+  IF NOT EXISTS (SELECT 1 FROM doc_documento d JOIN `doc_documento.cotizacion` c ON c.id = d.id
+                 JOIN `doc_documento.alquiler` a ON a.id = d.id_documento WHERE d.id = p_id AND d.active = 1) THEN
+    SELECT 'El documento no es una preliquidación de un alquiler' AS mensaje;
+  ELSE
+    UPDATE doc_itemDocumento SET cantidadEjecutado = cantidadPlaneado, valorUnitarioEjecutado = valorUnitarioPlaneado,
+      dtoEjecutado = dtoPlaneado, subtotalEjecutado = subtotalPlaneado, ivaEjecutado = ivaPlaneado, totalEjecutado = totalPlaneado,
+      costoEjecutado = costoPlaneado, fechaModificacion = NOW(6), id_usuario_modifico = p_idUsuario
+    WHERE id_documento = p_id AND active = 1;
+    UPDATE doc_documento d JOIN (SELECT IFNULL(SUM(totalEjecutado), 0) AS total, IFNULL(SUM(subtotalEjecutado), 0) AS subtotal,
+        IFNULL(SUM(dtoEjecutado), 0) AS descuento, IFNULL(SUM(costoEjecutado), 0) AS costo, IFNULL(SUM(ivaEjecutado), 0) AS iva
+        FROM doc_itemDocumento WHERE id_documento = p_id AND active = 1 AND id_itemDocumento_superior = 0 AND costear = 1) i
+      SET d.total = i.total, d.subtotal = i.subtotal, d.descuento = i.descuento, d.costo = i.costo, d.iva = i.iva,
+        d.fechaModificacion = NOW(6), d.id_usuario_modifico = p_idUsuario
+    WHERE d.id = p_id;
+    SELECT '' AS mensaje;
+  END IF;
+END//
+
+-- Las características de un equipo prestado (prestamo.f_dttHerramientas las muestra como sus
+-- observaciones): cada característica del equipo (atributo no variable) con el último valor
+-- registrado hasta la fecha del préstamo (el texto de la opción si es de lista), como
+-- "atributo: valor", separadas por comas y en orden de atributo; '' si no tiene.
+CREATE FUNCTION f_caracterisiticasEquipoPrestado(p_idEquipo INT, p_idPrestamo INT) RETURNS TEXT READS SQL DATA
+BEGIN
+  DECLARE v_fecha DATETIME DEFAULT NULL;
+  SELECT fechaPrestamo_ff INTO v_fecha FROM equ_prestamo WHERE id = p_idPrestamo;
+  RETURN IFNULL((SELECT GROUP_CONCAT(CONCAT(a.atributo, ': ', IF(ea.id_opcionAtributo > 0, IFNULL(o.opcionAtributo, ea.equipoAtributo), ea.equipoAtributo)) ORDER BY a.atributo SEPARATOR ', ')
+    FROM equ_equipoAtributo ea JOIN cat_atributo a ON a.id = ea.id_atributo AND a.esVariable = 0
+    LEFT JOIN equ_opcionAtributo o ON o.id = ea.id_opcionAtributo
+    WHERE ea.active = 1 AND ea.id_equipo = p_idEquipo
+      AND ea.id = (SELECT x.id FROM equ_equipoAtributo x WHERE x.active = 1 AND x.id_equipo = ea.id_equipo AND x.id_atributo = ea.id_atributo
+                   AND (v_fecha IS NULL OR x.fecha_ff <= v_fecha) ORDER BY x.fecha_ff DESC, x.id DESC LIMIT 1)), '');
+END//
+DELIMITER ;
 
 
 -- Equipos.
