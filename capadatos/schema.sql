@@ -261,7 +261,7 @@ CREATE TABLE `cat_posicion` (
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `id_equipo` INT NOT NULL DEFAULT 0,
-  `posicion` INT NOT NULL DEFAULT 0
+  `posicion` TEXT NOT NULL DEFAULT ''
 );
 CREATE TABLE `cat_pruebaCheckList` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
