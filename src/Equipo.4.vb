@@ -11,11 +11,11 @@ Partial Public Class Equipo
         Dim bln_esUltimoHorometro As Boolean
         'Verifica que no exista otro horometro posterior al que se inicio
         Dim dtt_horometros As DataTable = capadatos.samm_datos.equ_trazabilidad.f_dttequ_trazabilidades( _
-                                                    "id_tipoTrazabilidad<>" & _
+                                                    "active=1 and id_tipoTrazabilidad<>" & _
                                                     3 & _
-                                                    " and id_ciclohorometro =(select max(id) from equ_cicloHorometro " & _
+                                                    " and id_ciclohorometro =isnull((select max(id) from equ_cicloHorometro " & _
                                                     "where active=1 and id_equipo=" & _
-                                                    p_obj_equipo.a_int_id & ") and horometro> " & p_dbl_horometro.ToString.Replace(",", ".") & _
+                                                    p_obj_equipo.a_int_id & "),0) and horometro> " & p_dbl_horometro.ToString.Replace(",", ".") & _
                                                     " and id_equipo >0 and  id_equipo=" & p_obj_equipo.a_int_id, _
                                                     "1", _
                                                     "count(*)", p_obj_equipo.f_str_getEid)
@@ -111,7 +111,7 @@ Partial Public Class Equipo
     ''' </summary>
     Public Shared Function f_dtr_ultimoHorometro(ByVal p_int_idEquipo As Integer) As DataRow
         Dim dtt_horometros As DataTable = capadatos.samm_datos.equ_trazabilidad.f_dttequ_trazabilidades( _
-                                                     "id_tipoTrazabilidad<>" & _
+                                                     "active=1 and id_tipoTrazabilidad<>" & _
                                                      3 & _
                                                      " and id_equipo >0 and  id_equipo=" & p_int_idEquipo, _
                                                      "fecha_ff desc,id_cicloHorometro desc", _

@@ -258,7 +258,7 @@ Partial Public Class Equipo
             If p_dat_fechaLectura < Now Then
                 Dim obj_equipo As equ_equipo = New equ_equipo(p_int_idEquipo, -1)
                 If f_bol_manejaHorometro(obj_equipo.a_int_id_catalogo_equipo) Then
-                    Dim dttResultado As DataTable = equ_trazabilidad.f_dttequ_trazabilidades("id_tipoTrazabilidad not in (0,3) and id_equipo=" & p_int_idEquipo & " and id_cicloHorometro=" & p_int_ciclohorometro, "horometro,fecha_ff", "horometro,fecha_ff,id_cicloHorometro", obj_equipo.f_str_getEid)
+                    Dim dttResultado As DataTable = equ_trazabilidad.f_dttequ_trazabilidades("active=1 and id_tipoTrazabilidad not in (0,3) and id_equipo=" & p_int_idEquipo & " and id_cicloHorometro=" & p_int_ciclohorometro, "horometro,fecha_ff", "horometro,fecha_ff,id_cicloHorometro", obj_equipo.f_str_getEid)
                     Dim datMinimo As Date = #1/1/1900#
                     Dim datMaximo As Date = #12/31/9999#
                     Dim dtvEquipos As New DataView(dttResultado)

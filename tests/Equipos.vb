@@ -258,4 +258,202 @@ Public Class Equipos
     End Sub
 #End Region
 
+#Region "Horómetros"
+    <Fact>
+    Public Sub HOR_1_registraLecturasPorCadaFormaYLasValida()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "H" & l_str_marca, 0, f_int_modelo("Tractor " & l_str_marca, True))
+        Dim l_obj_doc As New doc_documento_ot(c_int_usuario)
+        Assert.Equal("", l_obj_doc.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into equ_estadoEquipo (eid, estadoEquipo, estadoEquipo_codigo) values ('01', 'Operativo', 'OP" & l_str_marca & "')")
+        Dim l_int_idEstado As Integer = CInt(equ_estadoEquipo.f_dttequ_estadoEquipos("estadoEquipo_codigo='OP" & l_str_marca & "'", "", "id", "01").Rows(0)(0))
+        Dim d As Date = s_dat_base
+
+        ' Cada forma en que las páginas registran una lectura.
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 100.0, d.AddDays(1), c_int_usuario))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 150.0, d.AddDays(2), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 200.0, d.AddDays(3), c_int_usuario, enu_tipoTraza.horometroEquipo, "Ronda"))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 250.0, d.AddDays(4), c_int_usuario, l_obj_doc.a_int_id))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 0, 300.0, d.AddDays(5), c_int_usuario))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 0, 350.0, d.AddDays(6), c_int_usuario, enu_tipoTraza.iniciaTurno, "Turno"))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 0, 400.0, d.AddDays(7), c_int_usuario, enu_tipoTraza.finTurno, "Fin", l_obj_doc.a_int_id))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 0, 450.0, d.AddDays(8), c_int_usuario, enu_tipoTraza.horometroEquipo, "", 0, 0))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 0, 500.0, d.AddDays(9), c_int_usuario, enu_tipoTraza.horometroEquipo, "", 0, 0, l_int_idEstado))
+        Dim l_dtt As DataTable = f_dtt_trazas(l_int_id)
+        Assert.Equal("0,7,7,0,0,1,2,7,7", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("id_tipoTrazabilidad").ToString)))
+        Assert.Equal("Hrs: 250", l_dtt.Rows(3)("trazabilidad"))
+        Assert.Equal(l_obj_doc.a_int_id, CInt(l_dtt.Rows(6)("id_documento")))
+        ' Corregir una lectura la deja con su tipo.
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, CInt(l_dtt.Rows(1)("id")), 160.0, d.AddDays(2), c_int_usuario, 0))
+        Dim l_obj_traza As New equ_trazabilidad(CInt(l_dtt.Rows(1)("id")), c_int_usuario)
+        Assert.Equal(160.0, l_obj_traza.a_dbl_horometro)
+        Assert.Equal(7, l_obj_traza.a_int_id_tipoTrazabilidad)
+        Dim l_obj_equipo As New equ_equipo(l_int_id, c_int_usuario)
+        Assert.Equal(500.0, l_obj_equipo.a_dbl_horometroActual)
+        Assert.Equal(d.AddDays(9), l_obj_equipo.a_dat_ultimaLectura_fh)
+        Assert.Equal(l_int_idEstado, l_obj_equipo.a_int_id_estadoEquipo)
+
+        ' Una lectura atrasada válida queda como traza y no cambia el horómetro del equipo.
+        Assert.Equal("", Equipo.f_str_horometroValido(180.0, l_int_id, d.AddDays(2).AddHours(5)))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 180.0, d.AddDays(2).AddHours(5), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Assert.Equal(500.0, New equ_equipo(l_int_id, c_int_usuario).a_dbl_horometroActual)
+        ' Menor que una lectura anterior o con fecha futura: no se registra.
+        Assert.Equal("horometroInvalido", Equipo.f_str_actualizarHorometro(l_int_id, 170.0, d.AddDays(5), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Assert.Equal("fechaInvalidaParaHorometro", Equipo.f_str_horometroValido(600.0, l_int_id, Now.AddDays(1)))
+        Assert.Equal(10, f_dtt_trazas(l_int_id).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub HOR_1_laLecturaReplanificaLasVisitasPorTrabajoDelContrato()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idCliente As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(l_int_idCliente, "Finca " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Cosechadora " & l_str_marca, True)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "V" & l_str_marca, 0, l_int_idModelo)
+        Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
+        l_obj_tempario.a_str_catalogo = "Servicio 250 " & l_str_marca
+        l_obj_tempario.a_int_periodoHoras = 250
+        Assert.Equal("", l_obj_tempario.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_catalogo.tempario] (eid, [id_catalogo.equipo], [id_catalogo.tempario]) values ('01', " & l_int_idModelo & ", " & l_obj_tempario.a_int_id & ")")
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 1000.0, s_dat_base, c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Dim l_obj_contrato As New cnt_contrato(c_int_usuario)
+        l_obj_contrato.a_str_contrato = "Contrato " & l_str_marca
+        l_obj_contrato.a_int_id_tercero = l_int_idCliente
+        l_obj_contrato.a_dat_fechaInicio_ff = s_dat_base.Date.AddDays(-10)
+        l_obj_contrato.a_dat_fechaFin_ff = Today.AddYears(1)
+        Assert.Equal("", l_obj_contrato.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_detalle As New cnt_contratoDetalleVisita(c_int_usuario)
+        l_obj_detalle.a_int_id_contrato = l_obj_contrato.a_int_id
+        l_obj_detalle.a_bol_porTrabajo = True
+        l_obj_detalle.a_dat_fecha_ff = l_obj_contrato.a_dat_fechaInicio_ff
+        Assert.Equal("", l_obj_detalle.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_contratoEquipo As New cnt_contratoEquipo(c_int_usuario)
+        l_obj_contratoEquipo.a_int_id_contrato = l_obj_contrato.a_int_id
+        l_obj_contratoEquipo.a_int_id_contratoDetalleVisita = l_obj_detalle.a_int_id
+        l_obj_contratoEquipo.a_int_id_equipo = l_int_id
+        l_obj_contratoEquipo.a_dat_fecha_ff = l_obj_contrato.a_dat_fechaInicio_ff
+        l_obj_contratoEquipo.a_dbl_promedio = 10
+        Assert.Equal("", l_obj_contratoEquipo.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update cnt_contratoEquipo set manejahorometro = 1 where id = " & l_obj_contratoEquipo.a_int_id)
+        Dim l_obj_visita As New cnt_visitaFija(c_int_usuario)
+        l_obj_visita.a_int_id_contratoEquipo = l_obj_contratoEquipo.a_int_id
+        l_obj_visita.a_int_id_contratoDetalleVisita = l_obj_detalle.a_int_id
+        l_obj_visita.a_int_id_catalogo_tempario = l_obj_tempario.a_int_id
+        l_obj_visita.a_bol_esPorTrabajo = True
+        l_obj_visita.a_dbl_horometro = 1250
+        l_obj_visita.a_dat_fecha_ff = s_dat_base.Date.AddDays(25)
+        Assert.Equal("", l_obj_visita.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+
+        Datos.s_config("con", "actualizarVisitas", "7")
+        Try
+            Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 1200.0, s_dat_base.AddDays(10), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Finally
+            tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and modulo='con' and config='actualizarVisitas'")
+        End Try
+        Assert.False(New cnt_visitaFija(l_obj_visita.a_int_id, c_int_usuario).a_bol_active)
+        Dim l_dtt As DataTable = cnt_visitaFija.f_dttcnt_visitaFijas("active=1 and id_contratoEquipo=" & l_obj_contratoEquipo.a_int_id, "fecha_ff", "horometro, fecha_ff", "01")
+        Assert.True(l_dtt.Rows.Count > 0)
+        Assert.Equal(1250.0, CDbl(l_dtt.Rows(0)("horometro")))
+        Assert.Equal(s_dat_base.Date.AddDays(15), CDate(l_dtt.Rows(0)("fecha_ff")).Date)
+    End Sub
+
+    <Fact>
+    Public Sub HOR_2_eliminaUnaLecturaYDevuelveElHorometroAnterior()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Cargador " & l_str_marca, True)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "D" & l_str_marca, 0, l_int_idModelo)
+        For i As Integer = 1 To 3
+            Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, i * 100.0, s_dat_base.AddDays(i), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Next
+        Dim l_dtt As DataTable = f_dtt_trazas(l_int_id)
+        ' Una lectura intermedia solo se desactiva.
+        Assert.Equal("", Equipo.f_str_eliminarTraza(CInt(l_dtt.Rows(1)("id")), l_int_id, c_int_usuario))
+        Assert.False(New equ_trazabilidad(CInt(l_dtt.Rows(1)("id")), c_int_usuario).a_bol_active)
+        Assert.Equal(300.0, New equ_equipo(l_int_id, c_int_usuario).a_dbl_horometroActual)
+        ' La última: el equipo vuelve a la lectura anterior que sigue activa.
+        Assert.Equal("", Equipo.f_str_eliminarTraza(CInt(l_dtt.Rows(2)("id")), l_int_id, c_int_usuario))
+        Dim l_obj_equipo As New equ_equipo(l_int_id, c_int_usuario)
+        Assert.Equal(100.0, l_obj_equipo.a_dbl_horometroActual)
+        Assert.Equal(s_dat_base.AddDays(1), l_obj_equipo.a_dat_ultimaLectura_fh)
+        ' Corregida la lectura equivocada, la nueva vuelve a ser la última.
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 250.0, s_dat_base.AddDays(4), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Assert.Equal(250.0, New equ_equipo(l_int_id, c_int_usuario).a_dbl_horometroActual)
+
+        ' La única lectura de un equipo no se puede eliminar.
+        Dim l_int_id2 As Integer = f_int_equipo(l_int_idSucursal, "D2" & l_str_marca, 0, l_int_idModelo)
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id2, 80.0, s_dat_base, c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Dim l_int_idTraza As Integer = CInt(f_dtt_trazas(l_int_id2).Rows(0)("id"))
+        Assert.Equal("horometroNoEliminable", Equipo.f_str_eliminarTraza(l_int_idTraza, l_int_id2, c_int_usuario))
+        Assert.True(New equ_trazabilidad(l_int_idTraza, c_int_usuario).a_bol_active)
+    End Sub
+
+    <Fact>
+    Public Sub HOR_3_importaLecturasDeUnArchivo()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Grupo " & l_str_marca, True)
+        Dim l_int_id1 As Integer = f_int_equipo(l_int_idSucursal, "I1" & l_str_marca, 0, l_int_idModelo)
+        Dim l_int_id2 As Integer = f_int_equipo(l_int_idSucursal, "I2" & l_str_marca, 0, l_int_idModelo)
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id2, 900.0, s_dat_base.AddDays(5), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("serial", GetType(String))
+        l_dtt.Columns.Add("horometro", GetType(Double))
+        l_dtt.Columns.Add("fecha", GetType(Date))
+        l_dtt.Rows.Add("I1" & l_str_marca, 120.0, s_dat_base.AddDays(1))
+        l_dtt.Rows.Add("I2" & l_str_marca, 950.0, s_dat_base.AddDays(6))
+        l_dtt.Rows.Add("I2" & l_str_marca, 100.0, s_dat_base.AddDays(7))
+        l_dtt.Rows.Add("NO" & l_str_marca, 10.0, s_dat_base)
+
+        Dim l_strV_lineas() As String = Equipo.f_str_actualizarHorometrosMasivo(l_dtt, "01", c_int_usuario).Split({vbCrLf}, StringSplitOptions.RemoveEmptyEntries)
+        Assert.Equal("Linea 1: Procesado", l_strV_lineas(0))
+        Assert.Equal("Linea 2: Procesado", l_strV_lineas(1))
+        Assert.Equal("Linea 3: SERIAL [I2" & l_str_marca & "] Horometro invalido", l_strV_lineas(2))
+        Assert.StartsWith("Linea 4: SERIAL [NO" & l_str_marca & "] Equipo no encontrado", l_strV_lineas(3))
+        Assert.Equal(120.0, New equ_equipo(l_int_id1, c_int_usuario).a_dbl_horometroActual)
+        Assert.Equal(950.0, New equ_equipo(l_int_id2, c_int_usuario).a_dbl_horometroActual)
+        Dim l_dtt_traza As DataTable = f_dtt_trazas(l_int_id2, "id_tipoTrazabilidad=7 and trazabilidad='horometroImportado'")
+        Assert.Equal(1, l_dtt_traza.Rows.Count)
+        Assert.Equal(s_dat_base.AddDays(6), CDate(l_dtt_traza.Rows(0)("fecha_ff")))
+    End Sub
+
+    <Fact>
+    Public Sub HOR_4_registraOverhaulReiniciaElHorometroYMuestraLosCiclos()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "O" & l_str_marca, 0, f_int_modelo("Motor " & l_str_marca, True))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 1500.0, s_dat_base.AddDays(1), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_equipo = l_int_id
+        Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_dat_fecha As Date = s_dat_base.AddDays(2)
+
+        ' Reparación mayor con reinicio: se cierra el ciclo y empieza uno nuevo en 0.
+        Assert.Equal("", Equipo.f_str_registrarOverhall(l_int_id, l_obj_ot.a_int_id, False, True, True, 1600.0, 0.0, l_dat_fecha, "Overhaul " & l_str_marca, c_int_usuario, Datos.c_str_uid, "01"))
+        Dim l_obj_equipo As New equ_equipo(l_int_id, c_int_usuario)
+        Assert.Equal(0.0, l_obj_equipo.a_dbl_horometroActual)
+        Dim l_dtt_ciclos As DataTable = Equipo.f_dtt_ciclosHorometro(l_int_id)
+        Assert.Equal(1, l_dtt_ciclos.Rows.Count)
+        Assert.Equal(1, CInt(l_dtt_ciclos.Rows(0)("nciclo")))
+        Dim l_dtt_trazas As DataTable = f_dtt_trazas(l_int_id, "id_tipoTrazabilidad=12")
+        Assert.Equal("1600:0,0:" & CInt(l_dtt_ciclos.Rows(0)("id")), String.Join(",", l_dtt_trazas.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("horometro")) & ":" & r("id_cicloHorometro").ToString)))
+        Dim l_dtt_overhaul As DataTable = Equipo.f_dtt_overHaults(l_int_id)
+        Assert.Equal("Lectura: 1600 Hrs.", l_dtt_overhaul.Rows(0)("overhall"))
+        Assert.Equal(l_obj_ot.a_int_id, CInt(l_dtt_overhaul.Rows(0)("id_documento.ot")))
+        Assert.Equal(CInt(l_dtt_ciclos.Rows(0)("id")), Equipo.f_obj_overhallExistenteOT(l_obj_ot.a_int_id, "01").a_int_id)
+        Assert.Null(Equipo.f_obj_overhallExistenteOT(-1, "01"))
+
+        ' En el ciclo nuevo una lectura menor que las del anterior es válida.
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 300.0, s_dat_base.AddDays(3), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Assert.Equal(300.0, New equ_equipo(l_int_id, c_int_usuario).a_dbl_horometroActual)
+        ' Un segundo cambio de horómetro sin reparación: cierra el ciclo 1 en 300 y abre el 2 en 50.
+        Assert.Equal("", Equipo.f_str_registrarOverhall(l_int_id, 0, False, False, True, 300.0, 50.0, s_dat_base.AddDays(4), "Cambio de tablero", c_int_usuario, Datos.c_str_uid, "01"))
+        l_dtt_ciclos = Equipo.f_dtt_ciclosHorometro(l_int_id)
+        Assert.Equal("0:300:300,50:50:0", String.Join(",", l_dtt_ciclos.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("horometroInicial")) & ":" & CDbl(r("horometroFinal")) & ":" & CDbl(r("horas")))))
+        Assert.Equal(1, Equipo.f_dtt_overHaults(l_int_id).Rows.Count)
+        Assert.Equal(300.0, Equipo.f_dbl_horometroAcumulado(New equ_equipo(l_int_id, c_int_usuario)))
+    End Sub
+#End Region
+
 End Class
