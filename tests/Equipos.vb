@@ -41,6 +41,36 @@ Public Class Equipos
     Private Shared Function f_dtt_trazas(ByVal p_int_idEquipo As Integer, Optional ByVal p_str_filtro As String = "1=1") As DataTable
         Return equ_trazabilidad.f_dttequ_trazabilidades("active=1 and id_equipo=" & p_int_idEquipo & " and (" & p_str_filtro & ")", "fecha_ff, id", "", "01")
     End Function
+    ''' <summary>Una sección de preguntas (cat_seccionAtributo) con su orden.</summary>
+    Private Shared Function f_int_seccion(ByVal p_str_nombre As String, ByVal p_int_orden As Integer, Optional ByVal p_str_codigo As String = "") As Integer
+        Dim l_obj As New cat_seccionAtributo(c_int_usuario)
+        l_obj.a_str_seccionAtributo = p_str_nombre
+        l_obj.a_str_seccionAtributo_codigo = p_str_codigo
+        l_obj.a_int_orden = p_int_orden
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Una pregunta o variable (cat_atributo) de la sección.</summary>
+    Private Shared Function f_int_atributo(ByVal p_str_nombre As String, ByVal p_int_idSeccion As Integer, ByVal p_bol_esVariable As Boolean, ByVal p_int_tipo As Integer,
+                                           Optional ByVal p_dbl_minimo As Double = 0, Optional ByVal p_dbl_maximo As Double = 0) As Integer
+        Dim l_obj As New cat_atributo(c_int_usuario)
+        l_obj.a_str_atributo = p_str_nombre
+        l_obj.a_str_atributo_codigo = p_str_nombre
+        l_obj.a_int_id_seccionAtributo = p_int_idSeccion
+        l_obj.a_bol_esVariable = p_bol_esVariable
+        l_obj.a_int_id_tipoAtributo = p_int_tipo
+        l_obj.a_dbl_valorMinimo = p_dbl_minimo
+        l_obj.a_dbl_ValorMaximo = p_dbl_maximo
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Liga la pregunta al modelo (cat_catalogo.equipo_atributo) con su orden y su valor por defecto.</summary>
+    Private Shared Sub s_atributoModelo(ByVal p_int_idModelo As Integer, ByVal p_int_idAtributo As Integer, ByVal p_int_orden As Integer, Optional ByVal p_str_defecto As String = "")
+        tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_atributo] (eid, [id_catalogo.equipo], id_atributo, orden, [catalogo.equipo_atributo], unidad) values ('01', " &
+                                     p_int_idModelo & ", " & p_int_idAtributo & ", " & p_int_orden & ", '" & p_str_defecto & "', 'u')")
+    End Sub
 #End Region
 
 #Region "Movimientos"
@@ -430,7 +460,7 @@ Public Class Equipos
         Dim l_dat_fecha As Date = s_dat_base.AddDays(2)
 
         ' Reparación mayor con reinicio: se cierra el ciclo y empieza uno nuevo en 0.
-        Assert.Equal("", Equipo.f_str_registrarOverhall(l_int_id, l_obj_ot.a_int_id, False, True, True, 1600.0, 0.0, l_dat_fecha, "Overhaul " & l_str_marca, c_int_usuario, Datos.c_str_uid, "01"))
+        Assert.Equal("", Equipo.f_str_registrarOverhall(l_int_id, l_obj_ot.a_int_id, True, True, True, 1600.0, 0.0, l_dat_fecha, "Overhaul " & l_str_marca, c_int_usuario, Datos.c_str_uid, "01"))
         Dim l_obj_equipo As New equ_equipo(l_int_id, c_int_usuario)
         Assert.Equal(0.0, l_obj_equipo.a_dbl_horometroActual)
         Dim l_dtt_ciclos As DataTable = Equipo.f_dtt_ciclosHorometro(l_int_id)
@@ -453,6 +483,138 @@ Public Class Equipos
         Assert.Equal("0:300:300,50:50:0", String.Join(",", l_dtt_ciclos.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("horometroInicial")) & ":" & CDbl(r("horometroFinal")) & ":" & CDbl(r("horas")))))
         Assert.Equal(1, Equipo.f_dtt_overHaults(l_int_id).Rows.Count)
         Assert.Equal(300.0, Equipo.f_dbl_horometroAcumulado(New equ_equipo(l_int_id, c_int_usuario)))
+    End Sub
+#End Region
+
+#Region "Variables"
+    <Fact>
+    Public Sub VAR_1_registraLasVariablesDeUnReporteYSuHorometro()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "R" & l_str_marca, 0, f_int_modelo("Turbina " & l_str_marca, True))
+        Dim l_int_idSeccion As Integer = f_int_seccion("Condición " & l_str_marca, 1)
+        Dim l_int_idPresion As Integer = f_int_atributo("Presión " & l_str_marca, l_int_idSeccion, True, 2)
+        Dim l_int_idTemperatura As Integer = f_int_atributo("Temperatura " & l_str_marca, l_int_idSeccion, True, 2)
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_equipo = l_int_id
+        Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_reporte As New ort_reporteTecnico(c_int_usuario)
+        l_obj_reporte.a_str_reporteTecnico = "Reporte " & l_str_marca
+        Assert.Equal("", l_obj_reporte.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_programacion As New ort_programacion(c_int_usuario)
+        l_obj_programacion.a_int_id_reporteTecnico = l_obj_reporte.a_int_id
+        l_obj_programacion.a_int_id_documento_ot = l_obj_ot.a_int_id
+        Assert.Equal("", l_obj_programacion.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_dtt_variables As New DataTable
+        l_dtt_variables.Columns.Add("atributo", GetType(Integer))
+        l_dtt_variables.Columns.Add("equipoAtributo", GetType(String))
+        l_dtt_variables.Rows.Add(l_int_idPresion, "30")
+        l_dtt_variables.Rows.Add(l_int_idTemperatura, "80")
+
+        ' El reporte deja la lectura ligada a él y los valores del reporte y la OT.
+        Assert.Equal("", New Variables().f_str_registrarVariables(l_dtt_variables, l_int_id, l_obj_reporte.a_int_id, l_obj_ot.a_int_id, 300, s_dat_base, c_int_usuario, "01", Datos.c_str_uid))
+        Dim l_dtt_traza As DataTable = f_dtt_trazas(l_int_id, "id_reporteTecnico=" & l_obj_reporte.a_int_id)
+        Assert.Equal(1, l_dtt_traza.Rows.Count)
+        Assert.Equal(300.0, CDbl(l_dtt_traza.Rows(0)("horometro")))
+        Dim l_dtt As DataTable = equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & l_int_id & " and id_reporteTecnico=" & l_obj_reporte.a_int_id & " and [id_documento.ot]=" & l_obj_ot.a_int_id, "id_atributo", "id_atributo, equipoAtributo", "01")
+        Assert.Equal("30,80", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("equipoAtributo").ToString)))
+        ' Corregido el reporte, la misma traza toma la nueva lectura.
+        Assert.Equal("", New Variables().f_str_registrarVariables(l_dtt_variables, l_int_id, l_obj_reporte.a_int_id, l_obj_ot.a_int_id, 320, s_dat_base, c_int_usuario, "01", Datos.c_str_uid))
+        Assert.Equal(320.0, New equ_trazabilidad(CInt(l_dtt_traza.Rows(0)("id")), c_int_usuario).a_dbl_horometro)
+        Assert.Equal(320.0, New equ_equipo(l_int_id, c_int_usuario).a_dbl_horometroActual)
+        ' Sin fecha no se registra nada.
+        Assert.Equal("verificarInformacion", New Variables().f_str_registrarVariables(l_dtt_variables, l_int_id, l_obj_reporte.a_int_id, l_obj_ot.a_int_id, 330, #1/1/1900#, c_int_usuario, "01", Datos.c_str_uid))
+
+        ' Una variable suelta con su lectura y el estado del equipo.
+        tablas.f_dtt_ejecutarcomando("insert into equ_estadoEquipo (eid, estadoEquipo, estadoEquipo_codigo) values ('01', 'Alerta', 'AL" & l_str_marca & "')")
+        Dim l_int_idEstado As Integer = CInt(equ_estadoEquipo.f_dttequ_estadoEquipos("estadoEquipo_codigo='AL" & l_str_marca & "'", "", "id", "01").Rows(0)(0))
+        Assert.Equal("", Equipo.f_str_regVariables(l_int_id, s_dat_base.AddDays(1), "PRES", 350, 32.5, l_int_idPresion, c_int_usuario, l_int_idEstado, Datos.c_str_uid, "01"))
+        Assert.Equal("32.5", equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & l_int_id & " and id_reporteTecnico=0", "", "equipoAtributo", "01").Rows(0)(0))
+        Dim l_obj_equipo As New equ_equipo(l_int_id, c_int_usuario)
+        Assert.Equal(350.0, l_obj_equipo.a_dbl_horometroActual)
+        Assert.Equal(l_int_idEstado, l_obj_equipo.a_int_id_estadoEquipo)
+    End Sub
+
+    <Fact>
+    Public Sub VAR_2_muestraVariablesCaracteristicasYRespuestasDeLista()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Patio " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Caldera " & l_str_marca, True)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "W" & l_str_marca, 0, l_int_idModelo)
+        Dim l_int_idSeccion1 As Integer = f_int_seccion("Motor " & l_str_marca, 1)
+        Dim l_int_idSeccion2 As Integer = f_int_seccion("Placa " & l_str_marca, 2)
+        Dim l_int_idPresion As Integer = f_int_atributo("Presión " & l_str_marca, l_int_idSeccion1, True, 2, 10, 50)
+        Dim l_int_idNivel As Integer = f_int_atributo("Nivel " & l_str_marca, l_int_idSeccion1, True, 2)
+        Dim l_int_idColor As Integer = f_int_atributo("Color " & l_str_marca, l_int_idSeccion2, False, 1)
+        Dim l_int_idVoltaje As Integer = f_int_atributo("Voltaje " & l_str_marca, l_int_idSeccion2, False, 1)
+        s_atributoModelo(l_int_idModelo, l_int_idPresion, 1)
+        s_atributoModelo(l_int_idModelo, l_int_idNivel, 2)
+        s_atributoModelo(l_int_idModelo, l_int_idColor, 1, "Rojo")
+        s_atributoModelo(l_int_idModelo, l_int_idVoltaje, 2, "220")
+        Assert.Equal("", Equipo.f_str_regVariables(l_int_id, s_dat_base, "", 100, 20, l_int_idPresion, c_int_usuario, 0, Datos.c_str_uid, "01"))
+        Assert.Equal("", Equipo.f_str_regVariables(l_int_id, s_dat_base.AddDays(1), "", 110, 25, l_int_idPresion, c_int_usuario, 0, Datos.c_str_uid, "01"))
+        Assert.Equal("", Equipo.f_str_regVariables(l_int_id, s_dat_base.AddDays(1), "", 110, 3, l_int_idNivel, c_int_usuario, 0, Datos.c_str_uid, "01"))
+        Dim l_obj_color As New equ_equipoAtributo(c_int_usuario)
+        l_obj_color.a_int_id_equipo = l_int_id
+        l_obj_color.a_int_id_atributo = l_int_idColor
+        l_obj_color.a_str_equipoAtributo = "Azul"
+        l_obj_color.a_dat_fecha_ff = s_dat_base
+        Assert.Equal("", l_obj_color.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+
+        ' Las variables del modelo con su último valor; los límites del catálogo si el modelo no tiene.
+        Dim l_dtt As DataTable = Equipo.f_dtt_variables(l_int_id, "01")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Dim l_dtr As DataRow = l_dtt.Select("id_atributo=" & l_int_idPresion)(0)
+        Assert.Equal(25.0, CDbl(l_dtr("ultimovalor")))
+        Assert.Equal(25.0, CDbl(l_dtr("valor")))
+        Assert.Equal(50.0, CDbl(l_dtr("valormaximo")))
+        Assert.Equal(s_dat_base.AddDays(1).ToString("dd/MM/yyyy"), l_dtr("fecha_ff"))
+        ' Agrupadas: una fila de sección (-1) y sus variables con sangría.
+        l_dtt = Equipo.f_dtt_variablesAgrupadas(l_int_id, "01", c_int_usuario)
+        Assert.Equal(3, l_dtt.Rows.Count)
+        Assert.Equal(-1, CInt(l_dtt.Rows(0)("id")))
+        Assert.Equal(("Motor " & l_str_marca).ToUpper, l_dtt.Rows(0)("cat_atributo_atributo"))
+        Assert.Equal(Miscelanea.f_str_espacios(3) & "Presión " & l_str_marca, l_dtt.Rows(1)("cat_atributo_atributo"))
+        ' Las lecturas de una variable, con o sin rango de fechas.
+        Assert.Equal(2, Equipo.f_dtt_variablesEditables(#1/1/1900#, #1/1/1900#, l_int_idPresion, l_int_id, "01").Rows.Count)
+        l_dtt = Equipo.f_dtt_editarVariables(s_dat_base.AddHours(1), s_dat_base.AddDays(2), l_int_idPresion, l_int_id, "01", c_int_usuario)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(25.0, CDbl(l_dtt.Rows(0)("valor")))
+
+        ' Las características: cabecera de sección, el valor guardado o nada.
+        l_dtt = Equipo.f_dtt_caracteristicas(l_int_id, "01")
+        Assert.Equal("Placa " & l_str_marca, l_dtt.Rows(0)("cat_atributo_atributo"))
+        Assert.Equal("Azul", l_dtt.Select("id_atributo=" & l_int_idColor)(0)("valor"))
+        Assert.Equal("", l_dtt.Select("id_atributo=" & l_int_idVoltaje)(0)("valor"))
+        Assert.Equal("220", l_dtt.Select("id_atributo=" & l_int_idVoltaje)(0)("valorDefecto"))
+
+        ' Las respuestas de una lista de chequeo en una OT.
+        Dim l_obj_lista As New cat_pruebaCheckList(c_int_usuario)
+        l_obj_lista.a_str_pruebaCheckList = "Lista " & l_str_marca
+        Assert.Equal("", l_obj_lista.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        For Each l_intV() As Integer In {New Integer() {l_int_idColor, 1}, New Integer() {l_int_idVoltaje, 2}, New Integer() {l_int_idPresion, 1}}
+            Dim l_obj_pregunta As New cat_pruebaCheckList_atributo(c_int_usuario)
+            l_obj_pregunta.a_int_id_pruebaCheckList = l_obj_lista.a_int_id
+            l_obj_pregunta.a_int_id_atributo = l_intV(0)
+            l_obj_pregunta.a_int_orden = l_intV(1)
+            Assert.Equal("", l_obj_pregunta.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Next
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_equipo = l_int_id
+        Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_respuesta As New equ_equipoAtributo(c_int_usuario)
+        l_obj_respuesta.a_int_id_equipo = l_int_id
+        l_obj_respuesta.a_int_id_atributo = l_int_idColor
+        l_obj_respuesta.a_int_id_documento_ot = l_obj_ot.a_int_id
+        l_obj_respuesta.a_int_id_pruebaCheckList = l_obj_lista.a_int_id
+        l_obj_respuesta.a_str_equipoAtributo = "Verde"
+        Assert.Equal("", l_obj_respuesta.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        l_dtt = Equipo.f_dtt_variablesChecklist(l_int_id, l_obj_ot.a_int_id, "01", l_obj_lista.a_int_id)
+        Assert.Equal("Placa " & l_str_marca & "|Color " & l_str_marca & "=Verde|Voltaje " & l_str_marca & "=",
+                     String.Join("|", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("cat_atributo_atributo").ToString & If(IsDBNull(r("id_atributo")) OrElse CInt(r("id_atributo")) = l_int_idSeccion2, "", "=" & r("valor").ToString))))
+        l_dtt = Equipo.f_dtt_variablesChecklistEquipo(l_int_id, l_obj_ot.a_int_id, "01", l_obj_lista.a_int_id)
+        Assert.Equal("Motor " & l_str_marca & "|Presión " & l_str_marca & "|Placa " & l_str_marca & "|Color " & l_str_marca & "|Voltaje " & l_str_marca,
+                     String.Join("|", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("cat_atributo_atributo").ToString)))
     End Sub
 #End Region
 
