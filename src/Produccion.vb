@@ -223,8 +223,8 @@ Public Class Produccion
         ' p_dat_fecha1. CInt throws on a non-numeric equipment id.
         l_dtt_tabla = dis_evento.f_dttdis_eventos("duracion_hh = " & Quavavan.f_str_fechaBD("01/01/1900") & _
                                                   "and id_equipo=" & CInt(p_int_idEquipo) & _
-                                                  " and fechaHoraInicio_ff<=" & Quavavan.f_str_fechaBD(p_dat_fecha1) & _
-                                                  " and fechaHoraInicio_ff>=" & Quavavan.f_str_fechaBD("01/01/1900"), _
+                                                  " and fechaHoraInicio_ff<=" & Quavavan.f_str_fechaBD(p_dat_fecha2) & _
+                                                  " and fechaHoraInicio_ff>=" & Quavavan.f_str_fechaBD(p_dat_fecha1), _
                                                   "", "[id], [evento],[fechaHoraInicio_ff] as [fecha]", p_str_eid)
         Return l_dtt_tabla
     End Function

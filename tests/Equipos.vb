@@ -618,4 +618,125 @@ Public Class Equipos
     End Sub
 #End Region
 
+#Region "Producción"
+    <Fact>
+    Public Sub PRO_1_registraCorrigeYEliminaTurnos()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Mina " & l_str_marca)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "T" & l_str_marca, 0, f_int_modelo("Volqueta " & l_str_marca, True))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 1000.0, s_dat_base, c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Dim d As Date = s_dat_base.Date
+        Assert.Equal("", Produccion.f_str_guardarTurno(l_int_id, d.AddDays(1).AddHours(6), d.AddDays(1).AddHours(14), 1000, 1008, "Turno A", 0, 0, c_int_usuario, "01"))
+        Assert.Equal("", Produccion.f_str_guardarTurno(l_int_id, d.AddDays(2).AddHours(6), d.AddDays(2).AddHours(14), 1008, 1016, "Turno B", 0, 0, c_int_usuario, "01"))
+        Dim l_dtt As DataTable = f_dtt_trazas(l_int_id, "id_tipoTrazabilidad in (1,2)")
+        Assert.Equal("1:1000,2:1008,1:1008,2:1016", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("id_tipoTrazabilidad").ToString & ":" & CDbl(r("horometro")))))
+        Assert.Equal("Turno A", l_dtt.Rows(1)("trazabilidad"))
+        Assert.Equal(1016.0, New equ_equipo(l_int_id, c_int_usuario).a_dbl_horometroActual)
+
+        ' Corregir el primer turno cambia sus dos trazas.
+        Assert.Equal("", Produccion.f_str_guardarTurno(l_int_id, d.AddDays(1).AddHours(6), d.AddDays(1).AddHours(13), 1000, 1007, "Corregido", CInt(l_dtt.Rows(0)("id")), CInt(l_dtt.Rows(1)("id")), c_int_usuario, "01"))
+        Dim l_obj_fin As New equ_trazabilidad(CInt(l_dtt.Rows(1)("id")), c_int_usuario)
+        Assert.Equal(1007.0, l_obj_fin.a_dbl_horometro)
+        Assert.Equal(d.AddDays(1).AddHours(13), l_obj_fin.a_dat_fecha_ff)
+        Assert.Equal(2, l_obj_fin.a_int_id_tipoTrazabilidad)
+
+        ' Eliminar el segundo turno desactiva sus trazas.
+        Assert.Equal("", Produccion.f_str_eliminarTurno(CInt(l_dtt.Rows(2)("id")), CInt(l_dtt.Rows(3)("id")), "01", c_int_usuario))
+        Assert.Equal(2, f_dtt_trazas(l_int_id, "id_tipoTrazabilidad in (1,2)").Rows.Count)
+        ' Un turno que empieza en el futuro no se registra.
+        Assert.Equal("horometroInvalido", Produccion.f_str_guardarTurno(l_int_id, Now.AddDays(1), Now.AddDays(1).AddHours(8), 1020, 1028, "", 0, 0, c_int_usuario, "01"))
+        Assert.Equal(2, f_dtt_trazas(l_int_id, "id_tipoTrazabilidad in (1,2)").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PRO_2_registraUnEventoConSusTrazasEstadosEInsumosYLoElimina()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idTercero As Integer = Datos.f_int_tercero("Dueño " & l_str_marca)
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(l_int_idTercero, "Planta " & l_str_marca)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "F" & l_str_marca, 0, f_int_modelo("Molino " & l_str_marca, True))
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 2000.0, s_dat_base, c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Dim d As Date = s_dat_base.Date.AddDays(1)
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_equipo = l_int_id
+        Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim f_obj_evento = Function(p_dat_inicio As Date, p_dat_fin As Date, p_str_nombre As String) As dis_evento
+                               Dim l_obj As New dis_evento(c_int_usuario)
+                               l_obj.a_int_id_equipo = l_int_id
+                               l_obj.a_dat_fechaHoraInicio_ff = p_dat_inicio
+                               l_obj.a_dat_duracion_hh = p_dat_fin
+                               Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+                               tablas.f_dtt_ejecutarcomando("update dis_evento set evento = '" & p_str_nombre & "', codigo = '" & p_str_nombre & "' where id = " & l_obj.a_int_id)
+                               Return l_obj
+                           End Function
+        Dim l_obj_evento As dis_evento = f_obj_evento(d.AddHours(10), d.AddHours(14), "Parada " & l_str_marca)
+        Dim l_obj_abierto As dis_evento = f_obj_evento(d.AddDays(1).AddHours(8), #1/1/1900#, "Abierto " & l_str_marca)
+
+        ' Cruces y consultas de los eventos.
+        Dim l_obj_cruce As New dis_evento(c_int_usuario)
+        l_obj_cruce.a_int_id_equipo = l_int_id
+        l_obj_cruce.a_dat_fechaHoraInicio_ff = d.AddHours(12)
+        l_obj_cruce.a_dat_duracion_hh = d.AddHours(16)
+        Assert.Equal("Parada " & l_str_marca, Produccion.f_str_CruceEvento(l_obj_cruce, "01"))
+        l_obj_cruce.a_dat_fechaHoraInicio_ff = d.AddHours(14)
+        Assert.Equal("", Produccion.f_str_CruceEvento(l_obj_cruce, "01"))
+        Assert.Equal(l_obj_abierto.a_int_id, CInt(Produccion.f_dtt_eventosAbiertosEquipo(l_int_id.ToString, "01").Rows(0)("id")))
+        Assert.Equal(1, Produccion.f_dtt_eventosAbiertosEquipo(l_int_id.ToString, d, Now, "01").Rows.Count)
+        Assert.Equal(0, Produccion.f_dtt_eventosAbiertosEquipoDistintoAActual(l_int_id.ToString, "01", l_obj_abierto.a_int_id).Rows.Count)
+        Assert.True(Produccion.f_bol_tieneEventoResgitradoCodigo("Parada " & l_str_marca, 0))
+        Assert.False(Produccion.f_bol_tieneEventoResgitradoCodigo("Parada " & l_str_marca, l_obj_evento.a_int_id))
+        tablas.f_dtt_ejecutarcomando("insert into dis_motivoEvento (eid, motivoEvento, esFalla) values ('01', 'Rotura " & l_str_marca & "', 1)")
+        Assert.True(Produccion.f_bln_motivoEsFalla(CInt(dis_motivoEvento.f_dttdis_motivoEventos("motivoEvento='Rotura " & l_str_marca & "'", "", "id", "01").Rows(0)(0))))
+
+        ' La traza del evento; registrarla de nuevo la corrige.
+        Assert.Equal("", Produccion.f_str_crearTrazaEvento(l_obj_evento, 2010, c_int_usuario, l_obj_ot.a_int_id, Datos.c_str_uid, "01"))
+        Assert.Equal("", Produccion.f_str_crearTrazaEvento(l_obj_evento, 2012, c_int_usuario, l_obj_ot.a_int_id, Datos.c_str_uid, "01"))
+        Dim l_dtt As DataTable = f_dtt_trazas(l_int_id, "id_evento=" & l_obj_evento.a_int_id)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(7, CInt(l_dtt.Rows(0)("id_tipoTrazabilidad")))
+        Assert.Equal(2012.0, Produccion.f_dbl_horometroEvento(l_obj_evento.a_int_id, "01"))
+        Assert.Equal(l_obj_ot.a_int_id, CInt(Produccion.f_int_otEvento(l_obj_evento.a_int_id, "01")))
+        Assert.Equal(2012.0, New equ_equipo(l_int_id, c_int_usuario).a_dbl_horometroActual)
+        ' En alquiler: una traza al inicio y otra de retiro al final, en la sucursal de la línea.
+        Dim l_obj_detalle As New equ_detalleAlquiler(c_int_usuario)
+        l_obj_detalle.a_int_id_equipo = l_int_id
+        l_obj_detalle.a_int_id_sucursal = l_int_idSucursal
+        l_obj_detalle.a_int_id_tercero = l_int_idTercero
+        Assert.Equal("", l_obj_detalle.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_evento2 As dis_evento = f_obj_evento(d.AddHours(16), d.AddHours(20), "Standby " & l_str_marca)
+        Assert.Equal("", Produccion.f_str_crearTrazaEvento(l_obj_evento2, 2020, c_int_usuario, 0, Datos.c_str_uid, "01", l_obj_detalle.a_int_id, 2025))
+        l_dtt = f_dtt_trazas(l_int_id, "id_evento=" & l_obj_evento2.a_int_id)
+        Assert.Equal("1:2020,2:2025", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("id_tipoTrazabilidad").ToString & ":" & CDbl(r("horometro")))))
+        Assert.Equal(d.AddHours(20), CDate(l_dtt.Rows(1)("fecha_ff")))
+
+        ' Los estados del evento: el primero queda con la fecha de inicio del evento.
+        Assert.Equal("", Produccion.f_str_guardarEstatusEvento(l_obj_evento.a_int_id, 0, 1, d.AddHours(10).AddMinutes(30), "Reportado", True, 0, c_int_usuario, "01", Datos.c_str_uid))
+        Assert.Equal("", Produccion.f_str_guardarEstatusEvento(l_obj_evento.a_int_id, 1, 2, d.AddHours(12).AddSeconds(45), "En reparación", False, 0, c_int_usuario, "01", Datos.c_str_uid))
+        Assert.Equal("", Produccion.f_str_guardarEstatusEvento(l_obj_evento.a_int_id, 2, 2, d.AddHours(13), "Esperando repuesto", False, 0, c_int_usuario, "01", Datos.c_str_uid))
+        l_dtt = dis_evento_estadoEvento.f_dttdis_evento_estadoEventos("id_evento=" & l_obj_evento.a_int_id, "id", "id_estadoEvento, fechaHoraRegistro_fh, evento_estadoEvento", "01")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal(d.AddHours(10), CDate(l_dtt.Rows(0)("fechaHoraRegistro_fh")))
+        Assert.Equal(d.AddHours(13), CDate(l_dtt.Rows(1)("fechaHoraRegistro_fh")))
+        Assert.Equal("Esperando repuesto", l_dtt.Rows(1)("evento_estadoEvento"))
+
+        ' Los insumos del evento, cada uno con la cantidad y el nombre de su actividad.
+        Dim l_intV_actividades(1) As Integer
+        For i As Integer = 0 To 1
+            Dim l_obj_actividad As New cat_catalogo_actividad(c_int_usuario)
+            l_obj_actividad.a_str_catalogo = "Actividad " & i & " " & l_str_marca
+            l_obj_actividad.a_str_catalogo_actividad = "Cambiar " & i
+            Assert.Equal("", l_obj_actividad.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+            l_intV_actividades(i) = l_obj_actividad.a_int_id
+        Next
+        Assert.Equal("", Produccion.f_str_guardarEventoCatalogo(String.Join(",", l_intV_actividades), l_obj_evento.a_int_id, 2, Datos.c_str_uid, "01", c_int_usuario))
+        l_dtt = dis_evento_catalogo.f_dttdis_evento_catalogos("active=1 and id_evento=" & l_obj_evento.a_int_id, "id_catalogo", "id_catalogo, cantidad, evento_catalogo", "01")
+        Assert.Equal("Cambiar 0:2,Cambiar 1:2", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("evento_catalogo").ToString & ":" & CDbl(r("cantidad")))))
+
+        ' Eliminar el evento desactiva sus trazas, sus insumos y el evento.
+        Assert.Equal("", Produccion.f_str_eliminarEvento(l_obj_evento.a_int_id, "01", c_int_usuario))
+        Assert.Equal(0, f_dtt_trazas(l_int_id, "id_evento=" & l_obj_evento.a_int_id).Rows.Count)
+        Assert.Equal(0, dis_evento_catalogo.f_dttdis_evento_catalogos("active=1 and id_evento=" & l_obj_evento.a_int_id, "", "id", "01").Rows.Count)
+        Assert.False(New dis_evento(l_obj_evento.a_int_id, c_int_usuario).a_bol_active)
+    End Sub
+#End Region
+
 End Class
