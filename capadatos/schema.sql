@@ -249,7 +249,8 @@ CREATE TABLE `cat_listaPrecio` (
   `listaPrecio` TEXT NOT NULL DEFAULT '',
   `paraCompra` BOOLEAN NOT NULL DEFAULT 0,
   `porcentajeDescuento` DOUBLE NOT NULL DEFAULT 0,
-  `id_moneda` INT NOT NULL DEFAULT 0
+  `id_moneda` INT NOT NULL DEFAULT 0,
+  `esPrivado` BOOLEAN NOT NULL DEFAULT 0
 );
 CREATE TABLE `cat_posicion` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -1192,7 +1193,8 @@ CREATE TABLE `equ_campana` (
   fechaModificacion DATETIME(6) NOT NULL DEFAULT '1900-01-01',
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
-  `campana` TEXT NOT NULL DEFAULT ''
+  `campana` TEXT NOT NULL DEFAULT '',
+  `id_catalogo.tempario` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `equ_campana_documento.ot` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -1305,7 +1307,7 @@ CREATE TABLE `equ_equipo` (
   `observaciones` TEXT NOT NULL DEFAULT '',
   `telefonoContacto` TEXT NOT NULL DEFAULT '',
   `ubicacion` TEXT NOT NULL DEFAULT '',
-  `garantiaCancelada` BOOLEAN NOT NULL DEFAULT 0
+  `garantiaCancelada` TEXT NOT NULL DEFAULT ''
 );
 CREATE TABLE `equ_equipo_itemDocumento` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -2202,6 +2204,7 @@ CREATE TABLE `cat_catalogo.equipo` (
   `id_familia` INT NOT NULL DEFAULT 0,
   `id_marca` INT NOT NULL DEFAULT 0,
   `catalogo.equipo` TEXT NOT NULL DEFAULT '',
+  `garantiaHoras` DOUBLE NOT NULL DEFAULT 0,
   FOREIGN KEY (id) REFERENCES `cat_catalogo` (id)
 );
 CREATE TABLE `cat_catalogo.otro` (
@@ -2722,6 +2725,39 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 
 -- Equipos.
+-- CMM (clase, marca, modelo): el nombre generado de un modelo de equipo es su familia y su
+-- nombre; el de un equipo, su serial y el CMM de su modelo (como Equipo.f_str_CMM); el de una OT,
+-- serial, equipo, sucursal y cliente (como OT.f_str_CMMOT). La vista del modelo lo expone en la
+-- columna CMM (cat_catalogo_equipo.f_str_CMM).
+DELIMITER //
+CREATE FUNCTION cmm_modelo(p_id INT) RETURNS TEXT READS SQL DATA
+BEGIN
+  RETURN (SELECT TRIM(CONCAT_WS(' ', NULLIF(f.familia, ''), NULLIF(c.catalogo, ''))) FROM cat_catalogo c
+          JOIN `cat_catalogo.equipo` e ON e.id = c.id LEFT JOIN gen_familia f ON f.id = e.id_familia WHERE c.id = p_id);
+END//
+CREATE FUNCTION cmm_equipo(p_id INT) RETURNS TEXT READS SQL DATA
+BEGIN
+  RETURN (SELECT CONCAT(e.equipo_serial, ' ', IFNULL(cmm_modelo(e.`id_catalogo.equipo`), '')) FROM equ_equipo e WHERE e.id = p_id);
+END//
+CREATE PROCEDURE sel_equ_CMM_general(IN p_id INT)
+BEGIN
+  SELECT cmm_equipo(p_id) AS CMM FROM equ_equipo WHERE id = p_id;
+END//
+-- La misma, que además deja el nombre generado en el equipo.
+CREATE PROCEDURE sel_equ_CMM_Actualizar(IN p_id INT)
+BEGIN
+  UPDATE equ_equipo SET equipo = cmm_equipo(p_id), fechaModificacion = NOW(6) WHERE id = p_id;
+  SELECT equipo AS CMM FROM equ_equipo WHERE id = p_id;
+END//
+CREATE PROCEDURE sel_doc_CMM_general(IN p_id INT)
+BEGIN
+  SELECT CONCAT(IFNULL(e.equipo_serial, ''), ' ', IFNULL(e.equipo, ''), ' ', IFNULL(s.sucursal, ''), ' ', IFNULL(t.tercero, '')) AS CMM
+  FROM `doc_documento.ot` o JOIN doc_documento d ON d.id = o.id LEFT JOIN equ_equipo e ON e.id = o.id_equipo
+  LEFT JOIN ter_sucursal s ON s.id = o.id_sucursal LEFT JOIN ter_tercero t ON t.id = d.id_tercero_cliente WHERE o.id = p_id;
+END//
+DELIMITER ;
+RENAME TABLE view_cat_catalogo_equipo TO view_cat_catalogo_equipo_base;
+CREATE VIEW view_cat_catalogo_equipo AS SELECT b.*, cmm_modelo(b.id) AS CMM FROM view_cat_catalogo_equipo_base b;
 
 
 -- Contratos.

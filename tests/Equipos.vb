@@ -71,6 +71,28 @@ Public Class Equipos
         tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_atributo] (eid, [id_catalogo.equipo], id_atributo, orden, [catalogo.equipo_atributo], unidad) values ('01', " &
                                      p_int_idModelo & ", " & p_int_idAtributo & ", " & p_int_orden & ", '" & p_str_defecto & "', 'u')")
     End Sub
+    ''' <summary>Inserta una fila con SQL (columnas que ninguna clase expone) y devuelve su id, buscándola por la marca.</summary>
+    Private Shared Function f_int_insertar(ByVal p_str_tabla As String, ByVal p_str_columnas As String, ByVal p_str_valores As String, ByVal p_str_columnaMarca As String, ByVal p_str_marca As String) As Integer
+        tablas.f_dtt_ejecutarcomando("insert into [" & p_str_tabla & "] (eid, " & p_str_columnas & ") values ('01', " & p_str_valores & ")")
+        Return CInt(tablas.f_dtt_ejecutarcomando("select max(id) from [" & p_str_tabla & "] where [" & p_str_columnaMarca & "] = '" & p_str_marca & "'").Rows(0)(0))
+    End Function
+
+    ''' <summary>
+    ''' Dos formatos de la categoría (tabla) y el grupo de reportes: el primero (orden 2) con una
+    ''' funcionalidad que tiene el perfil 2, el segundo (orden 1) con una que no. Devuelve sus ids.
+    ''' </summary>
+    Private Shared Function f_intV_formatos(ByVal p_str_tabla As String, ByVal p_str_grupo As String, ByVal p_str_marca As String) As Integer()
+        Dim l_int_funcionalidad As Integer = New Random().Next(100000, 900000)
+        tablas.f_dtt_ejecutarcomando("insert into seg_perfil_funcionalidad (eid, id_perfil, id_funcionalidad) values ('01', 2, " & l_int_funcionalidad & ")")
+        Dim l_int_idCategoria As Integer = f_int_insertar("rep_categoria", "categoria", "'" & p_str_grupo & "'", "categoria", p_str_grupo)
+        Dim l_intV(1) As Integer
+        For i As Integer = 0 To 1
+            l_intV(i) = f_int_insertar("rep_reporte", "reporte, esformato, orden, id_funcionalidad", "'F" & i & p_str_marca & "', 1, " & (2 - i) & ", " & (l_int_funcionalidad + i), "reporte", "F" & i & p_str_marca)
+            tablas.f_dtt_ejecutarcomando("insert into rep_reporte_categoria (eid, reporte_categoria, id_categoria, id_reporte) values ('01', '" & p_str_tabla & "', " & l_int_idCategoria & ", " & l_intV(i) & ")")
+        Next
+        Return l_intV
+    End Function
+
 #End Region
 
 #Region "Movimientos"
@@ -736,6 +758,230 @@ Public Class Equipos
         Assert.Equal(0, f_dtt_trazas(l_int_id, "id_evento=" & l_obj_evento.a_int_id).Rows.Count)
         Assert.Equal(0, dis_evento_catalogo.f_dttdis_evento_catalogos("active=1 and id_evento=" & l_obj_evento.a_int_id, "", "id", "01").Rows.Count)
         Assert.False(New dis_evento(l_obj_evento.a_int_id, c_int_usuario).a_bol_active)
+    End Sub
+#End Region
+
+#Region "Hoja de vida del equipo"
+    <Fact>
+    Public Sub EQU_1_serialNombreGeneradoCamposOcultosUbicacionYFormato()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idTercero As Integer = Datos.f_int_tercero("Dueño " & l_str_marca)
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(l_int_idTercero, "Sede " & l_str_marca)
+        Dim l_int_idFamilia As Integer = f_int_insertar("gen_familia", "familia", "'Familia " & l_str_marca & "'", "familia", "Familia " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Modelo " & l_str_marca, True)
+        tablas.f_dtt_ejecutarcomando("update [cat_catalogo.equipo] set id_familia = " & l_int_idFamilia & " where id = " & l_int_idModelo)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "N" & l_str_marca, 0, l_int_idModelo)
+
+        ' El serial ya usado por otro equipo devuelve ese equipo y su dueño.
+        Assert.Equal("Equipo N" & l_str_marca & "-Dueño " & l_str_marca, Equipo.f_str_validarSerial(0, "N" & l_str_marca, "01"))
+        Assert.Equal("", Equipo.f_str_validarSerial(l_int_id, "N" & l_str_marca, "01"))
+
+        ' El nombre generado: serial y CMM del modelo (clase y modelo), o el campo configurado.
+        Dim l_str_cmm As String = "N" & l_str_marca & " Familia " & l_str_marca & " Modelo " & l_str_marca
+        Assert.Equal(l_str_cmm, Equipo.f_str_CMM(l_int_id.ToString, enu_cmm_procedimiento.sel_equ_CMM_general.ToString))
+        Assert.Equal("X1 Familia " & l_str_marca & " Modelo " & l_str_marca, Equipo.f_str_CMM("X1", l_int_idModelo, "01"))
+        Datos.s_config("equipos", "cmm", "1catalogo_codigo")
+        Try
+            tablas.f_dtt_ejecutarcomando("update cat_catalogo set catalogo_codigo = 'REF-" & l_str_marca & "' where id = " & l_int_idModelo)
+            Assert.Equal("X1 REF-" & l_str_marca, Equipo.f_str_CMM("X1", l_int_idModelo, "01"))
+            Datos.s_config("equipos", "cmm", "0campoQueNoExiste")
+            Assert.Equal("Familia " & l_str_marca & " Modelo " & l_str_marca, Equipo.f_str_CMM("X1", l_int_idModelo, "01"))
+        Finally
+            tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and modulo='equipos' and config='cmm'")
+        End Try
+        ' La variante de actualización deja el nombre en el equipo.
+        Assert.Equal(l_str_cmm, Equipo.f_str_CMM(l_int_id.ToString, enu_cmm_procedimiento.sel_equ_CMM_Actualizar.ToString))
+        Assert.Equal(l_str_cmm, New equ_equipo(l_int_id, c_int_usuario).a_str_equipo)
+        ' El de una OT: serial, equipo, sucursal y cliente.
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_equipo = l_int_id
+        l_obj_ot.a_int_id_sucursal = l_int_idSucursal
+        l_obj_ot.a_int_id_tercero_cliente = l_int_idTercero
+        Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Assert.Equal(OT.f_str_CMMOT("N" & l_str_marca, l_str_cmm, "Sede " & l_str_marca, "Dueño " & l_str_marca), Documento.f_str_CMM(l_obj_ot.a_int_id.ToString, enu_cmm_procedimiento.sel_doc_CMM_general.ToString))
+
+        ' Campos ocultos: se ven solo los que lista la configuración.
+        tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and modulo='param' and config='CamposEquipos'")
+        Assert.Equal("", Equipo.f_str_camposOcultos("01"))
+        Datos.s_config("param", "CamposEquipos", "1,4,6")
+        Try
+            Assert.Equal("ter_tercero_servicio_tercero, ter_tercero_comprador_tercero, nombreContacto, horasGarantia, fechaImportacion_ff, observaciones, costo, ", Equipo.f_str_camposOcultos("01"))
+        Finally
+            tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and modulo='param' and config='CamposEquipos'")
+        End Try
+
+        ' La ubicación del equipo pasa a sus componentes, a cualquier profundidad.
+        Dim l_obj_padre As New equ_equipo(l_int_id, c_int_usuario)
+        l_obj_padre.a_str_ubicacion = "Nave 3"
+        l_obj_padre.a_int_id_zona = 7
+        Assert.Equal("", l_obj_padre.f_strActualizar())
+        Dim l_int_idOtraSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Otro " & l_str_marca), "Lejos " & l_str_marca)
+        Dim l_int_idHijo As Integer = f_int_equipo(l_int_idOtraSucursal, "NH" & l_str_marca, 0, l_int_idModelo, l_int_id)
+        Dim l_int_idNieto As Integer = f_int_equipo(l_int_idOtraSucursal, "NN" & l_str_marca, 0, l_int_idModelo, l_int_idHijo)
+        Assert.Equal("", Equipo.f_str_actualizarDetalleEquipos(l_int_id, 0, c_int_usuario))
+        For Each l_int_idComponente As Integer In {l_int_idHijo, l_int_idNieto}
+            Dim l_obj As New equ_equipo(l_int_idComponente, c_int_usuario)
+            Assert.Equal(l_int_idSucursal, l_obj.a_int_id_sucursal)
+            Assert.Equal(l_int_idTercero, l_obj.a_int_id_tercero)
+            Assert.Equal(7, l_obj.a_int_id_zona)
+            Assert.Equal("Nave 3", l_obj.a_str_ubicacion)
+        Next
+
+        ' El formato de impresión: el de menor orden que el perfil puede ver.
+        tablas.f_dtt_ejecutarcomando("update rep_reporte_categoria set active = 0 where reporte_categoria = 'equ_equipo'")
+        Assert.Equal(0, Equipo.f_int_obtener_idReporte("01", Datos.f_int_usuario("S" & l_str_marca, 1)))
+        Dim l_intV_reportes() As Integer = f_intV_formatos("equ_equipo", "Equipos", l_str_marca)
+        Assert.Equal(l_intV_reportes(1), Equipo.f_int_obtener_idReporte("01", Datos.f_int_usuario("S" & l_str_marca, 1)))
+        Assert.Equal(l_intV_reportes(0), Equipo.f_int_obtener_idReporte("01", Datos.f_int_usuario("A" & l_str_marca, 2)))
+    End Sub
+
+    <Fact>
+    Public Sub EQU_2_duplicaUnEquipoYCopiaSusCaracteristicas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Dueño " & l_str_marca), "Sede " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Planta " & l_str_marca, True)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "DU" & l_str_marca, 0, l_int_idModelo)
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, 700.0, s_dat_base, c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Dim l_int_idSeccion As Integer = f_int_seccion("Datos " & l_str_marca, 1)
+        For Each l_str_valor As String In {"Diésel", "4 tiempos"}
+            Dim l_obj As New equ_equipoAtributo(c_int_usuario)
+            l_obj.a_int_id_equipo = l_int_id
+            l_obj.a_int_id_atributo = f_int_atributo(l_str_valor & " " & l_str_marca, l_int_idSeccion, False, 1)
+            l_obj.a_str_equipoAtributo = l_str_valor
+            Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Next
+
+        Dim l_str_id As String = Equipo.f_str_duplicarEquipo(l_int_id, "DU2" & l_str_marca, c_int_usuario, "01", Datos.c_str_uid)
+        Dim l_obj_copia As New equ_equipo(CInt(l_str_id), c_int_usuario)
+        Assert.Equal("DU2" & l_str_marca, l_obj_copia.a_str_equipo_serial)
+        Assert.Equal(l_int_idModelo, l_obj_copia.a_int_id_catalogo_equipo)
+        Assert.Equal(700.0, l_obj_copia.a_dbl_horometroActual)
+        Dim l_dtt_traza As DataTable = f_dtt_trazas(l_obj_copia.a_int_id)
+        Assert.Equal(700.0, CDbl(l_dtt_traza.Rows(0)("horometro")))
+        Assert.Equal(s_dat_base, CDate(l_dtt_traza.Rows(0)("fecha_ff")))
+        Assert.Equal("existeSerial", Equipo.f_str_duplicarEquipo(l_int_id, "DU2" & l_str_marca, c_int_usuario, "01", Datos.c_str_uid))
+
+        Assert.Equal("", Equipo.f_str_duplicarEquipos(l_int_id, l_obj_copia.a_int_id, "DU2" & l_str_marca, c_int_usuario, "01", Datos.c_str_uid))
+        Dim l_dtt As DataTable = equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & l_obj_copia.a_int_id, "id", "equipoAtributo", "01")
+        Assert.Equal("Diésel,4 tiempos", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+        ' Solo entre equipos del mismo modelo.
+        Dim l_int_idOtro As Integer = f_int_equipo(l_int_idSucursal, "DU3" & l_str_marca, 0, f_int_modelo("Otro " & l_str_marca, False))
+        Assert.Equal("", Equipo.f_str_duplicarEquipos(l_int_id, l_int_idOtro, "DU3" & l_str_marca, c_int_usuario, "01", Datos.c_str_uid))
+        Assert.Equal(0, equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & l_int_idOtro, "", "id", "01").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub EQU_3_servicioContratosPromediosYGarantia()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idCliente As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_idProveedor As Integer = Datos.f_int_tercero("Proveedor " & l_str_marca)
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(l_int_idCliente, "Sede " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Ascensor " & l_str_marca, True)
+        tablas.f_dtt_ejecutarcomando("update [cat_catalogo.equipo] set garantiaHoras = 1000 where id = " & l_int_idModelo)
+        Dim l_int_id As Integer = f_int_equipo(l_int_idSucursal, "G1" & l_str_marca, 0, l_int_idModelo)
+        Dim l_int_id2 As Integer = f_int_equipo(l_int_idSucursal, "G2" & l_str_marca, 0, l_int_idModelo)
+        Dim l_obj_equipo As New equ_equipo(l_int_id2, c_int_usuario)
+        l_obj_equipo.a_int_id_tercero_servicio = l_int_idCliente
+        Assert.Equal("", l_obj_equipo.f_strActualizar())
+
+        ' Proveedor del servicio: el del equipo o el del contrato vigente.
+        Assert.Equal(0, Equipo.f_int_terceroServicio(New equ_equipo(l_int_id, c_int_usuario)))
+        Dim l_dtt_contratos As DataTable = Nothing
+        Assert.False(Equipo.f_bln_enContrato(l_int_id, "01", l_dtt_contratos))
+        Dim l_int_idTipo As Integer = f_int_insertar("cnt_tipocontrato", "tipocontrato", "'Tipo " & l_str_marca & "'", "tipocontrato", "Tipo " & l_str_marca)
+        Dim l_obj_contrato As New cnt_contrato(c_int_usuario)
+        l_obj_contrato.a_str_contrato = "Contrato " & l_str_marca
+        l_obj_contrato.a_int_id_tercero_servicio = l_int_idProveedor
+        l_obj_contrato.a_int_id_tipoContrato = l_int_idTipo
+        l_obj_contrato.a_dat_fechaInicio_ff = Today.AddDays(-10)
+        l_obj_contrato.a_dat_fechaFin_ff = Today.AddDays(10)
+        Assert.Equal("", l_obj_contrato.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into cnt_tiempoRespuesta (eid, id_contrato, tiempolimite) values ('01', " & l_obj_contrato.a_int_id & ", 8)")
+        For Each l_int_idEquipo As Integer In {l_int_id, l_int_id2}
+            Dim l_obj_ce As New cnt_contratoEquipo(c_int_usuario)
+            l_obj_ce.a_int_id_contrato = l_obj_contrato.a_int_id
+            l_obj_ce.a_int_id_equipo = l_int_idEquipo
+            Assert.Equal("", l_obj_ce.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Next
+        Assert.Equal(l_int_idProveedor, Equipo.f_int_terceroServicio(New equ_equipo(l_int_id, c_int_usuario)))
+        Assert.Equal(l_int_idCliente, Equipo.f_int_terceroServicio(New equ_equipo(l_int_id2, c_int_usuario)))
+        Assert.True(Equipo.f_bln_enContrato(New equ_equipo(l_int_id, c_int_usuario), l_dtt_contratos))
+        Assert.Equal("Contrato " & l_str_marca, l_dtt_contratos.Rows(0)("contrato"))
+        Assert.Equal("Tipo " & l_str_marca, l_dtt_contratos.Rows(0)("tipocontrato"))
+        Assert.Equal(8, CInt(l_dtt_contratos.Rows(0)("tiempolimite")))
+
+        ' Los servicios del modelo.
+        Dim l_intV_temparios(1) As Integer
+        For i As Integer = 0 To 1
+            Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
+            l_obj_tempario.a_str_catalogo = "Servicio " & i & " " & l_str_marca
+            Assert.Equal("", l_obj_tempario.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+            l_intV_temparios(i) = l_obj_tempario.a_int_id
+            tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_catalogo.tempario] (eid, [id_catalogo.equipo], [id_catalogo.tempario]) values ('01', " & l_int_idModelo & ", " & l_obj_tempario.a_int_id & ")")
+        Next
+        Assert.Equal(String.Join(",", l_intV_temparios), Equipo.f_str_tempariosXEquipo(l_int_id, "01", c_int_usuario))
+
+        ' Promedios de uso: entre las dos últimas lecturas y en toda la vida.
+        Dim l_dblV_lecturas() As Double = {1000, 1100, 1200}
+        Dim l_intV_dias() As Integer = {0, 4, 5}
+        For i As Integer = 0 To 2
+            Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_id, l_dblV_lecturas(i), s_dat_base.AddDays(l_intV_dias(i)), c_int_usuario, enu_tipoTraza.horometroEquipo))
+        Next
+        Assert.Equal(100.0, Equipo.f_dbl_promedioUltimaTraza(l_int_id, "01"))
+        Assert.Equal(40.0, Equipo.f_dbl_promedioVida(l_int_id, "01"))
+
+        ' La garantía del distribuidor: vigente por fecha y por horas.
+        l_obj_equipo = New equ_equipo(l_int_id2, c_int_usuario)
+        l_obj_equipo.a_dat_vencimientoGarantiaDistribuidor_ff = Today.AddDays(30)
+        l_obj_equipo.a_dbl_horometroActual = 900
+        Assert.Equal("", l_obj_equipo.f_strActualizar())
+        tablas.f_dtt_ejecutarcomando("update equ_equipo set vencimientoGarantiaDistribuidor_ff = '" & Today.AddDays(30).ToString("yyyy-MM-dd") & "' where id = " & l_int_id)
+        Dim l_str_columnas As String = Equipo.f_str_columnasCalculargarantia("id,horometroActual")
+        Assert.Equal("id,horometroActual,vencimientoGarantiaDistribuidor_ff,[cat_catalogo.equipo_manejaHorometro],[cat_catalogo.equipo_garantiaHoras] as 'horasGarantia',garantiaCancelada", l_str_columnas)
+        Dim l_dtt As DataTable = equ_equipo.f_dttequ_equipos("id in (" & l_int_id & "," & l_int_id2 & ")", "id", l_str_columnas & ",[cat_catalogo.equipo_garantiaHoras],0 as ico_garantia", "01")
+        Assert.Equal(1000.0, CDbl(l_dtt.Rows(0)("horasGarantia")))
+        Assert.True(Equipo.f_bol_tablaEquipoColumnasOk(l_dtt))
+        Assert.Equal("False,True", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CBool(r("ico_garantia")).ToString)))
+        Assert.False(Equipo.f_bol_tablaEquipoColumnasOk(equ_equipo.f_dttequ_equipos("id=" & l_int_id, "", "id", "01")))
+        Assert.True(Equipo.f_bln_enGarantiaFabrica(Today.AddDays(1), ""))
+        Assert.False(Equipo.f_bln_enGarantiaFabrica(Today, ""))
+        Assert.False(Equipo.f_bln_enGarantiaDistribuidor(Today.AddDays(1), True, 10, 100, "Anulada"))
+    End Sub
+
+    <Fact>
+    Public Sub EQU_4_equiposPendientesYAtendidosDeUnaCampana()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idCliente1 As Integer = Datos.f_int_tercero("A " & l_str_marca)
+        Dim l_int_idCliente2 As Integer = Datos.f_int_tercero("B " & l_str_marca)
+        Dim l_int_idSucursal1 As Integer = Datos.f_int_sucursal(l_int_idCliente1, "SA " & l_str_marca)
+        Dim l_int_idSucursal2 As Integer = Datos.f_int_sucursal(l_int_idCliente2, "SB " & l_str_marca)
+        Dim l_int_idModelo As Integer = f_int_modelo("Modelo " & l_str_marca, False)
+        Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
+        l_obj_tempario.a_str_catalogo = "Campaña filtros " & l_str_marca
+        Assert.Equal("", l_obj_tempario.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_catalogo.tempario] (eid, [id_catalogo.equipo], [id_catalogo.tempario]) values ('01', " & l_int_idModelo & ", " & l_obj_tempario.a_int_id & ")")
+        Dim l_int_idCampana As Integer = f_int_insertar("equ_campana", "campana, [id_catalogo.tempario]", "'Campaña " & l_str_marca & "', " & l_obj_tempario.a_int_id, "campana", "Campaña " & l_str_marca)
+        Dim l_int_id1 As Integer = f_int_equipo(l_int_idSucursal1, "K1" & l_str_marca, 0, l_int_idModelo)
+        Dim l_int_id2 As Integer = f_int_equipo(l_int_idSucursal2, "K2" & l_str_marca, 0, l_int_idModelo)
+        Dim l_int_id3 As Integer = f_int_equipo(l_int_idSucursal2, "K3" & l_str_marca, 0, l_int_idModelo)
+        f_int_equipo(l_int_idSucursal1, "K4" & l_str_marca, 0, f_int_modelo("Otro " & l_str_marca, False))
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_equipo = l_int_id3
+        l_obj_ot.a_str_prefijo = "OT"
+        l_obj_ot.a_int_documento_numero = 77
+        Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into [equ_campana_documento.ot] (eid, id_campana, [id_documento.ot]) values ('01', " & l_int_idCampana & ", " & l_obj_ot.a_int_id & ")")
+
+        Dim l_dtt As DataTable = Equipo.f_dtt_equiposCampana(l_int_idCampana, True, "01")
+        Assert.Equal(l_int_id1 & "," & l_int_id2, String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("id").ToString)))
+        Assert.Equal("SA " & l_str_marca, l_dtt.Rows(0)("ter_sucursal_sucursal"))
+        l_dtt = Equipo.f_dtt_equiposCampana(l_int_idCampana, True, "01", l_int_idCliente2.ToString)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(l_int_id2, CInt(l_dtt.Rows(0)("id")))
+        l_dtt = Equipo.f_dtt_equiposCampana(l_int_idCampana, False, "01")
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(l_int_id3, CInt(l_dtt.Rows(0)("id")))
+        Assert.Equal("OT-77", l_dtt.Rows(0)("ot"))
     End Sub
 #End Region
 
