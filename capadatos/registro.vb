@@ -33,6 +33,10 @@ Namespace samm_datos
 
         Protected Sub New(ByVal p_int_idUsuario As Integer)
             m_int_idUsuario = p_int_idUsuario
+            ' Los textos de un registro vacío valen "", como los de una fila cargada.
+            For Each l_prp As PropertyInfo In Me.GetType().GetProperties(BindingFlags.Public Or BindingFlags.Instance)
+                If l_prp.PropertyType Is GetType(String) AndAlso l_prp.CanWrite AndAlso l_prp.Name.StartsWith("a_str_") Then l_prp.SetValue(Me, "")
+            Next
         End Sub
 
         Protected Sub New(ByVal p_int_id As Integer, ByVal p_int_idUsuario As Integer)

@@ -985,4 +985,139 @@ Public Class Equipos
     End Sub
 #End Region
 
+#Region "Listas de chequeo"
+    ''' <summary>La fila que la página arma para una pregunta de la plantilla.</summary>
+    Private Shared Function f_dtr_pregunta(ByVal p_int_id As Integer, ByVal p_bol_active As Boolean, ByVal p_str_nombre As String, ByVal p_int_tipo As Integer,
+                                           ByVal p_int_idSeccion As Integer, ByVal p_int_idLista As Integer, ByVal p_int_orden As Integer) As DataRow
+        Dim l_dtt As New DataTable
+        For Each l_str As String In {"id", "tipo", "id_seccionAtributo", "id_pruebaChecklist", "orden"}
+            l_dtt.Columns.Add(l_str, GetType(Integer))
+        Next
+        For Each l_str As String In {"active", "esVariable", "obligatorio"}
+            l_dtt.Columns.Add(l_str, GetType(Boolean))
+        Next
+        l_dtt.Columns.Add("valormin", GetType(Double))
+        l_dtt.Columns.Add("valormax", GetType(Double))
+        l_dtt.Columns.Add("nombre", GetType(String))
+        l_dtt.Columns.Add("codigo", GetType(String))
+        Return l_dtt.Rows.Add(p_int_id, p_int_tipo, p_int_idSeccion, p_int_idLista, p_int_orden, p_bol_active, False, True, 0, 0, p_str_nombre, p_str_nombre)
+    End Function
+
+    ''' <summary>Las opciones (id, active, nombre, orden) que la página manda con una pregunta.</summary>
+    Private Shared Function f_dtt_opciones(ByVal ParamArray p_strV_nombres() As String) As DataTable
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id", GetType(Integer))
+        l_dtt.Columns.Add("active", GetType(Boolean))
+        l_dtt.Columns.Add("nombre", GetType(String))
+        l_dtt.Columns.Add("orden", GetType(Integer))
+        For i As Integer = 0 To p_strV_nombres.Length - 1
+            l_dtt.Rows.Add(0, True, p_strV_nombres(i), i + 1)
+        Next
+        Return l_dtt
+    End Function
+
+    Private Shared Function f_int_idDe(ByVal p_str_resultado As String) As Integer
+        Assert.StartsWith("ok|", p_str_resultado)
+        Return CInt(p_str_resultado.Split("|"c)(1))
+    End Function
+
+    <Fact>
+    Public Sub CHK_1_editaUnaPlantillaConSeccionesPreguntasYOpciones()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idLista As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularChecklist(0, True, "Inventario " & l_str_marca, "PLA-" & l_str_marca, True, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("ok|" & l_int_idLista, PlantillaCheckList.f_str_manipularChecklist(l_int_idLista, True, "Inventario sitio " & l_str_marca, "PLA-" & l_str_marca, True, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("Inventario sitio " & l_str_marca, New cat_pruebaCheckList(l_int_idLista, c_int_usuario).a_str_pruebaCheckList)
+
+        ' Secciones: la de equipo toma el número de la de sucursal de la misma plantilla.
+        Dim l_int_idSitio As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularSeccion(0, True, "Sitio", "SUC-4", 1, l_int_idLista, Datos.c_str_uid, "01", c_int_usuario))
+        f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(0, True, "Teléfono " & l_str_marca, 1, l_int_idSitio, l_int_idLista, 0), f_dtt_opciones(), Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_str_seccion As String = PlantillaCheckList.f_str_manipularSeccion(0, True, "Equipo", "EQU", 2, l_int_idLista, Datos.c_str_uid, "01", c_int_usuario)
+        Assert.EndsWith("|EQU-4", l_str_seccion)
+        Dim l_int_idSeccion As Integer = f_int_idDe(l_str_seccion)
+
+        ' Una pregunta de lista con sus dos opciones, y otra que depende de una opción.
+        Dim l_dtt_opciones As DataTable = f_dtt_opciones("Bueno", "Malo")
+        Dim l_int_idEstado As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(0, True, "Estado " & l_str_marca, 4, l_int_idSeccion, l_int_idLista, 0), l_dtt_opciones, Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_dtt As DataTable = equ_opcionAtributo.f_dttequ_opcionAtributos("id_atributo=" & l_int_idEstado, "orden", "id, opcionAtributo", "01")
+        Assert.Equal("Bueno,Malo", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("opcionAtributo").ToString)))
+        Assert.Equal(CInt(l_dtt.Rows(1)("id")), CInt(l_dtt_opciones.Rows(1)("id")))
+        Dim l_int_idFalla As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(0, True, "Falla " & l_str_marca, 1, l_int_idSeccion, l_int_idLista, 0), f_dtt_opciones(), Datos.c_str_uid, "01", c_int_usuario))
+        l_dtt = cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("active=1 and id_pruebaCheckList=" & l_int_idLista & " and cat_atributo_id_seccionAtributo=" & l_int_idSeccion, "orden", "id_atributo, orden", "01")
+        Assert.Equal(l_int_idEstado & ":1," & l_int_idFalla & ":2", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("id_atributo").ToString & ":" & r("orden").ToString)))
+        Dim l_int_idDependencia As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularAtributoOpcionesAtributo(True, l_int_idFalla, CInt(l_dtt_opciones.Rows(1)("id")), Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("ok|" & l_int_idDependencia, PlantillaCheckList.f_str_manipularAtributoOpcionesAtributo(False, l_int_idFalla, CInt(l_dtt_opciones.Rows(1)("id")), Datos.c_str_uid, "01", c_int_usuario))
+        Assert.False(New cat_atributo_opcionAtributo(l_int_idDependencia, c_int_usuario).a_bol_active)
+
+        ' Una opción más, renombrada y luego retirada.
+        Dim l_int_idOpcion As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularOpcionesAtributo(0, True, "Regular", 3, l_int_idEstado, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("ok|" & l_int_idOpcion, PlantillaCheckList.f_str_manipularOpcionesAtributo(l_int_idOpcion, True, "Aceptable", 3, l_int_idEstado, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("Aceptable", New equ_opcionAtributo(l_int_idOpcion, c_int_usuario).a_str_opcionAtributo)
+        Assert.Equal("ok|" & l_int_idOpcion, PlantillaCheckList.f_str_manipularOpcionesAtributo(l_int_idOpcion, False, "", 0, 0, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.False(New equ_opcionAtributo(l_int_idOpcion, c_int_usuario).a_bol_active)
+
+        ' Guardar de nuevo la sección de equipo pone sus preguntas en los modelos de equipo.
+        Dim l_int_idModelo As Integer = f_int_modelo("Antena " & l_str_marca, False)
+        Assert.Equal("ok|" & l_int_idSeccion & "|EQU-4", PlantillaCheckList.f_str_manipularSeccion(l_int_idSeccion, True, "Equipo", "EQU-4", 2, l_int_idLista, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal(3, cat_catalogo_equipo_atributo.f_dttcat_catalogo_equipo_atributos("active=1 and [id_catalogo.equipo]=" & l_int_idModelo, "", "id_atributo", "01").Rows.Count)
+
+        ' Retirar una pregunta retira sus opciones y su lugar en la plantilla.
+        Assert.Equal("ok|" & l_int_idEstado, PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(l_int_idEstado, False, "", 4, l_int_idSeccion, l_int_idLista, 1), l_dtt_opciones, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.False(New cat_atributo(l_int_idEstado, c_int_usuario).a_bol_active)
+        Assert.Equal(0, equ_opcionAtributo.f_dttequ_opcionAtributos("active=1 and id_atributo=" & l_int_idEstado, "", "id", "01").Rows.Count)
+        Assert.Equal(2, cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("active=1 and id_pruebaCheckList=" & l_int_idLista, "", "id", "01").Rows.Count)
+        Assert.Equal("ok|" & l_int_idSitio & "|SUC-4", PlantillaCheckList.f_str_manipularSeccion(l_int_idSitio, False, "", "", 0, l_int_idLista, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("ok|" & l_int_idLista, PlantillaCheckList.f_str_manipularChecklist(l_int_idLista, False, "", "", False, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.False(New cat_pruebaCheckList(l_int_idLista, c_int_usuario).a_bol_active)
+    End Sub
+
+    <Fact>
+    Public Sub CHK_2_duplicaPlantillaYSeccionYReplicaPreguntasDependientes()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idLista As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularChecklist(0, True, "Torre " & l_str_marca, "T-" & l_str_marca, True, Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_int_idSeccion As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularSeccion(0, True, "Energía " & l_str_marca, "ENE", 1, l_int_idLista, Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_dtt_cuantos As DataTable = f_dtt_opciones("Sí", "No")
+        Dim l_int_idTiene As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(0, True, "Tiene baterías", 9, l_int_idSeccion, l_int_idLista, 0), l_dtt_cuantos, Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_int_idMarca As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(0, True, "Marca batería", 1, l_int_idSeccion, l_int_idLista, 0), f_dtt_opciones(), Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_int_idCarga As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(0, True, "Carga batería", 4, l_int_idSeccion, l_int_idLista, 0), f_dtt_opciones("Llena", "Baja"), Datos.c_str_uid, "01", c_int_usuario))
+        f_int_idDe(PlantillaCheckList.f_str_manipularAtributoOpcionesAtributo(True, l_int_idMarca, CInt(l_dtt_cuantos.Rows(0)("id")), Datos.c_str_uid, "01", c_int_usuario))
+
+        ' La plantilla copiada con sus preguntas y opciones.
+        Dim l_int_idCopia As Integer = CInt(PlantillaCheckList.f_str_duplicarChecklist(l_int_idLista, "Copia " & l_str_marca, "C-" & l_str_marca, Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("C-" & l_str_marca, New cat_pruebaCheckList(l_int_idCopia, c_int_usuario).a_str_pruebaCheckList_codigo)
+        Dim l_dtt As DataTable = cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("active=1 and id_pruebaCheckList=" & l_int_idCopia, "orden", "id_atributo, cat_atributo_atributo", "01")
+        Assert.Equal("Tiene baterías,Marca batería,Carga batería", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("cat_atributo_atributo").ToString)))
+        Assert.DoesNotContain(l_int_idMarca, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_atributo"))))
+
+        ' La sección duplicada: preguntas nuevas en la misma plantilla y la dependencia entre ellas.
+        Assert.Equal("", PlantillaCheckList.f_str_duplicarSeccion(l_int_idLista, l_int_idSeccion, Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_int_idSeccionCopia As Integer = CInt(cat_seccionAtributo.f_dttcat_seccionAtributos("seccionAtributo='Energía " & l_str_marca & " (Duplicada)'", "", "id", "01").Rows(0)(0))
+        l_dtt = cat_atributo.f_dttcat_atributos("id_seccionAtributo=" & l_int_idSeccionCopia, "id", "id, atributo", "01")
+        Assert.Equal(3, l_dtt.Rows.Count)
+        Dim l_int_idMarcaCopia As Integer = CInt(l_dtt.Select("atributo='Marca batería'")(0)("id"))
+        Dim l_int_idTieneCopia As Integer = CInt(l_dtt.Select("atributo='Tiene baterías'")(0)("id"))
+        Dim l_dtt_dependencia As DataTable = cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_atributo=" & l_int_idMarcaCopia, "", "id_opcionAtributo", "01")
+        Assert.Equal(l_int_idTieneCopia, New equ_opcionAtributo(CInt(l_dtt_dependencia.Rows(0)(0)), c_int_usuario).a_int_id_atributo)
+        Assert.Equal(6, cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("active=1 and id_pruebaCheckList=" & l_int_idLista, "", "id", "01").Rows.Count)
+
+        ' Replicar dos preguntas para hasta dos baterías de la lista condicional "Cuántas".
+        Dim l_int_idCuantas As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(0, True, "Cuántas", 9, l_int_idSeccion, l_int_idLista, 0), f_dtt_opciones(), Datos.c_str_uid, "01", c_int_usuario))
+        Assert.Equal("", PlantillaCheckList.f_str_replicarDependientes(l_int_idLista, l_int_idMarca & "," & l_int_idCarga, 2, l_int_idCuantas, Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_dtt_cuantas As DataTable = equ_opcionAtributo.f_dttequ_opcionAtributos("id_atributo=" & l_int_idCuantas, "orden", "id, opcionAtributo", "01")
+        Assert.Equal("1,2", String.Join(",", l_dtt_cuantas.Rows.Cast(Of DataRow).Select(Function(r) r("opcionAtributo").ToString)))
+        l_dtt = cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("active=1 and id_pruebaCheckList=" & l_int_idLista & " and cat_atributo_atributo like '%batería - %'", "orden, id", "id_atributo, cat_atributo_atributo", "01")
+        Assert.Equal("Marca batería - 1,Carga batería - 1,Marca batería - 2,Carga batería - 2", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("cat_atributo_atributo").ToString)))
+        ' La copia 1 se pregunta con una o dos baterías; la 2 solo con dos.
+        Dim l_int_idMarca2 As Integer = CInt(l_dtt.Rows(2)("id_atributo"))
+        Dim l_dtt_de2 As DataTable = cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_atributo=" & l_int_idMarca2, "", "id_opcionAtributo", "01")
+        Assert.Equal(1, l_dtt_de2.Rows.Count)
+        Assert.Equal(CInt(l_dtt_cuantas.Rows(1)("id")), CInt(l_dtt_de2.Rows(0)(0)))
+        Assert.Equal(2, cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_atributo=" & CInt(l_dtt.Rows(0)("id_atributo")), "", "id", "01").Rows.Count)
+        Dim l_int_idCarga1 As Integer = CInt(l_dtt.Rows(1)("id_atributo"))
+        Assert.Equal("Llena - 1,Baja - 1", String.Join(",", equ_opcionAtributo.f_dttequ_opcionAtributos("id_atributo=" & l_int_idCarga1, "orden", "opcionAtributo", "01").Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+        ' Las originales quedan retiradas.
+        Assert.False(New cat_atributo(l_int_idMarca, c_int_usuario).a_bol_active)
+        Assert.Equal(0, equ_opcionAtributo.f_dttequ_opcionAtributos("active=1 and id_atributo=" & l_int_idCarga, "", "id", "01").Rows.Count)
+    End Sub
+#End Region
+
 End Class
