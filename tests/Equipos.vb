@@ -1118,6 +1118,98 @@ Public Class Equipos
         Assert.False(New cat_atributo(l_int_idMarca, c_int_usuario).a_bol_active)
         Assert.Equal(0, equ_opcionAtributo.f_dttequ_opcionAtributos("active=1 and id_atributo=" & l_int_idCarga, "", "id", "01").Rows.Count)
     End Sub
+    ''' <summary>Una tabla del reporte móvil: el nombre lleva el id de la pregunta (y "-n" para el componente n).</summary>
+    Private Shared Function f_dtt_respuestas(ByVal p_dts As DataSet, ByVal p_str_nombre As String, ByVal p_strV_columnas() As String, ByVal ParamArray p_objV_valores() As Object) As DataTable
+        Dim l_dtt As DataTable = p_dts.Tables.Add(p_str_nombre)
+        For Each l_str As String In p_strV_columnas
+            l_dtt.Columns.Add(l_str)
+        Next
+        l_dtt.Rows.Add(p_objV_valores)
+        Return l_dtt
+    End Function
+
+    <Fact>
+    Public Sub CHK_3_cargaUnReporteDeInventarioMovilYSusFotos()
+        PeticionWeb.s_iniciar()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idCliente As Integer = Datos.f_int_tercero("Operador " & l_str_marca)
+        tablas.f_dtt_ejecutarcomando("update ter_tercero set tercero_codigo = '" & l_str_marca & "' where id = " & l_int_idCliente)
+        Dim l_int_idSucursal As Integer = Datos.f_int_sucursal(l_int_idCliente, "Torre " & l_str_marca)
+        Dim l_int_idModeloSitio As Integer = f_int_modelo("Estación " & l_str_marca, False)
+        Dim l_int_idModeloAntena As Integer = f_int_modelo("Antena " & l_str_marca, False, enu_subTipoCatalogo.Componentes)
+
+        ' Sin plantilla PLA-<código del cliente> no se carga nada.
+        Assert.Equal("No existe lista de chequeo", PlantillaCheckList.f_str_cargarReporteInventario(New DataSet, {}, l_int_idSucursal, Datos.c_str_uid, "01", c_int_usuario))
+
+        Dim l_int_idLista As Integer = f_int_idDe(PlantillaCheckList.f_str_manipularChecklist(0, True, "Inventario " & l_str_marca, "PLA-" & l_str_marca, True, Datos.c_str_uid, "01", c_int_usuario))
+        Dim l_int_idSecSitio As Integer = f_int_seccion("Sitio", 1, "SUC-1")
+        Dim l_int_idSecEquipo As Integer = f_int_seccion("Equipo", 2, "EQU-1")
+        Dim l_int_idSecComponente As Integer = f_int_seccion("Antenas", 3, "CPT-1")
+        Dim l_int_idTelefono As Integer = f_int_atributo("Teléfono " & l_str_marca, l_int_idSecSitio, False, 1)
+        tablas.f_dtt_ejecutarcomando("update cat_atributo set atributo_codigo = 'dfl-telefono' where id = " & l_int_idTelefono)
+        Dim l_int_idUbicacion As Integer = f_int_atributo("Ubicación " & l_str_marca, l_int_idSecEquipo, False, 1)
+        tablas.f_dtt_ejecutarcomando("update cat_atributo set atributo_codigo = 'dfl-ubicacion' where id = " & l_int_idUbicacion)
+        Dim l_int_idNota As Integer = f_int_atributo("Nota " & l_str_marca, l_int_idSecEquipo, False, 1)
+        Dim l_int_idBanda As Integer = f_int_atributo("Banda " & l_str_marca, l_int_idSecComponente, False, 5)
+        Dim l_int_idSerie As Integer = f_int_atributo("Serie " & l_str_marca, l_int_idSecComponente, False, 1)
+        Dim l_dtt_bandas As DataTable = f_dtt_opciones("700", "1900")
+        f_int_idDe(PlantillaCheckList.f_str_manipularAtributo(f_dtr_pregunta(l_int_idBanda, True, "Banda " & l_str_marca, 5, l_int_idSecComponente, l_int_idLista, 0), l_dtt_bandas, Datos.c_str_uid, "01", c_int_usuario))
+
+        ' El reporte: modelo y respuestas del sitio, y dos antenas (componentes 1 y 2).
+        Dim l_dts As New DataSet
+        Dim l_strV_texto() As String = {"texto"}
+        Dim l_strV_componente() As String = {"texto", "seleccionados", "id_seccion"}
+        f_dtt_respuestas(l_dts, "id0", {"tipo"}, l_int_idModeloSitio)
+        f_dtt_respuestas(l_dts, "id" & l_int_idTelefono, l_strV_texto, "555-0101")
+        f_dtt_respuestas(l_dts, "id" & l_int_idUbicacion, l_strV_texto, "Azotea")
+        f_dtt_respuestas(l_dts, "id" & l_int_idNota, l_strV_texto, "Sin novedad")
+        f_dtt_respuestas(l_dts, "id0-1", {"tipo", "id_seccion"}, l_int_idModeloAntena, l_int_idSecComponente)
+        f_dtt_respuestas(l_dts, "id" & l_int_idBanda & "-1", l_strV_componente, "", "," & l_dtt_bandas.Rows(0)("id").ToString & "," & l_dtt_bandas.Rows(1)("id").ToString, l_int_idSecComponente)
+        f_dtt_respuestas(l_dts, "id" & l_int_idSerie & "-1", l_strV_componente, "A1-" & l_str_marca, "", l_int_idSecComponente)
+        f_dtt_respuestas(l_dts, "id" & l_int_idSerie & "-2", l_strV_componente, "A2-" & l_str_marca, "", l_int_idSecComponente)
+        Dim l_strV_nombres() As String = l_dts.Tables.Cast(Of DataTable).Select(Function(t) t.TableName).ToArray()
+
+        Dim l_strV_resultado() As String = PlantillaCheckList.f_str_cargarReporteInventario(l_dts, l_strV_nombres, l_int_idSucursal, Datos.c_str_uid, "01", c_int_usuario).Split("|"c)
+        Assert.Equal("ok", l_strV_resultado(0))
+        Dim l_obj_sitio As New equ_equipo(CInt(l_strV_resultado(1)), c_int_usuario)
+        Dim l_intV_componentes() As Integer = l_strV_resultado(2).TrimEnd(","c).Split(","c).Select(Function(x) CInt(x)).ToArray()
+        Assert.Equal(2, l_intV_componentes.Length)
+        Assert.Equal(l_int_idSucursal, l_obj_sitio.a_int_id_sucursal)
+        Assert.StartsWith("ss ", l_obj_sitio.a_str_equipo_serial)
+        Assert.Equal(l_int_idModeloSitio, l_obj_sitio.a_int_id_catalogo_equipo)
+        Assert.Equal(l_obj_sitio.a_str_equipo_serial & " Estación " & l_str_marca, l_obj_sitio.a_str_equipo)
+        Assert.Equal("Azotea", l_obj_sitio.a_str_ubicacion)
+        Assert.Equal("555-0101", New ter_sucursal(l_int_idSucursal, c_int_usuario).a_str_Telefono)
+        Dim l_obj_antena As New equ_equipo(l_intV_componentes(0), c_int_usuario)
+        Assert.Equal(l_obj_sitio.a_int_id, l_obj_antena.a_int_id_equipo)
+        Assert.Equal(l_int_idModeloAntena, l_obj_antena.a_int_id_catalogo_equipo)
+        Assert.EndsWith(" Antena " & l_str_marca, l_obj_antena.a_str_equipo)
+        Assert.Equal(l_obj_sitio.a_int_id, New equ_equipo(l_intV_componentes(1), c_int_usuario).a_int_id_equipo)
+        Assert.Equal("Sin novedad", equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & l_obj_sitio.a_int_id & " and id_pruebaCheckList=" & l_int_idLista, "", "equipoAtributo", "01").Rows(0)(0))
+        Dim l_dtt As DataTable = equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & l_intV_componentes(0) & " and id_atributo=" & l_int_idBanda, "id_opcionAtributo", "id_opcionAtributo", "01")
+        Assert.Equal(l_dtt_bandas.Rows(0)("id") & "," & l_dtt_bandas.Rows(1)("id"), String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r(0).ToString)))
+        Assert.Equal("A2-" & l_str_marca, equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & l_intV_componentes(1), "", "equipoAtributo", "01").Rows(0)(0))
+
+        ' Las fotos: la de la antena 2 (por su serie) y la de la nota del sitio.
+        Dim l_dts_foto As New DataSet
+        f_dtt_respuestas(l_dts_foto, "inventario", {"id_sucursal", "consecutivo", "id_atributo"}, l_int_idSucursal, "A2-" & l_str_marca, l_int_idSerie)
+        f_dtt_respuestas(l_dts_foto, "datos", {"x"}, "")
+        f_dtt_respuestas(l_dts_foto, "imagen", {"base64"}, "iVBORw0KGgoAAAANSUhEUgAAAAEAAAABCAYAAAAfFcSJAAAADUlEQVR42mNk+M9QDwADhgGAWjR9awAAAABJRU5ErkJggg==")
+        l_strV_resultado = PlantillaCheckList.f_str_cargarImagenEquipo(l_dts_foto, "http://sitio", "01", Datos.c_str_uid, c_int_usuario).Split("|"c)
+        Assert.Equal("OK", l_strV_resultado(0))
+        Assert.Equal("http://sitio/archivos/equ_equipo/" & l_intV_componentes(1) & "/Serie " & l_str_marca & ".png", l_strV_resultado(2))
+        Assert.True(IO.File.Exists(PeticionWeb.CarpetaSitio & "archivos/equ_equipo/" & l_intV_componentes(1) & "/Serie " & l_str_marca & ".png"))
+        Dim l_obj_archivo As New gen_archivo(CInt(l_strV_resultado(1)), c_int_usuario)
+        Assert.Equal(l_intV_componentes(1), l_obj_archivo.a_int_idObjeto)
+        Assert.Equal("equ_equipo", l_obj_archivo.a_str_tabla)
+        l_dts_foto.Tables("inventario").Rows(0)("consecutivo") = ""
+        l_dts_foto.Tables("inventario").Rows(0)("id_atributo") = l_int_idNota
+        l_strV_resultado = PlantillaCheckList.f_str_cargarImagen(l_dts_foto, "http://sitio", "01", Datos.c_str_uid, c_int_usuario).Split("|"c)
+        Assert.Equal("OK", l_strV_resultado(0))
+        Dim l_str_carpeta As String = l_strV_resultado(2).Replace("http://sitio/", PeticionWeb.CarpetaSitio)
+        Assert.True(IO.File.Exists(l_str_carpeta))
+        Assert.Equal("equ_equipoAtributo", New gen_archivo(CInt(l_strV_resultado(1)), c_int_usuario).a_str_tabla)
+    End Sub
 #End Region
 
 End Class

@@ -10,7 +10,7 @@ Imports System.Web.Hosting
 Public Class PeticionWeb
     Inherits SimpleWorkerRequest
 
-    Public Shared ReadOnly Property CarpetaSitio As String = Path.Combine(Path.GetTempPath(), "sellario_sitio") & Path.DirectorySeparatorChar
+    Public Shared ReadOnly Property CarpetaSitio As String = Path.Combine(Path.GetTempPath(), "sellario_sitio_" & (AppDomain.CurrentDomain.BaseDirectory.GetHashCode() And &H7FFFFFFF)) & Path.DirectorySeparatorChar
 
     Private ReadOnly m_str_ruta As String
     Private ReadOnly m_int_puerto As Integer
@@ -24,6 +24,9 @@ Public Class PeticionWeb
     ''' <summary>Deja HttpContext.Current en una petición a 127.0.0.1:puerto.</summary>
     Public Shared Sub s_iniciar(Optional ByVal p_int_puerto As Integer = 80)
         Directory.CreateDirectory(CarpetaSitio & "archivos" & Path.DirectorySeparatorChar & "temp")
+        ' Dentro de una petición la configuración es el web.config del sitio: el del programa de pruebas.
+        File.Copy(AppDomain.CurrentDomain.SetupInformation.ConfigurationFile, CarpetaSitio & "web.config", True)
+        AppDomain.CurrentDomain.SetData(".:!MonoAspNetHostedApp!:.", "yes")
         AppDomain.CurrentDomain.SetData(".appDomain", "*")
         AppDomain.CurrentDomain.SetData(".appPath", CarpetaSitio)
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
