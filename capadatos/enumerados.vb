@@ -13,9 +13,12 @@ Namespace samm_datos
         Año = 5
     End Enum
 
-    ''' <summary>Subtipos de catálogo (cat_subtipoCatalogo), como sellario.enu_subTipoCatalogo.</summary>
+    ''' <summary>
+    ''' Subtipos de catálogo (cat_subtipoCatalogo): Catalogo.f_str_tropicalizarActividades busca los
+    ''' subtipos cuyo id_tipoCatalogo es Actividad, es decir el tipo de las actividades (enu_tipoCatalogo).
+    ''' </summary>
     Public Enum SubTipoCatalogo
-        Actividad = 5
+        Actividad = 3
     End Enum
 
     ''' <summary>Tipos de catálogo (cat_tipoCatalogo), como sellario.enu_tipoCatalogo.</summary>

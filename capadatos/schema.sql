@@ -214,9 +214,9 @@ CREATE TABLE `cat_catalogo_listaPrecio` (
   fechaModificacion DATETIME(6) NOT NULL DEFAULT '1900-01-01',
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
-  `catalogo_listaPrecio` TEXT NOT NULL DEFAULT '',
+  `catalogo_listaprecio` TEXT NOT NULL DEFAULT '',
   `id_catalogo` INT NOT NULL DEFAULT 0,
-  `id_listaPrecio` INT NOT NULL DEFAULT 0,
+  `id_listaprecio` INT NOT NULL DEFAULT 0,
   `porcDto` DOUBLE NOT NULL DEFAULT 0,
   `precioventa` DOUBLE NOT NULL DEFAULT 0
 );
@@ -2758,6 +2758,13 @@ END//
 DELIMITER ;
 RENAME TABLE view_cat_catalogo_equipo TO view_cat_catalogo_equipo_base;
 CREATE VIEW view_cat_catalogo_equipo AS SELECT b.*, cmm_modelo(b.id) AS CMM FROM view_cat_catalogo_equipo_base b;
+-- Tipos de catálogo (enu_tipoCatalogo; mueven inventario los repuestos y los productos) y los
+-- subtipos que el código nombra por su id (enu_subTipoCatalogo).
+INSERT IGNORE INTO cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) VALUES
+  (1, '01', 'Equipos', 0), (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0),
+  (5, '01', 'Productos', 1), (6, '01', 'Otros', 0);
+INSERT IGNORE INTO cat_subtipoCatalogo (id, eid, subtipoCatalogo, id_tipoCatalogo) VALUES
+  (3, '01', 'Repuestos', 2), (5, '01', 'Actividades', 3), (11, '01', 'Componentes', 1);
 
 
 -- Contratos.

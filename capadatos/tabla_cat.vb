@@ -71,6 +71,10 @@ Namespace samm_datos
         Public Shared Function f_dttcat_catalogos(ByVal p_str_filtro As String, Optional ByVal p_str_orden As String = "", Optional ByVal p_str_campos As String = "", Optional ByVal p_str_eid As String = "") As DataTable
             Return f_dtt_listar("cat_catalogo", p_str_filtro, p_str_orden, p_str_campos, p_str_eid)
         End Function
+
+        Public Shared Function f_strActivarXID(ByVal p_str_id As String, ByVal p_str_activo As String, ByVal p_int_idUsuario As Integer, Optional ByVal p_obj_transaccion As DbTransaction = Nothing) As String
+            Return f_str_activarXID(GetType(cat_catalogo), p_str_id, p_str_activo, p_int_idUsuario, p_obj_transaccion)
+        End Function
     End Class
 
     Partial Public Class cat_catalogo_actividad

@@ -1212,4 +1212,235 @@ Public Class Equipos
     End Sub
 #End Region
 
+#Region "Catálogo"
+    ''' <summary>Un elemento del catálogo del tipo y subtipo dados.</summary>
+    Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, ByVal p_int_tipo As Integer, ByVal p_int_subtipo As Integer, Optional ByVal p_dbl_precio As Double = 0, Optional ByVal p_str_codigo As String = "") As Integer
+        Dim l_obj As New cat_catalogo(c_int_usuario)
+        l_obj.a_str_catalogo = p_str_nombre
+        l_obj.a_int_id_tipoCatalogo = p_int_tipo
+        l_obj.a_int_id_subTipoCatalogo = p_int_subtipo
+        l_obj.a_dbl_precioVenta = p_dbl_precio
+        l_obj.a_str_codigoInventario = p_str_codigo
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Una línea del tempario con su cantidad estándar (la tropicalizada igual) y el sistema.</summary>
+    Private Shared Function f_int_detalleTempario(ByVal p_int_idTempario As Integer, ByVal p_int_idCatalogo As Integer, ByVal p_dbl_estandar As Double, Optional ByVal p_int_idSistema As Integer = 0) As Integer
+        Return f_int_insertar("cat_detalleTempario", "detalleTempario, [id_catalogo.tempario], id_catalogo, cantidadEstandar, cantidadTropicalizada, id_sistema",
+                              "'D" & p_int_idTempario & "-" & p_int_idCatalogo & "', " & p_int_idTempario & ", " & p_int_idCatalogo & ", " & p_dbl_estandar & ", " & p_dbl_estandar & ", " & p_int_idSistema,
+                              "detalleTempario", "D" & p_int_idTempario & "-" & p_int_idCatalogo)
+    End Function
+
+    Private Shared Function f_int_tempario(ByVal p_str_nombre As String) As Integer
+        Dim l_obj As New cat_catalogo_tempario(c_int_usuario)
+        l_obj.a_str_catalogo = p_str_nombre
+        l_obj.a_int_id_tipoCatalogo = enu_tipoCatalogo.Temparios
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_dbl_tropicalizada(ByVal p_int_idDetalle As Integer) As Double
+        Return Math.Round(New cat_detalleTempario(p_int_idDetalle, c_int_usuario).a_dbl_cantidadTropicalizada, 4)
+    End Function
+
+    <Fact>
+    Public Sub CAT_1_tropicalizaLosTiemposDelTempario()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idTempario As Integer = f_int_tempario("Mantenimiento " & l_str_marca)
+        Dim l_int_idActividad1 As Integer = f_int_catalogo("Cambio aceite " & l_str_marca, 3, 5)
+        Dim l_int_idActividad2 As Integer = f_int_catalogo("Engrase " & l_str_marca, 3, 5)
+        Dim l_int_idRepuesto As Integer = f_int_catalogo("Filtro " & l_str_marca, 2, 3)
+        Dim l_int_idDetalle1 As Integer = f_int_detalleTempario(l_int_idTempario, l_int_idActividad1, 2)
+        Dim l_int_idDetalle2 As Integer = f_int_detalleTempario(l_int_idTempario, l_int_idActividad2, 4)
+        Dim l_int_idDetalleRepuesto As Integer = f_int_detalleTempario(l_int_idTempario, l_int_idRepuesto, 1)
+        For Each l_dbl As Double In {0.5, 1.0}
+            tablas.f_dtt_ejecutarcomando("insert into cat_soporteActividad (eid, id_detalleTempario, duracion) values ('01', " & l_int_idDetalle1 & ", " & l_dbl & ")")
+        Next
+
+        ' Desde los soportes: la actividad con soportes toma su suma.
+        Assert.Equal("", Catalogo.f_str_tropicalizarActividades(l_int_idTempario, "01", c_int_usuario))
+        Assert.Equal(1.5, f_dbl_tropicalizada(l_int_idDetalle1))
+        Assert.Equal(4.0, f_dbl_tropicalizada(l_int_idDetalle2))
+
+        ' Desde el histórico: el promedio ejecutado en las OT cerradas del periodo; los soportes se escalan.
+        For Each l_arr() As Object In {New Object() {24, 3.0}, New Object() {24, 5.0}, New Object() {21, 100.0}}
+            Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+            l_obj_ot.a_int_id_tipodocumento = 2
+            l_obj_ot.a_int_id_estadoTipoDocumento = CInt(l_arr(0))
+            l_obj_ot.a_dat_fechaCierre_ff = s_dat_base
+            Assert.Equal("", l_obj_ot.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+            Dim l_obj_item As New doc_itemDocumento(c_int_usuario)
+            l_obj_item.a_int_id_documento = l_obj_ot.a_int_id
+            l_obj_item.a_int_id_catalogo = l_int_idActividad1
+            l_obj_item.a_dbl_cantidadEjecutado = CDbl(l_arr(1))
+            Assert.Equal("", l_obj_item.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Next
+        Assert.Equal("", Catalogo.f_str_tropicalizarPorHistorico(l_int_idTempario, c_int_usuario, "01", "01", "01", s_dat_base.AddDays(-1), s_dat_base.AddDays(1)))
+        Assert.Equal(4.0, f_dbl_tropicalizada(l_int_idDetalle1))
+        Dim l_dtt As DataTable = cat_soporteActividad.f_dttcat_soporteActividades("id_detalleTempario=" & l_int_idDetalle1, "duracion", "duracion", "01")
+        Assert.Equal("1.3333,2.6667", String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) Math.Round(CDbl(r(0)), 4).ToString(Globalization.CultureInfo.InvariantCulture))))
+        Assert.Equal(4.0, f_dbl_tropicalizada(l_int_idDetalle2))
+
+        ' Por porcentaje sobre la cantidad estándar, solo las actividades.
+        Assert.Equal("", Catalogo.f_str_tropicalizarPorPorcentaje(l_int_idTempario, c_int_usuario, 10, "01"))
+        Assert.Equal(2.2, f_dbl_tropicalizada(l_int_idDetalle1))
+        Assert.Equal(4.4, f_dbl_tropicalizada(l_int_idDetalle2))
+        Assert.Equal(1.0, f_dbl_tropicalizada(l_int_idDetalleRepuesto))
+        Assert.Equal(2.2, Math.Round(Catalogo.f_dbl_tiempoTropicalizado(l_int_idActividad1, "01"), 4))
+    End Sub
+
+    <Fact>
+    Public Sub CAT_2_preciosYDescuentosDeUnElemento()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idMoneda As Integer = f_int_insertar("gen_moneda", "moneda, cambio", "'M" & l_str_marca & "', 1", "moneda", "M" & l_str_marca)
+        Dim l_int_idCliente As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_idProveedor As Integer = Datos.f_int_tercero("Proveedor " & l_str_marca)
+        Dim l_int_id As Integer = f_int_catalogo("Rodamiento " & l_str_marca, 2, 3, 100)
+        Dim f_int_lista = Function(p_str_nombre As String, p_bol_privada As Boolean, p_bol_compra As Boolean, p_dbl_descuento As Double, p_int_idTercero As Integer) As Integer
+                              Dim l_int As Integer = f_int_insertar("cat_listaPrecio", "listaPrecio, esPrivado, paraCompra, porcentajeDescuento, id_moneda",
+                                                                    "'" & p_str_nombre & "', " & If(p_bol_privada, 1, 0) & ", " & If(p_bol_compra, 1, 0) & ", " & p_dbl_descuento & ", " & l_int_idMoneda, "listaPrecio", p_str_nombre)
+                              If p_int_idTercero > 0 Then tablas.f_dtt_ejecutarcomando("insert into ter_tercero_listaprecio (eid, id_tercero, id_listaprecio) values ('01', " & p_int_idTercero & ", " & l_int & ")")
+                              Return l_int
+                          End Function
+        Dim l_int_idPrivada As Integer = f_int_lista("Privada " & l_str_marca, True, False, 0, l_int_idCliente)
+        Dim l_int_idPorTipo As Integer = f_int_lista("Por tipo " & l_str_marca, False, False, 0, 0)
+        Dim l_int_idGeneral As Integer = f_int_lista("General " & l_str_marca, False, False, 5, 0)
+        Dim l_int_idAjena As Integer = f_int_lista("Ajena " & l_str_marca, True, False, 0, 0)
+        Dim l_int_idCompra As Integer = f_int_lista("Compra " & l_str_marca, True, True, 0, l_int_idProveedor)
+        For Each l_arr() As Double In {New Double() {l_int_idPrivada, 90, 7}, New Double() {l_int_idAjena, 70, 0}, New Double() {l_int_idCompra, 0, 12}}
+            tablas.f_dtt_ejecutarcomando("insert into cat_catalogo_listaPrecio (eid, id_catalogo, id_listaPrecio, precioventa, porcDto) values ('01', " & l_int_id & ", " & l_arr(0) & ", " & l_arr(1) & ", " & l_arr(2) & ")")
+        Next
+        tablas.f_dtt_ejecutarcomando("insert into cat_tipoCatalogo_listaPrecio (eid, id_tipocatalogo, id_listaprecio, porcentaje) values ('01', 2, " & l_int_idPorTipo & ", 20)")
+
+        ' Las listas del cliente en la moneda: su precio del elemento, el descuento de su tipo y el general.
+        Dim l_dtt As DataTable = Catalogo.f_dtt_listasDePrecioXCatalogo(l_int_id, l_int_idMoneda, l_int_idCliente)
+        Assert.Equal(l_int_idPrivada & ":90:0," & l_int_idPorTipo & ":80:20," & l_int_idGeneral & ":95:5",
+                     String.Join(",", l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("id_listaprecio").ToString & ":" & CDbl(r("precioventa")) & ":" & CDbl(r("porcentaje")))))
+        Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CDbl(r("vlr_base")) = 100))
+
+        ' El costo en una bodega.
+        Dim l_int_idBodega As Integer = f_int_insertar("gen_bodega", "bodega", "'Bodega " & l_str_marca & "'", "bodega", "Bodega " & l_str_marca)
+        tablas.f_dtt_ejecutarcomando("insert into cat_catalogo_bodega (eid, id_catalogo, id_bodega, costo) values ('01', " & l_int_id & ", " & l_int_idBodega & ", 60)")
+        l_dtt = Catalogo.dtt_preciosCompraXCatalogo(l_int_id, l_int_idBodega, "01")
+        Assert.Equal("Bodega " & l_str_marca, l_dtt.Rows(0)("lista_precio"))
+        Assert.Equal(60.0, CDbl(l_dtt.Rows(0)("precioventa")))
+
+        ' El descuento para un documento: de compra en las listas de compra del tercero, si no en las otras.
+        Dim f_int_documento = Function(p_int_tipo As Integer, p_int_idTercero As Integer) As Integer
+                                  Dim l_obj As New doc_documento(c_int_usuario)
+                                  l_obj.a_int_id_tipodocumento = p_int_tipo
+                                  l_obj.a_int_id_tercero_cliente = p_int_idTercero
+                                  Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+                                  Return l_obj.a_int_id
+                              End Function
+        Assert.Equal("12", Catalogo.dtt_preciosCompraXCatalogoDTO(f_int_documento(7, l_int_idProveedor), l_int_id, l_int_idMoneda))
+        Assert.Equal("7", Catalogo.dtt_preciosCompraXCatalogoDTO(f_int_documento(2, l_int_idCliente), l_int_id, l_int_idMoneda))
+        Assert.Equal("", Catalogo.dtt_preciosCompraXCatalogoDTO(f_int_documento(2, l_int_idProveedor), l_int_id, l_int_idMoneda))
+    End Sub
+
+    <Fact>
+    Public Sub CAT_3_unificaDosElementosDelCatalogo()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_idOrigen As Integer = f_int_catalogo("Tornillo viejo " & l_str_marca, 2, 3)
+        Dim l_int_idDestino As Integer = f_int_catalogo("Tornillo " & l_str_marca, 2, 3)
+        Dim l_intV_bodegas() As Integer = {f_int_insertar("gen_bodega", "bodega", "'B1 " & l_str_marca & "'", "bodega", "B1 " & l_str_marca),
+                                           f_int_insertar("gen_bodega", "bodega", "'B2 " & l_str_marca & "'", "bodega", "B2 " & l_str_marca)}
+        Dim f_int_existencia = Function(p_int_idCatalogo As Integer, p_int_idBodega As Integer, p_dbl_existencia As Double) As Integer
+                                   Dim l_obj As New cat_catalogo_bodega(c_int_usuario)
+                                   l_obj.a_int_id_catalogo = p_int_idCatalogo
+                                   l_obj.a_int_id_bodega = p_int_idBodega
+                                   l_obj.a_dbl_existencia = p_dbl_existencia
+                                   l_obj.a_dbl_disponible = p_dbl_existencia
+                                   Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+                                   Return l_obj.a_int_id
+                               End Function
+        Dim l_int_idOrigen1 As Integer = f_int_existencia(l_int_idOrigen, l_intV_bodegas(0), 10)
+        Dim l_int_idOrigen2 As Integer = f_int_existencia(l_int_idOrigen, l_intV_bodegas(1), 3)
+        Dim l_int_idDestino1 As Integer = f_int_existencia(l_int_idDestino, l_intV_bodegas(0), 5)
+        Dim l_obj_doc As New doc_documento(c_int_usuario)
+        Assert.Equal("", l_obj_doc.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        For i As Integer = 1 To 2
+            Dim l_obj_item As New doc_itemDocumento(c_int_usuario)
+            l_obj_item.a_int_id_documento = l_obj_doc.a_int_id
+            l_obj_item.a_int_id_catalogo = l_int_idOrigen
+            Assert.Equal("", l_obj_item.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Next
+
+        ' Las existencias del origen, leídas por su nombre de clase.
+        Assert.Equal(2, Catalogo.f_dtt_cargarDatosCatalogos(l_int_idOrigen, "01").Rows.Count)
+        ' Donde el destino ya tiene existencia se suman allí; donde no, se le pasa la del origen.
+        Assert.Equal("", Catalogo.f_str_actualizarExistencia(l_int_idDestino1, l_int_idOrigen1, 15, 1, 14, c_int_usuario))
+        Dim l_obj_destino As New cat_catalogo_bodega(l_int_idDestino1, c_int_usuario)
+        Assert.Equal(15.0, l_obj_destino.a_dbl_existencia)
+        Assert.Equal(14.0, l_obj_destino.a_dbl_disponible)
+        Assert.Equal("", Catalogo.f_str_insertarExistencia(l_int_idOrigen2, c_int_usuario, l_int_idDestino, Datos.c_str_uid, "01"))
+        Dim l_dtt As DataTable = Catalogo.f_dtt_cargarDatosCatalogos(l_int_idDestino, "01")
+        Assert.Equal(3.0, CDbl(l_dtt.Select("id_bodega=" & l_intV_bodegas(1))(0)("existencia")))
+        Assert.Equal(0, Catalogo.f_dtt_cargarDatosCatalogos(l_int_idOrigen, "01").Rows.Count)
+        ' Las líneas de documento pasan al destino y el origen se retira.
+        Assert.Equal("", Catalogo.f_str_actualizarItems(l_int_idDestino, l_int_idOrigen, c_int_usuario))
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & l_obj_doc.a_int_id & " and id_catalogo=" & l_int_idDestino, "", "id", "01").Rows.Count)
+        Catalogo.s_eliminarOrigen("cat_catalogo", l_int_idOrigen, c_int_usuario)
+        Assert.False(New cat_catalogo(l_int_idOrigen, c_int_usuario).a_bol_active)
+        Assert.True(New cat_catalogo(l_int_idDestino, c_int_usuario).a_bol_active)
+    End Sub
+
+    <Fact>
+    Public Sub CAT_4_codigoVersionTotalYFormatoDelTempario()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        ' El código de inventario ya usado por otro elemento.
+        Dim l_int_idRepuesto As Integer = f_int_catalogo("Correa " & l_str_marca, 2, 3, 30, "COD-" & l_str_marca)
+        Assert.Equal("Correa " & l_str_marca, Catalogo.f_str_validarCodigo("COD-" & l_str_marca, 0, "01"))
+        Assert.Equal("", Catalogo.f_str_validarCodigo("COD-" & l_str_marca, l_int_idRepuesto, "01"))
+
+        ' La nueva versión de un modelo recibe las líneas de los temparios del modelo.
+        Dim l_int_idActividad As Integer = f_int_catalogo("Ajuste " & l_str_marca, 3, 5, 50)
+        Dim l_int_idTempario1 As Integer = f_int_tempario("Revisión A " & l_str_marca)
+        Dim l_int_idTempario2 As Integer = f_int_tempario("Revisión B " & l_str_marca)
+        Dim l_obj_sistema As New cat_sistema(c_int_usuario)
+        l_obj_sistema.a_str_sistema = "Motor " & l_str_marca
+        Assert.Equal("", l_obj_sistema.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        f_int_detalleTempario(l_int_idTempario1, l_int_idActividad, 2, l_obj_sistema.a_int_id)
+        f_int_detalleTempario(l_int_idTempario1, l_int_idRepuesto, 3, l_obj_sistema.a_int_id)
+        f_int_detalleTempario(l_int_idTempario2, l_int_idActividad, 1)
+        Dim l_int_idModelo As Integer = f_int_modelo("Bus " & l_str_marca, True)
+        For Each l_int_idTempario As Integer In {l_int_idTempario1, l_int_idTempario2}
+            tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_catalogo.tempario] (eid, [id_catalogo.equipo], [id_catalogo.tempario]) values ('01', " & l_int_idModelo & ", " & l_int_idTempario & ")")
+        Next
+        Dim l_obj_version As New cat_versionEquipo(c_int_usuario)
+        l_obj_version.a_int_id_catalogo_equipo = l_int_idModelo
+        Assert.Equal("", l_obj_version.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Assert.Equal("", Catalogo.f_str_copiarDetalleANuevaVersion(l_obj_version, "01", Datos.c_str_uid, c_int_usuario))
+        Assert.Equal(3, cat_versionEquipo_detalleTempario.f_dttcat_versionEquipo_detalleTemparios("id_versionEquipo=" & l_obj_version.a_int_id, "", "id", "01").Rows.Count)
+
+        ' Si algún elemento de la lista está en el tempario para ese sistema.
+        Assert.True(Catalogo.f_bln_elementoEnCatalogo("x," & l_int_idRepuesto, l_obj_sistema.a_int_id, l_int_idTempario1))
+        Assert.False(Catalogo.f_bln_elementoEnCatalogo(l_int_idRepuesto.ToString, l_obj_sistema.a_int_id, l_int_idTempario2))
+
+        ' El total del tempario: sin facturar todo, la suma de precios; con él, según tipo y configuración.
+        Dim l_obj_tempario As New cat_catalogo_tempario(l_int_idTempario1, c_int_usuario)
+        Assert.Equal(80.0, Catalogo.dbl_sumatoriaTempario(l_obj_tempario, "01"))
+        l_obj_tempario.a_bol_facturaTodo = True
+        Assert.Equal("", l_obj_tempario.f_strActualizar())
+        Try
+            tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and modulo='catalogo' and config='facturaTodo'")
+            Assert.Equal(90.0, Catalogo.dbl_sumatoriaTempario(l_obj_tempario, "01"))
+            Datos.s_config("catalogo", "facturaTodo", "2,3")
+            Datos.s_config("ots", "cobroActividadHora", "0")
+            Assert.Equal(140.0, Catalogo.dbl_sumatoriaTempario(l_obj_tempario, "01"))
+            Datos.s_config("ots", "cobroActividadHora", "1")
+            Assert.Equal(190.0, Catalogo.dbl_sumatoriaTempario(l_obj_tempario, "01"))
+        Finally
+            tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and ((modulo='catalogo' and config='facturaTodo') or (modulo='ots' and config='cobroActividadHora'))")
+        End Try
+
+        ' El formato de impresión del tempario.
+        tablas.f_dtt_ejecutarcomando("update rep_reporte_categoria set active = 0 where reporte_categoria = 'cat_catalogo_tempario'")
+        Dim l_intV_reportes() As Integer = f_intV_formatos("cat_catalogo_tempario", "Temparios", l_str_marca)
+        Assert.Equal(l_intV_reportes(1), Catalogo.f_int_obtener_idReporte("01", Datos.f_int_usuario("S" & l_str_marca, 1)))
+        Assert.Equal(l_intV_reportes(0), Catalogo.f_int_obtener_idReporte("01", Datos.f_int_usuario("A" & l_str_marca, 2)))
+    End Sub
+#End Region
+
 End Class
