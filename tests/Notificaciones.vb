@@ -482,7 +482,8 @@ Public Class Notificaciones
         Try
             Contrato.s_enviarcorreosVisitas(l_int_idUsuario, Datos.c_str_eid)
 
-            Dim l_strL As List(Of String) = f_strL_correosApi()
+            ' El envío recorre todas las visitas de la base: se miran las de esta prueba.
+            Dim l_strL As List(Of String) = f_strL_correosApi().Where(Function(c) f_str_campo(c, "Asunto").Contains(m_str_marca)).ToList()
             Assert.Equal(2, l_strL.Count)
             For i As Integer = 0 To 1
                 Assert.Equal("Recordatorio Visita " & i & " " & m_str_marca, f_str_campo(l_strL(i), "Asunto"))
@@ -490,14 +491,14 @@ Public Class Notificaciones
                 Assert.Contains("Le recordamos la visita <b>Visita " & i & " " & m_str_marca & "</b>", l_strL(i))
                 Dim l_obj_visita As New cnt_visitaFija(l_intV_visitas(i), 1)
                 Assert.EndsWith("|" & f_str_correo("coordina") & "," & f_str_correo("supervisa"), l_obj_visita.a_str_correoRecordatorio)
-                Assert.Equal(l_intV_visitas(i), CInt(f_dtt_detalleEnvio(l_int_idRegla).Rows(i)("idObjeto")))
+                Assert.Equal(1, f_dtt_detalleEnvio(l_int_idRegla).Select("idObjeto=" & l_intV_visitas(i)).Length)
             Next
             Assert.Equal("", New cnt_visitaFija(l_intV_visitas(2), 1).a_str_correoRecordatorio)
             Assert.Equal("ya recordada", New cnt_visitaFija(l_intV_visitas(3), 1).a_str_correoRecordatorio)
 
             ' Una segunda pasada no repite los recordatorios.
             Contrato.s_enviarcorreosVisitas(l_int_idUsuario, Datos.c_str_eid)
-            Assert.Equal(2, f_strL_correosApi().Count)
+            Assert.Equal(2, f_strL_correosApi().Where(Function(c) f_str_campo(c, "Asunto").Contains(m_str_marca)).Count())
         Finally
             s_borrarReglas(l_int_idRegla)
         End Try

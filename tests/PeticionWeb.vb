@@ -30,12 +30,7 @@ Public Class PeticionWeb
         AppDomain.CurrentDomain.SetData(".appDomain", "*")
         AppDomain.CurrentDomain.SetData(".appPath", CarpetaSitio)
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
-        ' Al crear la petición, Mono cambia la configuración del programa por la del sitio web, que
-        ' aquí no existe (se perderían la cadena de conexión y los ajustes): se deja la de la prueba.
-        Dim l_fld_config As Reflection.FieldInfo = GetType(Global.System.Configuration.ConfigurationManager).GetField("configSystem", Reflection.BindingFlags.Static Or Reflection.BindingFlags.NonPublic)
-        Dim l_obj_config As Object = l_fld_config.GetValue(Nothing)
         HttpContext.Current = New HttpContext(New PeticionWeb("/forms/pagina/pagina.aspx", p_int_puerto))
-        l_fld_config.SetValue(Nothing, l_obj_config)
     End Sub
 
     Public Overrides Function GetFilePath() As String
