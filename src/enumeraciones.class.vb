@@ -414,12 +414,18 @@ Public Enum enu_tipoProgramacion
     Aplazamiento = aplazada
     ''' <summary>Alias de reportada: los reportes técnicos se programan con tipo 6.</summary>
     reporte_tecnico = reportada
-    reprogramada = 12
-    incapacitada = 13
-    Planificacion = 14
-    Programado = 15
-    programadoSinTecnico = 16
-    noProgramado = 17
+    ''' <summary>Alias de no_disponible: al editar se validan cruces contra reprogramada y programada, como "2,3" en Programacion.5/.6; f_dtt_generarGrupoProgramacion lo agrupa como los no disponibles de f_dtt_infoProgramaciones.</summary>
+    reprogramada = no_disponible
+    ''' <summary>Alias de disponible: el tercer tipo del tablero que f_dtt_generarGrupoProgramacion crea (bloque que solo se cruza con otros iguales).</summary>
+    incapacitada = disponible
+    ''' <summary>Alias de no_disponible: Programacion.7.vb valida cruces contra ProgramacionTecnico y Planificacion, como "2,3" en Programacion.6.vb.</summary>
+    Planificacion = no_disponible
+    ''' <summary>Alias de ot_asignada: la programación automática promedia las programaciones del técnico en las OT.</summary>
+    Programado = ot_asignada
+    ''' <summary>Alias de ot_asignada: f_bln_agregarProgramacionUnitaria guarda este tipo donde su gemela f_int_agregarProgramacionIndividual guarda 3.</summary>
+    programadoSinTecnico = ot_asignada
+    ''' <summary>Alias de no_disponible: f_bln_agregarProgramacionUnitaria valida contra noProgramado y programadoSinTecnico donde su gemela valida "2,3".</summary>
+    noProgramado = no_disponible
     ot_relacionada = 18
 End Enum
 
