@@ -49,7 +49,58 @@ Public Class Programaciones
     Friend Shared Function f_dtt_programaciones(ByVal p_str_filtro As String) As DataTable
         Return ort_programacion.f_dttort_programaciones("active=1 and " & p_str_filtro, "desde_fh, id", "", c_str_eid)
     End Function
+    ''' <summary>Una programación guardada directamente.</summary>
+    Friend Shared Function f_int_programacion(ByVal p_int_tecnico As Integer, ByVal p_int_ot As Integer, ByVal p_int_tipo As Integer, ByVal p_dat_desde As Date, ByVal p_dbl_duracion As Double,
+                                              Optional ByVal p_int_idProgramacion As Integer = 0, Optional ByVal p_int_actividad As Integer = 0, Optional ByVal p_int_reporte As Integer = 0) As Integer
+        Dim l_obj As New ort_programacion(1)
+        l_obj.a_int_id_usuario = p_int_tecnico
+        l_obj.a_int_id_documento_ot = p_int_ot
+        l_obj.a_int_id_tipoProgramacion = p_int_tipo
+        l_obj.a_dat_desde_fh = p_dat_desde
+        l_obj.a_dbl_duracion = p_dbl_duracion
+        l_obj.a_int_id_programacion = p_int_idProgramacion
+        l_obj.a_int_id_catalogo_actividad = p_int_actividad
+        l_obj.a_int_id_reporteTecnico = p_int_reporte
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Las filas de la tabla, en su orden, cuyo valor en la columna es uno de los dados.</summary>
+    Friend Shared Function f_dtrV_filas(ByVal p_dtt As DataTable, ByVal p_str_columna As String, ByVal ParamArray p_intV_ids() As Integer) As DataRow()
+        Return p_dtt.Rows.Cast(Of DataRow)().Where(Function(r) p_intV_ids.Contains(CInt(r(p_str_columna)))).ToArray()
+    End Function
 #End Region
+
+    <Fact>
+    Public Sub PRG_1_tableroSemanalYDiarioDeDosTecnicos()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_int_ot As Integer = f_int_ot()
+        Dim l_dat_lunes As New Date(2031, 3, 3)
+        Dim l_int_p1 As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(1).AddHours(8), 2)
+        Dim l_int_p2 As Integer = f_int_programacion(l_int_t1, 0, 2, l_dat_lunes.AddDays(3).AddHours(14), 1)
+        Dim l_int_p3 As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes.AddDays(2).AddHours(9.5), 1.5)
+        f_int_programacion(l_int_t2, l_int_ot, 5, l_dat_lunes.AddDays(2).AddHours(13), 1)
+        Dim l_str_filtroUsuario As String = " and id_usuario in (" & l_int_t1 & "," & l_int_t2 & ")"
+
+        Dim l_dtt As DataTable = New Programacion().f_dtt_tecnicosPorSemana(l_dat_lunes, c_str_eid, False, "1,2,3,6", "", l_str_filtroUsuario)
+
+        ' Una fila por técnico y franja de 15 minutos donde empieza o termina algo; la programación
+        ' queda en la columna de su día, en todas las franjas que ocupa.
+        Dim l_dtr() As DataRow = f_dtrV_filas(l_dtt, "id_tecnico", l_int_t1, l_int_t2)
+        Assert.Equal({"8-00", "9-45", "14-00", "14-45", "9-30", "10-45"}, l_dtr.Select(Function(r) r("item").ToString).ToArray())
+        Dim l_strV_dias() As String = Enumerable.Range(0, 7).Select(Function(i) Format(l_dat_lunes.AddDays(i), "dddd")).ToArray()
+        Assert.Equal({l_int_p1, l_int_p1, l_int_p2, l_int_p2, l_int_p3, l_int_p3}, l_dtr.Select(Function(r) CInt(r(l_strV_dias(If(r("id_tecnico") = l_int_t2, 2, If(r("item").ToString.StartsWith("14"), 3, 1)))))).ToArray())
+        Assert.Equal("a" & l_str_marca, l_dtr(0)("usuario"))
+        Assert.True(IsDBNull(l_dtr(0)(l_strV_dias(2))))
+
+        ' El día solo trae sus programaciones, y la consulta de información las mismas filas crudas.
+        Dim l_dtt_dia As DataTable = New Programacion().f_dtt_tecnicosPorSemana(l_dat_lunes.AddDays(2), c_str_eid, True, "1,2,3,6", CStr(l_int_ot), l_str_filtroUsuario)
+        Assert.Equal({l_int_p3}, f_dtrV_filas(l_dtt_dia, "id_tecnico", l_int_t1, l_int_t2).Select(Function(r) CInt(r("id"))).ToArray())
+        Dim l_dtt_info As DataTable = New Programacion().f_dtt_infoProgramaciones(l_dat_lunes, c_str_eid, False, "1,2,3,6", "", l_str_filtroUsuario)
+        Assert.Equal({l_int_p1, l_int_p3, l_int_p2}, f_dtrV_filas(l_dtt_info, "id_usuario", l_int_t1, l_int_t2).Select(Function(r) CInt(r("id"))).ToArray())
+    End Sub
 
     <Fact>
     Public Sub PRG_2_programaDosTecnicosPorActividadEnLaOT()
