@@ -69,6 +69,39 @@ Public Class Programaciones
     Friend Shared Function f_dtrV_filas(ByVal p_dtt As DataTable, ByVal p_str_columna As String, ByVal ParamArray p_intV_ids() As Integer) As DataRow()
         Return p_dtt.Rows.Cast(Of DataRow)().Where(Function(r) p_intV_ids.Contains(CInt(r(p_str_columna)))).ToArray()
     End Function
+
+    ''' <summary>Un técnico: usuario con un cargo de técnico, en la zona dada.</summary>
+    Friend Shared Function f_int_tecnico(ByVal p_str_nombre As String, Optional ByVal p_int_zona As Integer = 0) As Integer
+        Dim l_obj_cargo As New seg_cargo(1)
+        l_obj_cargo.a_bol_esTecnico = True
+        Assert.Equal("", l_obj_cargo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj As New seg_usuario(Datos.f_int_usuario(p_str_nombre), 1)
+        l_obj.a_int_id_cargo = l_obj_cargo.a_int_id
+        l_obj.a_int_id_zona = p_int_zona
+        Assert.Equal("", l_obj.f_strActualizar())
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Una prioridad con una estrategia de lunes a viernes de 8:00 a 17:00 y su horario de programación.</summary>
+    Friend Shared Function f_int_prioridad() As Integer
+        Datos.s_config("ots", "horaInicioProgramacion", "08:00")
+        Datos.s_config("ots", "horaFinProgramacion", "17:00")
+        Dim l_obj_estrategia As New doc_estrategiaPrioridad(1)
+        Dim l_dat_ini As Date = New Date(1900, 1, 1, 8, 0, 0), l_dat_fin As Date = New Date(1900, 1, 1, 17, 0, 0)
+        With l_obj_estrategia
+            .a_dat_lunesIni_hh = l_dat_ini : .a_dat_lunesFin_hh = l_dat_fin
+            .a_dat_martesIni_hh = l_dat_ini : .a_dat_martesFin_hh = l_dat_fin
+            .a_dat_miercolesIni_hh = l_dat_ini : .a_dat_miercolesFin_hh = l_dat_fin
+            .a_dat_juevesIni_hh = l_dat_ini : .a_dat_juevesFin_hh = l_dat_fin
+            .a_dat_viernesIni_hh = l_dat_ini : .a_dat_viernesFin_hh = l_dat_fin
+        End With
+        Assert.Equal("", l_obj_estrategia.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj As New doc_prioridadDocumento(1)
+        l_obj.a_int_id_estrategiaPrioridad = l_obj_estrategia.a_int_id
+        l_obj.a_int_tiempoRespuesta = 8
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
 #End Region
 
     <Fact>
@@ -135,6 +168,53 @@ Public Class Programaciones
         ' Otra programación del primer técnico a la misma hora se cruza: devuelve la que estorba.
         Dim l_int_cruce As Integer = Programacion.f_bln_agregarProgramacionUnitaria(f_int_ot(), CStr(l_int_t1), l_dat_inicio.AddHours(1), 2, "", "", 1, c_str_uid, c_str_eid, Path.GetTempPath(), "")
         Assert.Equal(CInt(l_dtt.Rows(0)("id")), l_int_cruce)
+    End Sub
+
+    <Fact>
+    Public Sub PRG_3_programaLaOTEnElPrimerEspacioLibreDelMejorTecnico()
+        s_configurar()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_obj_zona As New gen_zona(1)
+        Assert.Equal("", l_obj_zona.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_tercero As Integer = Datos.f_int_tercero("C" & l_str_marca)
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_tercero, "S" & l_str_marca)
+        Dim l_int_tA As Integer = f_int_tecnico("a" & l_str_marca)
+        Dim l_int_tB As Integer = f_int_tecnico("b" & l_str_marca, l_obj_zona.a_int_id)
+        ' El técnico A atiende la sucursal de la OT (pesa 4); B solo su zona (pesa 1).
+        Dim l_obj_contacto As New ter_contacto(1)
+        l_obj_contacto.a_int_id_tercero = l_int_tercero
+        l_obj_contacto.a_int_id_usuario = l_int_tA
+        Assert.Equal("", l_obj_contacto.f_strInsertar(c_str_uid, c_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into ter_contacto_sucursal (eid, uid, active, id_contacto, id_sucursal) values ('01', 'lic_1', 1, " & l_obj_contacto.a_int_id & ", " & l_int_sucursal & ")")
+        Dim l_obj_ot As New doc_documento_ot(f_int_ot(p_dbl_duracionEstimada:=3), 1)
+        l_obj_ot.a_int_id_prioridadDocumento = f_int_prioridad()
+        l_obj_ot.a_int_id_zona = l_obj_zona.a_int_id
+        l_obj_ot.a_int_id_sucursal = l_int_sucursal
+        Assert.Equal("", l_obj_ot.f_strActualizar())
+        Dim l_dat_lunes As New Date(2031, 3, 3)
+        f_int_programacion(l_int_tA, 0, 2, l_dat_lunes.AddHours(8), 4)
+
+        ' A, con la duración de la OT, queda después de su bloque no disponible del lunes.
+        Assert.Equal("", Programacion.f_str_programacionAutomatica(l_int_tA, l_obj_ot.a_int_id, 2, l_dat_lunes.AddHours(7), l_dat_lunes.AddDays(4), False, True, False, c_str_eid, c_str_uid, 1))
+        Dim l_dtt As DataTable = f_dtt_programaciones("[id_documento.ot]=" & l_obj_ot.a_int_id)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(l_int_tA, CInt(l_dtt.Rows(0)("id_usuario")))
+        Assert.Equal(l_dat_lunes.AddHours(12), CDate(l_dtt.Rows(0)("desde_fh")))
+        Assert.Equal(3.0, CDbl(l_dtt.Rows(0)("duracion")))
+        Assert.Equal(3, CInt(l_dtt.Rows(0)("id_tipoProgramacion")))
+        Assert.Equal("## - Revisión", l_dtt.Rows(0)("comentario"))
+
+        ' Sin técnico, se prueba por prioridad: A antes que B, al abrir la jornada del martes.
+        Assert.Equal("", Programacion.f_str_programacionAutomatica(0, l_obj_ot.a_int_id, 2, l_dat_lunes.AddDays(1).AddHours(7), l_dat_lunes.AddDays(4), False, False, False, c_str_eid, c_str_uid, 1))
+        l_dtt = f_dtt_programaciones("[id_documento.ot]=" & l_obj_ot.a_int_id & " and desde_fh>='2031-03-04'")
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(l_int_tA, CInt(l_dtt.Rows(0)("id_usuario")))
+        Assert.Equal(l_dat_lunes.AddDays(1).AddHours(8), CDate(l_dtt.Rows(0)("desde_fh")))
+        Assert.Equal(2.0, CDbl(l_dtt.Rows(0)("duracion")))
+
+        ' Un rango de fechas al revés no tiene espacio.
+        Assert.Equal("espacioNoEncontrado", Programacion.f_str_programacionAutomatica(l_int_tB, l_obj_ot.a_int_id, 2, l_dat_lunes.AddDays(4), l_dat_lunes, False, False, False, c_str_eid, c_str_uid, 1))
+        Assert.Equal(0, f_dtt_programaciones("id_usuario=" & l_int_tB).Rows.Count)
     End Sub
 
 End Class
