@@ -1,4 +1,6 @@
+Imports System.Configuration
 Imports System.IO
+Imports System.Reflection
 Imports System.Web
 Imports System.Web.Hosting
 
@@ -27,7 +29,12 @@ Public Class PeticionWeb
         AppDomain.CurrentDomain.SetData(".appDomain", "*")
         AppDomain.CurrentDomain.SetData(".appPath", CarpetaSitio)
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
+        ' Al crear la primera petición Mono cambia la configuración del proceso por la del sitio web,
+        ' que sin alojamiento no halla su web.config: se deja la de las pruebas (cadena, appSettings).
+        Dim l_fld_config As FieldInfo = GetType(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
+        Dim l_obj_config As Object = l_fld_config.GetValue(Nothing)
         HttpContext.Current = New HttpContext(New PeticionWeb("/forms/pagina/pagina.aspx", p_int_puerto))
+        l_fld_config.SetValue(Nothing, l_obj_config)
     End Sub
 
     Public Overrides Function GetFilePath() As String

@@ -217,4 +217,72 @@ Public Class Programaciones
         Assert.Equal(0, f_dtt_programaciones("id_usuario=" & l_int_tB).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub PRG_4_reprogramaCambiandoTecnicoFechaYActividades()
+        s_configurar()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_int_ot As Integer = f_int_ot()
+        Dim l_int_a1 As Integer = f_int_actividad("Limpieza")
+        Dim l_int_a2 As Integer = f_int_actividad("Ajuste")
+        Dim l_dat_lunes As New Date(2031, 3, 3)
+        Dim l_int_prog As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddHours(8), 2)
+
+        ' Otro técnico: la programación se crea para él y la original queda inactiva.
+        Assert.Equal("0", Programacion.f_str_editarProgramacion(l_int_prog, CStr(l_int_t2), l_dat_lunes.AddDays(1).AddHours(10), 3, "Cambio", 1, c_str_uid, c_str_eid, Path.GetTempPath(), ""))
+        Assert.False(New ort_programacion(l_int_prog, 1).a_bol_active)
+        Dim l_dtt As DataTable = f_dtt_programaciones("[id_documento.ot]=" & l_int_ot)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Dim l_int_nueva As Integer = CInt(l_dtt.Rows(0)("id"))
+        Assert.Equal(l_int_t2, CInt(l_dtt.Rows(0)("id_usuario")))
+        Assert.Equal(l_dat_lunes.AddDays(1).AddHours(10), CDate(l_dtt.Rows(0)("desde_fh")))
+        Assert.Equal(3.0, CDbl(l_dtt.Rows(0)("duracion")))
+        Assert.Equal("Cambio", l_dtt.Rows(0)("comentario"))
+
+        ' El mismo técnico con actividades: la programación se actualiza con la primera y la segunda cuelga de ella.
+        Assert.Equal("0", Programacion.f_str_editarProgramacion(l_int_nueva, CStr(l_int_t2), l_dat_lunes.AddDays(2).AddHours(8), 4, "Por actividad", 1, c_str_uid, c_str_eid, Path.GetTempPath(), l_int_a1 & "@1|" & l_int_a2 & "@1"))
+        l_dtt = f_dtt_programaciones("[id_documento.ot]=" & l_int_ot)
+        Assert.Equal({l_int_nueva, 0}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) If(CInt(r("id")) = l_int_nueva, l_int_nueva, 0)).ToArray())
+        Assert.Equal({l_int_a1, l_int_a2}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_catalogo.actividad"))).ToArray())
+        Assert.Equal({l_dat_lunes.AddDays(2).AddHours(8), l_dat_lunes.AddDays(2).AddHours(10)}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("desde_fh"))).ToArray())
+        Assert.Equal(l_int_nueva, CInt(l_dtt.Rows(1)("id_programacion")))
+
+        ' Sobre un bloque no disponible del técnico no se guarda: devuelve el bloque.
+        Dim l_int_bloque As Integer = f_int_programacion(l_int_t2, 0, 2, l_dat_lunes.AddDays(3).AddHours(8), 8)
+        Assert.Equal(CStr(l_int_bloque), Programacion.f_str_editarProgramacion(l_int_nueva, CStr(l_int_t2), l_dat_lunes.AddDays(3).AddHours(9), 1, "", 1, c_str_uid, c_str_eid, Path.GetTempPath(), ""))
+        Assert.Equal(l_dat_lunes.AddDays(2).AddHours(8), New ort_programacion(l_int_nueva, 1).a_dat_desde_fh)
+    End Sub
+
+    <Fact>
+    Public Sub PRG_4_reprogramaDesdeElTableroAplazandoOParaVariosTecnicos()
+        s_configurar()
+        PeticionWeb.s_iniciar()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_int_ot As Integer = f_int_ot()
+        Dim l_obj_motivo As New ort_motivoCancelacion(1)
+        Assert.Equal("", l_obj_motivo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_dat_lunes As New Date(2031, 3, 3)
+        Dim l_int_prog As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddHours(8), 2)
+
+        ' Con motivo, la vieja queda aplazada y se crea la nueva.
+        Assert.Equal("", Programacion.f_str_editarProgramacion(l_int_prog, l_dat_lunes.AddDays(1).AddHours(9), l_int_ot, 3, CStr(l_int_t1), "", enu_tipoProgramacion.ot_asignada, "Aplazada", "prog", c_str_uid, 1, c_str_eid, False, l_obj_motivo.a_int_id))
+        Dim l_obj_vieja As New ort_programacion(l_int_prog, 1)
+        Assert.Equal(CInt(enu_tipoProgramacion.aplazada), l_obj_vieja.a_int_id_tipoProgramacion)
+        Assert.Equal(l_obj_motivo.a_int_id, l_obj_vieja.a_int_id_motivoCancelacion)
+        Dim l_dtt As DataTable = f_dtt_programaciones("[id_documento.ot]=" & l_int_ot & " and id_tipoProgramacion=3")
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(l_dat_lunes.AddDays(1).AddHours(9), CDate(l_dtt.Rows(0)("desde_fh")))
+        Dim l_int_nueva As Integer = CInt(l_dtt.Rows(0)("id"))
+
+        ' Para dos técnicos se rehace: la anterior se borra y cada técnico tiene la suya.
+        Assert.Equal("", Programacion.f_str_editarProgramacion(l_int_nueva, l_dat_lunes.AddDays(2).AddHours(7), l_int_ot, 2, l_int_t1 & "," & l_int_t2, "", enu_tipoProgramacion.ot_asignada, "Dos", "prog", c_str_uid, 1, c_str_eid, False, 0))
+        Assert.False(New ort_programacion(l_int_nueva, 1).a_bol_active)
+        l_dtt = f_dtt_programaciones("[id_documento.ot]=" & l_int_ot & " and id_tipoProgramacion=3")
+        Assert.Equal({l_int_t1, l_int_t2}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_usuario"))).OrderBy(Function(i) i).ToArray())
+        Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CDate(r("desde_fh")) = l_dat_lunes.AddDays(2).AddHours(7) AndAlso CDbl(r("duracion")) = 2))
+    End Sub
+
 End Class
