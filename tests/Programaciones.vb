@@ -285,4 +285,56 @@ Public Class Programaciones
         Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CDate(r("desde_fh")) = l_dat_lunes.AddDays(2).AddHours(7) AndAlso CDbl(r("duracion")) = 2))
     End Sub
 
+    <Fact>
+    Public Sub PRG_5_cancelaUnaProgramacionOTodoSuGrupoConElMotivo()
+        s_configurar()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_int_ot As Integer = f_int_ot()
+        Dim l_obj_motivo As New ort_motivoCancelacion(1)
+        Assert.Equal("", l_obj_motivo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_dat_lunes As New Date(2031, 3, 3, 8, 0, 0)
+        Dim l_int_cabeza As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes, 2)
+        Dim l_int_h1 As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes, 2, l_int_cabeza)
+        Dim l_int_h2 As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(1), 2, l_int_cabeza)
+
+        ' Sin grupo solo se cancela la pedida.
+        Assert.Equal("", Programacion.f_str_cancelarProgramacion(l_int_h1, l_obj_motivo.a_int_id, False, 1, c_str_eid))
+        Assert.Equal({5, 3, 3}, {l_int_h1, l_int_cabeza, l_int_h2}.Select(Function(i) New ort_programacion(i, 1).a_int_id_tipoProgramacion).ToArray())
+        Assert.Equal(l_obj_motivo.a_int_id, New ort_programacion(l_int_h1, 1).a_int_id_motivoCancelacion)
+
+        ' Con grupo, desde una hija se cancelan la cabeza y todas las hijas.
+        Assert.Equal("", Programacion.f_str_cancelarProgramacion(l_int_h2, l_obj_motivo.a_int_id, True, 1, c_str_eid))
+        Assert.True({l_int_cabeza, l_int_h1, l_int_h2}.All(Function(i) New ort_programacion(i, 1).a_int_id_tipoProgramacion = enu_tipoProgramacion.cancelada AndAlso New ort_programacion(i, 1).a_int_id_motivoCancelacion = l_obj_motivo.a_int_id))
+    End Sub
+
+    <Fact>
+    Public Sub PRG_6_borraLasProgramacionesDeUnDiaODeTodoElGrupoSinTocarLasReportadas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_int_ot As Integer = f_int_ot()
+        Dim l_dat_lunes As New Date(2031, 3, 3, 8, 0, 0)
+        Dim l_int_cabeza As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes, 2)
+        Dim l_int_lunes As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes, 2, l_int_cabeza)
+        Dim l_int_martes As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(1), 2, l_int_cabeza)
+        Dim l_int_reportada As Integer = f_int_programacion(l_int_t2, l_int_ot, 6, l_dat_lunes, 1, l_int_cabeza)
+        Dim f_bolV_activas As Func(Of Boolean()) = Function() {l_int_cabeza, l_int_lunes, l_int_martes, l_int_reportada}.Select(Function(i) New ort_programacion(i, 1).a_bol_active).ToArray()
+
+        ' Desde una hija, solo su día del grupo.
+        Assert.Equal("", Programacion.f_str_eliminarProgramaciones(l_int_lunes, c_str_eid, 1, False))
+        Assert.Equal({False, False, True, True}, f_bolV_activas())
+        ' Todas las fechas del grupo, nunca la reportada.
+        Assert.Equal("", Programacion.f_str_eliminarProgramaciones(l_int_martes, c_str_eid, 1, True))
+        Assert.Equal({False, False, False, True}, f_bolV_activas())
+
+        ' s_eliminarprogramado borra las hijas de una cabeza y deja la cabeza.
+        Dim l_int_cabeza2 As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(2), 1)
+        Dim l_int_hija2 As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes.AddDays(2), 1, l_int_cabeza2)
+        Programacion.s_eliminarprogramado(l_int_cabeza2, 1)
+        Assert.True(New ort_programacion(l_int_cabeza2, 1).a_bol_active)
+        Assert.False(New ort_programacion(l_int_hija2, 1).a_bol_active)
+    End Sub
+
 End Class
