@@ -337,4 +337,55 @@ Public Class Programaciones
         Assert.False(New ort_programacion(l_int_hija2, 1).a_bol_active)
     End Sub
 
+    <Fact>
+    Public Sub PRG_7_generaProgramacionesRecurrentesYBloquesPorSemanas()
+        s_configurar()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_coordinador As Integer = Datos.f_int_usuario("c" & l_str_marca)
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_int_t3 As Integer = Datos.f_int_usuario("d" & l_str_marca)
+        Dim l_int_ot As Integer = f_int_ot()
+        Dim l_dat_lunes As New Date(2031, 3, 3)
+        Dim l_dat_ocho As New Date(1900, 1, 1, 8, 0, 0)
+        Dim l_int_bloque As Integer = f_int_programacion(l_int_t2, 0, 2, l_dat_lunes.AddDays(2).AddHours(9), 1)
+
+        ' Lunes y miércoles de dos semanas, para dos técnicos: el cruce con el bloque de B se informa y no se crea.
+        Dim l_dtt As DataTable = Programacion.f_dtt_generarGrupoProgramacion(l_dat_lunes, l_dat_lunes.AddDays(13), l_dat_ocho, l_dat_ocho.AddHours(2), 1, l_int_t1 & "," & l_int_t2,
+                                                                            New DayOfWeek() {DayOfWeek.Monday, DayOfWeek.Wednesday}, enu_tipoProgramacion.programada, "Preventivo", "", l_int_ot, Path.GetTempPath(), l_int_coordinador, c_str_uid, c_str_eid, "")
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal("b" & l_str_marca, l_dtt.Rows(0)("Nombre"))
+        Dim l_dtt_ot As DataTable = f_dtt_programaciones("[id_documento.ot]=" & l_int_ot)
+        Assert.Equal(7, l_dtt_ot.Rows.Count)
+        Assert.Equal({0, 2, 7, 9}, l_dtt_ot.Rows.Cast(Of DataRow).Where(Function(r) CInt(r("id_usuario")) = l_int_t1).Select(Function(r) (CDate(r("desde_fh")) - l_dat_lunes.AddHours(8)).Days).ToArray())
+        Dim l_int_cabeza As Integer = l_dtt_ot.Rows.Cast(Of DataRow).Min(Function(r) CInt(r("id")))
+        Assert.True(l_dtt_ot.Rows.Cast(Of DataRow).All(Function(r) CInt(r("id_tipoProgramacion")) = 3 AndAlso CDbl(r("duracion")) = 2 AndAlso
+                                                           r("programacion").ToString.StartsWith("c" & l_str_marca & "_OT-") AndAlso (CInt(r("id")) = l_int_cabeza OrElse CInt(r("id_programacion")) = l_int_cabeza)))
+
+        ' Un bloque de los viernes cada dos semanas, con el motivo por nombre.
+        l_dtt = Programacion.f_dtt_generarGrupoProgramacion(l_dat_lunes, l_dat_lunes.AddDays(20), l_dat_ocho, l_dat_ocho.AddHours(4), 2, CStr(l_int_t1),
+                                                           New DayOfWeek() {DayOfWeek.Friday}, enu_tipoProgramacion.incapacitada, "", "Capacitación", 0, Path.GetTempPath(), l_int_coordinador, c_str_uid, c_str_eid, "")
+        Assert.Equal(0, l_dtt.Rows.Count)
+        Dim l_dtt_bloques As DataTable = f_dtt_programaciones("id_usuario=" & l_int_t1 & " and id_tipoProgramacion=" & CInt(enu_tipoProgramacion.incapacitada))
+        Assert.Equal({l_dat_lunes.AddDays(4).AddHours(8), l_dat_lunes.AddDays(18).AddHours(8)}, l_dtt_bloques.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("desde_fh"))).ToArray())
+        Assert.Equal("Capacitación", l_dtt_bloques.Rows(0)("programacion"))
+
+        ' Con actividades, cada fecha se programa por actividad, una tras otra.
+        Dim l_int_a1 As Integer = f_int_actividad("Inspección")
+        Dim l_int_a2 As Integer = f_int_actividad("Informe")
+        l_dtt = Programacion.f_dtt_generarGrupoProgramacion(l_dat_lunes, l_dat_lunes.AddDays(6), l_dat_ocho, l_dat_ocho.AddHours(2), 1, CStr(l_int_t3),
+                                                           New DayOfWeek() {DayOfWeek.Tuesday}, enu_tipoProgramacion.programada, "", "", l_int_ot, Path.GetTempPath(), l_int_coordinador, c_str_uid, c_str_eid, l_int_a1 & "@1|" & l_int_a2 & "@1")
+        Assert.Equal(0, l_dtt.Rows.Count)
+        Dim l_dtt_t3 As DataTable = f_dtt_programaciones("id_usuario=" & l_int_t3)
+        Assert.Equal({l_int_a1, l_int_a2}, l_dtt_t3.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_catalogo.actividad"))).ToArray())
+        Assert.Equal({l_dat_lunes.AddDays(1).AddHours(8), l_dat_lunes.AddDays(1).AddHours(9)}, l_dtt_t3.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("desde_fh"))).ToArray())
+        Assert.Equal(CInt(l_dtt_t3.Rows(0)("id")), CInt(l_dtt_t3.Rows(1)("id_programacion")))
+
+        ' Sin periodo de semanas no se crea nada.
+        l_dtt = Programacion.f_dtt_generarGrupoProgramacion(l_dat_lunes, l_dat_lunes.AddDays(6), l_dat_ocho, l_dat_ocho.AddHours(2), 0, CStr(l_int_t3),
+                                                           New DayOfWeek() {DayOfWeek.Thursday}, enu_tipoProgramacion.programada, "", "", l_int_ot, Path.GetTempPath(), l_int_coordinador, c_str_uid, c_str_eid, "")
+        Assert.Equal(0, l_dtt.Rows.Count)
+        Assert.Equal(2, f_dtt_programaciones("id_usuario=" & l_int_t3).Rows.Count)
+    End Sub
+
 End Class
