@@ -388,4 +388,32 @@ Public Class Programaciones
         Assert.Equal(2, f_dtt_programaciones("id_usuario=" & l_int_t3).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub PRG_8_programaVariasOTsParaVariosTecnicosEnCadaFecha()
+        s_configurar()
+        PeticionWeb.s_iniciar()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_arr_ot As New ArrayList From {CStr(f_int_ot()), CStr(f_int_ot())}
+        Dim l_dat_lunes As New Date(2031, 3, 3, 8, 0, 0)
+        f_int_programacion(l_int_t2, 0, 2, l_dat_lunes.AddDays(2).AddHours(2.5), 1)
+
+        Dim l_str_resultado As String = Programacion.f_str_generarProgramacionMasiva(l_arr_ot, l_int_t1 & "," & l_int_t2, New ArrayList From {l_dat_lunes, l_dat_lunes.AddDays(2)}, 4, "Ronda", 1, c_str_eid, c_str_uid)
+
+        ' Las OTs van una tras otra en cada fecha y para cada técnico; la que se cruza con el bloque de B no se crea.
+        Assert.StartsWith("ok|", l_str_resultado)
+        Dim l_dts As New DataSet
+        l_dts.ReadXml(New StringReader(l_str_resultado.Substring(3)))
+        Dim l_dtt_mensajes As DataTable = l_dts.Tables("programacion")
+        Assert.Equal(8, l_dtt_mensajes.Rows.Count)
+        Assert.Equal(7, l_dtt_mensajes.Rows.Cast(Of DataRow).Count(Function(r) r("Motivo").ToString = "ok"))
+        Dim l_dtt As DataTable = f_dtt_programaciones("[id_documento.ot] in (" & String.Join(",", l_arr_ot.ToArray()) & ")")
+        Assert.Equal(7, l_dtt.Rows.Count)
+        Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CDbl(r("duracion")) = 2 AndAlso CInt(r("id_tipoProgramacion")) = 3 AndAlso r("comentario").ToString = "Ronda"))
+        Assert.Equal({l_dat_lunes, l_dat_lunes.AddHours(2), l_dat_lunes.AddDays(2), l_dat_lunes.AddDays(2).AddHours(2)},
+                     l_dtt.Rows.Cast(Of DataRow).Where(Function(r) CInt(r("id_usuario")) = l_int_t1).Select(Function(r) CDate(r("desde_fh"))).ToArray())
+        Assert.Equal(0, l_dtt.Rows.Cast(Of DataRow).Count(Function(r) CInt(r("id_usuario")) = l_int_t2 AndAlso CDate(r("desde_fh")) = l_dat_lunes.AddDays(2).AddHours(2)))
+    End Sub
+
 End Class
