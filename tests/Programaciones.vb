@@ -416,4 +416,37 @@ Public Class Programaciones
         Assert.Equal(0, l_dtt.Rows.Cast(Of DataRow).Count(Function(r) CInt(r("id_usuario")) = l_int_t2 AndAlso CDate(r("desde_fh")) = l_dat_lunes.AddDays(2).AddHours(2)))
     End Sub
 
+    <Fact>
+    Public Sub PRG_9_reparteLasOTsEnLosDiasHabilesDelPeriodo()
+        s_configurar()
+        PeticionWeb.s_iniciar()
+        Dim l_cul_anterior As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        Try
+            Dim l_str_marca As String = Datos.f_str_marca()
+            Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+            Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+            Dim l_int_ot1 As Integer = f_int_ot(), l_int_ot2 As Integer = f_int_ot()
+            Dim l_dat_lunes As New Date(2031, 3, 3, 8, 0, 0)
+            Dim l_lis_dias As New List(Of DayOfWeek) From {DayOfWeek.Monday, DayOfWeek.Tuesday, DayOfWeek.Wednesday, DayOfWeek.Thursday, DayOfWeek.Friday}
+
+            ' Jornada de 8:00 a 17:00: la segunda OT llena lo que queda del lunes y sigue el martes.
+            Dim l_str_resultado As String = Programacion.f_str_generarProgramacionMasivaContrato(New ArrayList From {l_int_ot1 & "|6", l_int_ot2 & "|5"}, l_int_t1 & "," & l_int_t2, l_dat_lunes, l_dat_lunes.AddDays(4).AddHours(9), "Contrato", 1, l_lis_dias, True, False, c_str_eid, c_str_uid)
+            Assert.StartsWith("ok|", l_str_resultado)
+            Dim l_dtt As DataTable = f_dtt_programaciones("[id_documento.ot] in (" & l_int_ot1 & "," & l_int_ot2 & ")")
+            Assert.Equal({l_int_ot1, l_int_ot2, l_int_ot2}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_documento.ot"))).ToArray())
+            Assert.Equal({l_dat_lunes, l_dat_lunes.AddHours(6), l_dat_lunes.AddDays(1)}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("desde_fh"))).ToArray())
+            Assert.Equal({6.0, 3.0, 2.0}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("duracion"))).ToArray())
+            Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CInt(r("id_usuario")) = l_int_t1 AndAlso CInt(r("id_tipoProgramacion")) = 3))
+
+            ' Una OT sin horas no deja qué repartir, y más horas de las que caben no se reparten.
+            Dim l_int_ot3 As Integer = f_int_ot()
+            Assert.Equal("tempariosSinDuracion", Programacion.f_str_generarProgramacionMasivaContrato(New ArrayList From {l_int_ot3 & "|0"}, CStr(l_int_t2), l_dat_lunes, l_dat_lunes.AddDays(4).AddHours(9), "", 1, l_lis_dias, True, False, c_str_eid, c_str_uid))
+            Assert.Equal("tiempoInsuficiente", Programacion.f_str_generarProgramacionMasivaContrato(New ArrayList From {l_int_ot3 & "|46"}, CStr(l_int_t2), l_dat_lunes, l_dat_lunes.AddDays(4).AddHours(9), "", 1, l_lis_dias, True, False, c_str_eid, c_str_uid))
+            Assert.Equal(0, f_dtt_programaciones("[id_documento.ot]=" & l_int_ot3).Rows.Count)
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_cul_anterior
+        End Try
+    End Sub
+
 End Class
