@@ -449,4 +449,40 @@ Public Class Programaciones
         End Try
     End Sub
 
+    <Fact>
+    Public Sub PRG_10_asignaElTecnicoResponsableALasOTs()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
+        Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
+        Dim l_intV_ots() As Integer = {f_int_ot(), f_int_ot()}
+
+        ' Cada técnico de la lista reemplaza al anterior: queda el último, sin programar nada.
+        Assert.Equal("", Programacion.f_str_asignarTecnicoOts(New ArrayList(l_intV_ots.Select(Function(i) CStr(i)).ToArray()), l_int_t1 & "," & l_int_t2, 1, c_str_eid, c_str_uid))
+        Assert.Equal({l_int_t2, l_int_t2}, l_intV_ots.Select(Function(i) New doc_documento(i, 1).a_int_id_usuario_asignado).ToArray())
+        Assert.Equal(0, f_dtt_programaciones("[id_documento.ot] in (" & String.Join(",", l_intV_ots) & ")").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub PRG_11_creaLaProgramacionDeUnReporteMovil()
+        Dim l_cul_anterior As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        Try
+            Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & Datos.f_str_marca())
+            Dim l_int_ot As Integer = f_int_ot()
+            Dim l_int_a1 As Integer = f_int_actividad("Diagnóstico")
+            Dim l_int_a2 As Integer = f_int_actividad("Reparación")
+            Dim l_dat_inicio As New Date(2031, 3, 3, 8, 0, 0)
+
+            Assert.Equal("", Programacion.f_dtt_generarProgramacion(l_dat_inicio, 1.25, l_int_ot, l_int_t1, l_int_a1, 77, "mov"))
+            Assert.Equal("", Programacion.f_dtt_generarProgramacion(l_dat_inicio.AddHours(1.25), 0.5, l_int_ot, l_int_t1, l_int_a2, 77, "mov"))
+            Dim l_dtt As DataTable = f_dtt_programaciones("[id_documento.ot]=" & l_int_ot)
+            Assert.Equal({1.25, 0.5}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("duracion"))).ToArray())
+            Assert.Equal({l_int_a1, l_int_a2}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_catalogo.actividad"))).ToArray())
+            Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CInt(r("id_tipoProgramacion")) = 6 AndAlso r("programacion").ToString = "mob|77" AndAlso
+                                                             CInt(r("id_usuario")) = l_int_t1 AndAlso r("uid").ToString.StartsWith("mov_")))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_cul_anterior
+        End Try
+    End Sub
+
 End Class
