@@ -50,7 +50,7 @@ Public Class Tecnico
         ' Each fallback runs only when the previous one found nobody: branch contacts, then
         ' customer contacts, then technicians for the equipment catalog and service type, then
         ' users with no type 2 or 3 schedule on the suggested date.
-        v_dtt_tecnicosCompetentes = ter_contacto_sucursal.f_dttter_contacto_sucursales("ter_contacto_id_usuario in (select id from seg_usuario where id_cargo in(select id from seg_cargo where esTecnico=1)) and id_sucursal=" & v_equ_equipo.a_int_id_tercero, "ter_contacto_id_usuario", "ter_contacto_id_usuario as id", p_str_eid)
+        v_dtt_tecnicosCompetentes = ter_contacto_sucursal.f_dttter_contacto_sucursales("ter_contacto_id_usuario in (select id from seg_usuario where id_cargo in(select id from seg_cargo where esTecnico=1)) and id_sucursal=" & v_equ_equipo.a_int_id_sucursal, "ter_contacto_id_usuario", "ter_contacto_id_usuario as id", p_str_eid)
         If v_dtt_tecnicosCompetentes.Rows.Count = 0 Then
             v_dtt_tecnicosCompetentes = ter_contacto.f_dttter_contactos("seg_usuario_id_cargo in (select id from seg_cargo where esTecnico=1) and id_tercero=" & v_equ_equipo.a_int_id_tercero, "id_usuario", "id_usuario as id", p_str_eid)
 

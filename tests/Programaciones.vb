@@ -485,4 +485,85 @@ Public Class Programaciones
         End Try
     End Sub
 
+    ''' <summary>Un técnico del grupo dado, con un contacto del tercero (y de la sucursal, si se da).</summary>
+    Private Shared Function f_int_tecnicoDeGrupo(ByVal p_str_nombre As String, ByVal p_int_grupo As Integer, Optional ByVal p_int_tercero As Integer = 0, Optional ByVal p_int_sucursal As Integer = 0) As Integer
+        Dim l_int_id As Integer = f_int_tecnico(p_str_nombre)
+        tablas.f_dtt_ejecutarcomando("update seg_usuario set id_grupo=" & p_int_grupo & " where id=" & l_int_id)
+        If p_int_tercero > 0 Then
+            Dim l_obj_contacto As New ter_contacto(1)
+            l_obj_contacto.a_int_id_tercero = p_int_tercero
+            l_obj_contacto.a_int_id_usuario = l_int_id
+            Assert.Equal("", l_obj_contacto.f_strInsertar(c_str_uid, c_str_eid))
+            If p_int_sucursal > 0 Then tablas.f_dtt_ejecutarcomando("insert into ter_contacto_sucursal (eid, uid, active, id_contacto, id_sucursal) values ('01', 'lic_1', 1, " & l_obj_contacto.a_int_id & ", " & p_int_sucursal & ")")
+        End If
+        Return l_int_id
+    End Function
+
+    <Fact>
+    Public Sub TEC_1_tecnicosCompetentesParaLaOT()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_grupo As Integer = New Random().Next(100000, 999999999)
+        Dim l_int_tercero As Integer = Datos.f_int_tercero("C" & l_str_marca)
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_tercero, "S" & l_str_marca)
+        Dim l_int_sucursal2 As Integer = Datos.f_int_sucursal(l_int_tercero, "T" & l_str_marca)
+        Dim l_int_tA As Integer = f_int_tecnicoDeGrupo("a" & l_str_marca, l_int_grupo, l_int_tercero, l_int_sucursal)
+        Dim l_int_tB As Integer = f_int_tecnicoDeGrupo("b" & l_str_marca, l_int_grupo, l_int_tercero)
+        Dim l_int_tD As Integer = f_int_tecnicoDeGrupo("d" & l_str_marca, l_int_grupo)
+
+        ' Primero los contactos técnicos de la sucursal del equipo; sin ellos, los del cliente.
+        Dim l_obj_ot As New doc_documento_ot(f_int_ot(p_int_idEquipo:=Datos.f_int_equipo(l_int_sucursal, "E" & l_str_marca)), 1)
+        Assert.Equal(CStr(l_int_tA), Tecnico.f_str_idsTecnicosCompetentes(l_obj_ot, c_str_eid))
+        Dim l_dtt As DataTable = Tecnico.f_dtt_Tecnicos(c_str_eid, l_int_grupo, l_obj_ot)
+        Assert.Equal({l_int_tA}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).ToArray())
+        Assert.Equal("a" & l_str_marca, l_dtt.Rows(0)("tecnico"))
+        Dim l_obj_ot2 As New doc_documento_ot(f_int_ot(p_int_idEquipo:=Datos.f_int_equipo(l_int_sucursal2, "F" & l_str_marca)), 1)
+        Assert.Equal({l_int_tA, l_int_tB}, Tecnico.f_str_idsTecnicosCompetentes(l_obj_ot2, c_str_eid).Split(","c).Select(Function(s) CInt(s)).OrderBy(Function(i) i).ToArray())
+
+        ' Sin contactos, los que no tienen nada programado el día sugerido.
+        Dim l_obj_ot3 As New doc_documento_ot(f_int_ot(), 1)
+        l_obj_ot3.a_dat_fechaSugerida_fh = New Date(2031, 3, 4, 10, 0, 0)
+        f_int_programacion(l_int_tD, 0, 2, New Date(2031, 3, 4, 8, 0, 0), 1)
+        Assert.Equal({l_int_tA, l_int_tB}, CType(Tecnico.f_dtt_Tecnicos(c_str_eid, l_int_grupo, l_obj_ot3), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).OrderBy(Function(i) i).ToArray())
+
+        ' Todo el grupo sin OT; con más de diez técnicos no hay lista.
+        Assert.Equal(3, Tecnico.f_dtt_Tecnicos(c_str_eid, l_int_grupo).Rows.Count)
+        For i As Integer = 1 To 8
+            f_int_tecnicoDeGrupo(i & l_str_marca, l_int_grupo)
+        Next
+        Assert.Null(Tecnico.f_dtt_Tecnicos(c_str_eid, l_int_grupo))
+    End Sub
+
+    <Fact>
+    Public Sub TEC_2_rolesDelUsuarioSegunSuCargoYPerfil()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_obj_cargo1 As New seg_cargo(1), l_obj_cargo2 As New seg_cargo(1)
+        l_obj_cargo1.a_bol_esTecnico = True : l_obj_cargo1.a_bol_esComercial = True
+        l_obj_cargo2.a_bol_esCoordinador = True : l_obj_cargo2.a_bol_esAdministrativo = True
+        Assert.Equal("", l_obj_cargo1.f_strInsertar(c_str_uid, c_str_eid))
+        Assert.Equal("", l_obj_cargo2.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_u1 As New seg_usuario(Datos.f_int_usuario("a" & l_str_marca), 1), l_obj_u2 As New seg_usuario(Datos.f_int_usuario("b" & l_str_marca), 1)
+        l_obj_u1.a_int_id_cargo = l_obj_cargo1.a_int_id : l_obj_u2.a_int_id_cargo = l_obj_cargo2.a_int_id
+        Assert.Equal("", l_obj_u1.f_strActualizar())
+        Assert.Equal("", l_obj_u2.f_strActualizar())
+        Dim l_int_u1 As Integer = l_obj_u1.a_int_id, l_int_u2 As Integer = l_obj_u2.a_int_id
+
+        Assert.Equal({True, False}, {Seguridad.f_bol_esTecnico(l_int_u1), Seguridad.f_bol_esTecnico(l_obj_u2)})
+        Assert.Equal({True, False}, {Seguridad.f_bol_esComercial(l_int_u1), Seguridad.f_bol_esComercial(l_obj_u2)})
+        Assert.Equal({False, True}, {Seguridad.f_bol_esCoordinador(l_int_u1), Seguridad.f_bol_esCoordinador(l_obj_u2)})
+        Assert.Equal({False, True, True}, {Tecnico.f_bol_esCoordinador(l_int_u1, c_str_eid), Tecnico.f_bol_esCoordinador(l_int_u2, c_str_eid), Tecnico.f_bol_esCoordinador(1, c_str_eid)})
+        Assert.Equal({False, True, True}, {Tecnico.f_bol_esAdministrativo(l_int_u1, c_str_eid), Tecnico.f_bol_esAdministrativo(l_int_u2, c_str_eid), Tecnico.f_bol_esAdministrativo(1, c_str_eid)})
+        Assert.Equal({True, False}, {Tercero.f_bol_escomercial(l_int_u1, c_str_eid), Tercero.f_bol_escomercial(l_int_u2, c_str_eid)})
+        Assert.Equal({False, True}, {Tercero.f_bol_esAdministrativo(l_int_u1, c_str_eid), Tercero.f_bol_esAdministrativo(l_int_u2, c_str_eid)})
+
+        ' El perfil dice si es de cliente o de proveedor; un usuario con contacto es hijo de un tercero.
+        tablas.f_dtt_ejecutarcomando("insert into seg_perfil (eid, uid, active, perfil, paraCliente, paraProveedor) values ('01', 'lic_1', 1, 'Cliente " & l_str_marca & "', 1, 0)")
+        Dim l_int_perfil As Integer = CInt(tablas.f_dtt_ejecutarcomando("select id from seg_perfil where perfil='Cliente " & l_str_marca & "'").Rows(0)("id"))
+        Assert.Equal({True, False}, {Perfil.f_bool_esCliente(l_int_perfil, c_str_eid), Perfil.f_bool_esProveedor(l_int_perfil, c_str_eid)})
+        Dim l_obj_contacto As New ter_contacto(1)
+        l_obj_contacto.a_int_id_tercero = Datos.f_int_tercero("C" & l_str_marca)
+        l_obj_contacto.a_int_id_usuario = l_int_u1
+        Assert.Equal("", l_obj_contacto.f_strInsertar(c_str_uid, c_str_eid))
+        Assert.Equal({True, False}, {Aplicacion.f_bol_usuarioHijo(l_int_u1), Aplicacion.f_bol_usuarioHijo(l_int_u2)})
+    End Sub
+
 End Class
