@@ -2728,6 +2728,9 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 
 -- Programación, reportes y técnicos.
+-- Las cantidades de los ítems de una OT no se atan a las de un ítem padre (las horas reportadas
+-- crean ítems sin padre): f_str_guardarItems compara con cantidadPadre si el tipo tiene límites.
+UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1 WHERE id = 2;
 
 
 -- Seguridad, aplicación, terceros y taxonomía.

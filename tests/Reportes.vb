@@ -1,0 +1,83 @@
+Imports sellario
+
+''' <summary>
+''' Reportes técnicos (REP-1 a REP-10): el trabajo reportado sobre las OTs, sus actividades y
+''' técnicos, sus horas en los ítems de la OT, horómetro, fallas y gastos. Sin reglas de correo.
+''' </summary>
+Public Class Reportes
+
+    Private Const c_str_eid As String = Datos.c_str_eid
+    Private Const c_str_uid As String = Datos.c_str_uid
+
+#Region "Ayudas"
+    ''' <summary>Lo que un reporte necesita: OT, dos técnicos con costo por hora, dos actividades y quien reporta (superadministrador).</summary>
+    Private Class escenario
+        Public ot, t1, t2, a1, a2, reportador As Integer
+        Public marca As String = Datos.f_str_marca()
+        Public inicio As New Date(2024, 3, 4, 8, 0, 0)
+
+        Public Sub New()
+            Programaciones.s_configurar()
+            ot = Programaciones.f_int_ot()
+            t1 = Datos.f_int_usuario("a" & marca, 2, 10000)
+            t2 = Datos.f_int_usuario("b" & marca, 2, 20000)
+            a1 = Programaciones.f_int_actividad("Cambio de filtros")
+            a2 = Programaciones.f_int_actividad("Prueba")
+            reportador = Datos.f_int_usuario("r" & marca, 1)
+        End Sub
+
+        ''' <summary>Crea el reporte de las dos actividades (2 y 1 partes de 6 h) para los dos técnicos.</summary>
+        Public Function f_obj_reporte(Optional ByVal p_int_ot As Integer = 0) As ort_reporteTecnico
+            Dim l_obj As New ort_reporteTecnico(1)
+            l_obj.a_str_trabajos = "Cambio de filtros"
+            Assert.Equal("", Reporte.f_str_crearReporte(If(p_int_ot = 0, ot, p_int_ot), l_obj, a1 & "@2|" & a2 & "@1", False, t1 & "," & t2, inicio, 6, "Reportado", reportador, c_str_eid, c_str_uid, False))
+            Return l_obj
+        End Function
+    End Class
+
+    ''' <summary>Las filas activas de un reporte, por técnico e inicio.</summary>
+    Private Shared Function f_dtt_reportadas(ByVal p_int_reporte As Integer) As DataTable
+        Return ort_programacion.f_dttort_programaciones("active=1 and id_reporteTecnico=" & p_int_reporte, "id_usuario, desde_fh", "", c_str_eid)
+    End Function
+
+    ''' <summary>La cantidad ejecutada de cada ítem activo de la OT con esas actividades, en ese orden.</summary>
+    Private Shared Function f_dblV_ejecutado(ByVal p_int_ot As Integer, ByVal ParamArray p_intV_actividades() As Integer) As Double()
+        Dim l_dtt As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & p_int_ot, "", "id_catalogo, cantidadEjecutado", c_str_eid)
+        Return p_intV_actividades.Select(Function(a) l_dtt.Rows.Cast(Of DataRow).Where(Function(r) CInt(r("id_catalogo")) = a).Sum(Function(r) CDbl(r("cantidadEjecutado")))).ToArray()
+    End Function
+#End Region
+
+    <Fact>
+    Public Sub REP_1_creaElReporteDeDosTecnicosConSusActividades()
+        Dim e As New escenario
+        ' Las ayudas del formulario: la fecha sale de la última programación ya pasada de la OT.
+        Programaciones.f_int_programacion(e.t1, e.ot, 3, e.inicio.AddHours(-2), 1.5)
+        Assert.Equal(e.inicio.AddHours(-2), Reporte.f_dat_fechaReporte(e.ot, e.reportador, c_str_eid))
+        Assert.Equal(e.inicio.AddHours(-0.5), Reporte.f_dat_fechaReporteFin(e.ot, e.reportador, c_str_eid))
+        Assert.Equal({"", "seleccioneFecha", "seleccioneFechaMenor"}, {Reporte.f_str_validarFecha(e.inicio, 6), Reporte.f_str_validarFecha(Nothing, 6), Reporte.f_str_validarFecha(Now.AddHours(-1), 2)})
+        Dim l_int_consecutivo As Integer = Reporte.f_int_consecutivoReporte(c_str_eid)
+
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Assert.Equal(l_int_consecutivo + 1, Reporte.f_int_consecutivoReporte(c_str_eid))
+
+        Assert.True(l_obj_reporte.a_int_id > 0)
+        Dim l_dtt As DataTable = f_dtt_reportadas(l_obj_reporte.a_int_id)
+        Assert.Equal({e.t1, e.t1, e.t2, e.t2}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_usuario"))).ToArray())
+        Assert.Equal({e.a1, e.a2, e.a1, e.a2}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_catalogo.actividad"))).ToArray())
+        Assert.Equal({4.0, 2.0, 4.0, 2.0}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("duracion"))).ToArray())
+        Assert.Equal({e.inicio, e.inicio.AddHours(4), e.inicio, e.inicio.AddHours(4)}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDate(r("desde_fh"))).ToArray())
+        Assert.Equal({40000.0, 20000.0, 80000.0, 40000.0}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("costo"))).ToArray())
+        Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CInt(r("id_tipoProgramacion")) = 6 AndAlso r("comentario").ToString = "Cambio de filtros"))
+        ' Las horas quedan ejecutadas en los ítems de la OT, y el reporte se nombra por su OT.
+        Assert.Equal({8.0, 4.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
+        Assert.Equal("OT-" & New doc_documento(e.ot, 1).a_int_documento_numero & " ", New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_str_reporteTecnico)
+
+        ' Las comprobaciones: la misma franja ya reportada, sin actividades, y la OT cerrada.
+        Dim l_obj_otro As New ort_reporteTecnico(1)
+        Assert.Equal("cruceEnActividad|" & CInt(l_dtt.Rows(0)("id")), Reporte.f_str_crearReporte(e.ot, l_obj_otro, e.a1 & "@1", False, CStr(e.t1), e.inicio.AddHours(1), 1, "", e.reportador, c_str_eid, c_str_uid, False))
+        Assert.Equal("seleccioneActividad", Reporte.f_str_crearReporte(e.ot, l_obj_otro, "", False, CStr(e.t1), e.inicio, 1, "", e.reportador, c_str_eid, c_str_uid, False))
+        Assert.Equal("otabierta", Reporte.f_str_crearReporte(Programaciones.f_int_ot(24), l_obj_otro, e.a1 & "@1", False, CStr(e.t1), e.inicio, 1, "", e.reportador, c_str_eid, c_str_uid, False))
+        Assert.Equal(0, l_obj_otro.a_int_id)
+    End Sub
+
+End Class
