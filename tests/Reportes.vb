@@ -45,6 +45,11 @@ Public Class Reportes
         Dim l_dtt As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & p_int_ot, "", "id_catalogo, cantidadEjecutado", c_str_eid)
         Return p_intV_actividades.Select(Function(a) l_dtt.Rows.Cast(Of DataRow).Where(Function(r) CInt(r("id_catalogo")) = a).Sum(Function(r) CDbl(r("cantidadEjecutado")))).ToArray()
     End Function
+
+    ''' <summary>Las filas del reporte como "horas desde la base@duración", por técnico e inicio.</summary>
+    Private Shared Function f_strV_horas(ByVal p_int_reporte As Integer, ByVal p_dat_base As Date) As String()
+        Return f_dtt_reportadas(p_int_reporte).Rows.Cast(Of DataRow).Select(Function(r) (CDate(r("desde_fh")) - p_dat_base).TotalHours & "@" & CDbl(r("duracion"))).ToArray()
+    End Function
 #End Region
 
     <Fact>
@@ -78,6 +83,31 @@ Public Class Reportes
         Assert.Equal("seleccioneActividad", Reporte.f_str_crearReporte(e.ot, l_obj_otro, "", False, CStr(e.t1), e.inicio, 1, "", e.reportador, c_str_eid, c_str_uid, False))
         Assert.Equal("otabierta", Reporte.f_str_crearReporte(Programaciones.f_int_ot(24), l_obj_otro, e.a1 & "@1", False, CStr(e.t1), e.inicio, 1, "", e.reportador, c_str_eid, c_str_uid, False))
         Assert.Equal(0, l_obj_otro.a_int_id)
+    End Sub
+
+    <Fact>
+    Public Sub REP_2_cambiaLasHorasYElInicioDelReporte()
+        Dim e As New escenario
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Dim l_dat_martes As Date = e.inicio.AddDays(1)
+
+        ' De 6 a 9 horas: cada actividad crece en proporción y cada técnico empieza el martes.
+        Assert.Equal("", Reporte.f_str_editarReporte(l_obj_reporte, 9, l_dat_martes, True, c_str_eid, c_str_uid, e.reportador, False))
+        Assert.Equal({"0@6", "6@3", "0@6", "6@3"}, f_strV_horas(l_obj_reporte.a_int_id, l_dat_martes))
+        Assert.Equal({12.0, 6.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
+        ' Sin permiso para reportar por otros, quien no es técnico del reporte no lo cambia.
+        Assert.Equal("noPuedeReportar", Reporte.f_str_editarReporte(l_obj_reporte, 3, l_dat_martes, False, c_str_eid, c_str_uid, e.t1, False))
+
+        ' Por actividades: se reparten 3 horas 1 a 2 y se encadenan desde la primera.
+        Assert.Equal("", Reporte.f_str_actualizaReporte(l_obj_reporte.a_int_id, 3, e.a1 & "@1|" & e.a2 & "@2", e.reportador, l_dat_martes, c_str_eid, c_str_uid, False))
+        Assert.Equal({"0@1", "1@2", "3@1", "4@2"}, f_strV_horas(l_obj_reporte.a_int_id, l_dat_martes))
+        Assert.Equal({2.0, 4.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
+
+        ' Con inicio y fin: cada técnico repite los inicios de la OT desde el nuevo inicio.
+        Dim l_dat_miercoles As Date = e.inicio.AddDays(2).AddHours(1)
+        Assert.Equal("", Reporte.f_str_actualizaReporte(l_obj_reporte.a_int_id, 4, e.a1 & "@1|" & e.a2 & "@1", e.reportador, Date.MinValue, l_dat_miercoles, c_str_eid, c_str_uid, False, False))
+        Assert.Equal({"0@2", "2@2", "0@2", "2@2"}, f_strV_horas(l_obj_reporte.a_int_id, l_dat_miercoles))
+        Assert.Equal({4.0, 4.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
     End Sub
 
 End Class
