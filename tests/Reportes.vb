@@ -110,4 +110,40 @@ Public Class Reportes
         Assert.Equal({4.0, 4.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
     End Sub
 
+    <Fact>
+    Public Sub REP_3_agregaActividadesPausaYQuitaUnaActividad()
+        Dim e As New escenario
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Dim l_int_a3 As Integer = Programaciones.f_int_actividad("Limpieza")
+        Dim f_obj_fila As Func(Of Integer, Integer, ort_programacion) = Function(t, a) New ort_programacion(CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Select("id_usuario=" & t & " and [id_catalogo.actividad]=" & a)(0)("id")), 1)
+
+        ' Una actividad nueva de 2 h cabe en las 6 h de cada técnico: las demás se encogen 6/8.
+        Dim l_str_avisos As String = Reporte.f_str_agregarActividades(f_obj_fila(e.t1, e.a1), l_int_a3 & "@2", False, 0, e.inicio, e.reportador, c_str_eid, c_str_uid)
+        Assert.StartsWith("$Las siguientes actividades estan existentes", l_str_avisos)
+        Assert.Equal({"0@3", "3@1.5", "4.5@1.5", "0@3", "3@1.5", "4.5@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
+        Assert.Equal({6.0, 3.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
+
+        ' La pausa registra hasta qué hora fue cada actividad: desde el inicio, 8 a 10 y 10 a 11, para todos los técnicos.
+        Dim l_dtt_tiempos As New DataTable
+        l_dtt_tiempos.Columns.Add("id", GetType(Integer))
+        l_dtt_tiempos.Columns.Add("id_catalogoActividad", GetType(Integer))
+        l_dtt_tiempos.Columns.Add("hasta_h", GetType(Date))
+        l_dtt_tiempos.Columns.Add("cantidad", GetType(Double))
+        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a1).a_int_id, e.a1, New Date(1900, 1, 1, 10, 0, 0), 0)
+        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a2).a_int_id, e.a2, New Date(1900, 1, 1, 11, 0, 0), 0)
+        Assert.Equal("", Reporte.f_str_guardarTiempos(f_obj_fila(e.t1, e.a1), l_dtt_tiempos, e.inicio, e.reportador, c_str_eid, c_str_uid, False))
+        Assert.Equal({"0@2", "2@1", "4.5@1.5", "0@2", "2@1", "4.5@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
+        Assert.Equal({4.0, 2.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
+
+        ' Quitar la segunda actividad la borra de todos los técnicos y corre la siguiente a su lugar.
+        l_dtt_tiempos = New DataTable
+        l_dtt_tiempos.Columns.Add("id", GetType(Integer))
+        l_dtt_tiempos.Columns.Add("id_catalogoActividad", GetType(Integer))
+        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a1).a_int_id, e.a1)
+        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a2).a_int_id, e.a2)
+        Assert.Equal("", Reporte.f_str_quitarActividad(f_obj_fila(e.t1, e.a1), l_dtt_tiempos, 1, e.inicio.AddHours(2), e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal({"0@2", "2@1.5", "0@2", "2@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
+        Assert.Equal({4.0, 0.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
+    End Sub
+
 End Class
