@@ -146,4 +146,29 @@ Public Class Reportes
         Assert.Equal({4.0, 0.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
     End Sub
 
+    <Fact>
+    Public Sub REP_4_agregaYQuitaTecnicosDelReporte()
+        Dim e As New escenario
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Dim l_int_t3 As Integer = Datos.f_int_usuario("c" & e.marca, 2, 5000)
+        Dim l_int_t4 As Integer = Datos.f_int_usuario("d" & e.marca)
+
+        ' El nuevo técnico recibe las actividades del primero, con sus horas y su costo.
+        Assert.Equal("", Reporte.f_str_agregarTecnico(CStr(l_int_t3), l_obj_reporte, e.reportador, c_str_eid, c_str_uid))
+        Dim l_dtt As DataTable = ort_programacion.f_dttort_programaciones("active=1 and id_reporteTecnico=" & l_obj_reporte.a_int_id & " and id_usuario=" & l_int_t3, "desde_fh", "", c_str_eid)
+        Assert.Equal({"0@4", "4@2"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) (CDate(r("desde_fh")) - e.inicio).TotalHours & "@" & CDbl(r("duracion"))).ToArray())
+        Assert.Equal({20000.0, 10000.0}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("costo"))).ToArray())
+        Assert.Equal({12.0, 6.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
+        ' Un técnico que ya reportó esa franja en otro reporte no se agrega: vuelve la actividad que se cruza.
+        Dim l_int_cruce As Integer = Programaciones.f_int_programacion(l_int_t4, Programaciones.f_int_ot(), 6, e.inicio.AddHours(1), 1, p_int_reporte:=l_obj_reporte.a_int_id + 100000)
+        Assert.Equal(CStr(l_int_cruce), Reporte.f_str_agregarTecnico(CStr(l_int_t4), l_obj_reporte, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal(0, ort_programacion.f_dttort_programaciones("id_reporteTecnico=" & l_obj_reporte.a_int_id & " and id_usuario=" & l_int_t4, "", "id", c_str_eid).Rows.Count)
+
+        ' Quitar un técnico desactiva sus actividades y descuenta sus horas.
+        Assert.Equal("", Reporte.f_str_quitarTecnico(e.t2, l_obj_reporte, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal({e.t1, e.t1, l_int_t3, l_int_t3}, f_dtt_reportadas(l_obj_reporte.a_int_id).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_usuario"))).ToArray())
+        Assert.Equal({8.0, 4.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
+        Assert.Equal("reporteSinProgramacion", Reporte.f_str_quitarTecnico(l_int_t4, l_obj_reporte, e.reportador, c_str_eid, c_str_uid))
+    End Sub
+
 End Class
