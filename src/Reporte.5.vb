@@ -464,7 +464,7 @@ Partial Public Class Reporte
 
             l_str_result &= f_str_disminuirCostoSoporteItems(l_arr_programaciones, l_int_costoSoporteInicial, p_str_eid, p_int_idUsuario, p_str_uid) '0 porque el soporte de la primera programacion 
             l_str_result &= f_str_agregaItemDocumentoActividad(l_arr_programaciones, p_int_idUsuario, p_str_eid, p_str_uid, Nothing)
-            f_bol_liquidarOTREP(p_int_idDocumentoOT, p_str_eid, p_int_idUsuario)
+            f_bol_liquidarOTREP(l_obj_reporteTecnico.a_int_id, p_str_eid, p_int_idUsuario)
             ' The new OT is set to state "CUR".
             l_str_result &= f_str_cambiarEstado(l_obj_documentoOt.a_int_id, "CUR", p_int_idUsuario, p_str_eid, p_str_uid)
         End If 'l_str_result=""

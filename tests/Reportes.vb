@@ -171,4 +171,47 @@ Public Class Reportes
         Assert.Equal("reporteSinProgramacion", Reporte.f_str_quitarTecnico(l_int_t4, l_obj_reporte, e.reportador, c_str_eid, c_str_uid))
     End Sub
 
+    <Fact>
+    Public Sub REP_5_pasaElReporteAOtraOTDelEquipoOLeQuitaUnaOT()
+        Dim e As New escenario
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("C" & e.marca), "S" & e.marca)
+        Dim l_int_equipo As Integer = Datos.f_int_equipo(l_int_sucursal, "E" & e.marca)
+        Dim l_int_ot1 As Integer = Programaciones.f_int_ot(p_int_idEquipo:=l_int_equipo)
+        Dim l_int_ot2 As Integer = Programaciones.f_int_ot(p_int_idEquipo:=l_int_equipo)
+        Dim l_int_ot3 As Integer = Programaciones.f_int_ot(p_int_idEquipo:=l_int_equipo)
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte(l_int_ot1)
+        ' El mismo reporte suma una hora del técnico A en otra OT.
+        Assert.Equal("", Reporte.f_str_crearReporte(l_int_ot2, l_obj_reporte, e.a1 & "@1", False, CStr(e.t1), e.inicio.AddHours(8), 1, "", e.reportador, c_str_eid, c_str_uid, False))
+        Assert.Equal({8.0, 4.0}, f_dblV_ejecutado(l_int_ot1, e.a1, e.a2))
+        Assert.Equal({1.0}, f_dblV_ejecutado(l_int_ot2, e.a1))
+
+        ' Las OTs del reporte que ya no se pueden editar, con las horas de su último técnico.
+        tablas.f_dtt_ejecutarcomando("update doc_documento set id_estadoTipoDocumento=24 where id=" & l_int_ot1)
+        Dim l_dtt_ots As New DataTable
+        l_dtt_ots.Columns.Add("ot", GetType(Integer))
+        l_dtt_ots.Rows.Add(l_int_ot1)
+        l_dtt_ots.Rows.Add(l_int_ot2)
+        Dim l_dtt As DataTable = Reporte.f_dtt_OTsNOEliminarREPORTE(l_dtt_ots, l_obj_reporte.a_int_id, c_str_eid)
+        Assert.Equal({l_int_ot1}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("ot"))).ToArray())
+        Assert.Equal(6.0, CDbl(l_dtt.Rows(0)("duracion")))
+        tablas.f_dtt_ejecutarcomando("update doc_documento set id_estadoTipoDocumento=21 where id=" & l_int_ot1)
+
+        ' Quitar la segunda OT desactiva sus actividades y descuenta sus horas.
+        Assert.Equal("", Reporte.f_str_EliminarOTenREporte(l_obj_reporte.a_int_id, l_int_ot2, e.reportador, c_str_eid, c_str_uid, False))
+        Assert.Equal(0, f_dtt_reportadas(l_obj_reporte.a_int_id).Rows.Cast(Of DataRow).Count(Function(r) CInt(r("id_documento.ot")) = l_int_ot2))
+        Assert.Equal({0.0}, f_dblV_ejecutado(l_int_ot2, e.a1))
+        Dim l_str_ot As Func(Of Integer, String) = Function(i) "OT-" & New doc_documento(i, 1).a_int_documento_numero & " "
+        Assert.Equal(l_str_ot(l_int_ot1), New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_str_reporteTecnico)
+
+        ' Pasar el reporte a otra OT del mismo equipo lleva todas sus actividades y la pone en curso.
+        Dim l_int_prog As Integer = CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Rows(0)("id"))
+        Assert.Equal("", Reporte.f_str_editarOTenReporte(l_int_prog, l_int_ot3, e.reportador, c_str_eid, c_str_uid))
+        Assert.True(f_dtt_reportadas(l_obj_reporte.a_int_id).Rows.Cast(Of DataRow).All(Function(r) CInt(r("id_documento.ot")) = l_int_ot3))
+        Assert.Equal({8.0, 4.0}, f_dblV_ejecutado(l_int_ot3, e.a1, e.a2))
+        Assert.Equal(23, New doc_documento(l_int_ot3, 1).a_int_id_estadoTipoDocumento)
+        Assert.Equal(l_str_ot(l_int_ot3), New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_str_reporteTecnico)
+        ' A una OT de otro equipo no se puede pasar.
+        Assert.Equal("equipoDistinto", Reporte.f_str_editarOTenReporte(l_int_prog, e.ot, e.reportador, c_str_eid, c_str_uid))
+    End Sub
+
 End Class
