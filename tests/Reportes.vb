@@ -214,4 +214,55 @@ Public Class Reportes
         Assert.Equal("equipoDistinto", Reporte.f_str_editarOTenReporte(l_int_prog, e.ot, e.reportador, c_str_eid, c_str_uid))
     End Sub
 
+    ''' <summary>Un gasto con dos líneas, ligadas a la OT, asociado al reporte. Devuelve los ids: gasto, líneas y enlaces.</summary>
+    Private Shared Function f_intV_gastoDelReporte(ByVal p_obj_reporte As ort_reporteTecnico, ByVal p_int_ot As Integer, Optional ByVal p_int_estado As Integer = 1) As Integer()
+        Dim l_obj_gasto As New gas_gasto(1)
+        l_obj_gasto.a_int_id_estadoTipoDocumento = p_int_estado
+        Assert.Equal("", l_obj_gasto.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_intL As New List(Of Integer) From {l_obj_gasto.a_int_id}
+        For i As Integer = 1 To 2
+            Dim l_obj_detalle As New gas_detalleGasto(1)
+            l_obj_detalle.a_int_id_gasto = l_obj_gasto.a_int_id
+            l_obj_detalle.a_dbl_valor = 1000 * i
+            Assert.Equal("", l_obj_detalle.f_strInsertar(c_str_uid, c_str_eid))
+            l_intL.Add(l_obj_detalle.a_int_id)
+        Next
+        If p_int_ot > 0 Then
+            For i As Integer = 1 To 2
+                Dim l_obj_enlace As New gas_documento_ot_detalleGasto(1)
+                l_obj_enlace.a_int_id_detalleGasto = l_intL(i)
+                l_obj_enlace.a_int_id_documento_ot = p_int_ot
+                Assert.Equal("", l_obj_enlace.f_strInsertar(c_str_uid, c_str_eid))
+                l_intL.Add(l_obj_enlace.a_int_id)
+            Next
+        End If
+        p_obj_reporte.a_int_id_gasto = l_obj_gasto.a_int_id
+        Assert.Equal("", p_obj_reporte.f_strActualizar())
+        Return l_intL.ToArray()
+    End Function
+
+    <Fact>
+    Public Sub REP_6_borraElReporteConSusHorasTrazasYGastos()
+        Dim e As New escenario
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Dim l_obj_traza As New equ_trazabilidad(1)
+        l_obj_traza.a_int_id_reporteTecnico = l_obj_reporte.a_int_id
+        l_obj_traza.a_int_id_documento = e.ot
+        Assert.Equal("", l_obj_traza.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_atributo As New equ_equipoAtributo(1)
+        l_obj_atributo.a_int_id_reporteTecnico = l_obj_reporte.a_int_id
+        Assert.Equal("", l_obj_atributo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_intV_gasto() As Integer = f_intV_gastoDelReporte(l_obj_reporte, e.ot)
+
+        Assert.Equal("", Reporte.f_str_eliminarReporteTecnico(l_obj_reporte.a_int_id, e.reportador, c_str_eid))
+        Assert.Equal(0, f_dtt_reportadas(l_obj_reporte.a_int_id).Rows.Count)
+        Assert.Equal({0.0, 0.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
+        Assert.False(New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_bol_active)
+        Assert.False(New equ_trazabilidad(l_obj_traza.a_int_id, 1).a_bol_active)
+        Assert.False(New equ_equipoAtributo(l_obj_atributo.a_int_id, 1).a_bol_active)
+        Assert.False(New gas_gasto(l_intV_gasto(0), 1).a_bol_active)
+        Assert.True({New gas_detalleGasto(l_intV_gasto(1), 1).a_bol_active, New gas_detalleGasto(l_intV_gasto(2), 1).a_bol_active,
+                     New gas_documento_ot_detalleGasto(l_intV_gasto(3), 1).a_bol_active, New gas_documento_ot_detalleGasto(l_intV_gasto(4), 1).a_bol_active}.All(Function(b) Not b))
+    End Sub
+
 End Class
