@@ -265,4 +265,49 @@ Public Class Reportes
                      New gas_documento_ot_detalleGasto(l_intV_gasto(3), 1).a_bol_active, New gas_documento_ot_detalleGasto(l_intV_gasto(4), 1).a_bol_active}.All(Function(b) Not b))
     End Sub
 
+    ''' <summary>Un equipo de un catálogo que maneja horómetro, con lecturas de 100 h el 1 y de 200 h el 10 de marzo de 2024.</summary>
+    Private Shared Function f_obj_equipoConHorometro(ByVal p_str_marca As String) As equ_equipo
+        Dim l_obj_catalogo As New cat_catalogo_equipo(1)
+        l_obj_catalogo.a_bol_manejaHorometro = True
+        Assert.Equal("", l_obj_catalogo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_equipo As New equ_equipo(Datos.f_int_equipo(Datos.f_int_sucursal(Datos.f_int_tercero("C" & p_str_marca), "S" & p_str_marca), "E" & p_str_marca, 200), 1)
+        l_obj_equipo.a_int_id_catalogo_equipo = l_obj_catalogo.a_int_id
+        Assert.Equal("", l_obj_equipo.f_strActualizar())
+        For Each l_par In {Tuple.Create(100.0, New Date(2024, 3, 1)), Tuple.Create(200.0, New Date(2024, 3, 10))}
+            Dim l_obj_traza As New equ_trazabilidad(1)
+            l_obj_traza.a_int_id_equipo = l_obj_equipo.a_int_id
+            l_obj_traza.a_int_id_tipoTrazabilidad = 7
+            l_obj_traza.a_dbl_horometro = l_par.Item1
+            l_obj_traza.a_dat_fecha_ff = l_par.Item2
+            Assert.Equal("", l_obj_traza.f_strInsertar(c_str_uid, c_str_eid))
+        Next
+        Return l_obj_equipo
+    End Function
+
+    <Fact>
+    Public Sub REP_7_registraElHorometroDelEquipoEnElReporte()
+        Dim e As New escenario
+        Dim l_obj_equipo As equ_equipo = f_obj_equipoConHorometro(e.marca)
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Dim l_obj_prog As New ort_programacion(CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Rows(0)("id")), 1)
+
+        ' Una lectura entre las dos que ya tiene queda trazada con el reporte y la OT, sin bajar el horómetro actual.
+        Assert.Equal("", Reporte.f_str_registraHorometro(l_obj_prog, l_obj_equipo.a_int_id, 150, e.inicio, e.reportador, c_str_eid, c_str_uid))
+        Dim l_dtt As DataTable = equ_trazabilidad.f_dttequ_trazabilidades("id_reporteTecnico=" & l_obj_reporte.a_int_id, "", "", c_str_eid)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal({"7", "horometroEnReporteTecnico", CStr(e.ot), "150"}, {l_dtt.Rows(0)("id_tipoTrazabilidad").ToString, l_dtt.Rows(0)("trazabilidad").ToString, l_dtt.Rows(0)("id_documento").ToString, l_dtt.Rows(0)("horometro").ToString})
+        Assert.Equal(200.0, New equ_equipo(l_obj_equipo.a_int_id, 1).a_dbl_horometroActual)
+
+        ' Una lectura mayor sube el horómetro y, con estado, cambia el del equipo.
+        Assert.Equal("", Reporte.f_str_registraHorometro(l_obj_prog, l_obj_equipo.a_int_id, 260, e.inicio.AddDays(10), e.reportador, c_str_eid, c_str_uid, 3))
+        Dim l_obj_cargado As New equ_equipo(l_obj_equipo.a_int_id, 1)
+        Assert.Equal({260.0, 3.0}, {l_obj_cargado.a_dbl_horometroActual, CDbl(l_obj_cargado.a_int_id_estadoEquipo)})
+        Assert.Equal(e.inicio.AddDays(10), l_obj_cargado.a_dat_ultimaLectura_fh)
+
+        ' Lecturas que no cuadran con las fechas no se guardan.
+        Assert.Equal("horometroInvalido", Reporte.f_str_registraHorometro(l_obj_prog, l_obj_equipo.a_int_id, 250, e.inicio, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal("fechaInvalidaParaHorometro", Reporte.f_str_registraHorometro(l_obj_prog, l_obj_equipo.a_int_id, 300, Now.AddDays(1), e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal(2, equ_trazabilidad.f_dttequ_trazabilidades("id_reporteTecnico=" & l_obj_reporte.a_int_id, "", "", c_str_eid).Rows.Count)
+    End Sub
+
 End Class
