@@ -310,4 +310,57 @@ Public Class Reportes
         Assert.Equal(2, equ_trazabilidad.f_dttequ_trazabilidades("id_reporteTecnico=" & l_obj_reporte.a_int_id, "", "", c_str_eid).Rows.Count)
     End Sub
 
+    <Fact>
+    Public Sub REP_8_registraLasFallasHalladasEnElReporteWebYMovil()
+        Dim e As New escenario
+        Dim l_obj_equipo As equ_equipo = f_obj_equipoConHorometro(e.marca)
+        Dim l_obj_ciclo As New equ_cicloHorometro(1)
+        l_obj_ciclo.a_int_id_equipo = l_obj_equipo.a_int_id
+        Assert.Equal("", l_obj_ciclo.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_int_ot As Integer = Programaciones.f_int_ot(p_int_idEquipo:=l_obj_equipo.a_int_id)
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte(l_int_ot)
+        Dim l_obj_prog As New ort_programacion(CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Rows(0)("id")), e.reportador)
+        Dim l_intV_fallas() As Integer = Enumerable.Range(1, 3).Select(Function(i)
+                                                                          Dim l_obj As New equ_falla(1)
+                                                                          Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+                                                                          Return l_obj.a_int_id
+                                                                      End Function).ToArray()
+        Dim f_dtt_trazas As Func(Of DataTable) = Function() equ_trazabilidad.f_dttequ_trazabilidades("active=1 and id_reporteTecnico=" & l_obj_reporte.a_int_id, "id", "id, id_evento, dis_evento_id_falla as falla, id_documento, fecha_ff, horometro, id_cicloHorometro", c_str_eid)
+
+        ' Cada falla nueva es un evento del equipo con su traza en el reporte.
+        Assert.Equal("", Reporte.f_str_guardarFallas({l_intV_fallas(0), l_intV_fallas(1)}, l_obj_prog, Nothing))
+        Dim l_dtt As DataTable = f_dtt_trazas()
+        Assert.Equal({l_intV_fallas(0), l_intV_fallas(1)}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CInt(r("falla"))).ToArray())
+        Assert.True(l_dtt.Rows.Cast(Of DataRow).All(Function(r) CInt(r("id_documento")) = l_int_ot AndAlso CDate(r("fecha_ff")) = e.inicio AndAlso CDbl(r("horometro")) = 200 AndAlso CInt(r("id_cicloHorometro")) = l_obj_ciclo.a_int_id))
+
+        ' Sin la segunda falla se desactiva su evento; con una tercera, se agrega.
+        Dim l_dtt_eventos As New DataTable
+        l_dtt_eventos.Columns.Add("id_evento", GetType(Integer))
+        l_dtt_eventos.Columns.Add("id", GetType(Integer))
+        For Each l_dtr As DataRow In l_dtt.Rows
+            l_dtt_eventos.Rows.Add(l_dtr("id_evento"), l_dtr("id"))
+        Next
+        Assert.Equal("", Reporte.f_str_guardarFallas({l_intV_fallas(0)}, l_obj_prog, l_dtt_eventos))
+        Assert.False(New dis_evento(CInt(l_dtt.Rows(1)("id_evento")), 1).a_bol_active)
+        l_dtt_eventos.Rows.RemoveAt(1)
+        Assert.Equal("", Reporte.f_str_guardarFallas({l_intV_fallas(0), l_intV_fallas(2)}, l_obj_prog, l_dtt_eventos))
+        Assert.Equal({l_intV_fallas(0), l_intV_fallas(2)}, f_dtt_trazas().Rows.Cast(Of DataRow).Select(Function(r) CInt(r("falla"))).ToArray())
+
+        ' Desde el móvil: cada fila devuelve su id de traza junto al id del móvil.
+        Dim l_dtt_movil As New DataTable
+        For Each l_str As String In {"id_ot", "id_equipo", "id_falla", "id_reportetecnico", "idmob"}
+            l_dtt_movil.Columns.Add(l_str, GetType(Integer))
+        Next
+        l_dtt_movil.Columns.Add("fecha_ff", GetType(Date))
+        l_dtt_movil.Rows.Add(l_int_ot, l_obj_equipo.a_int_id, l_intV_fallas(1), l_obj_reporte.a_int_id, 71, e.inicio.AddHours(1))
+        l_dtt_movil.Rows.Add(l_int_ot, l_obj_equipo.a_int_id, l_intV_fallas(2), l_obj_reporte.a_int_id, 72, e.inicio.AddHours(2))
+        Dim l_dts As DataSet = Reporte.f_dts_guardarFallas(l_dtt_movil, e.reportador)
+        Dim l_dtt_codigos As DataTable = l_dts.Tables("reportefallas")
+        Assert.Equal({"71", "72"}, l_dtt_codigos.Rows.Cast(Of DataRow).Select(Function(r) r("idmob").ToString).ToArray())
+        Assert.True(l_dtt_codigos.Rows.Cast(Of DataRow).All(Function(r) r("mensaje").ToString = ""))
+        Dim l_obj_traza As New equ_trazabilidad(CInt(l_dtt_codigos.Rows(1)("idsamm")), 1)
+        Assert.Equal({l_obj_reporte.a_int_id, l_int_ot, l_intV_fallas(2)}, {l_obj_traza.a_int_id_reporteTecnico, l_obj_traza.a_int_id_documento, New dis_evento(l_obj_traza.a_int_id_evento, 1).a_int_id_falla})
+        Assert.Equal(e.inicio.AddHours(2), l_obj_traza.a_dat_fecha_ff)
+    End Sub
+
 End Class
