@@ -363,4 +363,26 @@ Public Class Reportes
         Assert.Equal(e.inicio.AddHours(2), l_obj_traza.a_dat_fecha_ff)
     End Sub
 
+    <Fact>
+    Public Sub REP_9_ligaYDesligaLosGastosDelReporteASusOTs()
+        Dim e As New escenario
+        Dim l_int_ot2 As Integer = Programaciones.f_int_ot()
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Assert.Equal("", Reporte.f_str_crearReporte(l_int_ot2, l_obj_reporte, e.a1 & "@1", False, CStr(e.t1), e.inicio.AddHours(8), 1, "", e.reportador, c_str_eid, c_str_uid, False))
+        Dim l_intV_gasto() As Integer = f_intV_gastoDelReporte(l_obj_reporte, 0)
+        Dim f_strV_enlaces As Func(Of String()) = Function() gas_documento_ot_detalleGasto.f_dttgas_documento_ot_detalleGastos("active=1 and id_detalleGasto in (" & l_intV_gasto(1) & "," & l_intV_gasto(2) & ")", "id_detalleGasto, [id_documento.ot]", "id_detalleGasto, [id_documento.ot]", c_str_eid) _
+            .Rows.Cast(Of DataRow).Select(Function(r) (CInt(r("id_detalleGasto")) - l_intV_gasto(1)) & "@" & If(CInt(r("id_documento.ot")) = e.ot, 1, 2)).ToArray()
+
+        ' Cada línea del gasto queda ligada a cada OT del reporte; al quitar una OT se desligan de ella.
+        Assert.Equal("", Reporte.f_str_asignarOtDetallegastoenReporte(l_obj_reporte.a_int_id, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal({"0@1", "0@2", "1@1", "1@2"}, f_strV_enlaces().OrderBy(Function(s) s).ToArray())
+        Assert.Equal("", Reporte.f_str_eliminarOtDetallegastoenReporte(l_obj_reporte.a_int_id, l_int_ot2, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal({"0@1", "1@1"}, f_strV_enlaces().OrderBy(Function(s) s).ToArray())
+
+        ' El gasto del reporte se puede quitar mientras no esté cerrado.
+        Assert.True(New Reporte().f_bol_eliminarReporteGasto(l_obj_reporte.a_int_id, e.reportador, c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update gas_gasto set id_estadoTipoDocumento=4 where id=" & l_intV_gasto(0))
+        Assert.False(New Reporte().f_bol_eliminarReporteGasto(l_obj_reporte.a_int_id, e.reportador, c_str_eid))
+    End Sub
+
 End Class
