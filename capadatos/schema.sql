@@ -2731,6 +2731,8 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 -- Las cantidades de los ítems de una OT no se atan a las de un ítem padre (las horas reportadas
 -- crean ítems sin padre): f_str_guardarItems compara con cantidadPadre si el tipo tiene límites.
 UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1 WHERE id = 2;
+-- El formato del reporte técnico firmado (Reporte.f_int_idFormatoFirmado).
+INSERT INTO rep_reporte (eid, reporte, reporte_codigo, esformato) VALUES ('01', 'Reporte técnico', 'formatos/reporteTecnico', 1);
 
 
 -- Seguridad, aplicación, terceros y taxonomía.

@@ -385,4 +385,32 @@ Public Class Reportes
         Assert.False(New Reporte().f_bol_eliminarReporteGasto(l_obj_reporte.a_int_id, e.reportador, c_str_eid))
     End Sub
 
+    <Fact>
+    Public Sub REP_10_elReporteSePuedeEditarHastaFirmarOCerrarSuOT()
+        Dim e As New escenario
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Dim l_int_rep As Integer = l_obj_reporte.a_int_id
+        Assert.True(Reporte.f_bol_puedereportar(l_int_rep, e.reportador, c_str_eid))
+
+        ' Firmado ya no se edita, salvo que no se mire la firma; con la OT cerrada, tampoco.
+        tablas.f_dtt_ejecutarcomando("insert into gen_firma (eid, uid, active, firma, idObjeto, tabla) values ('01', 'lic_1', 1, 'firma', " & l_int_rep & ", 'ort_reporteTecnico')")
+        Assert.Equal({False, True}, {Reporte.f_bol_puedereportar(l_int_rep, e.reportador, c_str_eid), Reporte.f_bol_puedereportar(l_int_rep, e.reportador, c_str_eid, False)})
+        tablas.f_dtt_ejecutarcomando("update doc_documento set id_estadoTipoDocumento=24 where id=" & e.ot)
+        Assert.False(Reporte.f_bol_puedereportar(l_int_rep, e.reportador, c_str_eid, False))
+
+        ' Con varias OTs solo lo impide una cerrada o cancelada.
+        Dim l_int_ot2 As Integer = Programaciones.f_int_ot(23)
+        Dim l_obj_otro As New ort_reporteTecnico(1)
+        Assert.Equal("", Reporte.f_str_crearReporte(l_int_ot2, l_obj_otro, e.a1 & "@1", False, CStr(e.t1), e.inicio.AddDays(1), 1, "", e.reportador, c_str_eid, c_str_uid, False))
+        Dim l_int_ot3 As Integer = Programaciones.f_int_ot(21)
+        Assert.Equal("", Reporte.f_str_crearReporte(l_int_ot3, l_obj_otro, e.a1 & "@1", False, CStr(e.t1), e.inicio.AddDays(1).AddHours(2), 1, "", e.reportador, c_str_eid, c_str_uid, False))
+        Assert.True(Reporte.f_bol_puedereportar(l_obj_otro.a_int_id, e.reportador, c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update doc_documento set id_estadoTipoDocumento=25 where id=" & l_int_ot3)
+        Assert.False(Reporte.f_bol_puedereportar(l_obj_otro.a_int_id, e.reportador, c_str_eid))
+
+        ' El formato del reporte firmado.
+        Dim l_int_formato As Integer = CInt(rep_reporte.f_dttrep_reportes("reporte_codigo='formatos/reporteTecnico'", "id", "id", c_str_eid).Rows(0)("id"))
+        Assert.Equal(l_int_formato, Reporte.f_int_idFormatoFirmado(l_int_rep, c_str_eid))
+    End Sub
+
 End Class
