@@ -16,8 +16,8 @@ Public Class Programaciones
     ''' estado de la OT (devolverElementosOT).
     ''' </summary>
     Friend Shared Sub s_configurar()
-        Datos.s_config("otros", "correoCertificado", "0")
-        Datos.s_config("documentos", "devolverElementosOT", "0")
+        If Aplicacion.f_str_parametroGeneral("correoCertificado", "otros", c_str_eid) = "" Then Datos.s_config("otros", "correoCertificado", "0")
+        If Aplicacion.f_str_parametroGeneral("devolverElementosOT", "documentos", c_str_eid) = "" Then Datos.s_config("documentos", "devolverElementosOT", "0")
     End Sub
 
     ''' <summary>Una OT (tipo 2, subtipo 2) en el estado dado, con su número.</summary>
@@ -180,7 +180,7 @@ Public Class Programaciones
         Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_tercero, "S" & l_str_marca)
         Dim l_int_tA As Integer = f_int_tecnico("a" & l_str_marca)
         Dim l_int_tB As Integer = f_int_tecnico("b" & l_str_marca, l_obj_zona.a_int_id)
-        ' El técnico A atiende la sucursal de la OT (pesa 4); B solo su zona (pesa 1).
+        ' El técnico A atiende la sucursal y el cliente de la OT (pesa 4 + 3); B solo su zona (pesa 1).
         Dim l_obj_contacto As New ter_contacto(1)
         l_obj_contacto.a_int_id_tercero = l_int_tercero
         l_obj_contacto.a_int_id_usuario = l_int_tA
@@ -190,6 +190,7 @@ Public Class Programaciones
         l_obj_ot.a_int_id_prioridadDocumento = f_int_prioridad()
         l_obj_ot.a_int_id_zona = l_obj_zona.a_int_id
         l_obj_ot.a_int_id_sucursal = l_int_sucursal
+        l_obj_ot.a_int_id_tercero_cliente = l_int_tercero
         Assert.Equal("", l_obj_ot.f_strActualizar())
         Dim l_dat_lunes As New Date(2031, 3, 3)
         f_int_programacion(l_int_tA, 0, 2, l_dat_lunes.AddHours(8), 4)

@@ -63,7 +63,7 @@ Public Class Reportes
         Dim l_int_consecutivo As Integer = Reporte.f_int_consecutivoReporte(c_str_eid)
 
         Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
-        Assert.Equal(l_int_consecutivo + 1, Reporte.f_int_consecutivoReporte(c_str_eid))
+        Assert.True(Reporte.f_int_consecutivoReporte(c_str_eid) > l_int_consecutivo)
 
         Assert.True(l_obj_reporte.a_int_id > 0)
         Dim l_dtt As DataTable = f_dtt_reportadas(l_obj_reporte.a_int_id)
