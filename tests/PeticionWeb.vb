@@ -1,4 +1,3 @@
-Imports System.Configuration
 Imports System.IO
 Imports System.Reflection
 Imports System.Web
@@ -26,15 +25,18 @@ Public Class PeticionWeb
     ''' <summary>Deja HttpContext.Current en una petición a 127.0.0.1:puerto.</summary>
     Public Shared Sub s_iniciar(Optional ByVal p_int_puerto As Integer = 80)
         Directory.CreateDirectory(CarpetaSitio & "archivos" & Path.DirectorySeparatorChar & "temp")
+        ' La primera vez que se usa HttpRuntime, Mono pasa todo el proceso a la configuración de un
+        ' sitio web (WebConfigurationManager.Init), que sin alojamiento no halla su web.config: todas
+        ' las pruebas perderían la cadena de conexión. Se da por iniciada antes de usarlo, y la
+        ' configuración sigue siendo la del programa (cadena de conexión, appSettings).
+        Dim l_fld_config As FieldInfo = GetType(HttpContext).Assembly.GetType("System.Web.Configuration.WebConfigurationManager").GetField("config", BindingFlags.NonPublic Or BindingFlags.Static)
+        If l_fld_config.GetValue(Nothing) Is Nothing Then
+            l_fld_config.SetValue(Nothing, l_fld_config.FieldType.GetMethod("GetInstance", BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static).Invoke(Nothing, Nothing))
+        End If
         AppDomain.CurrentDomain.SetData(".appDomain", "*")
         AppDomain.CurrentDomain.SetData(".appPath", CarpetaSitio)
         AppDomain.CurrentDomain.SetData(".appVPath", "/")
-        ' Al crear la primera petición Mono cambia la configuración del proceso por la del sitio web,
-        ' que sin alojamiento no halla su web.config: se deja la de las pruebas (cadena, appSettings).
-        Dim l_fld_config As FieldInfo = GetType(ConfigurationManager).GetField("configSystem", BindingFlags.NonPublic Or BindingFlags.Static)
-        Dim l_obj_config As Object = l_fld_config.GetValue(Nothing)
         HttpContext.Current = New HttpContext(New PeticionWeb("/forms/pagina/pagina.aspx", p_int_puerto))
-        l_fld_config.SetValue(Nothing, l_obj_config)
     End Sub
 
     Public Overrides Function GetFilePath() As String
