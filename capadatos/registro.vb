@@ -294,7 +294,7 @@ Namespace samm_datos
             Dim l_dic_tablas As New Dictionary(Of String, String)
             Dim l_dic_columnas As New Dictionary(Of String, List(Of String))
             Dim l_dic_padres As New Dictionary(Of String, String)
-            For Each l_dtr As DataRow In conexion.f_dtt_ejecutar("SELECT table_name AS tabla, column_name AS columna FROM information_schema.columns WHERE table_schema = DATABASE() " &
+            For Each l_dtr As DataRow In conexion.f_dtt_ejecutar("SELECT table_name AS tabla, column_name AS columna FROM information_schema.columns WHERE table_schema = DATABASE() AND is_generated = 'NEVER' " &
                                                                   "AND table_name IN (SELECT table_name FROM information_schema.tables WHERE table_schema = DATABASE() AND table_type = 'BASE TABLE') ORDER BY ordinal_position", Nothing).Rows
                 Dim l_str_tabla As String = l_dtr("tabla").ToString
                 If Not l_dic_columnas.ContainsKey(l_str_tabla) Then
