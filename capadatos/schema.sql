@@ -916,7 +916,8 @@ CREATE TABLE `doc_estadoTipoDocumento_subtipoDocumento` (
   `id_estadoTipoDocumento` INT NOT NULL DEFAULT 0,
   `id_estadoTipoDocumento_destino` INT NOT NULL DEFAULT 0,
   `id_subtipoDocumento` INT NOT NULL DEFAULT 0,
-  `sp_ejecucionfinal` TEXT NOT NULL DEFAULT ''
+  `sp_ejecucionfinal` TEXT NOT NULL DEFAULT '',
+  `tiempoDeEjecucion` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `doc_estrategiaPrioridad` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -2716,6 +2717,12 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 -- Filas de referencia, procedimientos y funciones de cada área.
 
 -- Documentos.
+-- El cambio de estado lee devolverElementosOT sin comprobar que exista (Documento.5.vb).
+INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'documentos', 'devolverElementosOT', '0', 1);
+-- Todo cambio de estado crea un Correo, que convierte correoCertificado a Boolean sin comprobar que exista.
+INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'otros', 'correoCertificado', '0', 1);
+-- Los movimientos de inventario y los valores de los ítems redondean a decimalesFloat, leído como entero.
+INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'general', 'decimalesFloat', '2', 1);
 
 
 -- Alquileres y préstamos.

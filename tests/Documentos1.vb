@@ -1,0 +1,259 @@
+Imports sellario
+
+''' <summary>
+''' Documentos, parte 1: cambios de estado, cotizaciones, órdenes de trabajo, movimientos de
+''' inventario e ítems de los documentos (DOC-1, DOC-3 … DOC-16).
+''' </summary>
+Public Class Documentos1
+
+#Region "Ayudas"
+    Private Const c_int_usuario As Integer = 1
+
+    ''' <summary>Un documento del subtipo dado (el tipo sale del subtipo) en el estado dado, hijo de otro si se da.</summary>
+    Private Shared Function f_int_documento(ByVal p_obj As doc_documento, ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer, Optional ByVal p_int_padre As Integer = 0) As Integer
+        Dim l_obj_subtipo As New doc_subtipoDocumento(p_int_subtipo, c_int_usuario)
+        p_obj.a_int_id_subtipoDocumento = p_int_subtipo
+        p_obj.a_int_id_tipodocumento = l_obj_subtipo.a_int_id_tipoDocumento
+        p_obj.a_str_prefijo = l_obj_subtipo.a_str_prefijo
+        p_obj.a_int_id_estadoTipoDocumento = p_int_estado
+        p_obj.a_int_id_documento = p_int_padre
+        p_obj.a_int_documento_numero = New Random().Next(1, 1000000)
+        p_obj.a_dat_fecha_fh = Now
+        p_obj.a_int_id_moneda = 1
+        Assert.Equal("", p_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return p_obj.a_int_id
+    End Function
+
+    ''' <summary>La transición del subtipo de un estado a otro, con su nombre (val_...) y su procedimiento final.</summary>
+    Private Shared Sub s_transicion(ByVal p_int_subtipo As Integer, ByVal p_int_origen As Integer, ByVal p_int_destino As Integer, Optional ByVal p_str_nombre As String = "", Optional ByVal p_str_spFinal As String = "")
+        tablas.f_dtt_ejecutarcomando("insert into doc_estadoTipoDocumento_subtipoDocumento (eid, uid, active, id_subtipoDocumento, id_estadoTipoDocumento, id_estadoTipoDocumento_destino, estadoTipoDocumento_subtipoDocumento, sp_ejecucionfinal) values ('01', 'lic', 1, " &
+                                     p_int_subtipo & ", " & p_int_origen & ", " & p_int_destino & ", '" & p_str_nombre & "', '" & p_str_spFinal & "')")
+    End Sub
+
+
+    ''' <summary>Un catálogo de un tipo que mueve inventario (o no), con su subtipo.</summary>
+    Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, Optional ByVal p_bol_inventario As Boolean = True, Optional ByVal p_dbl_precio As Double = 0) As Integer
+        Dim l_obj_tipo As New cat_tipoCatalogo(c_int_usuario)
+        l_obj_tipo.a_bol_afectaInventario = p_bol_inventario
+        Assert.Equal("", l_obj_tipo.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_subtipo As New cat_subtipoCatalogo(c_int_usuario)
+        l_obj_subtipo.a_int_id_tipoCatalogo = l_obj_tipo.a_int_id
+        l_obj_subtipo.a_str_subtipoCatalogo = p_str_nombre
+        Assert.Equal("", l_obj_subtipo.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj As New cat_catalogo(c_int_usuario)
+        l_obj.a_str_catalogo = p_str_nombre
+        l_obj.a_str_codigoInventario = p_str_nombre
+        l_obj.a_int_id_tipoCatalogo = l_obj_tipo.a_int_id
+        l_obj.a_int_id_subTipoCatalogo = l_obj_subtipo.a_int_id
+        l_obj.a_dbl_precioVenta = p_dbl_precio
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Una bodega; con existencias de los catálogos dados (catálogo, cantidad, costo).</summary>
+    Private Shared Function f_int_bodega(ByVal p_bol_salidasEnRojo As Boolean, ByVal ParamArray p_dblV_existencias() As Double) As Integer
+        Dim l_obj As New gen_bodega(c_int_usuario)
+        l_obj.a_str_bodega = "Bodega " & Datos.f_str_marca()
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        tablas.f_dtt_ejecutarcomando("update gen_bodega set permiteSalidasEnRojo=" & IIf(p_bol_salidasEnRojo, 1, 0) & " where id=" & l_obj.a_int_id)
+        For i As Integer = 0 To p_dblV_existencias.Length - 1 Step 3
+            Dim l_obj_existencia As New cat_catalogo_bodega(c_int_usuario)
+            l_obj_existencia.a_int_id_bodega = l_obj.a_int_id
+            l_obj_existencia.a_int_id_catalogo = CInt(p_dblV_existencias(i))
+            l_obj_existencia.a_dbl_existencia = p_dblV_existencias(i + 1)
+            l_obj_existencia.a_dbl_costo = p_dblV_existencias(i + 2)
+            Assert.Equal("", l_obj_existencia.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Next
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_dbl_existencia(ByVal p_int_catalogo As Integer, ByVal p_int_bodega As Integer) As Double
+        Return CDbl(cat_catalogo_bodega.f_dttcat_catalogo_bodegas("id_catalogo=" & p_int_catalogo & " and id_bodega=" & p_int_bodega, "", "existencia", "").Rows(0)(0))
+    End Function
+
+    ''' <summary>Una línea planeada del documento.</summary>
+    Private Shared Function f_int_item(ByVal p_int_documento As Integer, ByVal p_int_catalogo As Integer, ByVal p_dbl_cantidad As Double, ByVal p_dbl_valor As Double, Optional ByVal p_int_bodega As Integer = 0, Optional ByVal p_int_itemPadre As Integer = 0) As Integer
+        Dim l_obj As New doc_itemDocumento(c_int_usuario)
+        l_obj.a_int_id_documento = p_int_documento
+        l_obj.a_int_id_catalogo = p_int_catalogo
+        l_obj.a_str_itemDocumento = New cat_catalogo(p_int_catalogo, c_int_usuario).a_str_catalogo
+        l_obj.a_int_id_bodega = p_int_bodega
+        l_obj.a_int_id_itemDocumento = p_int_itemPadre
+        l_obj.a_dbl_cantidadPlaneado = p_dbl_cantidad
+        l_obj.a_dbl_valorUnitarioPlaneado = p_dbl_valor
+        l_obj.a_dbl_subtotalPlaneado = p_dbl_cantidad * p_dbl_valor
+        l_obj.a_dbl_totalPlaneado = p_dbl_cantidad * p_dbl_valor
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Un estado propio del tipo de documento, con su código y sus banderas.</summary>
+    Private Shared Function f_int_estadoNuevo(ByVal p_int_tipo As Integer, ByVal p_str_codigo As String, Optional ByVal p_bol_afectaInventario As Boolean = False, Optional ByVal p_bol_observacion As Boolean = False) As Integer
+        Dim l_dtt As DataTable = tablas.f_dtt_ejecutarcomando("insert into doc_estadoTipoDocumento (eid, uid, active, id_tipoDocumento, estadoTipoDocumento, estadoTipoDocumento_codigo, orden, afectaInventario, observacionesObligatorio) values ('01', 'lic', 1, " &
+                                                             p_int_tipo & ", 'Estado " & p_str_codigo & "', '" & p_str_codigo & "', 9, " & IIf(p_bol_afectaInventario, 1, 0) & ", " & IIf(p_bol_observacion, 1, 0) & "); select last_insert_id() as id")
+        Return CInt(l_dtt.Rows(0)("id"))
+    End Function
+
+    Private Shared Function f_int_estado(ByVal p_int_idDocumento As Integer) As Integer
+        Return New doc_documento(p_int_idDocumento, c_int_usuario).a_int_id_estadoTipoDocumento
+    End Function
+
+    Private Shared Function f_dtt_historico(ByVal p_int_idDocumento As Integer) As DataTable
+        Return doc_documento_estadoTipoDocumento.f_dttdoc_documento_estadoTipoDocumentos("id_documento=" & p_int_idDocumento, "id", "id, id_estadoTipoDocumento, notas", "")
+    End Function
+#End Region
+
+#Region "DOC-1 cambio de estado"
+    <Fact>
+    Public Sub DOC_1_cambiaElEstadoYEscribeElHistorico()
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        s_transicion(2, 21, 23)
+        Dim l_obj_ot As doc_documento = New doc_documento_ot(l_int_ot, c_int_usuario)
+
+        Dim l_str As String = New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 23, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", "", "En curso")
+
+        Assert.Equal("", l_str)
+        Assert.Equal(23, f_int_estado(l_int_ot))
+        Dim l_dtt As DataTable = f_dtt_historico(l_int_ot)
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(23, CInt(l_dtt.Rows(0)("id_estadoTipoDocumento")))
+        Assert.Equal("En curso", l_dtt.Rows(0)("notas"))
+    End Sub
+
+    <Fact>
+    Public Sub DOC_1_unaSalidaQueAfectaInventarioDescuentaExistencias()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_cat1 As Integer = f_int_catalogo("Filtro " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Aceite " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 10, 5, l_int_cat2, 4, 20)
+        Dim l_int_cerrado As Integer = f_int_estadoNuevo(6, "CER", True)
+        Dim l_int_salida As Integer = f_int_documento(New doc_documento_salida(c_int_usuario), 7, 61)
+        f_int_item(l_int_salida, l_int_cat1, 3, 5, l_int_bodega)
+        f_int_item(l_int_salida, l_int_cat2, 1.5, 20, l_int_bodega)
+        Dim l_obj_salida As doc_documento = New doc_documento_salida(l_int_salida, c_int_usuario)
+
+        Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_salida, l_int_cerrado, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+
+        Assert.Equal(l_int_cerrado, f_int_estado(l_int_salida))
+        Assert.Equal(7, f_dbl_existencia(l_int_cat1, l_int_bodega))
+        Assert.Equal(2.5, f_dbl_existencia(l_int_cat2, l_int_bodega))
+        Dim l_dtt As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & l_int_salida, "id", "cantidadEjecutado", "")
+        Assert.Equal(3, CDbl(l_dtt.Rows(0)(0)))
+        Assert.Equal(1.5, CDbl(l_dtt.Rows(1)(0)))
+        Assert.True(New doc_documento(l_int_salida, c_int_usuario).a_dat_fechaCierre_ff > Now.AddMinutes(-5))
+    End Sub
+
+    <Fact>
+    Public Sub DOC_1_laValidacionYElProcedimientoFinalDeLaTransicion()
+        tablas.f_dtt_ejecutarcomando("create procedure if not exists val_docConItems(p_id INT, p_eid VARCHAR(20), p_usuario INT) select case when (select count(*) from doc_itemDocumento where id_documento = p_id and active = 1) = 0 then 'sinItems' else '' end as mensaje")
+        tablas.f_dtt_ejecutarcomando("create procedure if not exists ejf_docMarcarCodigo(p_id INT, p_eid VARCHAR(20), p_usuario INT, p_tiempo INT) begin update doc_documento set documento_codigo = concat('ejf', p_usuario) where id = p_id; select '' as mensaje; end")
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        s_transicion(2, 21, 22, "Aprobar val_docConItems", "ejf_docMarcarCodigo")
+        Dim l_obj_ot As doc_documento = New doc_documento_ot(l_int_ot, c_int_usuario)
+
+        ' Sin ítems la validación configurada no deja pasar.
+        Assert.Equal("val_sinItems", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 22, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+        Assert.Equal(21, f_int_estado(l_int_ot))
+        Assert.Equal(0, f_dtt_historico(l_int_ot).Rows.Count)
+
+        f_int_item(l_int_ot, f_int_catalogo("Revisión " & Datos.f_str_marca(), False), 1, 100)
+        Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 22, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+        Assert.Equal(22, f_int_estado(l_int_ot))
+        Assert.Equal("ejf" & c_int_usuario, New doc_documento(l_int_ot, c_int_usuario).a_str_documento_codigo)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_1_observacionObligatoriaYSalidaSinExistencias()
+        Dim l_int_revisado As Integer = f_int_estadoNuevo(2, "REV", False, True)
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        Dim l_obj_ot As doc_documento = New doc_documento_ot(l_int_ot, c_int_usuario)
+        Assert.Equal("observacionObligatorio", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, l_int_revisado, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+        Assert.Equal(21, f_int_estado(l_int_ot))
+
+        ' Con manejo de almacén, una bodega sin salidas en rojo no entrega más de lo que tiene.
+        Datos.s_config("catalogo", "manejaAlmacen", "1")
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_cat1 As Integer = f_int_catalogo("Correa " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Polea " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 10, 5, l_int_cat2, 2, 8)
+        Dim l_int_salida As Integer = f_int_documento(New doc_documento_salida(c_int_usuario), 7, 61)
+        f_int_item(l_int_salida, l_int_cat1, 3, 5, l_int_bodega)
+        f_int_item(l_int_salida, l_int_cat2, 5, 8, l_int_bodega)
+        Dim l_obj_salida As doc_documento = New doc_documento_salida(l_int_salida, c_int_usuario)
+        Assert.Equal("noPermiteSalidasRojo", New Documento().f_str_cambiarEstadoDocumento(l_obj_salida, f_int_estadoNuevo(6, "CER", True), Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+        Assert.Equal(10, f_dbl_existencia(l_int_cat1, l_int_bodega))
+        Assert.Equal(2, f_dbl_existencia(l_int_cat2, l_int_bodega))
+        Assert.Equal(61, f_int_estado(l_int_salida))
+    End Sub
+
+    <Fact>
+    Public Sub DOC_1_unaEntradaSueltaSumaExistenciasYLuegoLoRecibidoEnLaOrdenDeCompra()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_cat1 As Integer = f_int_catalogo("Rodamiento " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Sello " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 1, 10)
+        Dim l_int_oc As Integer = f_int_documento(New doc_documento_ordenCompra(c_int_usuario), 8, 72)
+        Dim l_int_itemOC1 As Integer = f_int_item(l_int_oc, l_int_cat1, 4, 10)
+        Dim l_int_itemOC2 As Integer = f_int_item(l_int_oc, l_int_cat2, 2, 30)
+        ' La entrada no cuelga de la orden de compra, pero sus líneas apuntan a las de ella.
+        Dim l_int_entrada As Integer = f_int_documento(New doc_documento_entrada(c_int_usuario), 6, 51)
+        f_int_item(l_int_entrada, l_int_cat1, 4, 10, l_int_bodega, l_int_itemOC1)
+        f_int_item(l_int_entrada, l_int_cat2, 2, 30, l_int_bodega, l_int_itemOC2)
+        Dim l_obj_entrada As doc_documento = New doc_documento_entrada(l_int_entrada, c_int_usuario)
+        Dim l_obj_documento As New Documento()
+
+        Assert.Equal("", l_obj_documento.f_str_cambiarEstadoDocumento(l_obj_entrada, f_int_estadoNuevo(5, "CER", True), Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+        Assert.Equal(5, f_dbl_existencia(l_int_cat1, l_int_bodega))
+        Assert.Equal(2, f_dbl_existencia(l_int_cat2, l_int_bodega))
+        Assert.Equal(0, New doc_itemDocumento(l_int_itemOC1, c_int_usuario).a_dbl_cantidadEjecutado)
+
+        ' La página pregunta si se actualizan los documentos de las líneas y responde que sí.
+        Assert.Equal("", l_obj_documento.f_str_actualizarDocumentosDespuesDePreguntar(l_int_entrada, Datos.c_str_uid, Datos.c_str_eid, c_int_usuario, "", "", enu_actualizaDocumentosPadre.si))
+        Assert.Equal(4, New doc_itemDocumento(l_int_itemOC1, c_int_usuario).a_dbl_cantidadEjecutado)
+        Assert.Equal(2, New doc_itemDocumento(l_int_itemOC2, c_int_usuario).a_dbl_cantidadEjecutado)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_1_actualizarExistenciasCreaLaQueFaltaYDevuelveLasLineas()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_cat1 As Integer = f_int_catalogo("Tornillo " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Tuerca " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 2, 10)
+        Dim l_int_entrada As Integer = f_int_documento(New doc_documento_entrada(c_int_usuario), 6, 51)
+        Dim l_int_item1 As Integer = f_int_item(l_int_entrada, l_int_cat1, 2, 10, l_int_bodega)
+        f_int_item(l_int_entrada, l_int_cat2, 6, 3, l_int_bodega)
+        Dim l_dtt_afectados As DataTable = Nothing
+
+        Assert.Equal("", Documento.f_str_actualizar_Existencias(l_int_entrada, False, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, Datos.c_str_eid, l_dtt_afectados))
+
+        Assert.Equal(4, f_dbl_existencia(l_int_cat1, l_int_bodega))
+        Assert.Equal(6, f_dbl_existencia(l_int_cat2, l_int_bodega))
+        Assert.Equal(2, l_dtt_afectados.Rows.Count)
+        Assert.Equal(l_int_item1, CInt(l_dtt_afectados.Rows(0)("id")))
+        Assert.Equal(2, CDbl(l_dtt_afectados.Rows(0)("cantidadEjecutado")))
+        Assert.Equal(6, New doc_itemDocumento(CInt(l_dtt_afectados.Rows(1)("id")), c_int_usuario).a_dbl_cantidadEjecutado)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_1_alCerrarLaUltimaOTSeCierraLaSolicitud()
+        ' Un subtipo de solicitud que se cierra con sus hijos.
+        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento, cerrarSol) values ('01', 'lic', 1, 'Solicitud que cierra', 'SOLC', 'SOLC', 1, 1); select last_insert_id() as id").Rows(0)("id"))
+        Dim l_int_sol As Integer = f_int_documento(New doc_documento_solicitud(c_int_usuario), l_int_subtipo, 12)
+        Dim l_int_ot1 As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 23, l_int_sol)
+        Dim l_int_ot2 As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 23, l_int_sol)
+        Dim l_dat_cierre As New Date(2024, 3, 5, 10, 0, 0)
+
+        Dim l_obj_ot As doc_documento = New doc_documento_ot(l_int_ot1, c_int_usuario)
+        Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 24, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", "", "", l_dat_cierre))
+        Assert.Equal(24, f_int_estado(l_int_ot1))
+        Assert.Equal(l_dat_cierre, New doc_documento(l_int_ot1, c_int_usuario).a_dat_fechaCierre_ff)
+        Assert.Equal(12, f_int_estado(l_int_sol))
+
+        l_obj_ot = New doc_documento_ot(l_int_ot2, c_int_usuario)
+        Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 24, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+        Assert.Equal(14, f_int_estado(l_int_sol))
+        Assert.Equal(1, f_dtt_historico(l_int_sol).Rows.Count)
+    End Sub
+#End Region
+
+End Class
