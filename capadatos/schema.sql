@@ -2723,6 +2723,30 @@ INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'docum
 INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'otros', 'correoCertificado', '0', 1);
 -- Los movimientos de inventario y los valores de los ítems redondean a decimalesFloat, leído como entero.
 INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'general', 'decimalesFloat', '2', 1);
+-- Al guardar ítems, un tipo que no puede ser ni mayor ni menor exige la cantidad de la línea padre (Documento.18.vb):
+-- los tipos de documento admiten cualquier cantidad.
+UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1;
+-- Tipos de catálogo con los ids de enu_tipoCatalogo: el costeo, el cobro, las garantías y el
+-- inventario de los ítems se deciden por el id del tipo.
+INSERT IGNORE INTO cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) VALUES
+  (1, '01', 'Equipos', 1), (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0),
+  (5, '01', 'Productos', 1), (6, '01', 'Otros', 0), (7, '01', 'Activos fijos', 1), (8, '01', 'Kits', 1), (9, '01', 'Gastos', 0);
+-- El código crea los documentos con su subtipo y nunca les da el tipo (doc_documento.id_tipodocumento),
+-- que leen casi todos los trabajos: el tipo de un documento es el de su subtipo.
+DELIMITER //
+CREATE TRIGGER doc_documento_tipoAlInsertar BEFORE INSERT ON doc_documento FOR EACH ROW
+BEGIN
+  IF NEW.id_subtipoDocumento > 0 THEN
+    SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento);
+  END IF;
+END//
+CREATE TRIGGER doc_documento_tipoAlActualizar BEFORE UPDATE ON doc_documento FOR EACH ROW
+BEGIN
+  IF NEW.id_subtipoDocumento > 0 THEN
+    SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento);
+  END IF;
+END//
+DELIMITER ;
 
 
 -- Alquileres y préstamos.

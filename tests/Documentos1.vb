@@ -7,7 +7,7 @@ Imports sellario
 Public Class Documentos1
 
 #Region "Ayudas"
-    Private Const c_int_usuario As Integer = 1
+    Private Shared ReadOnly c_int_usuario As Integer = Datos.f_int_usuario("documentos1_" & Datos.f_str_marca())
 
     ''' <summary>Un documento del subtipo dado (el tipo sale del subtipo) en el estado dado, hijo de otro si se da.</summary>
     Private Shared Function f_int_documento(ByVal p_obj As doc_documento, ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer, Optional ByVal p_int_padre As Integer = 0) As Integer
@@ -31,19 +31,16 @@ Public Class Documentos1
     End Sub
 
 
-    ''' <summary>Un catálogo de un tipo que mueve inventario (o no), con su subtipo.</summary>
-    Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, Optional ByVal p_bol_inventario As Boolean = True, Optional ByVal p_dbl_precio As Double = 0) As Integer
-        Dim l_obj_tipo As New cat_tipoCatalogo(c_int_usuario)
-        l_obj_tipo.a_bol_afectaInventario = p_bol_inventario
-        Assert.Equal("", l_obj_tipo.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+    ''' <summary>Un catálogo del tipo dado (5 productos, que mueven inventario; 3 actividades), con su subtipo.</summary>
+    Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, Optional ByVal p_int_tipo As Integer = 5, Optional ByVal p_dbl_precio As Double = 0) As Integer
         Dim l_obj_subtipo As New cat_subtipoCatalogo(c_int_usuario)
-        l_obj_subtipo.a_int_id_tipoCatalogo = l_obj_tipo.a_int_id
+        l_obj_subtipo.a_int_id_tipoCatalogo = p_int_tipo
         l_obj_subtipo.a_str_subtipoCatalogo = p_str_nombre
         Assert.Equal("", l_obj_subtipo.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
         Dim l_obj As New cat_catalogo(c_int_usuario)
         l_obj.a_str_catalogo = p_str_nombre
         l_obj.a_str_codigoInventario = p_str_nombre
-        l_obj.a_int_id_tipoCatalogo = l_obj_tipo.a_int_id
+        l_obj.a_int_id_tipoCatalogo = p_int_tipo
         l_obj.a_int_id_subTipoCatalogo = l_obj_subtipo.a_int_id
         l_obj.a_dbl_precioVenta = p_dbl_precio
         Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
@@ -72,15 +69,18 @@ Public Class Documentos1
     End Function
 
     ''' <summary>Una línea planeada del documento.</summary>
-    Private Shared Function f_int_item(ByVal p_int_documento As Integer, ByVal p_int_catalogo As Integer, ByVal p_dbl_cantidad As Double, ByVal p_dbl_valor As Double, Optional ByVal p_int_bodega As Integer = 0, Optional ByVal p_int_itemPadre As Integer = 0) As Integer
+    Private Shared Function f_int_item(ByVal p_int_documento As Integer, ByVal p_int_catalogo As Integer, ByVal p_dbl_cantidad As Double, ByVal p_dbl_valor As Double, Optional ByVal p_int_bodega As Integer = 0, Optional ByVal p_int_itemPadre As Integer = 0, Optional ByVal p_int_superior As Integer = 0) As Integer
         Dim l_obj As New doc_itemDocumento(c_int_usuario)
         l_obj.a_int_id_documento = p_int_documento
         l_obj.a_int_id_catalogo = p_int_catalogo
-        l_obj.a_str_itemDocumento = New cat_catalogo(p_int_catalogo, c_int_usuario).a_str_catalogo
+        l_obj.a_str_itemDocumento = If(p_int_catalogo = 0, "Categoría", New cat_catalogo(p_int_catalogo, c_int_usuario).a_str_catalogo)
+        l_obj.a_int_id_itemDocumento_superior = p_int_superior
         l_obj.a_int_id_bodega = p_int_bodega
         l_obj.a_int_id_itemDocumento = p_int_itemPadre
         l_obj.a_dbl_cantidadPlaneado = p_dbl_cantidad
         l_obj.a_dbl_valorUnitarioPlaneado = p_dbl_valor
+        l_obj.a_dbl_cantAuxiliar = 1
+        l_obj.a_bol_costear = True
         l_obj.a_dbl_subtotalPlaneado = p_dbl_cantidad * p_dbl_valor
         l_obj.a_dbl_totalPlaneado = p_dbl_cantidad * p_dbl_valor
         Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
@@ -156,7 +156,7 @@ Public Class Documentos1
         Assert.Equal(21, f_int_estado(l_int_ot))
         Assert.Equal(0, f_dtt_historico(l_int_ot).Rows.Count)
 
-        f_int_item(l_int_ot, f_int_catalogo("Revisión " & Datos.f_str_marca(), False), 1, 100)
+        f_int_item(l_int_ot, f_int_catalogo("Revisión " & Datos.f_str_marca(), 3), 1, 100)
         Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 22, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
         Assert.Equal(22, f_int_estado(l_int_ot))
         Assert.Equal("ejf" & c_int_usuario, New doc_documento(l_int_ot, c_int_usuario).a_str_documento_codigo)
@@ -253,6 +253,83 @@ Public Class Documentos1
         Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 24, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
         Assert.Equal(14, f_int_estado(l_int_sol))
         Assert.Equal(1, f_dtt_historico(l_int_sol).Rows.Count)
+    End Sub
+#End Region
+
+#Region "DOC-15 y DOC-16 ítems"
+    <Fact>
+    Public Sub DOC_15_guardaLasLineasConPreciosDescuentosYTotales()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_repuesto As Integer = f_int_catalogo("Repuesto " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(True, l_int_repuesto, 10, 40)
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        ' Una categoría (sin catálogo) agrupa las dos líneas.
+        Dim l_int_categoria As Integer = f_int_item(l_int_ot, 0, 1, 0)
+        Dim l_int_item1 As Integer = f_int_item(l_int_ot, l_int_repuesto, 2, 100, l_int_bodega, 0, l_int_categoria)
+        Dim l_int_item2 As Integer = f_int_item(l_int_ot, f_int_catalogo("Servicio " & l_str_marca, 3), 1, 50, 0, 0, l_int_categoria)
+        ' La página carga la grilla del documento, el usuario la edita y la guarda.
+        Dim l_dtt As DataTable = Documento.f_dtt_validarDatos(New doc_documento(l_int_ot, c_int_usuario), c_int_usuario, Nothing, Datos.c_str_eid, Datos.c_str_uid, False)
+        Assert.Equal(3, l_dtt.Rows.Count)
+        Dim l_dtr1 As DataRow = l_dtt.Select("id=" & l_int_item1)(0)
+        l_dtr1("porciva") = 19
+        l_dtr1("cantidad") = 3
+        Dim l_dtr2 As DataRow = l_dtt.Select("id=" & l_int_item2)(0)
+        l_dtr2("descuento") = 10
+
+        Assert.Equal("", Documento.f_str_guardarDetalleDocumento(l_dtt, l_int_ot, Datos.c_str_uid, Datos.c_str_eid, c_int_usuario, Global.capadatos.Enumerados.enu_tipoDocumento.ot))
+
+        Dim l_obj_item1 As New doc_itemDocumento(l_int_item1, c_int_usuario)
+        Assert.Equal(3, l_obj_item1.a_dbl_cantidadPlaneado)
+        Assert.Equal(300, l_obj_item1.a_dbl_subtotalPlaneado)
+        Assert.Equal(19, l_obj_item1.a_dbl_porciva)
+        Assert.Equal(57, l_obj_item1.a_dbl_ivaPlaneado)
+        Assert.Equal(357, l_obj_item1.a_dbl_totalPlaneado)
+        Assert.Equal(120, l_obj_item1.a_dbl_costoPlaneado)
+        Dim l_obj_item2 As New doc_itemDocumento(l_int_item2, c_int_usuario)
+        Assert.Equal(5, l_obj_item2.a_dbl_dtoPlaneado)
+        Assert.Equal(45, l_obj_item2.a_dbl_totalPlaneado)
+        Assert.Equal(402, New doc_itemDocumento(l_int_categoria, c_int_usuario).a_dbl_totalPlaneado)
+        Dim l_obj_ot As New doc_documento(l_int_ot, c_int_usuario)
+        Assert.Equal(57, l_obj_ot.a_dbl_ivaPlaneado)
+        Assert.Equal(120, l_obj_ot.a_dbl_costoPlaneado)
+        Assert.Equal(402, l_obj_ot.a_dbl_totalPlaneado)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_15_copiaLineasDelPadreYUnaRequisicionNoLlevaServicios()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_cat1 As Integer = f_int_catalogo("Manguera " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Abrazadera " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(True, l_int_cat1, 5, 7, l_int_cat2, 5, 2)
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        Dim l_int_itemOT1 As Integer = f_int_item(l_int_ot, l_int_cat1, 2, 30, l_int_bodega)
+        Dim l_int_itemOT2 As Integer = f_int_item(l_int_ot, l_int_cat2, 4, 5, l_int_bodega)
+        Dim l_int_salida As Integer = f_int_documento(New doc_documento_salida(c_int_usuario), 7, 61, l_int_ot)
+
+        Dim l_int_nuevo1 As Integer = Documento.f_int_crearItemDocumento(l_int_itemOT1, 0, l_int_salida, Datos.c_str_uid, Datos.c_str_eid, c_int_usuario)
+        Dim l_int_nuevo2 As Integer = Documento.f_int_crearItemDocumento(l_int_itemOT2, 0, l_int_salida, Datos.c_str_uid, Datos.c_str_eid, c_int_usuario)
+
+        Dim l_obj_nuevo As New doc_itemDocumento(l_int_nuevo1, c_int_usuario)
+        Assert.Equal(l_int_salida, l_obj_nuevo.a_int_id_documento)
+        Assert.Equal(l_int_itemOT1, l_obj_nuevo.a_int_id_itemDocumento)
+        Assert.Equal(60, l_obj_nuevo.a_dbl_totalPlaneado)
+        Assert.Equal(14, l_obj_nuevo.a_dbl_costoPlaneado)
+        Assert.Equal(l_int_itemOT2, New doc_itemDocumento(l_int_nuevo2, c_int_usuario).a_int_id_itemDocumento)
+        Assert.Equal(80, New doc_documento(l_int_salida, c_int_usuario).a_dbl_totalPlaneado)
+
+        ' Una requisición solo pide elementos de inventario.
+        Dim l_obj_rq As New doc_documento_requisicion(c_int_usuario)
+        l_obj_rq.a_int_id_subtipoDocumento = 3
+        l_obj_rq.a_int_id_estadoTipoDocumento = 31
+        l_obj_rq.a_int_id_documento = l_int_ot
+        Assert.Equal("", l_obj_rq.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_int_rq As Integer = l_obj_rq.a_int_id
+        Dim l_obj_item As New doc_itemDocumento(c_int_usuario)
+        l_obj_item.a_int_id_documento = l_int_rq
+        l_obj_item.a_int_id_catalogo = f_int_catalogo("Mano de obra " & l_str_marca, 3)
+        l_obj_item.a_dbl_cantidadPlaneado = 1
+        Assert.Equal("elementoNoAfectaInventario", Documento.f_str_guardarItemDocumento(l_obj_item, True, Datos.c_str_uid, Datos.c_str_eid, c_int_usuario))
+        Assert.Equal(0, doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & l_int_rq, "", "id", "").Rows.Count)
     End Sub
 #End Region
 
