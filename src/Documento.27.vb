@@ -173,7 +173,7 @@ Partial Public Class Documento
     ''' through the catalog 0 rows.
     ''' </summary>
     Public Shared Function f_str_validarCategoriasSinHijos(ByVal p_int_idSuperior As Integer, ByVal p_int_idDocumento As Integer, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As String
-        Dim dtt_documentos As DataTable = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_itemDocumento_superior=" & p_int_idSuperior & " and id_documento=" & p_int_idDocumento, "", "id,id_catalogo", p_str_eid)
+        Dim dtt_documentos As DataTable = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_itemDocumento_superior=" & p_int_idSuperior & " and id_documento=" & p_int_idDocumento, "", "id,id_catalogo", p_str_eid)
         Dim str_Resultado As String = ""
         If dtt_documentos.Rows.Count = 0 Then
             str_Resultado += capadatos.samm_datos.doc_itemDocumento.f_strActivarXID(p_int_idSuperior, "0", p_int_idUsuario)
@@ -189,7 +189,7 @@ Partial Public Class Documento
 
             ' Read the children again, because the recursive calls may have deactivated child
             ' categories. The superior is deactivated only if none remain.
-            dtt_documentos = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_itemDocumento_superior=" & p_int_idSuperior & " and id_documento=" & p_int_idDocumento, "", "id", p_str_eid)
+            dtt_documentos = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_itemDocumento_superior=" & p_int_idSuperior & " and id_documento=" & p_int_idDocumento, "", "id", p_str_eid)
             If dtt_documentos.Rows.Count = 0 Then
                 str_Resultado += capadatos.samm_datos.doc_itemDocumento.f_strActivarXID(p_int_idSuperior, "0", p_int_idUsuario)
             End If

@@ -331,6 +331,53 @@ Public Class Documentos1
         Assert.Equal("elementoNoAfectaInventario", Documento.f_str_guardarItemDocumento(l_obj_item, True, Datos.c_str_uid, Datos.c_str_eid, c_int_usuario))
         Assert.Equal(0, doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & l_int_rq, "", "id", "").Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub DOC_16_eliminaUnaCategoriaConSusLineasYRecalculaElTotal()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        Dim l_int_categoria As Integer = f_int_item(l_int_ot, 0, 1, 0)
+        Dim l_int_item1 As Integer = f_int_item(l_int_ot, f_int_catalogo("Cable " & l_str_marca), 2, 10, 0, 0, l_int_categoria)
+        Dim l_int_item2 As Integer = f_int_item(l_int_ot, f_int_catalogo("Conector " & l_str_marca), 1, 5, 0, 0, l_int_categoria)
+        Dim l_int_ejecutado As Integer = f_int_item(l_int_ot, f_int_catalogo("Fusible " & l_str_marca), 3, 4)
+        tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado = 1 where id = " & l_int_ejecutado)
+
+        Assert.Equal("", Documento.f_str_eliminarItemDocumento(New doc_itemDocumento(l_int_categoria, c_int_usuario), c_int_usuario))
+
+        For Each l_int_id As Integer In {l_int_categoria, l_int_item1, l_int_item2}
+            Assert.False(New doc_itemDocumento(l_int_id, c_int_usuario).a_bol_active)
+        Next
+        Assert.Equal(12, New doc_documento(l_int_ot, c_int_usuario).a_dbl_totalPlaneado)
+        ' Una línea con algo ejecutado no se elimina, ni una que no existe.
+        Assert.Equal("noEliminaXelementoEjecutado", Documento.f_str_eliminarItemDocumento(New doc_itemDocumento(l_int_ejecutado, c_int_usuario), c_int_usuario))
+        Assert.True(New doc_itemDocumento(l_int_ejecutado, c_int_usuario).a_bol_active)
+        Assert.Equal("no se puede eliminar el item 0", Documento.f_str_eliminarItemDocumento(New doc_itemDocumento(c_int_usuario), c_int_usuario))
+    End Sub
+
+    <Fact>
+    Public Sub DOC_16_desactivaLasFilasDeLaGrillaYLasCategoriasQueQuedanVacias()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        Dim l_int_categoria As Integer = f_int_item(l_int_ot, 0, 1, 0)
+        Dim l_int_item1 As Integer = f_int_item(l_int_ot, f_int_catalogo("Lámpara " & l_str_marca), 2, 10, 0, 0, l_int_categoria)
+        Dim l_int_item2 As Integer = f_int_item(l_int_ot, f_int_catalogo("Balasto " & l_str_marca), 1, 5, 0, 0, l_int_categoria)
+        Dim l_obj_localizacion As New gen_localizacion_itemDocumento(c_int_usuario)
+        l_obj_localizacion.a_int_id_itemDocumento = l_int_item1
+        Assert.Equal("", l_obj_localizacion.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id", GetType(Integer))
+        l_dtt.Rows.Add(l_int_item1)
+        l_dtt.Rows.Add(l_int_item2)
+
+        Assert.Equal("", Documento.f_str_validarCategoriasSinHijos(l_int_ot, l_dtt, Datos.c_str_eid, c_int_usuario))
+        Assert.False(New doc_itemDocumento(l_int_item1, c_int_usuario).a_bol_active)
+        Assert.False(New doc_itemDocumento(l_int_item2, c_int_usuario).a_bol_active)
+        Assert.False(New gen_localizacion_itemDocumento(l_obj_localizacion.a_int_id, c_int_usuario).a_bol_active)
+
+        ' La categoría sin líneas activas también se quita.
+        Assert.Equal("", Documento.f_str_validarCategoriasSinHijos(l_int_categoria, l_int_ot, Datos.c_str_eid, c_int_usuario))
+        Assert.False(New doc_itemDocumento(l_int_categoria, c_int_usuario).a_bol_active)
+    End Sub
 #End Region
 
 End Class
