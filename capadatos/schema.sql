@@ -962,8 +962,9 @@ CREATE TABLE `doc_flujoDocumento` (
   `id_subTipoDocumento_destino` INT NOT NULL DEFAULT 0,
   `id_subtipoDocumento_origen` INT NOT NULL DEFAULT 0,
   `replicarAtributos` BOOLEAN NOT NULL DEFAULT 0,
-  `replicarItems` BOOLEAN NOT NULL DEFAULT 0,
-  `replicarItemsActividades` BOOLEAN NOT NULL DEFAULT 0
+  `replicarItems` INT NOT NULL DEFAULT 0,
+  `replicarItemsActividades` INT NOT NULL DEFAULT 0,
+  `replicarcomentario` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `doc_itemDocumento` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

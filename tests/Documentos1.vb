@@ -94,6 +94,24 @@ Public Class Documentos1
         Return CInt(l_dtt.Rows(0)("id"))
     End Function
 
+    ''' <summary>Una regla del flujo: del subtipo en un estado se crea el subtipo destino, con lo que se replica y el estado al que pasa el origen.</summary>
+    Private Shared Sub s_flujo(ByVal p_int_subtipoOrigen As Integer, ByVal p_int_estadoOrigen As Integer, ByVal p_int_subtipoDestino As Integer, ByVal p_int_estadoResultado As Integer,
+                               Optional ByVal p_int_replicarItems As Integer = 0, Optional ByVal p_int_replicarActividades As Integer = 0, Optional ByVal p_bol_atributos As Boolean = False,
+                               Optional ByVal p_int_comentarios As Integer = 0, Optional ByVal p_str_codigo As String = "")
+        tablas.f_dtt_ejecutarcomando("insert into doc_flujoDocumento (eid, uid, active, id_subtipoDocumento_origen, id_estadoTipoDocumento_origen, id_subTipoDocumento_destino, id_estadoTipoDocumento_resultado, replicarItems, replicarItemsActividades, replicarAtributos, replicarcomentario, flujoDocumento_codigo) values ('01', 'lic', 1, " &
+                                     p_int_subtipoOrigen & ", " & p_int_estadoOrigen & ", " & p_int_subtipoDestino & ", " & p_int_estadoResultado & ", " & p_int_replicarItems & ", " & p_int_replicarActividades & ", " & IIf(p_bol_atributos, 1, 0) & ", " & p_int_comentarios & ", '" & p_str_codigo & "')")
+    End Sub
+
+    Private Shared Function f_int_comentario(ByVal p_int_documento As Integer, ByVal p_str_texto As String) As Integer
+        Dim l_obj As New doc_documentoComentario(c_int_usuario)
+        l_obj.a_int_id_documento = p_int_documento
+        l_obj.a_str_comentario = p_str_texto
+        l_obj.a_str_documentoComentario = p_str_texto
+        l_obj.a_dat_fechaOriginal = Now
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
     Private Shared Function f_int_estado(ByVal p_int_idDocumento As Integer) As Integer
         Return New doc_documento(p_int_idDocumento, c_int_usuario).a_int_id_estadoTipoDocumento
     End Function
@@ -253,6 +271,49 @@ Public Class Documentos1
         Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, 24, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
         Assert.Equal(14, f_int_estado(l_int_sol))
         Assert.Equal(1, f_dtt_historico(l_int_sol).Rows.Count)
+    End Sub
+#End Region
+
+#Region "DOC-3 acciones al crear"
+    <Fact>
+    Public Sub DOC_3_elNuevoDocumentoTomaLineasAtributosYComentariosYElPadreAvanza()
+        ' Un subtipo de salida propio para que la regla del flujo sea solo de esta prueba.
+        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) values ('01', 'lic', 1, 'Salida de prueba', 'RSP', 'RSP', 6); select last_insert_id() as id").Rows(0)("id"))
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 22)
+        s_flujo(2, 22, l_int_subtipo, 23, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.noReplica, True, enu_replicarComentario.origenSinRecordatoriosAprobado)
+        Dim l_int_item1 As Integer = f_int_item(l_int_ot, f_int_catalogo("Batería " & l_str_marca), 2, 80)
+        Dim l_int_item2 As Integer = f_int_item(l_int_ot, f_int_catalogo("Borne " & l_str_marca), 4, 3)
+        f_int_item(l_int_ot, f_int_catalogo("Instalación " & l_str_marca, 3), 1, 50)
+        Dim l_obj_atributo As New doc_documentoAtributo(c_int_usuario)
+        l_obj_atributo.a_int_id_documento = l_int_ot
+        Assert.Equal("", l_obj_atributo.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        f_int_comentario(l_int_ot, "Cliente pide entrega en la mañana " & l_str_marca)
+        ' La página guarda la salida hija de la OT en su estado inicial y llama a las acciones al crear.
+        Dim l_int_salida As Integer = f_int_documento(New doc_documento_salida(c_int_usuario), l_int_subtipo, 61, l_int_ot)
+
+        Assert.Equal("", Documento.f_str_accionesAlCrearDocumento1(l_int_salida, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+
+        Dim l_dtt As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_int_salida, "id_itemDocumento", "id_itemDocumento, cantidadPlaneado, totalPlaneado", "")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.Equal(l_int_item1, CInt(l_dtt.Rows(0)("id_itemDocumento")))
+        Assert.Equal(l_int_item2, CInt(l_dtt.Rows(1)("id_itemDocumento")))
+        Assert.Equal(160, CDbl(l_dtt.Rows(0)("totalPlaneado")))
+        Assert.Equal(172, New doc_documento(l_int_salida, c_int_usuario).a_dbl_totalPlaneado)
+        ' Los atributos se copian al replicar las líneas y otra vez al pasar el padre de estado.
+        Assert.NotEqual(0, doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento=" & l_int_salida, "", "id", "").Rows.Count)
+        Assert.Equal(1, doc_documentoComentario.f_dttdoc_documentoComentarios("id_documento=" & l_int_salida & " and comentario like '%" & l_str_marca & "'", "", "id", "").Rows.Count)
+        Assert.Equal(23, f_int_estado(l_int_ot))
+        Assert.Equal(1, f_dtt_historico(l_int_salida).Rows.Count)
+        Assert.Equal(1, f_dtt_historico(l_int_ot).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_3_sinReglaDeFlujoElPadreNoCambia()
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        Dim l_int_entrada As Integer = f_int_documento(New doc_documento_entrada(c_int_usuario), 12, 51, l_int_ot)
+        Assert.Equal("errorFlujoDocumento", Documento.f_str_accionesAlCrearDocumento1(l_int_entrada, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+        Assert.Equal(21, f_int_estado(l_int_ot))
     End Sub
 #End Region
 
