@@ -326,7 +326,7 @@ Partial Public Class Documento
         Dim l_obj_doc As doc_documento = p_obj_cotizacion
         f_str_buscarPadreCotizacion = ""
         Do While l_obj_doc.a_int_id_documento > 0
-            l_obj_doc = New doc_documento(l_obj_doc.a_int_id_documento, p_int_idUsuario)
+            l_obj_doc = New doc_documento_cotizacion(l_obj_doc.a_int_id_documento, p_int_idUsuario)
             If l_obj_doc.a_int_id_tipodocumento = enu_doc_tipoDoc.cotizacion Then
                 p_obj_cotizacion.a_dbl_procentajeA = CType(l_obj_doc, doc_documento_cotizacion).a_dbl_procentajeA
                 p_obj_cotizacion.a_dbl_procentajeI = CType(l_obj_doc, doc_documento_cotizacion).a_dbl_procentajeI

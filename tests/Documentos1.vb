@@ -112,6 +112,13 @@ Public Class Documentos1
         Return l_obj.a_int_id
     End Function
 
+    ''' <summary>Crea una cotización como la página: los campos del formulario como texto, "-1" lo no elegido.</summary>
+    Private Shared Function f_str_crearCotizacion(ByVal p_int_padre As Integer, ByVal p_str_version As String, ByVal p_str_numero As String, ByVal p_str_fecha As String, ByVal p_str_contactos As String) As String
+        Return Documento.f_str_crearDocumentoCotizacion(p_int_padre, "Cotización de prueba", p_str_version, "30", "Ana", "Compras", "ana@cliente.co", "Encabezado", "Condiciones", "Notas", "", "", "", "", "", "", "",
+                                                        "-1", "-1", "-1", "", p_str_numero, "", "", "", "", "", "", p_str_fecha, "", "", "", "4", "-1", "-1", "-1", "-1", "1", "-1", "-1", p_str_contactos,
+                                                        c_int_usuario, Datos.c_str_eid, Datos.c_str_uid)
+    End Function
+
     Private Shared Function f_int_estado(ByVal p_int_idDocumento As Integer) As Integer
         Return New doc_documento(p_int_idDocumento, c_int_usuario).a_int_id_estadoTipoDocumento
     End Function
@@ -314,6 +321,72 @@ Public Class Documentos1
         Dim l_int_entrada As Integer = f_int_documento(New doc_documento_entrada(c_int_usuario), 12, 51, l_int_ot)
         Assert.Equal("errorFlujoDocumento", Documento.f_str_accionesAlCrearDocumento1(l_int_entrada, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
         Assert.Equal(21, f_int_estado(l_int_ot))
+    End Sub
+#End Region
+
+#Region "DOC-4 a DOC-6 cotizaciones"
+    <Fact>
+    Public Sub DOC_4_creaLaCotizacionDeUnaOTYUnaNuevaVersion()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_strV_contactos(1) As String
+        For i As Integer = 0 To 1
+            Dim l_obj_contacto As New ter_contacto(c_int_usuario)
+            l_obj_contacto.a_str_contacto = "Contacto " & i & " " & l_str_marca
+            l_obj_contacto.a_int_id_tercero = l_int_tercero
+            Assert.Equal("", l_obj_contacto.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+            l_strV_contactos(i) = l_obj_contacto.a_int_id.ToString
+        Next
+        ' La OT aprobada genera cotizaciones que toman sus líneas; la cotización nueva puede versionarse.
+        Dim l_int_estadoOT As Integer = f_int_estadoNuevo(2, "APR")
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, l_int_estadoOT)
+        s_flujo(2, l_int_estadoOT, 4, 23, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado)
+        s_transicion(4, 41, 42)
+        f_int_item(l_int_ot, f_int_catalogo("Motor " & l_str_marca), 1, 500)
+        f_int_item(l_int_ot, f_int_catalogo("Montaje " & l_str_marca, 3), 2, 60)
+        Dim l_int_numero As Integer = New Random().Next(100000, 999999)
+
+        Dim l_strV As String() = f_str_crearCotizacion(l_int_ot, "", l_int_numero.ToString, Now.AddHours(-1).ToString("yyyy-MM-dd HH:mm"), String.Join(",", l_strV_contactos)).Split("|"c)
+
+        Assert.Equal("OK", l_strV(0))
+        Assert.Equal(l_int_numero.ToString, l_strV(2))
+        Dim l_obj_cot As New doc_documento_cotizacion(CInt(l_strV(1)), c_int_usuario)
+        Assert.Equal(l_int_ot, l_obj_cot.a_int_id_documento)
+        Assert.Equal(41, l_obj_cot.a_int_id_estadoTipoDocumento)
+        Assert.Equal(1, l_obj_cot.a_int_version)
+        Assert.Equal("COT", l_obj_cot.a_str_prefijo)
+        Assert.Equal(2, doc_documento_contacto.f_dttdoc_documento_contactos("active=1 and id_documento=" & l_obj_cot.a_int_id, "", "id", "").Rows.Count)
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_obj_cot.a_int_id, "", "id", "").Rows.Count)
+        Assert.Equal(620, l_obj_cot.a_dbl_totalPlaneado)
+        Assert.Equal(23, f_int_estado(l_int_ot))
+
+        ' La versión 2 cuelga de la versión 1 al crearse y queda con su número bajo la OT.
+        s_flujo(4, 41, 4, 43, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado)
+        Dim l_str_version As String = Documento.f_int_versionCotizacion(l_obj_cot, Datos.c_str_eid).ToString
+        Assert.Equal("2", l_str_version)
+        l_strV = f_str_crearCotizacion(l_obj_cot.a_int_id, l_str_version, l_int_numero.ToString, "", "").Split("|"c)
+        Assert.Equal("OK", l_strV(0))
+        Dim l_obj_version As New doc_documento_cotizacion(CInt(l_strV(1)), c_int_usuario)
+        Assert.Equal(2, l_obj_version.a_int_version)
+        Assert.Equal(l_int_ot, l_obj_version.a_int_id_documento)
+        Assert.Equal(l_int_numero, l_obj_version.a_int_documento_numero)
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_obj_version.a_int_id, "", "id", "").Rows.Count)
+        Assert.Equal(43, f_int_estado(l_obj_cot.a_int_id))
+        ' El formulario copia los porcentajes AIU de la cotización de la que cuelga.
+        tablas.f_dtt_ejecutarcomando("update `doc_documento.cotizacion` set procentajeA = 10, procentajeU = 5 where id = " & l_obj_cot.a_int_id)
+        l_obj_version.a_int_id_documento = l_obj_cot.a_int_id
+        Assert.Equal("", Documento.f_str_buscarPadreCotizacion(l_obj_version, c_int_usuario))
+        Assert.Equal(10, New doc_documento_cotizacion(l_obj_version.a_int_id, c_int_usuario).a_dbl_procentajeA)
+        Assert.Equal(5, New doc_documento_cotizacion(l_obj_version.a_int_id, c_int_usuario).a_dbl_procentajeU)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_4_unaFechaFuturaOUnPadreSinFlujoNoCreanLaCotizacion()
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, f_int_estadoNuevo(2, "REV"))
+        s_transicion(4, 41, 42)
+        Assert.Equal("fechaInvalida", f_str_crearCotizacion(l_int_ot, "", "1", Now.AddDays(2).ToString("yyyy-MM-dd"), ""))
+        Assert.Equal("errorGuardar: errorFlujoDocumento", f_str_crearCotizacion(l_int_ot, "", "1", "", ""))
+        Assert.Equal(0, doc_documento.f_dttdoc_documentos("id_documento=" & l_int_ot, "", "id", "").Rows.Count)
     End Sub
 #End Region
 
