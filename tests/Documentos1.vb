@@ -119,6 +119,16 @@ Public Class Documentos1
                                                         c_int_usuario, Datos.c_str_eid, Datos.c_str_uid)
     End Function
 
+    ''' <summary>Una cotización (o preliquidación) con su número y versión, hija del documento dado.</summary>
+    Private Shared Function f_int_cotizacion(ByVal p_int_padre As Integer, ByVal p_int_numero As Integer, ByVal p_int_version As Integer, Optional ByVal p_int_subtipo As Integer = 4, Optional ByVal p_int_estado As Integer = 41) As Integer
+        Dim l_obj As New doc_documento_cotizacion(c_int_usuario)
+        l_obj.a_int_version = p_int_version
+        l_obj.a_str_documento_cotizacion = "Cotización " & p_int_numero
+        Dim l_int_id As Integer = f_int_documento(l_obj, p_int_subtipo, p_int_estado, p_int_padre)
+        tablas.f_dtt_ejecutarcomando("update doc_documento set documento_numero = " & p_int_numero & " where id = " & l_int_id)
+        Return l_int_id
+    End Function
+
     Private Shared Function f_int_estado(ByVal p_int_idDocumento As Integer) As Integer
         Return New doc_documento(p_int_idDocumento, c_int_usuario).a_int_id_estadoTipoDocumento
     End Function
@@ -387,6 +397,41 @@ Public Class Documentos1
         Assert.Equal("fechaInvalida", f_str_crearCotizacion(l_int_ot, "", "1", Now.AddDays(2).ToString("yyyy-MM-dd"), ""))
         Assert.Equal("errorGuardar: errorFlujoDocumento", f_str_crearCotizacion(l_int_ot, "", "1", "", ""))
         Assert.Equal(0, doc_documento.f_dttdoc_documentos("id_documento=" & l_int_ot, "", "id", "").Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_5_apruebaLaCotizacionYCancelaLasVersionesAnteriores()
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        Dim l_int_numero As Integer = New Random().Next(100000, 999999)
+        Dim l_int_version1 As Integer = f_int_cotizacion(l_int_ot, l_int_numero, 1)
+        Dim l_int_version2 As Integer = f_int_cotizacion(l_int_ot, l_int_numero, 2)
+        Dim l_int_version3 As Integer = f_int_cotizacion(l_int_ot, l_int_numero, 3)
+        Dim l_str_error As String = ""
+
+        Assert.Equal("", Documento.s_verificarAprobarCotizacion(l_int_version3, "2", "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+        Assert.Equal("", Documento.s_soloaprobarCotizacion(l_int_version3, "", "Aprobada por el cliente", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, False, l_str_error, Nothing))
+
+        Assert.Equal("", l_str_error)
+        Assert.Equal(42, f_int_estado(l_int_version3))
+        Assert.Equal(45, f_int_estado(l_int_version1))
+        Assert.Equal(45, f_int_estado(l_int_version2))
+        Assert.Equal("Aprobada por el cliente", f_dtt_historico(l_int_version3).Rows(0)("notas"))
+        Assert.Equal(1, f_dtt_historico(l_int_version1).Rows.Count)
+        ' Una cotización ya aprobada no se aprueba otra vez.
+        Assert.Equal(Aplicacion.f_str_textoRecurso("res_etiquetas_doc", "cotizacionAprobada"), Documento.s_soloaprobarCotizacion(l_int_version3, "", "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, False, l_str_error, Nothing))
+        Assert.NotEqual("", l_str_error)
+        Assert.Equal(1, f_dtt_historico(l_int_version3).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_5_laValidacionDeLaAprobacionDevuelveSuMensaje()
+        tablas.f_dtt_ejecutarcomando("create procedure if not exists val_docConItems(p_id INT, p_eid VARCHAR(20), p_usuario INT) select case when (select count(*) from doc_itemDocumento where id_documento = p_id and active = 1) = 0 then 'sinItems' else '' end as mensaje")
+        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) values ('01', 'lic', 1, 'Cotización validada', 'COTV', 'COTV', 4); select last_insert_id() as id").Rows(0)("id"))
+        s_transicion(l_int_subtipo, 41, 42, "Aprobar val_docConItems")
+        Dim l_int_cot As Integer = f_int_cotizacion(0, New Random().Next(100000, 999999), 1, l_int_subtipo)
+        Assert.Equal("sinItems", Documento.s_verificarAprobarCotizacion(l_int_cot, "2", "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+        f_int_item(l_int_cot, f_int_catalogo("Visita " & Datos.f_str_marca(), 3), 1, 90)
+        Assert.Equal("", Documento.s_verificarAprobarCotizacion(l_int_cot, "2", "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
     End Sub
 #End Region
 
