@@ -433,6 +433,75 @@ Public Class Documentos1
         f_int_item(l_int_cot, f_int_catalogo("Visita " & Datos.f_str_marca(), 3), 1, 90)
         Assert.Equal("", Documento.s_verificarAprobarCotizacion(l_int_cot, "2", "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
     End Sub
+
+    <Fact>
+    Public Sub DOC_6_generaLaOTConSuRequisicionDesdeLaCotizacion()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Cliente " & l_str_marca), "Sede " & l_str_marca)
+        Dim l_int_equipo As Integer = Datos.f_int_equipo(l_int_sucursal, "S" & l_str_marca)
+        s_transicion(2, 21, 22)
+        s_transicion(3, 31, 32)
+        s_transicion(4, 41, 42)
+        s_flujo(2, 21, 3, 21, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.noReplica)
+        s_flujo(4, 41, 2, 42, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado)
+        Dim l_obj_cot As New doc_documento_cotizacion(c_int_usuario)
+        l_obj_cot.a_int_id_equipo = l_int_equipo
+        l_obj_cot.a_int_id_sucursal = l_int_sucursal
+        l_obj_cot.a_str_documento_cotizacion = "Cambio de motor " & l_str_marca
+        Dim l_int_cot As Integer = f_int_documento(l_obj_cot, 4, 41)
+        f_int_item(l_int_cot, f_int_catalogo("Motor " & l_str_marca), 1, 700)
+        f_int_item(l_int_cot, f_int_catalogo("Cambio " & l_str_marca, 3), 3, 50)
+        Dim l_str_error As String = ""
+
+        Documento.s_aprobarCotizacion(l_int_cot, "2", True, 0, 0, True, 0, 0, "Aprobada", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error)
+
+        Assert.Equal("", l_str_error)
+        Assert.Equal(42, f_int_estado(l_int_cot))
+        Dim l_dtt_ot As DataTable = doc_documento_ot.f_dttdoc_documento_otes("id_documento=" & l_int_cot, "", "id, id_equipo, id_sucursal, enTaller, motivoServicio, id_estadoTipoDocumento", "")
+        Assert.Equal(1, l_dtt_ot.Rows.Count)
+        Dim l_int_ot As Integer = CInt(l_dtt_ot.Rows(0)("id"))
+        Assert.Equal(l_int_equipo, CInt(l_dtt_ot.Rows(0)("id_equipo")))
+        Assert.True(CBool(l_dtt_ot.Rows(0)("enTaller")))
+        Assert.Equal(21, CInt(l_dtt_ot.Rows(0)("id_estadoTipoDocumento")))
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_int_ot, "", "id", "").Rows.Count)
+        Assert.Equal(850, New doc_documento(l_int_ot, c_int_usuario).a_dbl_totalPlaneado)
+        ' La requisición cuelga de la OT y pide solo el elemento de inventario.
+        Dim l_dtt_rq As DataTable = doc_documento.f_dttdoc_documentos("id_documento=" & l_int_ot & " and id_tipodocumento=3", "", "id", "")
+        Assert.Equal(1, l_dtt_rq.Rows.Count)
+        Dim l_dtt_itemsRQ As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & CInt(l_dtt_rq.Rows(0)("id")), "", "id, id_itemDocumento, cantidadPlaneado", "")
+        Assert.Equal(1, l_dtt_itemsRQ.Rows.Count)
+        Assert.Equal(l_int_ot, New doc_itemDocumento(CInt(l_dtt_itemsRQ.Rows(0)("id_itemDocumento")), c_int_usuario).a_int_id_documento)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_6_copiaLaCotizacionEnSuPadreOCreaElAlquiler()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        s_transicion(4, 41, 42)
+        s_flujo(4, 41, 2, 42, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado)
+        s_flujo(4, 41, 16, 42, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado)
+        ' Modo 1: las líneas de la cotización pasan a la OT de la que cuelga.
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
+        Dim l_int_cot As Integer = f_int_cotizacion(l_int_ot, New Random().Next(100000, 999999), 1)
+        f_int_item(l_int_cot, f_int_catalogo("Filtro " & l_str_marca), 2, 15)
+        f_int_item(l_int_cot, f_int_catalogo("Ajuste " & l_str_marca, 3), 1, 40)
+        Dim l_str_error As String = ""
+        Documento.s_aprobarCotizacion(l_int_cot, "1", False, 0, 0, False, 0, 0, "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error)
+        Assert.Equal("", l_str_error)
+        Assert.Equal(42, f_int_estado(l_int_cot))
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_int_ot, "", "id", "").Rows.Count)
+
+        ' Modo 3: la cotización aprobada crea un alquiler nuevo con sus líneas.
+        Dim l_int_cotAlquiler As Integer = f_int_cotizacion(0, New Random().Next(100000, 999999), 1)
+        f_int_item(l_int_cotAlquiler, f_int_catalogo("Andamio " & l_str_marca), 10, 3)
+        f_int_item(l_int_cotAlquiler, f_int_catalogo("Escalera " & l_str_marca), 2, 5)
+        Documento.s_aprobarCotizacion(l_int_cotAlquiler, "3", False, 0, 0, False, 0, 0, "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error)
+        Assert.Equal("", l_str_error)
+        Assert.Equal(42, f_int_estado(l_int_cotAlquiler))
+        Dim l_dtt As DataTable = doc_documento_alquiler.f_dttdoc_documento_alquileres("id_documento=" & l_int_cotAlquiler, "", "id, id_estadoTipoDocumento, mesVencido", "")
+        Assert.Equal(1, l_dtt.Rows.Count)
+        Assert.Equal(91, CInt(l_dtt.Rows(0)("id_estadoTipoDocumento")))
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & CInt(l_dtt.Rows(0)("id")), "", "id", "").Rows.Count)
+    End Sub
 #End Region
 
 #Region "DOC-15 y DOC-16 ítems"
