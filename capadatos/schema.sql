@@ -2732,6 +2732,11 @@ UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1;
 INSERT IGNORE INTO cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) VALUES
   (1, '01', 'Equipos', 1), (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0),
   (5, '01', 'Productos', 1), (6, '01', 'Otros', 0), (7, '01', 'Activos fijos', 1), (8, '01', 'Kits', 1), (9, '01', 'Gastos', 0);
+-- Las prioridades se buscan por código dentro del tipo de documento (la de una solicitud pasa a la
+-- OT con el mismo código, la OT de una cotización cae en MEDIA): cada tipo tiene las suyas.
+INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_tipoDocumento)
+  SELECT '01', p.prioridadDocumento, p.prioridadDocumento_codigo, p.tiempoRespuesta, t.id FROM doc_prioridadDocumento p JOIN doc_tipoDocumento t
+  WHERE p.id_tipoDocumento = 0 ORDER BY t.id, p.id;
 -- El código crea los documentos con su subtipo y nunca les da el tipo (doc_documento.id_tipodocumento),
 -- que leen casi todos los trabajos: el tipo de un documento es el de su subtipo.
 DELIMITER //

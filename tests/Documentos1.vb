@@ -504,6 +504,87 @@ Public Class Documentos1
     End Sub
 #End Region
 
+#Region "DOC-7 crear OT"
+    Private Shared Function f_int_prioridad(ByVal p_str_codigo As String, ByVal p_int_tipo As Integer) As Integer
+        Return CInt(doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("prioridadDocumento_codigo='" & p_str_codigo & "' and id_tipoDocumento=" & p_int_tipo, "id", "id", "").Rows(0)("id"))
+    End Function
+
+    <Fact>
+    Public Sub DOC_7_creaLaOTQueAtiendeUnaSolicitud()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_tercero As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_obj_sucursal As New ter_sucursal(c_int_usuario)
+        l_obj_sucursal.a_int_id_tercero = l_int_tercero
+        l_obj_sucursal.a_str_sucursal = "Planta " & l_str_marca
+        l_obj_sucursal.a_str_Direccion = "Calle 1 # 2-3"
+        l_obj_sucursal.a_str_Telefono = "6041234"
+        Assert.Equal("", l_obj_sucursal.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_int_equipo As Integer = Datos.f_int_equipo(l_obj_sucursal.a_int_id, "E" & l_str_marca)
+        s_transicion(2, 21, 22)
+        Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
+        l_obj_sol.a_int_id_equipo = l_int_equipo
+        l_obj_sol.a_int_id_sucursal = l_obj_sucursal.a_int_id
+        l_obj_sol.a_int_id_tercero_cliente = l_int_tercero
+        l_obj_sol.a_int_id_prioridadDocumento = f_int_prioridad("ALTA", 1)
+        l_obj_sol.a_str_motivoServicio = "No arranca"
+        l_obj_sol.a_str_solicitante = "Luis"
+        f_int_documento(l_obj_sol, 1, 11)
+        Dim l_str_error As String = ""
+
+        Dim l_int_ot As Integer = New OT().f_int_creaOTatencionSOL(l_obj_sol, 2, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error)
+
+        Assert.Equal("", l_str_error)
+        Dim l_obj_ot As New doc_documento_ot(l_int_ot, c_int_usuario)
+        Assert.Equal(l_obj_sol.a_int_id, l_obj_ot.a_int_id_documento)
+        Assert.Equal(2, l_obj_ot.a_int_id_tipodocumento)
+        Assert.Equal(21, l_obj_ot.a_int_id_estadoTipoDocumento)
+        Assert.Equal(l_int_equipo, l_obj_ot.a_int_id_equipo)
+        Assert.Equal(f_int_prioridad("ALTA", 2), l_obj_ot.a_int_id_prioridadDocumento)
+        Assert.Equal("No arranca", l_obj_ot.a_str_motivoServicio)
+        Assert.Equal("Luis", l_obj_ot.a_str_contacto)
+        Assert.Equal("Calle 1 # 2-3", l_obj_ot.a_str_direccionUbicacion)
+        Assert.Equal("E" & l_str_marca & " Equipo E" & l_str_marca & " Planta " & l_str_marca & " Cliente " & l_str_marca, l_obj_ot.a_str_documento_ot)
+
+        ' La versión anterior toma la prioridad de la solicitud y vence a las horas de respuesta de esa prioridad.
+        Dim l_int_ot2 As Integer = Documento.f_int_crearOT(l_obj_sol, 2, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error)
+        Assert.Equal("", l_str_error)
+        Dim l_obj_ot2 As New doc_documento_ot(l_int_ot2, c_int_usuario)
+        Assert.Equal(l_obj_sol.a_int_id, l_obj_ot2.a_int_id_documento)
+        Assert.InRange(l_obj_ot2.a_dat_fechaLimite_fh, Now.AddHours(7.9), Now.AddHours(8.1))
+
+        ' Un subtipo sin estados configurados no crea la OT.
+        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) values ('01', 'lic', 1, 'OT sin estados', 'OTX', 'OTX', 2); select last_insert_id() as id").Rows(0)("id"))
+        Assert.Throws(Of Exception)(Function() Documento.f_int_crearOT(l_obj_sol, l_int_subtipo, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error))
+    End Sub
+
+    <Fact>
+    Public Sub DOC_7_creaUnaOTPorEquipoConLosDatosDeOtra()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Cliente " & l_str_marca), "Sede " & l_str_marca)
+        s_transicion(2, 21, 22)
+        Dim l_obj_datos As New doc_documento_ot(c_int_usuario)
+        l_obj_datos.a_int_id_sucursal = l_int_sucursal
+        l_obj_datos.a_int_id_tercero_cliente = New ter_sucursal(l_int_sucursal, c_int_usuario).a_int_id_tercero
+        l_obj_datos.a_int_id_prioridadDocumento = f_int_prioridad("MEDIA", 2)
+        l_obj_datos.a_str_motivoServicio = "Mantenimiento preventivo"
+        l_obj_datos.a_bol_enTaller = True
+        Dim l_str_error As String = ""
+        Dim l_intL_ots As New List(Of Integer)
+        For Each l_str_serial As String In {"A" & l_str_marca, "B" & l_str_marca}
+            l_intL_ots.Add(Documento.f_int_crearOT(l_obj_datos, 2, Datos.f_int_equipo(l_int_sucursal, l_str_serial), 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error))
+        Next
+
+        Assert.Equal("", l_str_error)
+        Dim l_dtt As DataTable = doc_documento_ot.f_dttdoc_documento_otes("id in (" & String.Join(",", l_intL_ots) & ")", "id", "id_equipo, id_sucursal, motivoServicio, enTaller, `documento.ot` as documento_ot, id_estadoTipoDocumento", "")
+        Assert.Equal(2, l_dtt.Rows.Count)
+        Assert.NotEqual(CInt(l_dtt.Rows(0)("id_equipo")), CInt(l_dtt.Rows(1)("id_equipo")))
+        Assert.StartsWith("A" & l_str_marca, l_dtt.Rows(0)("documento_ot").ToString)
+        Assert.Equal("Mantenimiento preventivo", l_dtt.Rows(1)("motivoServicio"))
+        Assert.True(CBool(l_dtt.Rows(1)("enTaller")))
+        Assert.Equal(21, CInt(l_dtt.Rows(1)("id_estadoTipoDocumento")))
+    End Sub
+#End Region
+
 #Region "DOC-15 y DOC-16 ítems"
     <Fact>
     Public Sub DOC_15_guardaLasLineasConPreciosDescuentosYTotales()
