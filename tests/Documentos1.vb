@@ -129,6 +129,11 @@ Public Class Documentos1
         Return l_int_id
     End Function
 
+    ''' <summary>Un subtipo propio del tipo dado, para que la configuración de una prueba no alcance a las demás.</summary>
+    Private Shared Function f_int_subtipo(ByVal p_int_tipo As Integer, ByVal p_str_prefijo As String, Optional ByVal p_bol_cerrarSol As Boolean = False) As Integer
+        Return CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento, cerrarSol) values ('01', 'lic', 1, 'Subtipo " & p_str_prefijo & "', '" & p_str_prefijo & "', '" & p_str_prefijo & "', " & p_int_tipo & ", " & IIf(p_bol_cerrarSol, 1, 0) & "); select last_insert_id() as id").Rows(0)("id"))
+    End Function
+
     Private Shared Function f_int_estado(ByVal p_int_idDocumento As Integer) As Integer
         Return New doc_documento(p_int_idDocumento, c_int_usuario).a_int_id_estadoTipoDocumento
     End Function
@@ -182,8 +187,9 @@ Public Class Documentos1
     Public Sub DOC_1_laValidacionYElProcedimientoFinalDeLaTransicion()
         tablas.f_dtt_ejecutarcomando("create procedure if not exists val_docConItems(p_id INT, p_eid VARCHAR(20), p_usuario INT) select case when (select count(*) from doc_itemDocumento where id_documento = p_id and active = 1) = 0 then 'sinItems' else '' end as mensaje")
         tablas.f_dtt_ejecutarcomando("create procedure if not exists ejf_docMarcarCodigo(p_id INT, p_eid VARCHAR(20), p_usuario INT, p_tiempo INT) begin update doc_documento set documento_codigo = concat('ejf', p_usuario) where id = p_id; select '' as mensaje; end")
-        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
-        s_transicion(2, 21, 22, "Aprobar val_docConItems", "ejf_docMarcarCodigo")
+        Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTV")
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), l_int_subtipo, 21)
+        s_transicion(l_int_subtipo, 21, 22, "Aprobar val_docConItems", "ejf_docMarcarCodigo")
         Dim l_obj_ot As doc_documento = New doc_documento_ot(l_int_ot, c_int_usuario)
 
         ' Sin ítems la validación configurada no deja pasar.
@@ -272,7 +278,7 @@ Public Class Documentos1
     <Fact>
     Public Sub DOC_1_alCerrarLaUltimaOTSeCierraLaSolicitud()
         ' Un subtipo de solicitud que se cierra con sus hijos.
-        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento, cerrarSol) values ('01', 'lic', 1, 'Solicitud que cierra', 'SOLC', 'SOLC', 1, 1); select last_insert_id() as id").Rows(0)("id"))
+        Dim l_int_subtipo As Integer = f_int_subtipo(1, "SOLC", True)
         Dim l_int_sol As Integer = f_int_documento(New doc_documento_solicitud(c_int_usuario), l_int_subtipo, 12)
         Dim l_int_ot1 As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 23, l_int_sol)
         Dim l_int_ot2 As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 23, l_int_sol)
@@ -295,7 +301,7 @@ Public Class Documentos1
     <Fact>
     Public Sub DOC_3_elNuevoDocumentoTomaLineasAtributosYComentariosYElPadreAvanza()
         ' Un subtipo de salida propio para que la regla del flujo sea solo de esta prueba.
-        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) values ('01', 'lic', 1, 'Salida de prueba', 'RSP', 'RSP', 6); select last_insert_id() as id").Rows(0)("id"))
+        Dim l_int_subtipo As Integer = f_int_subtipo(6, "RSP")
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 22)
         s_flujo(2, 22, l_int_subtipo, 23, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.noReplica, True, enu_replicarComentario.origenSinRecordatoriosAprobado)
@@ -426,7 +432,7 @@ Public Class Documentos1
     <Fact>
     Public Sub DOC_5_laValidacionDeLaAprobacionDevuelveSuMensaje()
         tablas.f_dtt_ejecutarcomando("create procedure if not exists val_docConItems(p_id INT, p_eid VARCHAR(20), p_usuario INT) select case when (select count(*) from doc_itemDocumento where id_documento = p_id and active = 1) = 0 then 'sinItems' else '' end as mensaje")
-        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) values ('01', 'lic', 1, 'Cotización validada', 'COTV', 'COTV', 4); select last_insert_id() as id").Rows(0)("id"))
+        Dim l_int_subtipo As Integer = f_int_subtipo(4, "COTV")
         s_transicion(l_int_subtipo, 41, 42, "Aprobar val_docConItems")
         Dim l_int_cot As Integer = f_int_cotizacion(0, New Random().Next(100000, 999999), 1, l_int_subtipo)
         Assert.Equal("sinItems", Documento.s_verificarAprobarCotizacion(l_int_cot, "2", "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
@@ -553,7 +559,7 @@ Public Class Documentos1
         Assert.InRange(l_obj_ot2.a_dat_fechaLimite_fh, Now.AddHours(7.9), Now.AddHours(8.1))
 
         ' Un subtipo sin estados configurados no crea la OT.
-        Dim l_int_subtipo As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento (eid, uid, active, subtipoDocumento, subtipoDocumento_codigo, prefijo, id_tipoDocumento) values ('01', 'lic', 1, 'OT sin estados', 'OTX', 'OTX', 2); select last_insert_id() as id").Rows(0)("id"))
+        Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTX")
         Assert.Throws(Of Exception)(Function() Documento.f_int_crearOT(l_obj_sol, l_int_subtipo, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_str_error))
     End Sub
 
