@@ -10,7 +10,7 @@ Public Class Documentos1
     Private Shared ReadOnly c_int_usuario As Integer = Datos.f_int_usuario("documentos1_" & Datos.f_str_marca())
 
     ''' <summary>Un documento del subtipo dado (el tipo sale del subtipo) en el estado dado, hijo de otro si se da.</summary>
-    Private Shared Function f_int_documento(ByVal p_obj As doc_documento, ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer, Optional ByVal p_int_padre As Integer = 0) As Integer
+    Private Shared Function f_int_documento(ByVal p_obj As doc_documento, ByVal p_int_subtipo As Integer, ByVal p_int_estado As Integer, Optional ByVal p_int_padre As Integer = 0, Optional ByVal p_str_eid As String = Datos.c_str_eid) As Integer
         Dim l_obj_subtipo As New doc_subtipoDocumento(p_int_subtipo, c_int_usuario)
         p_obj.a_int_id_subtipoDocumento = p_int_subtipo
         p_obj.a_int_id_tipodocumento = l_obj_subtipo.a_int_id_tipoDocumento
@@ -20,7 +20,7 @@ Public Class Documentos1
         p_obj.a_int_documento_numero = New Random().Next(1, 1000000)
         p_obj.a_dat_fecha_fh = Now
         p_obj.a_int_id_moneda = 1
-        Assert.Equal("", p_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Assert.Equal("", p_obj.f_strInsertar(Datos.c_str_uid, p_str_eid))
         Return p_obj.a_int_id
     End Function
 
@@ -97,8 +97,8 @@ Public Class Documentos1
     ''' <summary>Una regla del flujo: del subtipo en un estado se crea el subtipo destino, con lo que se replica y el estado al que pasa el origen.</summary>
     Private Shared Sub s_flujo(ByVal p_int_subtipoOrigen As Integer, ByVal p_int_estadoOrigen As Integer, ByVal p_int_subtipoDestino As Integer, ByVal p_int_estadoResultado As Integer,
                                Optional ByVal p_int_replicarItems As Integer = 0, Optional ByVal p_int_replicarActividades As Integer = 0, Optional ByVal p_bol_atributos As Boolean = False,
-                               Optional ByVal p_int_comentarios As Integer = 0, Optional ByVal p_str_codigo As String = "")
-        tablas.f_dtt_ejecutarcomando("insert into doc_flujoDocumento (eid, uid, active, id_subtipoDocumento_origen, id_estadoTipoDocumento_origen, id_subTipoDocumento_destino, id_estadoTipoDocumento_resultado, replicarItems, replicarItemsActividades, replicarAtributos, replicarcomentario, flujoDocumento_codigo) values ('01', 'lic', 1, " &
+                               Optional ByVal p_int_comentarios As Integer = 0, Optional ByVal p_str_codigo As String = "", Optional ByVal p_str_eid As String = Datos.c_str_eid)
+        tablas.f_dtt_ejecutarcomando("insert into doc_flujoDocumento (eid, uid, active, id_subtipoDocumento_origen, id_estadoTipoDocumento_origen, id_subTipoDocumento_destino, id_estadoTipoDocumento_resultado, replicarItems, replicarItemsActividades, replicarAtributos, replicarcomentario, flujoDocumento_codigo) values ('" & p_str_eid & "', 'lic', 1, " &
                                      p_int_subtipoOrigen & ", " & p_int_estadoOrigen & ", " & p_int_subtipoDestino & ", " & p_int_estadoResultado & ", " & p_int_replicarItems & ", " & p_int_replicarActividades & ", " & IIf(p_bol_atributos, 1, 0) & ", " & p_int_comentarios & ", '" & p_str_codigo & "')")
     End Sub
 
@@ -588,6 +588,48 @@ Public Class Documentos1
         Assert.Equal("Mantenimiento preventivo", l_dtt.Rows(1)("motivoServicio"))
         Assert.True(CBool(l_dtt.Rows(1)("enTaller")))
         Assert.Equal(21, CInt(l_dtt.Rows(1)("id_estadoTipoDocumento")))
+    End Sub
+#End Region
+
+#Region "DOC-8 a DOC-10 cierre de OT"
+    ''' <summary>Un parámetro de las OT para una empresa hija propia, que no alcanza a las demás pruebas.</summary>
+    Private Shared Sub s_configEmpresa(ByVal p_str_eid As String, ByVal p_str_config As String, ByVal p_str_valor As String)
+        tablas.f_dtt_ejecutarcomando("insert into gen_config (eid, modulo, config, valor, active) values ('" & p_str_eid & "', 'ots', '" & p_str_config & "', '" & p_str_valor & "', 1)")
+    End Sub
+
+    <Fact>
+    Public Sub DOC_8_lasValidacionesDeCierreBloqueanOAvisan()
+        Dim l_str_eid As String = "01" & New Random().Next(100000, 999999)
+        s_configEmpresa(l_str_eid, "cierreOT", "5,6,9")
+        s_configEmpresa(l_str_eid, "subtipoPreliquidacionCliente", "5")
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_dbl_porcentajeCliente = 100
+        Dim l_int_ot As Integer = f_int_documento(l_obj_ot, 2, 21, 0, l_str_eid)
+        f_int_item(l_int_ot, f_int_catalogo("Bujía " & Datos.f_str_marca()), 4, 9)
+        tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set eid = '" & l_str_eid & "' where id_documento = " & l_int_ot)
+        f_int_documento(New doc_documento_salida(c_int_usuario), 7, 61, l_int_ot, l_str_eid)
+        l_obj_ot = New doc_documento_ot(l_int_ot, c_int_usuario)
+
+        ' Las validaciones configuradas en cierreOT bloquean el cierre.
+        Assert.Equal("faltaequipo|faltaReporte|documentosHijosAbiertos|", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, True))
+        ' Las demás solo avisan: líneas sin ejecutar, sin evaluación y sin flujo a la preliquidación del cliente.
+        Assert.Equal("evaluacionPendientes|itemsNoValidos|errorFlujoDocumento|", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, False))
+        Assert.Equal("faltaReporte|evaluacionPendientes|itemsNoValidos|faltaequipo|", OT.f_str_informacionCierreOT(l_obj_ot, l_str_eid, l_str_eid))
+        Assert.Equal(1, OT.f_dtt_itemsOTValidos(l_obj_ot).Rows.Count)
+
+        ' Con equipo, reporte técnico, la salida cerrada, evaluación, lo planeado ejecutado y el flujo, nada la detiene.
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Cliente " & Datos.f_str_marca()), "Sede")
+        tablas.f_dtt_ejecutarcomando("update `doc_documento.ot` set id_equipo = " & Datos.f_int_equipo(l_int_sucursal, Datos.f_str_marca()) & " where id = " & l_int_ot)
+        Dim l_obj_reporte As New ort_reporteTecnico(c_int_usuario)
+        Assert.Equal("", l_obj_reporte.f_strInsertar(Datos.c_str_uid, l_str_eid))
+        tablas.f_dtt_ejecutarcomando("insert into ort_programacion (eid, uid, active, `id_documento.ot`, id_tipoProgramacion, id_reporteTecnico, desde_fh) values ('" & l_str_eid & "', 'lic', 1, " & l_int_ot & ", " & CInt(enu_ort_tipoProgramacion.reporte) & ", " & l_obj_reporte.a_int_id & ", now() - interval 1 day)")
+        tablas.f_dtt_ejecutarcomando("update doc_documento set id_estadoTipoDocumento = 64 where id_documento = " & l_int_ot)
+        tablas.f_dtt_ejecutarcomando("insert into doc_documento_evaluacion (eid, uid, active, id_documento) values ('" & l_str_eid & "', 'lic', 1, " & l_int_ot & ")")
+        tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado = 4 where id_documento = " & l_int_ot)
+        s_flujo(2, 21, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado, False, 0, "", l_str_eid)
+        l_obj_ot = New doc_documento_ot(l_int_ot, c_int_usuario)
+        Assert.Equal("", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, True))
+        Assert.Equal("", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, False))
     End Sub
 #End Region
 
