@@ -19,6 +19,7 @@ Namespace samm_datos
         Private Shared ReadOnly s_objV_bloqueo As New Object
         Private Shared ReadOnly s_dic_tablas As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
         Private Shared ReadOnly s_dic_columnas As New Dictionary(Of String, List(Of String))(StringComparer.OrdinalIgnoreCase)
+        Private Shared ReadOnly s_dic_tiposSubtipo As New Dictionary(Of Integer, Integer)
         Private Shared ReadOnly r_nombreProcedimiento As New Regex("^[A-Za-z_][A-Za-z0-9_]*$")
 
         Private Sub New()
@@ -248,6 +249,20 @@ Namespace samm_datos
                 "WHERE i.id_documento = @p0 AND i.active = 1"
             conexion.f_obj_escalar(l_str_sql, p_trn, p_int_idDocumento, p_int_idUsuario)
         End Sub
+
+        ''' <summary>El tipo de documento (doc_subtipoDocumento.id_tipoDocumento) de un subtipo; 0 si no existe.</summary>
+        Friend Shared Function f_int_tipoDelSubtipo(ByVal p_int_idSubtipo As Integer) As Integer
+            SyncLock s_objV_bloqueo
+                Dim l_int As Integer
+                If s_dic_tiposSubtipo.TryGetValue(p_int_idSubtipo, l_int) Then Return l_int
+            End SyncLock
+            Dim l_obj As Object = conexion.f_obj_escalar("SELECT id_tipoDocumento FROM " & f_str_tablaSQL("doc_subtipoDocumento") & " WHERE id = @p0", Nothing, p_int_idSubtipo)
+            If l_obj Is Nothing OrElse IsDBNull(l_obj) Then Return 0
+            SyncLock s_objV_bloqueo
+                s_dic_tiposSubtipo(p_int_idSubtipo) = CInt(l_obj)
+            End SyncLock
+            Return CInt(l_obj)
+        End Function
 
         ''' <summary>El documento padre (id_documento) de un documento, 0 si no tiene o no existe.</summary>
         Friend Shared Function f_int_documentoPadre(ByVal p_int_idDocumento As Integer, ByVal p_trn As DbTransaction) As Integer

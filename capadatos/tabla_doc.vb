@@ -30,7 +30,23 @@ Namespace samm_datos
         Public Property a_int_id_subtipoDocumento As Integer
         Public Property a_int_id_tercero_cliente As Integer
         Public Property a_int_id_tercero_proveedor As Integer
+
+        Private m_int_id_tipodocumento As Integer
+        ''' <summary>
+        ''' El tipo del documento. El código crea los documentos dándoles solo el subtipo, así que
+        ''' mientras no tenga uno propio el tipo es el de su subtipo.
+        ''' </summary>
         Public Property a_int_id_tipodocumento As Integer
+            Get
+                If m_int_id_tipodocumento = 0 AndAlso a_int_id_subtipoDocumento > 0 Then
+                    Return ayudaRutinas.f_int_tipoDelSubtipo(a_int_id_subtipoDocumento)
+                End If
+                Return m_int_id_tipodocumento
+            End Get
+            Set(ByVal value As Integer)
+                m_int_id_tipodocumento = value
+            End Set
+        End Property
         Public Property a_int_id_usuario_asignado As Integer
         Public Property a_str_documento As String
         Public Property a_str_documento_codigo As String

@@ -631,6 +631,44 @@ Public Class Documentos1
         Assert.Equal("", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, True))
         Assert.Equal("", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, False))
     End Sub
+
+    <Fact>
+    Public Sub DOC_9_cierraLaOTConLasPreliquidacionesDeQuienesPagan()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Datos.s_config("ots", "subtipoPreliquidacionCliente", "5")
+        Datos.s_config("ots", "subtipoPreliquidacionDistribuidor", "5")
+        Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTC")
+        s_transicion(5, 41, 42)
+        s_flujo(l_int_subtipo, 23, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado)
+        Dim l_int_cliente As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_propia As Integer = Datos.f_int_tercero("Distribuidor " & l_str_marca)
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_cliente, "Sede " & l_str_marca)
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_tercero_cliente = l_int_cliente
+        l_obj_ot.a_int_id_sucursal = l_int_sucursal
+        l_obj_ot.a_int_id_equipo = Datos.f_int_equipo(l_int_sucursal, "C" & l_str_marca)
+        l_obj_ot.a_dbl_porcentajeCliente = 70
+        l_obj_ot.a_dbl_porcentajeDistribuidor = 30
+        Dim l_int_ot As Integer = f_int_documento(l_obj_ot, l_int_subtipo, 23)
+        For Each l_int_item As Integer In {f_int_item(l_int_ot, f_int_catalogo("Pieza " & l_str_marca), 2, 100), f_int_item(l_int_ot, f_int_catalogo("Labor " & l_str_marca, 3), 1, 50)}
+            tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado = cantidadPlaneado, valorUnitarioEjecutado = valorUnitarioPlaneado, subtotalEjecutado = totalPlaneado, totalEjecutado = totalPlaneado where id = " & l_int_item)
+        Next
+        l_obj_ot = New doc_documento_ot(l_int_ot, c_int_usuario)
+
+        Assert.Equal("", OT.f_str_cerrarOT(l_obj_ot, -1, False, l_int_cliente, l_int_propia, c_int_usuario, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_uid, True))
+
+        Assert.Equal(24, f_int_estado(l_int_ot))
+        Dim l_dtt_pre As DataTable = doc_documento_cotizacion.f_dttdoc_documento_cotizaciones("id_documento=" & l_int_ot, "id", "id, id_tercero_cliente, id_subtipoDocumento, totalPlaneado", "")
+        Assert.Equal(2, l_dtt_pre.Rows.Count)
+        Assert.Equal(l_int_cliente, CInt(l_dtt_pre.Rows(0)("id_tercero_cliente")))
+        Assert.Equal(l_int_propia, CInt(l_dtt_pre.Rows(1)("id_tercero_cliente")))
+        Assert.Equal(5, CInt(l_dtt_pre.Rows(0)("id_subtipoDocumento")))
+        Assert.Equal(175, CDbl(l_dtt_pre.Rows(0)("totalPlaneado")), 6)
+        Assert.Equal(75, CDbl(l_dtt_pre.Rows(1)("totalPlaneado")), 6)
+        Dim l_dtt_traza As DataTable = equ_trazabilidad.f_dttequ_trazabilidades("id_documento=" & l_int_ot & " and trazabilidad_codigo='cierreOT'", "", "id_equipo", "")
+        Assert.Equal(1, l_dtt_traza.Rows.Count)
+        Assert.Equal(l_obj_ot.a_int_id_equipo, CInt(l_dtt_traza.Rows(0)("id_equipo")))
+    End Sub
 #End Region
 
 #Region "DOC-15 y DOC-16 ítems"
