@@ -976,7 +976,7 @@ CREATE TABLE `doc_itemDocumento` (
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `afectoInventario` BOOLEAN NOT NULL DEFAULT 0,
-  `costear` BOOLEAN NOT NULL DEFAULT 0,
+  `costear` BOOLEAN NOT NULL DEFAULT 1,
   `esUrgente` BOOLEAN NOT NULL DEFAULT 0,
   `vencimientoGarantia_ff` DATETIME NOT NULL DEFAULT '1900-01-01',
   `cantAuxiliar` DOUBLE NOT NULL DEFAULT 0,

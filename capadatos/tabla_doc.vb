@@ -602,7 +602,8 @@ Namespace samm_datos
         Inherits registro
 
         Public Property a_bol_afectoInventario As Boolean
-        Public Property a_bol_costear As Boolean
+        ''' <summary>Si la línea suma en los totales del documento: una línea nueva suma, como las que crea el código sin fijarlo (cabeceras de preliquidación, categorías).</summary>
+        Public Property a_bol_costear As Boolean = True
         Public Property a_bol_esUrgente As Boolean
         Public Property a_dat_vencimientoGarantia_ff As Date
         Public Property a_dbl_cantAuxiliar As Double
