@@ -78,9 +78,9 @@ Namespace samm_datos
 
     ''' <summary>Tipos de documento cuyo estado CER se busca, como sellario.enu_tipoDocumento.</summary>
     Public Enum enu_estadoTipoDocumento
-        ejecutado = 2
-        entregado = 3
-        recibido = 7
+        ejecutado = 7
+        entregado = 6
+        recibido = 5
     End Enum
 
     ''' <summary>Estrategias del cronograma de un contrato (cnt_contratoDetalleVisita.estrategia).</summary>

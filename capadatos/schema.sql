@@ -2732,6 +2732,9 @@ UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1;
 INSERT IGNORE INTO cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) VALUES
   (1, '01', 'Equipos', 1), (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0),
   (5, '01', 'Productos', 1), (6, '01', 'Otros', 0), (7, '01', 'Activos fijos', 1), (8, '01', 'Kits', 1), (9, '01', 'Gastos', 0);
+-- Cerrar una entrada o una salida mueve el inventario: entregar una requisición y recibir una orden
+-- de compra las pasan a su estado CER.
+UPDATE doc_estadoTipoDocumento SET afectaInventario = 1 WHERE id IN (54, 64);
 -- Las prioridades se buscan por código dentro del tipo de documento (la de una solicitud pasa a la
 -- OT con el mismo código, la OT de una cotización cae en MEDIA): cada tipo tiene las suyas.
 INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_tipoDocumento)

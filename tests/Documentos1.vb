@@ -703,6 +703,64 @@ Public Class Documentos1
     End Sub
 #End Region
 
+#Region "DOC-11 a DOC-14 inventario"
+    <Fact>
+    Public Sub DOC_11_entregaUnaRequisicionDesdeUnaBodega()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_subtipoSalida As Integer = f_int_subtipo(6, "RSE")
+        s_transicion(l_int_subtipoSalida, 61, 64)
+        s_flujo(3, 31, l_int_subtipoSalida, 33, enu_replicarItems.planeadoAPlaneado)
+        Dim l_int_cat1 As Integer = f_int_catalogo("Aceite " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Grasa " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 10, 5, l_int_cat2, 10, 8)
+        Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 23)
+        Dim l_int_itemOT1 As Integer = f_int_item(l_int_ot, l_int_cat1, 2, 12)
+        Dim l_int_itemOT2 As Integer = f_int_item(l_int_ot, l_int_cat2, 3, 15)
+        Dim l_obj_rq As New doc_documento_requisicion(c_int_usuario)
+        l_obj_rq.a_int_id_subtipoDocumento = 3
+        l_obj_rq.a_int_id_estadoTipoDocumento = 31
+        l_obj_rq.a_int_id_documento = l_int_ot
+        l_obj_rq.a_str_documento_requisicion = "Repuestos " & l_str_marca
+        Assert.Equal("", l_obj_rq.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id", GetType(Integer))
+        l_dtt.Columns.Add("entregar", GetType(Double))
+        l_dtt.Rows.Add(f_int_item(l_obj_rq.a_int_id, l_int_cat1, 2, 12, 0, l_int_itemOT1), 2)
+        l_dtt.Rows.Add(f_int_item(l_obj_rq.a_int_id, l_int_cat2, 3, 15, 0, l_int_itemOT2), 1)
+        Dim l_int_recibe As Integer = Datos.f_int_usuario("recibe_" & l_str_marca)
+
+        Assert.Equal("", Documento.f_str_entregarRQ(l_obj_rq.a_int_id, l_int_subtipoSalida, l_dtt, l_int_bodega, "Entrega parcial", "E-1", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_int_recibe))
+
+        Dim l_dtt_salida As DataTable = doc_documento_salida.f_dttdoc_documento_salidas("id_documento=" & l_obj_rq.a_int_id, "", "id, id_estadoTipoDocumento, id_usuario_recibe, observaciones", "")
+        Assert.Equal(1, l_dtt_salida.Rows.Count)
+        Dim l_int_salida As Integer = CInt(l_dtt_salida.Rows(0)("id"))
+        Assert.Equal(64, CInt(l_dtt_salida.Rows(0)("id_estadoTipoDocumento")))
+        Assert.Equal(l_int_recibe, CInt(l_dtt_salida.Rows(0)("id_usuario_recibe")))
+        Assert.Equal("Entrega parcial", l_dtt_salida.Rows(0)("observaciones"))
+        Dim l_dtt_items As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_int_salida, "id", "cantidadPlaneado, cantidadEjecutado, id_bodega", "")
+        Assert.Equal(2, l_dtt_items.Rows.Count)
+        Assert.Equal(1, CDbl(l_dtt_items.Rows(1)("cantidadEjecutado")))
+        Assert.Equal(l_int_bodega, CInt(l_dtt_items.Rows(0)("id_bodega")))
+        Assert.Equal(8, f_dbl_existencia(l_int_cat1, l_int_bodega))
+        Assert.Equal(9, f_dbl_existencia(l_int_cat2, l_int_bodega))
+        Assert.Equal(2, f_dtt_historico(l_int_salida).Rows.Count)
+    End Sub
+
+    <Fact>
+    Public Sub DOC_11_sinFlujoHaciaLaSalidaNoSeEntrega()
+        Dim l_obj_rq As New doc_documento_requisicion(c_int_usuario)
+        l_obj_rq.a_int_id_subtipoDocumento = 3
+        l_obj_rq.a_int_id_estadoTipoDocumento = 32
+        Assert.Equal("", l_obj_rq.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id", GetType(Integer))
+        l_dtt.Columns.Add("entregar", GetType(Double))
+        Dim l_int_subtipoSalida As Integer = f_int_subtipo(6, "RSN")
+        Assert.StartsWith("errorFlujoDocumento", Documento.f_str_entregarRQ(l_obj_rq.a_int_id, l_int_subtipoSalida, l_dtt, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+        Assert.Equal(0, doc_documento.f_dttdoc_documentos("id_documento=" & l_obj_rq.a_int_id, "", "id", "").Rows.Count)
+    End Sub
+#End Region
+
 #Region "DOC-15 y DOC-16 ítems"
     <Fact>
     Public Sub DOC_15_guardaLasLineasConPreciosDescuentosYTotales()
