@@ -759,6 +759,42 @@ Public Class Documentos1
         Assert.StartsWith("errorFlujoDocumento", Documento.f_str_entregarRQ(l_obj_rq.a_int_id, l_int_subtipoSalida, l_dtt, 0, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
         Assert.Equal(0, doc_documento.f_dttdoc_documentos("id_documento=" & l_obj_rq.a_int_id, "", "id", "").Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub DOC_12_recibeUnaOrdenDeCompraEnUnaBodega()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_subtipoEntrada As Integer = f_int_subtipo(5, "ENR")
+        s_transicion(l_int_subtipoEntrada, 51, 54)
+        s_flujo(8, 72, l_int_subtipoEntrada, 72, enu_replicarItems.planeadoAPlaneado)
+        Dim l_int_cat1 As Integer = f_int_catalogo("Cable " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Tubo " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 1, 20)
+        Dim l_obj_oc As New doc_documento_ordenCompra(c_int_usuario)
+        l_obj_oc.a_str_documento_ordenCompra = "Compra " & l_str_marca
+        l_obj_oc.a_str_asunto = "Reposición"
+        Dim l_int_oc As Integer = f_int_documento(l_obj_oc, 8, 72)
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id", GetType(Integer))
+        l_dtt.Columns.Add("recibir", GetType(Double))
+        l_dtt.Columns.Add("localizacion", GetType(String))
+        l_dtt.Rows.Add(f_int_item(l_int_oc, l_int_cat1, 5, 20), 5, "Estante A")
+        l_dtt.Rows.Add(f_int_item(l_int_oc, l_int_cat2, 2, 30), 2, "Estante B")
+
+        Assert.Equal("", Documento.f_str_recibirOC(l_int_oc, l_int_subtipoEntrada, l_dtt, l_int_bodega, "Llegó completo", "F-77", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+
+        Dim l_dtt_entrada As DataTable = doc_documento_entrada.f_dttdoc_documento_entradas("id_documento=" & l_int_oc, "", "id, id_estadoTipoDocumento, asunto, observaciones, documento_codigo", "")
+        Assert.Equal(1, l_dtt_entrada.Rows.Count)
+        Assert.Equal(54, CInt(l_dtt_entrada.Rows(0)("id_estadoTipoDocumento")))
+        Assert.Equal("Reposición", l_dtt_entrada.Rows(0)("asunto"))
+        Assert.Equal("F-77", l_dtt_entrada.Rows(0)("documento_codigo"))
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & CInt(l_dtt_entrada.Rows(0)("id")), "", "id", "").Rows.Count)
+        Assert.Equal(6, f_dbl_existencia(l_int_cat1, l_int_bodega))
+        Assert.Equal(2, f_dbl_existencia(l_int_cat2, l_int_bodega))
+        Assert.Equal("Estante A", cat_catalogo_bodega.f_dttcat_catalogo_bodegas("id_catalogo=" & l_int_cat1 & " and id_bodega=" & l_int_bodega, "", "localizacion", "").Rows(0)(0))
+        ' Recibida toda, la orden de compra queda cerrada.
+        Assert.Equal(5, New doc_itemDocumento(CInt(l_dtt.Rows(0)("id")), c_int_usuario).a_dbl_cantidadEjecutado)
+        Assert.Equal(74, f_int_estado(l_int_oc))
+    End Sub
 #End Region
 
 #Region "DOC-15 y DOC-16 ítems"
