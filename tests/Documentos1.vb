@@ -795,6 +795,76 @@ Public Class Documentos1
         Assert.Equal(5, New doc_itemDocumento(CInt(l_dtt.Rows(0)("id")), c_int_usuario).a_dbl_cantidadEjecutado)
         Assert.Equal(74, f_int_estado(l_int_oc))
     End Sub
+
+    <Fact>
+    Public Sub DOC_13_creaLaEntradaATallerDeUnaOTConSuTraza()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_subtipoOT As Integer = f_int_subtipo(2, "OTE")
+        s_transicion(14, 51, 54)
+        s_flujo(l_int_subtipoOT, 22, 14, 23, enu_replicarItems.noReplica, enu_replicarItems.noReplica)
+        Dim l_int_tercero As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_tercero, "Sede " & l_str_marca)
+        Dim l_int_equipo As Integer = Datos.f_int_equipo(l_int_sucursal, "T" & l_str_marca, 120)
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_equipo = l_int_equipo
+        Dim l_int_ot As Integer = f_int_documento(l_obj_ot, l_int_subtipoOT, 22)
+        Dim l_strL_contactos As New List(Of String)
+        For i As Integer = 1 To 2
+            Dim l_obj_contacto As New ter_contacto(c_int_usuario)
+            l_obj_contacto.a_str_contacto = "Contacto " & i
+            l_obj_contacto.a_int_id_tercero = l_int_tercero
+            Assert.Equal("", l_obj_contacto.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+            l_strL_contactos.Add(l_obj_contacto.a_int_id.ToString)
+        Next
+
+        Dim l_strV As String() = Documento.f_str_crearDocumentoEntrada(l_int_ot, "Ingreso a taller", "604", "Calle 9", "Reparación", "Golpe en el chasís", "Ana", "-1", "-1", l_int_sucursal.ToString,
+                                                                       "", "321", "", "", "", "", "", "", "", Now.AddMinutes(-5).ToString("yyyy-MM-dd HH:mm"), "", "", "", "14", l_int_tercero.ToString, "-1", "-1", "-1", "1", "-1", "-1",
+                                                                       "False", 0, String.Join(",", l_strL_contactos), c_int_usuario, Datos.c_str_eid, Datos.c_str_uid).Split("|"c)
+
+        Assert.Equal("OK", l_strV(0))
+        Assert.Equal("ET-321", l_strV(2))
+        Dim l_obj_entrada As New doc_documento_entrada(CInt(l_strV(1)), c_int_usuario)
+        Assert.Equal(l_int_ot, l_obj_entrada.a_int_id_documento)
+        Assert.Equal(51, l_obj_entrada.a_int_id_estadoTipoDocumento)
+        Assert.Equal("Golpe en el chasís", l_obj_entrada.a_str_observaciones)
+        Assert.Equal(2, doc_documento_contacto.f_dttdoc_documento_contactos("active=1 and id_documento=" & l_obj_entrada.a_int_id, "", "id", "").Rows.Count)
+        Dim l_dtt_traza As DataTable = equ_trazabilidad.f_dttequ_trazabilidades("id_documento=" & l_obj_entrada.a_int_id, "", "id_equipo, horometro, id_sucursal", "")
+        Assert.Equal(1, l_dtt_traza.Rows.Count)
+        Assert.Equal(l_int_equipo, CInt(l_dtt_traza.Rows(0)("id_equipo")))
+        Assert.Equal(1, f_dtt_historico(l_obj_entrada.a_int_id).Rows.Count)
+        Assert.Equal(23, f_int_estado(l_int_ot))
+
+        ' Una fecha futura no se acepta.
+        Assert.Equal("fechaInvalida", Documento.f_str_crearDocumentoEntrada(l_int_ot, "Ingreso", "", "", "", "", "", "-1", "-1", "-1", "", "", "", "", "", "", "", "", "", Now.AddDays(1).ToString("yyyy-MM-dd"), "", "", "", "14", "-1", "-1", "-1", "-1", "1", "-1", "-1",
+                                                                            "False", 0, "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+    End Sub
+
+    <Fact>
+    Public Sub DOC_13_alRecibirEnOtraMonedaConvierteElTotalDeLaOrden()
+        Dim l_int_subtipoEntrada As Integer = f_int_subtipo(5, "ENM")
+        s_transicion(l_int_subtipoEntrada, 51, 54)
+        s_flujo(8, 72, l_int_subtipoEntrada, 72, enu_replicarItems.planeadoAPlaneado)
+        Dim l_obj_moneda As New gen_moneda(c_int_usuario)
+        l_obj_moneda.a_str_abreviatura = "USD"
+        l_obj_moneda.a_dbl_cambio = 4000
+        Assert.Equal("", l_obj_moneda.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Dim l_obj_oc As New doc_documento_ordenCompra(c_int_usuario)
+        Dim l_int_oc As Integer = f_int_documento(l_obj_oc, 8, 72)
+        f_int_item(l_int_oc, f_int_catalogo("Válvula " & Datos.f_str_marca()), 2, 100)
+        f_int_item(l_int_oc, f_int_catalogo("Empaque " & Datos.f_str_marca()), 1, 50)
+        Documento.f_str_totalizarDocumento(l_int_oc, True, Datos.c_str_eid, c_int_usuario)
+        Dim l_obj_entrada As doc_documento_entrada = Nothing
+
+        Dim l_str As String = Documento.f_str_crearDocumentoEntradaRecibir(l_int_oc, "Recibo", "", "", "", "", "", c_int_usuario, 0, 0, "", "12", "", "", "", "", "", "", "", Now.ToString("yyyy-MM-dd HH:mm:ss"), "", "", "",
+                                                                          l_int_subtipoEntrada, 0, l_int_oc, 0, 0, l_obj_moneda.a_int_id, 51, 0, "False", 0, "", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_obj_entrada)
+
+        Assert.Equal("OK|" & l_obj_entrada.a_int_id & "|ENM-12", l_str)
+        Dim l_obj_guardada As New doc_documento_entrada(l_obj_entrada.a_int_id, c_int_usuario)
+        Assert.Equal(1, l_obj_guardada.a_int_id_moneda)
+        Assert.Equal(1000000, l_obj_guardada.a_dbl_subtotal)
+        Assert.Equal(1000000, l_obj_guardada.a_dbl_total)
+        Assert.Equal(0, f_dtt_historico(l_obj_entrada.a_int_id).Rows.Count)
+    End Sub
 #End Region
 
 #Region "DOC-15 y DOC-16 ítems"
