@@ -865,6 +865,43 @@ Public Class Documentos1
         Assert.Equal(1000000, l_obj_guardada.a_dbl_total)
         Assert.Equal(0, f_dtt_historico(l_obj_entrada.a_int_id).Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub DOC_14_entregaRepuestosAUnaOTDesdeLaBodega()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_subtipoOT As Integer = f_int_subtipo(2, "OTR")
+        s_transicion(7, 61, 64)
+        s_flujo(l_int_subtipoOT, 22, 7, 22, enu_replicarItems.planeadoAPlaneado)
+        Dim l_int_cat1 As Integer = f_int_catalogo("Pastilla " & l_str_marca)
+        Dim l_int_cat2 As Integer = f_int_catalogo("Disco " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 6, 30, l_int_cat2, 3, 90)
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_str_motivoServicio = "Frenos"
+        Dim l_int_ot As Integer = f_int_documento(l_obj_ot, l_int_subtipoOT, 22)
+        Dim l_dtt As New DataTable
+        For Each l_str_columna As String In {"id_bodega", "id_catalogo", "id_centroCosto", "cantidad"}
+            l_dtt.Columns.Add(l_str_columna, GetType(Double))
+        Next
+        l_dtt.Rows.Add(l_int_bodega, l_int_cat1, 0, 4)
+        l_dtt.Rows.Add(l_int_bodega, l_int_cat2, 0, 2)
+
+        Assert.Equal("", New Documento().f_str_ejecutarRepuestos(l_int_ot, l_dtt, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+
+        Dim l_dtt_salida As DataTable = doc_documento_salida.f_dttdoc_documento_salidas("id_documento=" & l_int_ot, "", "id, id_estadoTipoDocumento, asunto, observaciones", "")
+        Assert.Equal(1, l_dtt_salida.Rows.Count)
+        Dim l_int_salida As Integer = CInt(l_dtt_salida.Rows(0)("id"))
+        Assert.Equal(64, CInt(l_dtt_salida.Rows(0)("id_estadoTipoDocumento")))
+        Assert.Equal("Frenos", l_dtt_salida.Rows(0)("observaciones"))
+        Assert.Equal(2, doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_int_salida, "", "id", "").Rows.Count)
+        Assert.Equal(2, f_dbl_existencia(l_int_cat1, l_int_bodega))
+        Assert.Equal(1, f_dbl_existencia(l_int_cat2, l_int_bodega))
+        Assert.Equal(2, f_dtt_historico(l_int_salida).Rows.Count)
+
+        ' Sin flujo de la OT hacia la salida no se entrega nada.
+        Dim l_int_ot2 As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), l_int_subtipoOT, 21)
+        Assert.Equal("errorFlujoDocumento", New Documento().f_str_ejecutarRepuestos(l_int_ot2, l_dtt, c_int_usuario, Datos.c_str_eid, Datos.c_str_uid))
+        Assert.Equal(2, f_dbl_existencia(l_int_cat1, l_int_bodega))
+    End Sub
 #End Region
 
 #Region "DOC-15 y DOC-16 ítems"
