@@ -295,6 +295,24 @@ Public Class Documentos1
         Assert.Equal(14, f_int_estado(l_int_sol))
         Assert.Equal(1, f_dtt_historico(l_int_sol).Rows.Count)
     End Sub
+
+    <Fact>
+    Public Sub DOC_1_despacharDeUnAlquilerLoPoneEnCurso()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_cat As Integer = f_int_catalogo("Andamio " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(True, l_int_cat, 20, 10)
+        Dim l_int_alquiler As Integer = f_int_documento(New doc_documento_alquiler(c_int_usuario), 16, 91)
+        Dim l_int_salida As Integer = f_int_documento(New doc_documento_salida(c_int_usuario), 7, 61, l_int_alquiler)
+        f_int_item(l_int_salida, l_int_cat, 5, 10, l_int_bodega)
+        Dim l_obj_salida As doc_documento = New doc_documento_salida(l_int_salida, c_int_usuario)
+
+        Assert.Equal("", New Documento().f_str_cambiarEstadoDocumento(l_obj_salida, 64, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+
+        Assert.Equal(64, f_int_estado(l_int_salida))
+        Assert.Equal(15, f_dbl_existencia(l_int_cat, l_int_bodega))
+        Assert.Equal(93, f_int_estado(l_int_alquiler))
+        Assert.Equal(Aplicacion.f_str_textoRecurso("res_mensajes", "alquilerdespacho"), f_dtt_historico(l_int_alquiler).Rows(0)("notas"))
+    End Sub
 #End Region
 
 #Region "DOC-3 acciones al crear"
