@@ -917,7 +917,8 @@ CREATE TABLE `doc_estadoTipoDocumento_subtipoDocumento` (
   `id_estadoTipoDocumento` INT NOT NULL DEFAULT 0,
   `id_estadoTipoDocumento_destino` INT NOT NULL DEFAULT 0,
   `id_subtipoDocumento` INT NOT NULL DEFAULT 0,
-  `sp_ejecucionfinal` TEXT NOT NULL DEFAULT ''
+  `sp_ejecucionfinal` TEXT NOT NULL DEFAULT '',
+  `tiempoDeEjecucion` INT NOT NULL DEFAULT 0
 );
 CREATE TABLE `doc_estrategiaPrioridad` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -976,7 +977,7 @@ CREATE TABLE `doc_itemDocumento` (
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `afectoInventario` BOOLEAN NOT NULL DEFAULT 0,
-  `costear` BOOLEAN NOT NULL DEFAULT 0,
+  `costear` BOOLEAN NOT NULL DEFAULT 1,
   `esUrgente` BOOLEAN NOT NULL DEFAULT 0,
   `vencimientoGarantia_ff` DATETIME NOT NULL DEFAULT '1900-01-01',
   `cantAuxiliar` DOUBLE NOT NULL DEFAULT 1,
@@ -2744,26 +2745,52 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 -- Filas de referencia, procedimientos y funciones de cada área.
 
 -- Documentos.
+-- El cambio de estado lee devolverElementosOT sin comprobar que exista (Documento.5.vb).
+INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'documentos', 'devolverElementosOT', '0', 1);
+-- Los movimientos de inventario y los valores de los ítems redondean a decimalesFloat, leído como entero.
+INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'general', 'decimalesFloat', '2', 1);
+-- Al guardar ítems, un tipo que no puede ser ni mayor ni menor exige la cantidad de la línea padre (Documento.18.vb):
+-- los tipos de documento admiten cualquier cantidad.
+UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1;
+-- Tipos de catálogo con los ids de enu_tipoCatalogo: el costeo, el cobro, las garantías y el
+-- inventario de los ítems se deciden por el id del tipo.
+INSERT IGNORE INTO cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) VALUES
+  (1, '01', 'Equipos', 1), (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0),
+  (5, '01', 'Productos', 1), (6, '01', 'Otros', 0), (7, '01', 'Activos fijos', 1), (8, '01', 'Kits', 1), (9, '01', 'Gastos', 0);
+-- Cerrar una entrada o una salida mueve el inventario: entregar una requisición y recibir una orden
+-- de compra las pasan a su estado CER.
+UPDATE doc_estadoTipoDocumento SET afectaInventario = 1 WHERE id IN (54, 64);
+-- Las prioridades se buscan por código dentro del tipo de documento (la de una solicitud pasa a la
+-- OT con el mismo código, la OT de una cotización cae en MEDIA): cada tipo tiene las suyas.
+INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_tipoDocumento)
+  SELECT '01', p.prioridadDocumento, p.prioridadDocumento_codigo, p.tiempoRespuesta, t.id FROM doc_prioridadDocumento p JOIN doc_tipoDocumento t
+  WHERE p.id_tipoDocumento = 0 ORDER BY t.id, p.id;
+-- El código crea los documentos con su subtipo y nunca les da el tipo (doc_documento.id_tipodocumento),
+-- que leen casi todos los trabajos: el tipo de un documento es el de su subtipo.
+DELIMITER //
+CREATE TRIGGER doc_documento_tipoAlInsertar BEFORE INSERT ON doc_documento FOR EACH ROW
+BEGIN
+  IF NEW.id_subtipoDocumento > 0 THEN
+    SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento);
+  END IF;
+END//
+CREATE TRIGGER doc_documento_tipoAlActualizar BEFORE UPDATE ON doc_documento FOR EACH ROW
+BEGIN
+  IF NEW.id_subtipoDocumento > 0 THEN
+    SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento);
+  END IF;
+END//
+DELIMITER ;
 
 -- Documentos (2).
 -- El tipo de gasto que Gasto.s_crearGasto da a los gastos registrados (id_tipogasto 2); su código
 -- REG es el que mira f_str_ajustarGastosOtsReporte para crear las líneas en las OT.
 INSERT INTO gas_tipoGasto (id, eid, tipoGasto, tipoGasto_codigo) VALUES (2, '01', 'Gastos registrados', 'REG');
--- Las cantidades de una OT no están atadas a las de su documento padre (f_str_guardarItems compara
--- con la cantidad del ítem padre solo cuando el tipo no deja que sea mayor ni menor).
-UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1 WHERE id = 2;
 
 
 -- Alquileres y préstamos.
 
 DELIMITER //
--- El tipo de un documento es el de su subtipo: el código solo escribe id_subtipoDocumento y lee
--- id_tipodocumento (qué documentos son remisiones o entradas de un alquiler, al cerrarlos).
-CREATE TRIGGER doc_documento_tipoDelSubtipo_ins BEFORE INSERT ON doc_documento FOR EACH ROW
-  SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento)//
-CREATE TRIGGER doc_documento_tipoDelSubtipo_upd BEFORE UPDATE ON doc_documento FOR EACH ROW
-  SET NEW.id_tipodocumento = IFNULL((SELECT s.id_tipoDocumento FROM doc_subtipoDocumento s WHERE s.id = NEW.id_subtipoDocumento), NEW.id_tipodocumento)//
-
 -- Procedimiento final de la preliquidación que se crea con un alquiler de mes anticipado
 -- (Alquiler.s_crearPreliquiDesdeCotizacion): la preliquidación cobra por adelantado el primer
 -- periodo, así que sus líneas activas pasan lo planeado a ejecutado y el documento toma como
@@ -2841,11 +2868,7 @@ END//
 DELIMITER ;
 RENAME TABLE view_cat_catalogo_equipo TO view_cat_catalogo_equipo_base;
 CREATE VIEW view_cat_catalogo_equipo AS SELECT b.*, cmm_modelo(b.id) AS CMM FROM view_cat_catalogo_equipo_base b;
--- Tipos de catálogo (enu_tipoCatalogo; mueven inventario los repuestos y los productos) y los
--- subtipos que el código nombra por su id (enu_subTipoCatalogo).
-INSERT IGNORE INTO cat_tipoCatalogo (id, eid, tipoCatalogo, afectaInventario) VALUES
-  (1, '01', 'Equipos', 0), (2, '01', 'Repuestos', 1), (3, '01', 'Actividades', 0), (4, '01', 'Temparios', 0),
-  (5, '01', 'Productos', 1), (6, '01', 'Otros', 0);
+-- Los subtipos de catálogo que el código nombra por su id (enu_subTipoCatalogo).
 INSERT IGNORE INTO cat_subtipoCatalogo (id, eid, subtipoCatalogo, id_tipoCatalogo) VALUES
   (3, '01', 'Repuestos', 2), (5, '01', 'Actividades', 3), (11, '01', 'Componentes', 1);
 
@@ -2854,9 +2877,6 @@ INSERT IGNORE INTO cat_subtipoCatalogo (id, eid, subtipoCatalogo, id_tipoCatalog
 
 
 -- Programación, reportes y técnicos.
--- Las cantidades de los ítems de una OT no se atan a las de un ítem padre (las horas reportadas
--- crean ítems sin padre): f_str_guardarItems compara con cantidadPadre si el tipo tiene límites.
-UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1 WHERE id = 2;
 -- El formato del reporte técnico firmado (Reporte.f_int_idFormatoFirmado).
 INSERT INTO rep_reporte (eid, reporte, reporte_codigo, esformato) VALUES ('01', 'Reporte técnico', 'formatos/reporteTecnico', 1);
 
@@ -2875,9 +2895,4 @@ INSERT INTO gen_config (eid, modulo, config, Valor) VALUES ('01', 'otros', 'corr
 CREATE VIEW v_notificacionAlquiler AS
   SELECT d.id, d.eid, d.active, d.prefijo, d.documento_numero, d.documento, d.id_tercero_cliente, a.fechaFin_ff, t.tercero, t.email AS email_tercero
   FROM doc_documento d JOIN `doc_documento.alquiler` a ON a.id = d.id LEFT JOIN ter_tercero t ON t.id = d.id_tercero_cliente;
--- La prioridad ALTA de las solicitudes (tipo 1), que Documento.f_str_CrearSolicitudAyuda manda al
--- sitio de soporte.
-INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_tipoDocumento)
-  SELECT '01', 'Alta', 'ALTA', 8, 1 FROM DUAL
-  WHERE NOT EXISTS (SELECT 1 FROM doc_prioridadDocumento WHERE eid = '01' AND id_tipoDocumento = 1 AND prioridadDocumento_codigo = 'ALTA');
 

@@ -6,6 +6,7 @@ Imports sellario
 ''' una sucursal y un alquiler (subtipo ALQ, estado NUE) de ese cliente.
 ''' </summary>
 Public Class Alquileres
+    Implements IDisposable
 
     Private Shared ReadOnly s_lzy_usuario As New Lazy(Of Integer)(Function() Datos.f_int_usuario("alquileres" & Datos.f_str_marca()))
     Private Const c_str_uid As String = Datos.c_str_uid
@@ -15,9 +16,10 @@ Public Class Alquileres
     Private m_int_ter, m_int_suc, m_int_alq As Integer
     Private m_obj_alq As doc_documento_alquiler
 
+    Private ReadOnly m_obj_cultura As IDisposable = Datos.f_obj_culturaSitio()
+
     ''' <summary>Las páginas corren en español de Colombia (fechas dd/MM/yyyy).</summary>
     Public Sub New()
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
         m_int_suc = f_int_cliente(m_str, m_int_ter)
         m_obj_alq = f_obj_alquiler(m_int_ter, m_str)
         m_int_alq = m_obj_alq.a_int_id
@@ -1199,5 +1201,9 @@ Public Class Alquileres
         Assert.Equal(0, New prestamo(0).f_dttHerramientas(c_str_eid).Rows.Count)
     End Sub
 #End Region
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        m_obj_cultura.Dispose()
+    End Sub
 
 End Class

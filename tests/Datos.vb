@@ -7,6 +7,25 @@ Public Module Datos
     Public Const c_str_eid As String = "01"
     Public Const c_str_uid As String = "lic"
 
+    ''' <summary>
+    ''' Pone la cultura del sitio (español de Colombia: fechas dd/MM/yyyy, que el código lee con
+    ''' CDate) en el hilo de la prueba hasta que se libera el objeto devuelto.
+    ''' </summary>
+    Public Function f_obj_culturaSitio() As IDisposable
+        Return New culturaSitio()
+    End Function
+
+    Private Class culturaSitio
+        Implements IDisposable
+        Private ReadOnly m_cul_anterior As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Public Sub New()
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        End Sub
+        Public Sub Dispose() Implements IDisposable.Dispose
+            Threading.Thread.CurrentThread.CurrentCulture = m_cul_anterior
+        End Sub
+    End Class
+
     Public Function f_str_marca() As String
         Return Guid.NewGuid().ToString("N").Substring(0, 12)
     End Function

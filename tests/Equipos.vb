@@ -151,52 +151,55 @@ Public Class Equipos
 #Region "Movimientos"
     <Fact>
     Public Sub MOV_1_instalaTrasladaYMueveEnAlquilerUnEquipoConSusComponentes()
-        Dim m As String = Datos.f_str_marca()
-        s_flujo(enu_subTipoDocumento.salidaTaller, 61)
-        s_flujo(enu_subTipoDocumento.entrada, 51)
-        Dim int_sucOrigen As Integer = f_int_sucursal("Bodega " & m)
-        Dim int_cliente As Integer = Datos.f_int_tercero("Cliente " & m)
-        Dim int_sucCliente As Integer = Datos.f_int_sucursal(int_cliente, "Planta " & m)
-        Dim int_modeloComp As Integer = f_int_modelo("Motor " & m, False, enu_subTipoCatalogo.Componentes)
-        Dim int_id As Integer = f_int_equipo(int_sucOrigen, "E" & m, 100, f_int_modelo("Compresor " & m, True))
-        Dim int_comp1 As Integer = f_int_equipo(int_sucOrigen, "C1" & m, 0, int_modeloComp, int_id)
-        Dim int_comp2 As Integer = f_int_equipo(int_sucOrigen, "C2" & m, 0, int_modeloComp, int_comp1)
-        Dim d As Date = s_dat_base.AddDays(1)
+        ' La fecha límite lee las horas de programación con la cultura del sitio.
+        Using Datos.f_obj_culturaSitio()
+            Dim m As String = Datos.f_str_marca()
+            s_flujo(enu_subTipoDocumento.salidaTaller, 61)
+            s_flujo(enu_subTipoDocumento.entrada, 51)
+            Dim int_sucOrigen As Integer = f_int_sucursal("Bodega " & m)
+            Dim int_cliente As Integer = Datos.f_int_tercero("Cliente " & m)
+            Dim int_sucCliente As Integer = Datos.f_int_sucursal(int_cliente, "Planta " & m)
+            Dim int_modeloComp As Integer = f_int_modelo("Motor " & m, False, enu_subTipoCatalogo.Componentes)
+            Dim int_id As Integer = f_int_equipo(int_sucOrigen, "E" & m, 100, f_int_modelo("Compresor " & m, True))
+            Dim int_comp1 As Integer = f_int_equipo(int_sucOrigen, "C1" & m, 0, int_modeloComp, int_id)
+            Dim int_comp2 As Integer = f_int_equipo(int_sucOrigen, "C2" & m, 0, int_modeloComp, int_comp1)
+            Dim d As Date = s_dat_base.AddDays(1)
 
-        ' Instalación en el cliente: un reporte de salida; el equipo y sus componentes quedan en la planta.
-        s_ok(Equipo.f_str_registrarInstalacionOTraslado(f_obj_eq(int_id), int_cliente, int_sucCliente, 0, d, "Instalación " & m, c_int_usr, 150, c_str_uid, "01", True))
-        Dim obj_rs As New doc_documento_salida(CInt(doc_documento_salida.f_dttdoc_documento_salidas("asunto='Instalación " & m & "'", "", "id", "01").Rows(0)(0)), c_int_usr)
-        Assert.Equal("15:61:" & int_sucCliente, obj_rs.a_int_id_subtipoDocumento & ":" & obj_rs.a_int_id_estadoTipoDocumento & ":" & obj_rs.a_int_id_sucursal)
-        Dim obj_equipo As equ_equipo = f_obj_eq(int_id)
-        Assert.Equal(int_cliente, obj_equipo.a_int_id_tercero)
-        Assert.Equal(150.0, obj_equipo.a_dbl_horometroActual)
-        Assert.Equal(1, f_dtt_trazas(int_id, "id_tipoTrazabilidad=4 and id_documento=" & obj_rs.a_int_id).Rows.Count)
-        For Each int_comp As Integer In {int_comp1, int_comp2}
-            Assert.Equal(int_sucCliente, f_obj_eq(int_comp).a_int_id_sucursal)
-            ' El componente se desmonta y se vuelve a montar en su padre en la nueva sucursal.
-            Dim dtt As DataTable = f_dtt_trazas(int_comp, "id_tipoTrazabilidad in (4,5)")
-            Assert.Equal("5,4", f_str_unir(dtt, Function(r) r("id_tipoTrazabilidad").ToString))
-        Next
+            ' Instalación en el cliente: un reporte de salida; el equipo y sus componentes quedan en la planta.
+            s_ok(Equipo.f_str_registrarInstalacionOTraslado(f_obj_eq(int_id), int_cliente, int_sucCliente, 0, d, "Instalación " & m, c_int_usr, 150, c_str_uid, "01", True))
+            Dim obj_rs As New doc_documento_salida(CInt(doc_documento_salida.f_dttdoc_documento_salidas("asunto='Instalación " & m & "'", "", "id", "01").Rows(0)(0)), c_int_usr)
+            Assert.Equal("15:61:" & int_sucCliente, obj_rs.a_int_id_subtipoDocumento & ":" & obj_rs.a_int_id_estadoTipoDocumento & ":" & obj_rs.a_int_id_sucursal)
+            Dim obj_equipo As equ_equipo = f_obj_eq(int_id)
+            Assert.Equal(int_cliente, obj_equipo.a_int_id_tercero)
+            Assert.Equal(150.0, obj_equipo.a_dbl_horometroActual)
+            Assert.Equal(1, f_dtt_trazas(int_id, "id_tipoTrazabilidad=4 and id_documento=" & obj_rs.a_int_id).Rows.Count)
+            For Each int_comp As Integer In {int_comp1, int_comp2}
+                Assert.Equal(int_sucCliente, f_obj_eq(int_comp).a_int_id_sucursal)
+                ' El componente se desmonta y se vuelve a montar en su padre en la nueva sucursal.
+                Dim dtt As DataTable = f_dtt_trazas(int_comp, "id_tipoTrazabilidad in (4,5)")
+                Assert.Equal("5,4", f_str_unir(dtt, Function(r) r("id_tipoTrazabilidad").ToString))
+            Next
 
-        ' Traslado con registro a una sucursal de la empresa propia: una entrada.
-        Dim obj_propia As New ter_tercero(Datos.f_int_tercero("Propia " & m), c_int_usr)
-        obj_propia.a_bol_esEmpresaPropia = True
-        s_ok(obj_propia.f_strActualizar())
-        Dim int_sucPropia As Integer = Datos.f_int_sucursal(obj_propia.a_int_id, "Taller " & m)
-        s_ok(Equipo.f_str_registrarInstalacionOTraslado(f_obj_eq(int_id), obj_propia.a_int_id, int_sucPropia, 0, d.AddDays(2), "Regreso " & m, c_int_usr, 0, c_str_uid, "01", False, True))
-        Assert.Equal(6, CInt(doc_documento_entrada.f_dttdoc_documento_entradas("asunto='Regreso " & m & "'", "", "id_subtipoDocumento", "01").Rows(0)(0)))
-        Assert.Equal(int_sucPropia, f_obj_eq(int_comp2).a_int_id_sucursal)
+            ' Traslado con registro a una sucursal de la empresa propia: una entrada.
+            Dim obj_propia As New ter_tercero(Datos.f_int_tercero("Propia " & m), c_int_usr)
+            obj_propia.a_bol_esEmpresaPropia = True
+            s_ok(obj_propia.f_strActualizar())
+            Dim int_sucPropia As Integer = Datos.f_int_sucursal(obj_propia.a_int_id, "Taller " & m)
+            s_ok(Equipo.f_str_registrarInstalacionOTraslado(f_obj_eq(int_id), obj_propia.a_int_id, int_sucPropia, 0, d.AddDays(2), "Regreso " & m, c_int_usr, 0, c_str_uid, "01", False, True))
+            Assert.Equal(6, CInt(doc_documento_entrada.f_dttdoc_documento_entradas("asunto='Regreso " & m & "'", "", "id_subtipoDocumento", "01").Rows(0)(0)))
+            Assert.Equal(int_sucPropia, f_obj_eq(int_comp2).a_int_id_sucursal)
 
-        ' A la sucursal de un alquiler: la traza lleva el alquiler y los componentes van con el equipo.
-        Dim obj_alquiler As New doc_documento_alquiler(c_int_usr)
-        f_int_guardar(obj_alquiler)
-        s_ok(Equipo.f_str_registrarMovimientoAlquiler(f_obj_eq(int_id), int_cliente, int_sucCliente, 0, d.AddDays(3), "Alquiler", c_int_usr, 0, c_str_uid, "01", obj_alquiler.a_int_id))
-        Assert.Equal(1, f_dtt_trazas(int_id, "[id_documento.alquiler]=" & obj_alquiler.a_int_id).Rows.Count)
-        Assert.Equal(int_sucCliente, f_obj_eq(int_comp2).a_int_id_sucursal)
+            ' A la sucursal de un alquiler: la traza lleva el alquiler y los componentes van con el equipo.
+            Dim obj_alquiler As New doc_documento_alquiler(c_int_usr)
+            f_int_guardar(obj_alquiler)
+            s_ok(Equipo.f_str_registrarMovimientoAlquiler(f_obj_eq(int_id), int_cliente, int_sucCliente, 0, d.AddDays(3), "Alquiler", c_int_usr, 0, c_str_uid, "01", obj_alquiler.a_int_id))
+            Assert.Equal(1, f_dtt_trazas(int_id, "[id_documento.alquiler]=" & obj_alquiler.a_int_id).Rows.Count)
+            Assert.Equal(int_sucCliente, f_obj_eq(int_comp2).a_int_id_sucursal)
 
-        ' Una lectura con fecha futura: el movimiento se registra pero la lectura no.
-        Assert.Equal("fechaInvalidaParaHorometro", Equipo.f_str_registrarInstalacionOTraslado(f_obj_eq(int_id), int_cliente, int_sucPropia, 0, Now.AddDays(1), "", c_int_usr, 300, c_str_uid, "01"))
-        Assert.Equal(0, f_dtt_trazas(int_id, "id_tipoTrazabilidad=0 and horometro=300").Rows.Count)
+            ' Una lectura con fecha futura: el movimiento se registra pero la lectura no.
+            Assert.Equal("fechaInvalidaParaHorometro", Equipo.f_str_registrarInstalacionOTraslado(f_obj_eq(int_id), int_cliente, int_sucPropia, 0, Now.AddDays(1), "", c_int_usr, 300, c_str_uid, "01"))
+            Assert.Equal(0, f_dtt_trazas(int_id, "id_tipoTrazabilidad=0 and horometro=300").Rows.Count)
+        End Using
     End Sub
 
     <Fact>
