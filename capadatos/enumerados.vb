@@ -83,9 +83,13 @@ Namespace samm_datos
         recibido = 7
     End Enum
 
-    ''' <summary>Estrategias del cronograma de un contrato (cnt_contratoDetalleVisita.estrategia).</summary>
+    ''' <summary>
+    ''' Estrategias del cronograma de un contrato (cnt_contratoDetalleVisita.estrategia). 0 a 5 son
+    ''' las de calendario (sellario.enu_estrategiaVisita); la automática es la 6, la que busca
+    ''' Contrato.f_str_renovarCronogramaAutomatico (estrategia='6').
+    ''' </summary>
     Public Enum enu_estragecos_de_cronograma
-        corrimientoAutomatico = 3
+        corrimientoAutomatico = 6
     End Enum
 
     ''' <summary>Frecuencias de servicio, como sellario.enu_frecuenciaGeneracion.</summary>

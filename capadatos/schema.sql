@@ -2725,6 +2725,12 @@ INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_
 
 
 -- Contratos.
+-- cnt_contratoEquipo.manejahorometro, que leen los cronogramas (Contrato.f_str_generarVisitas y la
+-- proyección por trabajo), es el del modelo del equipo ([cat_catalogo.equipo].manejaHorometro).
+CREATE TRIGGER cnt_contratoEquipo_manejahorometro_ins BEFORE INSERT ON `cnt_contratoEquipo` FOR EACH ROW
+  SET NEW.manejahorometro = IFNULL((SELECT c.manejaHorometro FROM equ_equipo e JOIN `cat_catalogo.equipo` c ON c.id = e.`id_catalogo.equipo` WHERE e.id = NEW.id_equipo), 0);
+CREATE TRIGGER cnt_contratoEquipo_manejahorometro_upd BEFORE UPDATE ON `cnt_contratoEquipo` FOR EACH ROW
+  SET NEW.manejahorometro = IFNULL((SELECT c.manejaHorometro FROM equ_equipo e JOIN `cat_catalogo.equipo` c ON c.id = e.`id_catalogo.equipo` WHERE e.id = NEW.id_equipo), 0);
 
 
 -- Programación, reportes y técnicos.

@@ -1831,9 +1831,9 @@ Partial Public Class Contrato
         ' Any other value of p_int_dia returns the date unchanged.
         Select Case p_int_dia
             Case enu_diaHabil.Posterior
-                p_dat_fecha = f_dat_ubicarFechaHabil(p_dat_fecha, True, p_str_diasDisponibles)
-            Case enu_diaHabil.Previo
                 p_dat_fecha = f_dat_ubicarFechaHabil(p_dat_fecha, False, p_str_diasDisponibles)
+            Case enu_diaHabil.Previo
+                p_dat_fecha = f_dat_ubicarFechaHabil(p_dat_fecha, True, p_str_diasDisponibles)
         End Select
         Return p_dat_fecha
     End Function

@@ -38,6 +38,89 @@ Public Class Contratos
         Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
         Return l_obj.a_int_id
     End Function
+
+    ''' <summary>Un equipo en la sucursal, del modelo dado, con su lectura.</summary>
+    Private Shared Function f_int_equipoModelo(ByVal p_int_idSucursal As Integer, ByVal p_int_idModelo As Integer, Optional ByVal p_dbl_horometro As Double = 0,
+                                               Optional ByVal p_dat_ultimaLectura As Date = Nothing) As Integer
+        Dim l_obj As New equ_equipo(f_int_equipo(p_int_idSucursal, "E" & f_str_marca(), p_dbl_horometro), 1)
+        l_obj.a_int_id_catalogo_equipo = p_int_idModelo
+        l_obj.a_dat_ultimaLectura_fh = p_dat_ultimaLectura
+        Assert.Equal("", l_obj.f_strActualizar())
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_int_modelo(ByVal p_bol_manejaHorometro As Boolean) As Integer
+        Dim l_obj As New cat_catalogo_equipo(1)
+        l_obj.a_str_catalogo_equipo = "Modelo " & f_str_marca()
+        l_obj.a_bol_manejaHorometro = p_bol_manejaHorometro
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj.a_int_id
+    End Function
+
+    ''' <summary>Un servicio (tempario) cíclico, ligado a los modelos dados.</summary>
+    Private Shared Function f_int_tempario(ByVal p_int_periodoDias As Integer, ByVal p_int_periodoHoras As Integer, ByVal p_dbl_duracion As Double, ParamArray p_intV_modelos() As Integer) As Integer
+        Dim l_obj As New cat_catalogo_tempario(1)
+        l_obj.a_str_catalogo = "Servicio " & f_str_marca()
+        l_obj.a_int_periodoDias = p_int_periodoDias
+        l_obj.a_int_periodoHoras = p_int_periodoHoras
+        l_obj.a_dbl_duracionEstimada = p_dbl_duracion
+        l_obj.a_bol_esCiclico = True
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        For Each l_int_modelo As Integer In p_intV_modelos
+            tablas.f_dtt_ejecutarcomando("insert into [cat_catalogo.equipo_catalogo.tempario] (eid, active, [id_catalogo.equipo], [id_catalogo.tempario]) values ('01', 1, " & l_int_modelo & ", " & l_obj.a_int_id & ")")
+        Next
+        Return l_obj.a_int_id
+    End Function
+
+    Private Shared Function f_obj_detalle(ByVal p_int_idContrato As Integer, ByVal p_int_frecuencia As Integer, ByVal p_int_estrategia As Integer, ByVal p_int_dia As Integer, ByVal p_dbl_cadaN As Double,
+                                          ByVal p_bol_porTrabajo As Boolean, ByVal p_int_idUsuario As Integer, Optional ByVal p_int_diaHabil As Integer = 0) As cnt_contratoDetalleVisita
+        Dim l_obj As New cnt_contratoDetalleVisita(p_int_idUsuario)
+        l_obj.a_int_id_contrato = p_int_idContrato
+        l_obj.a_dat_fecha_ff = New cnt_contrato(p_int_idContrato, p_int_idUsuario).a_dat_fechaInicio_ff
+        l_obj.a_int_frecuencia = p_int_frecuencia
+        l_obj.a_int_estrategia = p_int_estrategia
+        l_obj.a_int_dia = p_int_dia
+        l_obj.a_dbl_cadaN = p_dbl_cadaN
+        l_obj.a_bol_porTrabajo = p_bol_porTrabajo
+        l_obj.a_int_diaHabil = p_int_diaHabil
+        Assert.Equal("", l_obj.f_strInsertar(c_str_uid, c_str_eid))
+        Return l_obj
+    End Function
+
+    ''' <summary>La tabla de equipos que pasa la página: id_equipo y promedio.</summary>
+    Private Shared Function f_dtt_equipos(ParamArray p_dblV_equipoPromedio() As Double) As DataTable
+        Dim l_dtt As New DataTable
+        l_dtt.Columns.Add("id_equipo", GetType(Integer))
+        l_dtt.Columns.Add("promedio", GetType(Double))
+        For i As Integer = 0 To p_dblV_equipoPromedio.Length - 1 Step 2
+            l_dtt.Rows.Add(CInt(p_dblV_equipoPromedio(i)), p_dblV_equipoPromedio(i + 1))
+        Next
+        Return l_dtt
+    End Function
+
+    ''' <summary>Los servicios por trabajo de cada equipo (pares equipo, servicio), con las columnas que lee la proyección.</summary>
+    Private Shared Function f_dtt_temparios(ParamArray p_intV_equipoTempario() As Integer) As DataTable
+        Dim l_dtt As New DataTable
+        For Each l_str_col As String In {"id", "id_equipo", "periodoDias", "periodoHoras", "esCiclico", "modoAjuste"}
+            l_dtt.Columns.Add(l_str_col, GetType(Integer))
+        Next
+        l_dtt.Columns.Add("incluirMenores", GetType(Boolean))
+        l_dtt.Columns.Add("ultimo", GetType(Date))
+        For i As Integer = 0 To p_intV_equipoTempario.Length - 1 Step 2
+            Dim l_obj As New cat_catalogo_tempario(p_intV_equipoTempario(i + 1), 1)
+            l_dtt.Rows.Add(l_obj.a_int_id, p_intV_equipoTempario(i), l_obj.a_int_periodoDias, l_obj.a_int_periodoHoras, 1, l_obj.a_int_modoAjuste, False, DBNull.Value)
+        Next
+        Return l_dtt
+    End Function
+
+    ''' <summary>Los días (MM-dd) de las visitas activas que cumplen el filtro, en orden.</summary>
+    Private Shared Function f_str_fechas(ByVal p_str_filtro As String) As String
+        Return String.Join(",", cnt_visitaFija.f_dttcnt_visitaFijas("active=1 and " & p_str_filtro, "fecha_ff, id", "fecha_ff", c_str_eid).Rows.Cast(Of DataRow)().Select(Function(r) CDate(r("fecha_ff")).ToString("MM-dd")))
+    End Function
+
+    Private Shared Function f_int_contratoEquipoDe(ByVal p_int_idContrato As Integer, ByVal p_int_idEquipo As Integer) As Integer
+        Return CInt(cnt_contratoEquipo.f_dttcnt_contratoEquipos("id_contrato=" & p_int_idContrato & " and id_equipo=" & p_int_idEquipo, "", "id", c_str_eid).Rows(0)("id"))
+    End Function
 #End Region
 
 #Region "CNT-1"
@@ -103,6 +186,112 @@ Public Class Contratos
         f_int_visita(l_int_ce, 0, #5/10/2031#, l_int_usuario)
         Assert.True(l_obj_contrato.f_bol_otsContrato(l_int_id, #2/28/2031#, c_str_eid))
         Assert.False(l_obj_contrato.f_bol_otsContrato(l_int_id, #3/31/2031#, c_str_eid))
+    End Sub
+#End Region
+
+#Region "CNT-2"
+    <Fact>
+    Public Sub CNT_2_generaVisitasDeCalendarioSemanalesYMensuales()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_tempario As Integer = f_int_tempario(30, 0, 2)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        s_config("con", "diasDisponibles", "1,2,3,4,5")
+
+        ' Cada dos semanas el lunes (dia 1), del 1 de enero (martes) al 31 de marzo.
+        Dim l_int_semanal As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #3/31/2030#)
+        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_semanal, 1, 0, 1, 2, False, l_int_usuario)
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, l_int_tempario, f_dtt_equipos(l_int_eq1, 0, l_int_eq2, 0), New DataTable, True, -1, #1/1/2030#,
+                                                           c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_semanal, l_int_eq1)
+        Assert.Equal(l_obj_detalle.a_int_id, New cnt_contratoEquipo(l_int_ce1, 1).a_int_id_contratoDetalleVisita)
+        Assert.Equal("01-07,01-21,02-04,02-18,03-04,03-18", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+        Assert.Equal("01-07,01-21,02-04,02-18,03-04,03-18", f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_semanal, l_int_eq2)))
+        Assert.Equal(l_int_tempario, CInt(cnt_visitaFija.f_dttcnt_visitaFijas("id_contratoEquipo=" & l_int_ce1, "", "[id_catalogo.tempario] as t", c_str_eid).Rows(0)("t")))
+        ' La sucursal de los equipos queda en el contrato, una vez.
+        Assert.Equal(1, cnt_contrato_sucursal.f_dttcnt_contrato_sucursales("id_contrato=" & l_int_semanal & " and id_sucursal=" & l_int_sucursal, "", "id", c_str_eid).Rows.Count)
+
+        ' Mensual, el último viernes (estrategia Ultimo, dia 5) de cada mes.
+        Dim l_int_ultimo As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #3/31/2030#)
+        l_obj_detalle = f_obj_detalle(l_int_ultimo, 2, enu_estrategiaVisita.Ultimo, 5, 1, False, l_int_usuario)
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, l_int_tempario, f_dtt_equipos(l_int_eq1, 0, l_int_eq2, 0), New DataTable, True, -1, #1/1/2030#,
+                                                           c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+        Assert.Equal("01-25,02-22,03-29", f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_ultimo, l_int_eq2)))
+
+        ' Mensual, el día 31 (el último día en febrero); el 31 de marzo es domingo y va al día hábil previo.
+        Dim l_int_dia As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #3/31/2030#)
+        l_obj_detalle = f_obj_detalle(l_int_dia, 2, enu_estrategiaVisita.DiaCalendario, 31, 1, False, l_int_usuario, enu_diaHabil.Previo)
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, l_int_tempario, f_dtt_equipos(l_int_eq1, 0), New DataTable, True, -1, #1/1/2030#,
+                                                           c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+        Assert.Equal("01-31,02-28,03-29", f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_dia, l_int_eq1)))
+    End Sub
+
+    <Fact>
+    Public Sub CNT_2_generaVisitasPorTrabajoPorDiasYPorHoras()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        ' Un equipo sin horómetro con un servicio cada 30 días; otro con horómetro (1100 h, 10 h/día) con uno cada 250 h.
+        Dim l_int_eqDias As Integer = f_int_equipoModelo(l_int_sucursal, f_int_modelo(False))
+        Dim l_int_eqHoras As Integer = f_int_equipoModelo(l_int_sucursal, f_int_modelo(True), 1100, #1/1/2030#)
+        Dim l_int_tDias As Integer = f_int_tempario(30, 0, 2)
+        Dim l_int_tHoras As Integer = f_int_tempario(0, 250, 3)
+        Dim l_int_contrato As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #3/31/2030#)
+        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_contrato, 0, 0, 0, 0, True, l_int_usuario)
+
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, f_dtt_equipos(l_int_eqDias, 0, l_int_eqHoras, 10), f_dtt_temparios(l_int_eqDias, l_int_tDias, l_int_eqHoras, l_int_tHoras),
+                                                           True, -1, #1/1/2030#, c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+        Dim l_int_ceDias As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eqDias)
+        Dim l_int_ceHoras As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eqHoras)
+        Assert.Equal("01-31,03-02", f_str_fechas("esPorTrabajo=1 and [id_catalogo.tempario]=" & l_int_tDias & " and id_contratoEquipo=" & l_int_ceDias))
+        ' Vence a las 1250 h: 15 días después de la última lectura, y luego cada 25 días.
+        Assert.Equal("01-16,02-10,03-07", f_str_fechas("esPorTrabajo=1 and [id_catalogo.tempario]=" & l_int_tHoras & " and id_contratoEquipo=" & l_int_ceHoras))
+        Assert.Equal("1250,1500,1750", String.Join(",", cnt_visitaFija.f_dttcnt_visitaFijas("id_contratoEquipo=" & l_int_ceHoras, "fecha_ff", "horometro", c_str_eid).Rows.Cast(Of DataRow)().Select(Function(r) CDbl(r("horometro")).ToString())))
+        Assert.Equal(10, New cnt_contratoEquipo(l_int_ceHoras, 1).a_dbl_promedio)
+    End Sub
+
+    <Fact>
+    Public Sub CNT_2_generaLaProgramacionAutomaticaPorCapacidad()
+        Dim l_obj_cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        ' La aplicación web corre en español (día/mes/año), que es como el cronograma automático arma sus fechas.
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        Try
+            Dim l_str_marca As String = f_str_marca()
+            Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+            Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+            Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+            Dim l_int_modelo As Integer = f_int_modelo(False)
+            Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
+            Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
+            ' Un servicio trimestral de 6 horas en una jornada de 8 a 17: no caben dos el mismo día.
+            Dim l_int_tempario As Integer = f_int_tempario(90, 0, 6, l_int_modelo)
+            s_config("ots", "horaInicioProgramacion", "08:00")
+            s_config("ots", "horaFinProgramacion", "17:00")
+            Dim l_int_contrato As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #12/31/2030#)
+            Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_contrato, 0, enu_estragecos_de_cronograma.corrimientoAutomatico, 0, 0, True, l_int_usuario)
+
+            Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, f_dtt_equipos(l_int_eq1, 0, l_int_eq2, 0), New DataTable, True, -1, #1/1/2030#,
+                                                               c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+            Dim l_str_eq1 As String = f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq1))
+            Dim l_str_eq2 As String = f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq2))
+            ' Cuatro visitas al año por equipo, y en un mes cabe una sola (2 equipos / 3 meses del periodo).
+            Assert.Equal("01-01,04-01,07-01,10-01", l_str_eq1)
+            Assert.Equal("02-01,05-01,08-01,11-01", l_str_eq2)
+            Assert.Equal(4, cnt_visitaFija.f_dttcnt_visitaFijas("esPorTrabajo=1 and id_contratoDetalleVisita=" & l_obj_detalle.a_int_id & " and [id_catalogo.tempario]=" & l_int_tempario &
+                                                                " and id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq1), "", "id", c_str_eid).Rows.Count)
+
+            ' Un contrato cuyos modelos no tienen servicios no se programa.
+            Dim l_int_sinServicios As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #12/31/2030#)
+            l_obj_detalle = f_obj_detalle(l_int_sinServicios, 0, enu_estragecos_de_cronograma.corrimientoAutomatico, 0, 0, True, l_int_usuario)
+            Assert.Equal("ModelosNoConfiguradosContrato", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, f_dtt_equipos(f_int_equipoModelo(l_int_sucursal, f_int_modelo(False)), 0), New DataTable,
+                                                                                            True, -1, #1/1/2030#, c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_obj_cultura
+        End Try
     End Sub
 #End Region
 
