@@ -2732,6 +2732,16 @@ CREATE TRIGGER cnt_contratoEquipo_manejahorometro_ins BEFORE INSERT ON `cnt_cont
 CREATE TRIGGER cnt_contratoEquipo_manejahorometro_upd BEFORE UPDATE ON `cnt_contratoEquipo` FOR EACH ROW
   SET NEW.manejahorometro = IFNULL((SELECT c.manejaHorometro FROM equ_equipo e JOIN `cat_catalogo.equipo` c ON c.id = e.`id_catalogo.equipo` WHERE e.id = NEW.id_equipo), 0);
 
+-- view_cnt_visitaFija lleva además totalDia: las horas (duracionEstimada del servicio) de las visitas
+-- activas del mismo contrato ese día, la carga que mira el cronograma automático al mover visitas
+-- (Contrato.f_str_corrimientoAutomatico y f_dat_ProgramacionFecha).
+SELECT CONCAT('CREATE OR REPLACE VIEW `view_cnt_visitaFija` AS SELECT v.*, CAST(SUM(IF(v.active = 1, IFNULL(v.`cat_catalogo.tempario_duracionEstimada`, 0), 0)) ',
+              'OVER (PARTITION BY v.cnt_contratoEquipo_id_contrato, CAST(v.fecha_ff AS DATE)) AS DOUBLE) AS totalDia FROM (', VIEW_DEFINITION, ') v')
+  INTO @sql_vista FROM information_schema.VIEWS WHERE TABLE_SCHEMA = DATABASE() AND TABLE_NAME = 'view_cnt_visitafija';
+PREPARE s_vista FROM @sql_vista;
+EXECUTE s_vista;
+DEALLOCATE PREPARE s_vista;
+
 
 -- Programación, reportes y técnicos.
 

@@ -121,6 +121,49 @@ Public Class Contratos
     Private Shared Function f_int_contratoEquipoDe(ByVal p_int_idContrato As Integer, ByVal p_int_idEquipo As Integer) As Integer
         Return CInt(cnt_contratoEquipo.f_dttcnt_contratoEquipos("id_contrato=" & p_int_idContrato & " and id_equipo=" & p_int_idEquipo, "", "id", c_str_eid).Rows(0)("id"))
     End Function
+
+    ''' <summary>Un contrato (1 ene a 31 mar de 2030) con visitas semanales los lunes para los equipos dados.</summary>
+    Private Shared Function f_obj_contratoSemanal(ByVal p_int_idUsuario As Integer, ByVal p_int_idCliente As Integer, ParamArray p_intV_equipos() As Integer) As cnt_contratoDetalleVisita
+        Dim l_int_contrato As Integer = f_int_contrato(p_int_idUsuario, p_int_idCliente, #1/1/2030#, #3/31/2030#)
+        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_contrato, 1, 0, 1, 1, False, p_int_idUsuario)
+        Dim l_dtt_equipos As DataTable = f_dtt_equipos()
+        For Each l_int_equipo As Integer In p_intV_equipos
+            l_dtt_equipos.Rows.Add(l_int_equipo, 0)
+        Next
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, f_int_tempario(7, 0, 2), l_dtt_equipos, New DataTable, True, -1, #1/1/2030#,
+                                                           c_str_eid, c_str_eid, c_str_uid, False, p_int_idUsuario))
+        Return l_obj_detalle
+    End Function
+
+    Private Shared Function f_int_visitaDel(ByVal p_int_idContratoEquipo As Integer, ByVal p_dat_fecha As Date) As Integer
+        Return CInt(cnt_visitaFija.f_dttcnt_visitaFijas("id_contratoEquipo=" & p_int_idContratoEquipo & " and fecha_ff=" & Idae.f_str_fechaBD(p_dat_fecha), "", "id", c_str_eid).Rows(0)("id"))
+    End Function
+
+    ''' <summary>Cambia la cultura del hilo a la de la aplicación web (es-CO: día/mes/año) mientras corre la acción.</summary>
+    Private Shared Sub s_enEspanol(ByVal p_act As Action)
+        Dim l_obj_cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
+        Try
+            p_act()
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = l_obj_cultura
+        End Try
+    End Sub
+
+    ''' <summary>Un contrato de 2030 con cronograma automático: un servicio trimestral de 6 horas para los equipos dados.</summary>
+    Private Shared Function f_int_contratoAutomatico(ByVal p_int_idUsuario As Integer, ByVal p_int_idCliente As Integer, ByVal p_int_idModelo As Integer, ParamArray p_intV_equipos() As Integer) As Integer
+        f_int_tempario(90, 0, 6, p_int_idModelo)
+        s_config("ots", "horaInicioProgramacion", "08:00")
+        s_config("ots", "horaFinProgramacion", "17:00")
+        Dim l_int_contrato As Integer = f_int_contrato(p_int_idUsuario, p_int_idCliente, #1/1/2030#, #12/31/2030#)
+        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_contrato, 0, enu_estragecos_de_cronograma.corrimientoAutomatico, 0, 0, True, p_int_idUsuario)
+        Dim l_dtt_equipos As DataTable = f_dtt_equipos()
+        For Each l_int_equipo As Integer In p_intV_equipos
+            l_dtt_equipos.Rows.Add(l_int_equipo, 0)
+        Next
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, l_dtt_equipos, New DataTable, True, -1, #1/1/2030#, c_str_eid, c_str_eid, c_str_uid, False, p_int_idUsuario))
+        Return l_int_contrato
+    End Function
 #End Region
 
 #Region "CNT-1"
@@ -256,42 +299,138 @@ Public Class Contratos
 
     <Fact>
     Public Sub CNT_2_generaLaProgramacionAutomaticaPorCapacidad()
-        Dim l_obj_cultura As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
-        ' La aplicación web corre en español (día/mes/año), que es como el cronograma automático arma sus fechas.
-        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")
-        Try
-            Dim l_str_marca As String = f_str_marca()
-            Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
-            Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
-            Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
-            Dim l_int_modelo As Integer = f_int_modelo(False)
-            Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
-            Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
-            ' Un servicio trimestral de 6 horas en una jornada de 8 a 17: no caben dos el mismo día.
-            Dim l_int_tempario As Integer = f_int_tempario(90, 0, 6, l_int_modelo)
-            s_config("ots", "horaInicioProgramacion", "08:00")
-            s_config("ots", "horaFinProgramacion", "17:00")
-            Dim l_int_contrato As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #12/31/2030#)
-            Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_contrato, 0, enu_estragecos_de_cronograma.corrimientoAutomatico, 0, 0, True, l_int_usuario)
+        s_enEspanol(Sub()
+                        Dim l_str_marca As String = f_str_marca()
+                        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+                        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+                        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+                        Dim l_int_modelo As Integer = f_int_modelo(False)
+                        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
+                        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
+                        ' Un servicio trimestral de 6 horas: cuatro visitas al año por equipo, y en un mes
+                        ' cabe una sola (2 equipos / 3 meses del periodo).
+                        Dim l_int_contrato As Integer = f_int_contratoAutomatico(l_int_usuario, l_int_cliente, l_int_modelo, l_int_eq1, l_int_eq2)
+                        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
+                        Assert.Equal("01-01,04-01,07-01,10-01", f_str_fechas("esPorTrabajo=1 and id_contratoEquipo=" & l_int_ce1))
+                        Assert.Equal("02-01,05-01,08-01,11-01", f_str_fechas("esPorTrabajo=1 and id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)))
+                        Dim l_obj_visita As New cnt_visitaFija(f_int_visitaDel(l_int_ce1, #4/1/2030#), 1)
+                        Assert.Equal(New cnt_contratoEquipo(l_int_ce1, 1).a_int_id_contratoDetalleVisita, l_obj_visita.a_int_id_contratoDetalleVisita)
+                        Assert.Equal(90, New cat_catalogo_tempario(l_obj_visita.a_int_id_catalogo_tempario, 1).a_int_periodoDias)
 
-            Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, f_dtt_equipos(l_int_eq1, 0, l_int_eq2, 0), New DataTable, True, -1, #1/1/2030#,
-                                                               c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
-            Dim l_str_eq1 As String = f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq1))
-            Dim l_str_eq2 As String = f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq2))
-            ' Cuatro visitas al año por equipo, y en un mes cabe una sola (2 equipos / 3 meses del periodo).
-            Assert.Equal("01-01,04-01,07-01,10-01", l_str_eq1)
-            Assert.Equal("02-01,05-01,08-01,11-01", l_str_eq2)
-            Assert.Equal(4, cnt_visitaFija.f_dttcnt_visitaFijas("esPorTrabajo=1 and id_contratoDetalleVisita=" & l_obj_detalle.a_int_id & " and [id_catalogo.tempario]=" & l_int_tempario &
-                                                                " and id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq1), "", "id", c_str_eid).Rows.Count)
+                        ' Un contrato cuyos modelos no tienen servicios no se programa.
+                        Dim l_int_sinServicios As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #12/31/2030#)
+                        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_sinServicios, 0, enu_estragecos_de_cronograma.corrimientoAutomatico, 0, 0, True, l_int_usuario)
+                        Assert.Equal("ModelosNoConfiguradosContrato", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, f_dtt_equipos(f_int_equipoModelo(l_int_sucursal, f_int_modelo(False)), 0), New DataTable,
+                                                                                                        True, -1, #1/1/2030#, c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+                    End Sub)
+    End Sub
+#End Region
 
-            ' Un contrato cuyos modelos no tienen servicios no se programa.
-            Dim l_int_sinServicios As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #12/31/2030#)
-            l_obj_detalle = f_obj_detalle(l_int_sinServicios, 0, enu_estragecos_de_cronograma.corrimientoAutomatico, 0, 0, True, l_int_usuario)
-            Assert.Equal("ModelosNoConfiguradosContrato", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, f_dtt_equipos(f_int_equipoModelo(l_int_sucursal, f_int_modelo(False)), 0), New DataTable,
-                                                                                            True, -1, #1/1/2030#, c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
-        Finally
-            Threading.Thread.CurrentThread.CurrentCulture = l_obj_cultura
-        End Try
+#Region "CNT-3"
+    <Fact>
+    Public Sub CNT_3_muestraElCronogramaYMueveVisitas()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_contrato As Integer = f_obj_contratoSemanal(l_int_usuario, l_int_cliente, l_int_eq1, l_int_eq2).a_int_id_contrato
+        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
+        Dim l_int_ce2 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)
+
+        ' Las visitas de enero de los dos equipos, con el filtro que arma la página.
+        Dim l_dtt As DataTable = Contrato.f_dtt_visitasCronograma(#1/1/2030#, #1/28/2030#, "vis.cnt_contratoEquipo_id_contrato=" & l_int_contrato, c_str_eid)
+        Assert.Equal(8, l_dtt.Rows.Count)
+        Assert.Equal(l_int_eq1, CInt(l_dtt.Rows(0)("cnt_contratoEquipo_id_equipo")))
+        Assert.Equal(#1/28/2030#, CDate(l_dtt.Rows(7)("fecha_ff")))
+
+        ' El permiso del perfil para mover visitas en el formulario del cronograma.
+        tablas.f_dtt_ejecutarcomando("insert into seg_perfil (eid, active, perfil) values ('01', 1, 'Perfil " & l_str_marca & "')")
+        Dim l_int_perfil As Integer = CInt(tablas.f_dtt_ejecutarcomando("select id from seg_perfil where perfil='Perfil " & l_str_marca & "'").Rows(0)(0))
+        tablas.f_dtt_ejecutarcomando("insert into gui_funcionalidad (eid, active, funcionalidad, id_tipoFuncionalidad, nombrecomando) values ('01', 1, '" & l_str_marca & "', 5, 'btnMover')")
+        Dim l_int_funcionalidad As Integer = CInt(tablas.f_dtt_ejecutarcomando("select id from gui_funcionalidad where funcionalidad='" & l_str_marca & "'").Rows(0)(0))
+        tablas.f_dtt_ejecutarcomando("insert into seg_perfil_funcionalidad (eid, active, id_perfil, id_funcionalidad, controlPadre) values ('01', 1, " & l_int_perfil & ", " & l_int_funcionalidad & ", 'frmCronograma')")
+        Assert.True(Contrato.f_bol_permisoCronograma(l_int_perfil, "frmCronograma", "btnMover"))
+        Assert.False(Contrato.f_bol_permisoCronograma(l_int_perfil, "frmCronograma", "btnBorrar"))
+        Assert.True(Contrato.f_bol_permisoCronograma(1, "frmCronograma", "btnBorrar"))
+
+        ' Solo la visita elegida: del 14 al 16 de enero; fuera del contrato no se mueve.
+        Dim l_int_visita As Integer = f_int_visitaDel(l_int_ce1, #1/14/2030#)
+        Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(False, False, l_int_visita, l_int_usuario, #1/16/2030#, c_str_uid, c_str_eid))
+        Assert.Equal("01-07,01-16,01-21", f_str_fechas("fecha_ff<'2030-01-25' and id_contratoEquipo=" & l_int_ce1))
+        Assert.Equal("01-07,01-14,01-21", f_str_fechas("fecha_ff<'2030-01-25' and id_contratoEquipo=" & l_int_ce2))
+        Assert.Equal("visitaFueraRangoContrato", Contrato.f_str_ejecutarCorrimiento(False, False, l_int_visita, l_int_usuario, #4/2/2030#, c_str_uid, c_str_eid))
+        Assert.Equal(#1/16/2030#, New cnt_visitaFija(l_int_visita, 1).a_dat_fecha_ff)
+
+        ' Equipos y visitas: la del 18 de marzo y las siguientes de la línea, de los dos equipos,
+        ' una semana más tarde; la que tiene OT se queda y la que sale del contrato se desactiva.
+        Dim l_obj_ot As New doc_documento_ot(l_int_usuario)
+        Assert.Equal("", l_obj_ot.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_conOT As New cnt_visitaFija(f_int_visitaDel(l_int_ce2, #3/18/2030#), l_int_usuario)
+        l_obj_conOT.a_int_id_documento_ot = l_obj_ot.a_int_id
+        Assert.Equal("", l_obj_conOT.f_strActualizar())
+        Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(True, True, f_int_visitaDel(l_int_ce1, #3/18/2030#), l_int_usuario, #3/25/2030#, c_str_uid, c_str_eid))
+        Assert.Equal("03-04,03-11,03-25", f_str_fechas("fecha_ff>='2030-03-01' and id_contratoEquipo=" & l_int_ce1))
+        Assert.Equal("03-04,03-11,03-18", f_str_fechas("fecha_ff>='2030-03-01' and id_contratoEquipo=" & l_int_ce2))
+        Assert.Equal(2, cnt_visitaFija.f_dttcnt_visitaFijas("active=0 and fecha_ff='2030-04-01' and id_contratoEquipo in (" & l_int_ce1 & "," & l_int_ce2 & ")", "", "id", c_str_eid).Rows.Count)
+    End Sub
+    <Fact>
+    Public Sub CNT_3_mueveLasVisitasDeUnDiaODeUnEquipo()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_eqOtraSucursal As Integer = f_int_equipoModelo(f_int_sucursal(l_int_cliente, "Otra " & l_str_marca), 0)
+        Dim l_int_contrato As Integer = f_obj_contratoSemanal(l_int_usuario, l_int_cliente, l_int_eq1, l_int_eq2, l_int_eqOtraSucursal).a_int_id_contrato
+        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
+        Dim l_int_ce2 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)
+        Dim l_int_ce3 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eqOtraSucursal)
+
+        ' Solo equipos: las visitas de ese día en la línea pasan a la fecha elegida, las de los
+        ' equipos de la misma sucursal.
+        Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(True, False, f_int_visitaDel(l_int_ce1, #1/14/2030#), l_int_usuario, #1/15/2030#, c_str_uid, c_str_eid))
+        Assert.Equal("01-07,01-15,01-21", f_str_fechas("fecha_ff<'2030-01-25' and id_contratoEquipo=" & l_int_ce1))
+        Assert.Equal("01-07,01-15,01-21", f_str_fechas("fecha_ff<'2030-01-25' and id_contratoEquipo=" & l_int_ce2))
+        Assert.Equal("01-07,01-14,01-21", f_str_fechas("fecha_ff<'2030-01-25' and id_contratoEquipo=" & l_int_ce3))
+
+        ' Solo visitas: la elegida y las siguientes del mismo equipo, dos días después.
+        Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(False, True, f_int_visitaDel(l_int_ce2, #3/11/2030#), l_int_usuario, #3/13/2030#, c_str_uid, c_str_eid))
+        Assert.Equal("03-04,03-13,03-20,03-27", f_str_fechas("fecha_ff>='2030-03-01' and id_contratoEquipo=" & l_int_ce2))
+        Assert.Equal("03-04,03-11,03-18,03-25", f_str_fechas("fecha_ff>='2030-03-01' and id_contratoEquipo=" & l_int_ce1))
+    End Sub
+    <Fact>
+    Public Sub CNT_3_mueveVisitasDelCronogramaAutomatico()
+        s_enEspanol(Sub()
+                        Dim l_str_marca As String = f_str_marca()
+                        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+                        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+                        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+                        Dim l_int_modelo As Integer = f_int_modelo(False)
+                        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
+                        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
+                        Dim l_int_contrato As Integer = f_int_contratoAutomatico(l_int_usuario, l_int_cliente, l_int_modelo, l_int_eq1, l_int_eq2)
+                        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
+                        Dim l_int_ce2 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)
+
+                        ' Sin marcas: la visita va a la fecha elegida, si está en el contrato.
+                        Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(False, False, f_int_visitaDel(l_int_ce1, #4/1/2030#), l_int_usuario, #4/10/2030#, c_str_uid, c_str_eid))
+                        Assert.Equal("visitaFueraRangoContrato", Contrato.f_str_ejecutarCorrimiento(False, False, f_int_visitaDel(l_int_ce1, #4/10/2030#), l_int_usuario, #1/5/2031#, c_str_uid, c_str_eid))
+                        Assert.Equal("01-01,04-10,07-01,10-01", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+
+                        ' Solo visitas: cada visita del equipo desde la elegida va al primer mes con cupo
+                        ' (uno al mes: el de mayo ya lo ocupa ella misma), las del otro equipo no se mueven.
+                        Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(False, True, f_int_visitaDel(l_int_ce2, #5/1/2030#), l_int_usuario, #5/6/2030#, c_str_uid, c_str_eid))
+                        Assert.Equal("02-01,06-01,09-01,12-01", f_str_fechas("id_contratoEquipo=" & l_int_ce2))
+                        Assert.Equal("01-01,04-10,07-01,10-01", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+
+                        ' Equipos y visitas: también las siguientes de la línea, de todos los equipos.
+                        Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(True, True, f_int_visitaDel(l_int_ce1, #7/1/2030#), l_int_usuario, #7/3/2030#, c_str_uid, c_str_eid))
+                        Assert.Equal("01-01,04-10,08-01,11-01", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+                        Assert.Equal("02-01,06-01,11-01,12-02", f_str_fechas("id_contratoEquipo=" & l_int_ce2))
+                    End Sub)
     End Sub
 #End Region
 
