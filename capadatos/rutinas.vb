@@ -453,16 +453,17 @@ Namespace samm_datos
         End Function
 
         ''' <summary>
-        ''' Borra (desactiva) las visitas de un contrato-equipo que se van a generar de nuevo: las
-        ''' que no tienen OT ni son manuales (id_contratoDetalleVisita 0) y caen desde el día de
-        ''' p_dat_fechaBorrar, o, si son por trabajo y se da una lectura, las planeadas a un horómetro
-        ''' mayor. Con p_bol_soloPorTrabajo solo se borran las visitas por trabajo; sin él también
-        ''' las periódicas.
+        ''' Borra las visitas de un contrato-equipo que se van a generar de nuevo: las que no tienen
+        ''' OT ni son manuales (id_contratoDetalleVisita 0) y caen desde el día de p_dat_fechaBorrar,
+        ''' o, si son por trabajo y se da una lectura, las planeadas a un horómetro mayor. Con
+        ''' p_bol_soloPorTrabajo solo se borran las visitas por trabajo; sin él también las
+        ''' periódicas. Se borran de verdad: la generación salta los días en que ya hay una visita
+        ''' del contrato-equipo, activa o no (Contrato.f_bol_fechaOtasignada).
         ''' </summary>
         Public Shared Function f_str_eliminarVisitas(ByVal p_int_id As Integer, ByVal p_dbl_horometro As Double, ByVal p_dat_fechaBorrar As Date, ByVal p_bol_soloPorTrabajo As Boolean, ByVal p_str_eid As String) As String
             Try
-                conexion.f_obj_escalar("UPDATE " & ayudaRutinas.f_str_tablaSQL("cnt_visitaFija") & " SET active = 0, fechaModificacion = NOW(6) " &
-                                       "WHERE active = 1 AND id_contratoEquipo = @p0 AND `id_documento.ot` = 0 AND id_contratoDetalleVisita > 0 AND eid LIKE @p1 " &
+                conexion.f_obj_escalar("DELETE FROM " & ayudaRutinas.f_str_tablaSQL("cnt_visitaFija") & " " &
+                                       "WHERE id_contratoEquipo = @p0 AND `id_documento.ot` = 0 AND id_contratoDetalleVisita > 0 AND eid LIKE @p1 " &
                                        "AND (esPorTrabajo = 1 OR @p2 = 0) AND (fecha_ff >= @p3 OR (esPorTrabajo = 1 AND @p4 > 0 AND horometro > @p4))",
                                        Nothing, p_int_id, If(p_str_eid, "") & "%", If(p_bol_soloPorTrabajo, 1, 0), p_dat_fechaBorrar.Date, p_dbl_horometro)
                 Return ""

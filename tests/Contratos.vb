@@ -150,18 +150,18 @@ Public Class Contratos
         End Try
     End Sub
 
-    ''' <summary>Un contrato de 2030 con cronograma automático: un servicio trimestral de 6 horas para los equipos dados.</summary>
-    Private Shared Function f_int_contratoAutomatico(ByVal p_int_idUsuario As Integer, ByVal p_int_idCliente As Integer, ByVal p_int_idModelo As Integer, ParamArray p_intV_equipos() As Integer) As Integer
+    ''' <summary>Un contrato de un año con cronograma automático: un servicio trimestral de 6 horas para los equipos dados.</summary>
+    Private Shared Function f_int_contratoAutomatico(ByVal p_int_idUsuario As Integer, ByVal p_int_idCliente As Integer, ByVal p_int_idModelo As Integer, ByVal p_dat_inicio As Date, ParamArray p_intV_equipos() As Integer) As Integer
         f_int_tempario(90, 0, 6, p_int_idModelo)
         s_config("ots", "horaInicioProgramacion", "08:00")
         s_config("ots", "horaFinProgramacion", "17:00")
-        Dim l_int_contrato As Integer = f_int_contrato(p_int_idUsuario, p_int_idCliente, #1/1/2030#, #12/31/2030#)
+        Dim l_int_contrato As Integer = f_int_contrato(p_int_idUsuario, p_int_idCliente, p_dat_inicio, p_dat_inicio.AddYears(1).AddDays(-1))
         Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_contrato, 0, enu_estragecos_de_cronograma.corrimientoAutomatico, 0, 0, True, p_int_idUsuario)
         Dim l_dtt_equipos As DataTable = f_dtt_equipos()
         For Each l_int_equipo As Integer In p_intV_equipos
             l_dtt_equipos.Rows.Add(l_int_equipo, 0)
         Next
-        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, l_dtt_equipos, New DataTable, True, -1, #1/1/2030#, c_str_eid, c_str_eid, c_str_uid, False, p_int_idUsuario))
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, l_dtt_equipos, New DataTable, True, -1, p_dat_inicio, c_str_eid, c_str_eid, c_str_uid, False, p_int_idUsuario))
         Return l_int_contrato
     End Function
 #End Region
@@ -309,7 +309,7 @@ Public Class Contratos
                         Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
                         ' Un servicio trimestral de 6 horas: cuatro visitas al año por equipo, y en un mes
                         ' cabe una sola (2 equipos / 3 meses del periodo).
-                        Dim l_int_contrato As Integer = f_int_contratoAutomatico(l_int_usuario, l_int_cliente, l_int_modelo, l_int_eq1, l_int_eq2)
+                        Dim l_int_contrato As Integer = f_int_contratoAutomatico(l_int_usuario, l_int_cliente, l_int_modelo, #1/1/2030#, l_int_eq1, l_int_eq2)
                         Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
                         Assert.Equal("01-01,04-01,07-01,10-01", f_str_fechas("esPorTrabajo=1 and id_contratoEquipo=" & l_int_ce1))
                         Assert.Equal("02-01,05-01,08-01,11-01", f_str_fechas("esPorTrabajo=1 and id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)))
@@ -411,7 +411,7 @@ Public Class Contratos
                         Dim l_int_modelo As Integer = f_int_modelo(False)
                         Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
                         Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo)
-                        Dim l_int_contrato As Integer = f_int_contratoAutomatico(l_int_usuario, l_int_cliente, l_int_modelo, l_int_eq1, l_int_eq2)
+                        Dim l_int_contrato As Integer = f_int_contratoAutomatico(l_int_usuario, l_int_cliente, l_int_modelo, #1/1/2030#, l_int_eq1, l_int_eq2)
                         Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
                         Dim l_int_ce2 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)
 
@@ -430,6 +430,128 @@ Public Class Contratos
                         Assert.Equal("", Contrato.f_str_ejecutarCorrimiento(True, True, f_int_visitaDel(l_int_ce1, #7/1/2030#), l_int_usuario, #7/3/2030#, c_str_uid, c_str_eid))
                         Assert.Equal("01-01,04-10,08-01,11-01", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
                         Assert.Equal("02-01,06-01,11-01,12-02", f_str_fechas("id_contratoEquipo=" & l_int_ce2))
+                    End Sub)
+    End Sub
+#End Region
+
+#Region "CNT-4"
+    <Fact>
+    Public Sub CNT_4_replaneaLasVisitasPorTrabajoConUnaLecturaNueva()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_modelo As Integer = f_int_modelo(True)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo, 1100, #1/1/2025#)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo, 1100, #1/1/2025#)
+        Dim l_int_tempario As Integer = f_int_tempario(0, 250, 3, l_int_modelo)
+        Dim l_int_contrato As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2025#, #3/31/2025#)
+        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_detalle(l_int_contrato, 0, 0, 0, 0, True, l_int_usuario)
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, 0, f_dtt_equipos(l_int_eq1, 10, l_int_eq2, 10), f_dtt_temparios(l_int_eq1, l_int_tempario, l_int_eq2, l_int_tempario),
+                                                           True, -1, #1/1/2025#, c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
+        Dim l_int_ce2 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)
+        Assert.Equal("01-16,02-10,03-07", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+
+        ' Lectura de 1300 h el 20 de enero, ahora a 20 h/día: la del 16 de enero (1250 h) queda; las
+        ' demás se planean de nuevo desde la lectura, cada 12,5 días.
+        Contrato.s_ajustarCronograma(f_int_visitaDel(l_int_ce1, #1/16/2025#), l_int_usuario, #1/20/2025#, 20, 1300, True, c_str_uid, c_str_eid, c_str_eid, c_str_eid)
+        Assert.Equal(20, New cnt_contratoEquipo(l_int_ce1, 1).a_dbl_promedio)
+        Assert.Equal(1300, New equ_equipo(l_int_eq1, 1).a_dbl_horometroActual)
+        Assert.Equal("01-16,01-30,02-11,02-24,03-08,03-21", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+        Assert.Equal("1250,1500,1750,2000,2250,2500", String.Join(",", cnt_visitaFija.f_dttcnt_visitaFijas("id_contratoEquipo=" & l_int_ce1, "fecha_ff", "horometro", c_str_eid).Rows.Cast(Of DataRow)().Select(Function(r) CDbl(r("horometro")).ToString())))
+        Assert.Equal("01-16,02-10,03-07", f_str_fechas("id_contratoEquipo=" & l_int_ce2))
+
+        ' Una lectura con fecha futura no se guarda y no cambia nada.
+        Contrato.s_ajustarCronograma(f_int_visitaDel(l_int_ce2, #1/16/2025#), l_int_usuario, Now.AddDays(2), 20, 1300, True, c_str_uid, c_str_eid, c_str_eid, c_str_eid)
+        Assert.Equal(10, New cnt_contratoEquipo(l_int_ce2, 1).a_dbl_promedio)
+        Assert.Equal("01-16,02-10,03-07", f_str_fechas("id_contratoEquipo=" & l_int_ce2))
+    End Sub
+    <Fact>
+    Public Sub CNT_4_replaneaUnContratoDeCalendario()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_contratoSemanal(l_int_usuario, l_int_cliente, l_int_eq1, l_int_eq2)
+        Dim l_obj_contrato As New cnt_contrato(l_obj_detalle.a_int_id_contrato, l_int_usuario)
+        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_obj_contrato.a_int_id, l_int_eq1)
+        Dim l_int_ce2 As Integer = f_int_contratoEquipoDe(l_obj_contrato.a_int_id, l_int_eq2)
+        ' La visita del 4 de marzo del segundo equipo ya tiene OT.
+        Dim l_obj_ot As New doc_documento_ot(l_int_usuario)
+        Assert.Equal("", l_obj_ot.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_conOT As New cnt_visitaFija(f_int_visitaDel(l_int_ce2, #3/4/2030#), l_int_usuario)
+        l_obj_conOT.a_int_id_documento_ot = l_obj_ot.a_int_id
+        Assert.Equal("", l_obj_conOT.f_strActualizar())
+
+        ' Las visitas pasan de los lunes cada semana a los miércoles cada dos semanas.
+        l_obj_detalle.a_int_dia = 3
+        l_obj_detalle.a_dbl_cadaN = 2
+        Assert.Equal("", l_obj_detalle.f_strActualizar())
+        Contrato.s_ajustarCronogramaXContrato(l_obj_contrato, True, -1, c_str_eid, c_str_eid, c_str_eid, c_str_uid, l_int_usuario)
+        Dim l_str_fechas As String = "01-02,01-16,01-30,02-13,02-27,03-13,03-27"
+        Assert.Equal(l_str_fechas, f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+        ' La visita con OT se queda, y ese día no se repite.
+        Assert.Equal("01-02,01-16,01-30,02-13,02-27,03-04,03-13,03-27", f_str_fechas("id_contratoEquipo=" & l_int_ce2))
+        Assert.Equal(l_obj_ot.a_int_id, New cnt_visitaFija(l_obj_conOT.a_int_id, 1).a_int_id_documento_ot)
+
+        ' Replanear otra vez sin cambios deja las mismas visitas.
+        Contrato.s_ajustarCronogramaXContrato(l_obj_contrato, True, -1, c_str_eid, c_str_eid, c_str_eid, c_str_uid, l_int_usuario)
+        Assert.Equal(l_str_fechas, f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+        Assert.Equal(7, cnt_visitaFija.f_dttcnt_visitaFijas("id_contratoEquipo=" & l_int_ce1, "", "id", c_str_eid).Rows.Count)
+    End Sub
+    <Fact>
+    Public Sub CNT_4_replaneaAlCambiarElPromedioYRenuevaElAutomatico()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_modelo As Integer = f_int_modelo(True)
+        Dim l_int_equipo As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modelo, 1100, #1/1/2025#)
+        Dim l_int_tempario As Integer = f_int_tempario(0, 250, 3, l_int_modelo)
+        ' El equipo está en dos contratos por trabajo, a 10 h/día.
+        Dim l_intV_ce(1) As Integer
+        For i As Integer = 0 To 1
+            Dim l_int_contrato As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2025#, If(i = 0, #3/31/2025#, #4/30/2025#))
+            Assert.Equal("", New Contrato().f_str_generarVisitas(f_obj_detalle(l_int_contrato, 0, 0, 0, 0, True, l_int_usuario), 0, f_dtt_equipos(l_int_equipo, 10), f_dtt_temparios(l_int_equipo, l_int_tempario),
+                                                               True, -1, #1/1/2025#, c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+            l_intV_ce(i) = f_int_contratoEquipoDe(l_int_contrato, l_int_equipo)
+        Next
+        Assert.Equal("01-16,02-10,03-07,04-01,04-26", f_str_fechas("id_contratoEquipo=" & l_intV_ce(1)))
+
+        ' Una lectura de 1300 h el 20 de enero y el promedio del equipo pasa a 20 h/día.
+        Assert.Equal("", Equipo.f_str_actualizarHorometro(l_int_equipo, 1300, #1/20/2025#, l_int_usuario))
+        Dim l_obj_equipo As New equ_equipo(l_int_equipo, l_int_usuario)
+        l_obj_equipo.a_dbl_promedioHoras = 20
+        Assert.Equal("", l_obj_equipo.f_strActualizar())
+        s_config("con", "actualizarVisitas", CInt(enu_tipoTraza.horometroEquipo).ToString)
+        Dim l_str_err As String = New Contrato().f_str_actualizarVisitasEquipo(l_obj_equipo, l_int_usuario, c_str_eid, c_str_uid)
+        tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and modulo='con' and config='actualizarVisitas'")
+        Assert.Equal("", l_str_err)
+        Assert.Equal(20, New cnt_contratoEquipo(l_intV_ce(0), 1).a_dbl_promedio)
+        Assert.Equal("01-16,01-30,02-11,02-24,03-08,03-21", f_str_fechas("id_contratoEquipo=" & l_intV_ce(0)))
+        Assert.Equal("01-16,01-30,02-11,02-24,03-08,03-21,04-02,04-15,04-27", f_str_fechas("id_contratoEquipo=" & l_intV_ce(1)))
+
+        ' Renovar un cronograma automático que va de hace cinco meses a dentro de siete: lo pasado se
+        ' queda y lo que falta se programa desde hoy, una visita por mes.
+        s_enEspanol(Sub()
+                        Dim l_int_modeloAut As Integer = f_int_modelo(False)
+                        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modeloAut)
+                        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, l_int_modeloAut)
+                        Dim l_dat_inicio As Date = New Date(Today.Year, Today.Month, 1).AddMonths(-5)
+                        Dim l_obj_contrato As New cnt_contrato(f_int_contratoAutomatico(l_int_usuario, l_int_cliente, l_int_modeloAut, l_dat_inicio, l_int_eq1, l_int_eq2), l_int_usuario)
+                        Dim l_str_filtro As String = "cnt_contratoEquipo_id_contrato=" & l_obj_contrato.a_int_id
+                        Dim l_str_pasadas As String = f_str_fechas(l_str_filtro & " and fecha_ff<" & Idae.f_str_fechaBD(Today))
+
+                        Assert.Equal("", Contrato.f_str_renovarCronogramaAutomatico(l_obj_contrato, l_int_usuario, c_str_eid, c_str_uid))
+                        Assert.Equal(l_str_pasadas, f_str_fechas(l_str_filtro & " and fecha_ff<" & Idae.f_str_fechaBD(Today)))
+                        Dim l_dtt As DataTable = cnt_visitaFija.f_dttcnt_visitaFijas("active=1 and " & l_str_filtro & " and fecha_ff>=" & Idae.f_str_fechaBD(Today), "fecha_ff", "fecha_ff", c_str_eid)
+                        Assert.True(l_dtt.Rows.Count >= 2)
+                        Dim l_strV_meses() As String = l_dtt.Rows.Cast(Of DataRow)().Select(Function(r) CDate(r("fecha_ff")).ToString("yyyy-MM")).ToArray()
+                        Assert.Equal(l_strV_meses.Length, l_strV_meses.Distinct().Count())
+                        Assert.True(CDate(l_dtt.Rows(l_dtt.Rows.Count - 1)("fecha_ff")) < l_dat_inicio.AddYears(1).AddDays(-1))
                     End Sub)
     End Sub
 #End Region
