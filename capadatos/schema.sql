@@ -2742,6 +2742,38 @@ PREPARE s_vista FROM @sql_vista;
 EXECUTE s_vista;
 DEALLOCATE PREPARE s_vista;
 
+-- El nombre de un servicio (tempario) es el del catálogo; la columna principal del subtipo,
+-- [cat_catalogo.tempario].[catalogo.tempario], lo repite, y es la que leen las vistas que unen el
+-- servicio ([cat_catalogo.tempario_catalogo.tempario]: Contrato.s_setMotivoServicio, Aplicacion).
+CREATE TRIGGER cat_catalogo_tempario_nombre_ins BEFORE INSERT ON `cat_catalogo.tempario` FOR EACH ROW
+  SET NEW.`catalogo.tempario` = IFNULL((SELECT c.catalogo FROM cat_catalogo c WHERE c.id = NEW.id), NEW.`catalogo.tempario`);
+CREATE TRIGGER cat_catalogo_tempario_nombre_upd AFTER UPDATE ON `cat_catalogo` FOR EACH ROW
+  UPDATE `cat_catalogo.tempario` SET `catalogo.tempario` = NEW.catalogo WHERE id = NEW.id;
+-- La prioridad MEDIA de solicitudes (1) y órdenes de trabajo (2) que toman las que nacen de una
+-- visita (Contrato.f_int_prioridadMedia).
+INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_tipoDocumento)
+  VALUES ('01', 'Media', 'MEDIA', 24, 1), ('01', 'Media', 'MEDIA', 24, 2);
+-- aju_planeaOTDesdeVisita (Contrato.s_planearOT): la OT hecha desde visitas del cronograma toma de
+-- ellas su planeación, para no depender de las visitas: la fecha sugerida es la de la primera visita
+-- activa ligada a la OT, la duración estimada la suma de las duraciones de sus servicios (tempario) y
+-- va según tempario si alguna visita tiene servicio. Una OT sin visitas activas no cambia.
+DELIMITER //
+CREATE PROCEDURE aju_planeaOTDesdeVisita(IN p_idOT INT)
+BEGIN
+  DECLARE v_fecha DATETIME;
+  DECLARE v_duracion DOUBLE;
+  DECLARE v_segunTempario BOOLEAN;
+  SELECT MIN(v.fecha_ff), SUM(IFNULL(t.duracionEstimada, 0)), MAX(v.`id_catalogo.tempario` > 0)
+    INTO v_fecha, v_duracion, v_segunTempario
+    FROM cnt_visitaFija v LEFT JOIN `cat_catalogo.tempario` t ON t.id = v.`id_catalogo.tempario`
+    WHERE v.active = 1 AND v.`id_documento.ot` = p_idOT AND p_idOT > 0;
+  IF v_fecha IS NOT NULL THEN
+    UPDATE doc_documento SET fechaSugerida_fh = v_fecha, fechaModificacion = NOW(6) WHERE id = p_idOT;
+    UPDATE `doc_documento.ot` SET duracionEstimada = v_duracion, segunTempario = v_segunTempario, fechaModificacion = NOW(6) WHERE id = p_idOT;
+  END IF;
+END//
+DELIMITER ;
+
 
 -- Programación, reportes y técnicos.
 

@@ -556,4 +556,83 @@ Public Class Contratos
     End Sub
 #End Region
 
+#Region "CNT-5"
+    <Fact>
+    Public Sub CNT_5_vuelveVisitasOrdenesDeTrabajoYSolicitudes()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        s_config("ots", "horaInicioProgramacion", "08:00")
+        Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_contratoSemanal(l_int_usuario, l_int_cliente, l_int_eq1, l_int_eq2)
+        ' El contrato crea OT del subtipo OT (2), con un servicio del proveedor.
+        Dim l_obj_contrato As New cnt_contrato(l_obj_detalle.a_int_id_contrato, l_int_usuario)
+        l_obj_contrato.a_int_id_subtipoDocumento = 2
+        l_obj_contrato.a_int_id_tercero_servicio = f_int_tercero("Proveedor " & l_str_marca)
+        Assert.Equal("", l_obj_contrato.f_strActualizar())
+        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_obj_contrato.a_int_id, l_int_eq1)
+        Dim l_obj_visita As New cnt_visitaFija(f_int_visitaDel(l_int_ce1, #1/14/2030#), l_int_usuario)
+        Dim l_obj_servicio As New cat_catalogo_tempario(l_obj_visita.a_int_id_catalogo_tempario, 1)
+        ' El mismo día, una visita manual del primer equipo con un servicio semestral más largo.
+        Dim l_int_semestral As Integer = f_int_tempario(180, 0, 5)
+        Dim l_int_manual As Integer = f_int_visita(l_int_ce1, 0, #1/14/2030#, l_int_usuario, 0, l_int_semestral)
+
+        Assert.Equal(-1, Contrato.f_bol_validarCrear_OT(l_obj_visita))
+        Dim l_obj_ot As doc_documento_ot = Contrato.f_OT_nuevaOT(l_obj_visita, l_int_usuario, c_str_uid, c_str_eid, c_str_eid, c_str_eid)
+        Assert.NotNull(l_obj_ot)
+        Assert.True(l_obj_ot.a_int_id > 0)
+        Assert.Equal(l_int_eq1, l_obj_ot.a_int_id_equipo)
+        Assert.Equal(l_int_sucursal, l_obj_ot.a_int_id_sucursal)
+        Assert.Equal(l_int_cliente, l_obj_ot.a_int_id_tercero_cliente)
+        Assert.Equal(l_obj_contrato.a_int_id, l_obj_ot.a_int_id_contrato)
+        Assert.Equal(l_obj_contrato.a_int_id_tercero_servicio, l_obj_ot.a_int_id_tercero_proveedor)
+        Assert.Equal(2, l_obj_ot.a_int_id_subtipoDocumento)
+        Assert.Equal("OT", l_obj_ot.a_str_prefijo)
+        Assert.Equal(Documento.f_int_estadoDocumento("APR", 2, c_str_eid), l_obj_ot.a_int_id_estadoTipoDocumento)
+        Assert.Equal("MEDIA", New doc_prioridadDocumento(l_obj_ot.a_int_id_prioridadDocumento, 1).a_str_prioridadDocumento_codigo)
+        Assert.Equal(#1/14/2030 8:00:00 AM#, l_obj_ot.a_dat_fecha_fh)
+        Assert.Equal(#1/15/2030#, l_obj_ot.a_dat_fechaLimite_fh)
+        Assert.Equal(l_obj_servicio.a_str_catalogo, l_obj_ot.a_str_motivoServicio)
+        Assert.True(l_obj_ot.a_bol_segunTempario)
+
+        ' La página liga las dos visitas del día a la OT; el motivo pasa a ser el servicio más largo
+        ' y la OT se planea con las dos.
+        For Each l_int_id As Integer In {l_obj_visita.a_int_id, l_int_manual}
+            Dim l_obj As New cnt_visitaFija(l_int_id, l_int_usuario)
+            l_obj.a_int_id_documento_ot = l_obj_ot.a_int_id
+            Assert.Equal("", l_obj.f_strActualizar())
+        Next
+        Dim l_obj_cnt As New Contrato()
+        l_obj_cnt.s_setMotivoServicio(l_obj_ot)
+        l_obj_cnt.s_planearOT(l_obj_ot.a_int_id)
+        l_obj_ot = New doc_documento_ot(l_obj_ot.a_int_id, l_int_usuario)
+        Assert.Equal(New cat_catalogo(l_int_semestral, 1).a_str_catalogo, l_obj_ot.a_str_motivoServicio)
+        Assert.Equal(7, l_obj_ot.a_dbl_duracionEstimada)
+        Assert.Equal(#1/14/2030#, l_obj_ot.a_dat_fechaSugerida_fh)
+
+        ' Una solicitud de servicio para una visita del otro equipo, en la sucursal del cliente.
+        Dim l_obj_visita2 As New cnt_visitaFija(f_int_visitaDel(f_int_contratoEquipoDe(l_obj_contrato.a_int_id, l_int_eq2), #1/21/2030#), l_int_usuario)
+        Dim l_obj_sol As doc_documento_solicitud = Contrato.f_SOL_nuevaSOL(l_obj_visita2, l_int_usuario, 1, c_str_uid, c_str_eid, c_str_eid, c_str_eid)
+        Assert.NotNull(l_obj_sol)
+        Assert.Equal(l_int_sucursal, l_obj_sol.a_int_id_sucursal)
+        Assert.Equal(l_int_cliente, l_obj_sol.a_int_id_tercero_cliente)
+        Assert.Equal("SOL", l_obj_sol.a_str_prefijo)
+        Assert.Equal(Documento.f_int_estadoDocumento("CUR", 1, c_str_eid), l_obj_sol.a_int_id_estadoTipoDocumento)
+        Assert.Equal(#1/22/2030#, l_obj_sol.a_dat_fechaLimite_fh)
+
+        ' Desligar la OT de sus visitas.
+        Assert.Equal("", Contrato.f_str_desasociarOTVisitas(l_obj_ot.a_int_id, c_str_eid, l_int_usuario))
+        Assert.Equal(0, cnt_visitaFija.f_dttcnt_visitaFijas("[id_documento.ot]=" & l_obj_ot.a_int_id, "", "id", c_str_eid).Rows.Count)
+        Assert.Equal(0, New cnt_visitaFija(l_int_manual, 1).a_int_id_documento_ot)
+
+        ' Un contrato sin subtipo de documento no crea OT.
+        Dim l_obj_sinSubtipo As cnt_contratoDetalleVisita = f_obj_contratoSemanal(l_int_usuario, l_int_cliente, l_int_eq1)
+        Dim l_obj_visita3 As New cnt_visitaFija(f_int_visitaDel(f_int_contratoEquipoDe(l_obj_sinSubtipo.a_int_id_contrato, l_int_eq1), #1/7/2030#), l_int_usuario)
+        Assert.Equal(0, Contrato.f_bol_validarCrear_OT(l_obj_visita3))
+        Assert.Null(Contrato.f_OT_nuevaOT(l_obj_visita3, l_int_usuario, c_str_uid, c_str_eid, c_str_eid, c_str_eid))
+    End Sub
+#End Region
+
 End Class
