@@ -635,4 +635,38 @@ Public Class Contratos
     End Sub
 #End Region
 
+#Region "CNT-6"
+    <Fact>
+    Public Sub CNT_6_quitaUnEquipoYBorraElContrato()
+        Dim l_str_marca As String = f_str_marca()
+        Dim l_int_usuario As Integer = f_int_usuario("u" & l_str_marca)
+        Dim l_int_cliente As Integer = f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = f_int_sucursal(l_int_cliente, "S" & l_str_marca)
+        Dim l_int_eq1 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_eq2 As Integer = f_int_equipoModelo(l_int_sucursal, 0)
+        Dim l_int_contrato As Integer = f_obj_contratoSemanal(l_int_usuario, l_int_cliente, l_int_eq1, l_int_eq2).a_int_id_contrato
+        Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq1)
+        Dim l_int_ce2 As Integer = f_int_contratoEquipoDe(l_int_contrato, l_int_eq2)
+        Dim l_obj_ot As New doc_documento_ot(l_int_usuario)
+        Assert.Equal("", l_obj_ot.f_strInsertar(c_str_uid, c_str_eid))
+        Dim l_obj_conOT As New cnt_visitaFija(f_int_visitaDel(l_int_ce1, #1/7/2030#), l_int_usuario)
+        l_obj_conOT.a_int_id_documento_ot = l_obj_ot.a_int_id
+        Assert.Equal("", l_obj_conOT.f_strActualizar())
+        Assert.Equal(2, Contrato.f_int_numEquiposContrato(l_int_contrato, c_str_eid))
+
+        ' Quitar el primer equipo: sus visitas sin OT y el equipo del contrato quedan inactivos.
+        Assert.Equal("", Contrato.f_str_eliminarEquipoContrato(l_int_ce1, c_str_eid, l_int_usuario))
+        Assert.False(New cnt_contratoEquipo(l_int_ce1, 1).a_bol_active)
+        Assert.Equal("01-07", f_str_fechas("id_contratoEquipo=" & l_int_ce1))
+        Assert.Equal(12, cnt_visitaFija.f_dttcnt_visitaFijas("active=1 and id_contratoEquipo=" & l_int_ce2, "", "id", c_str_eid).Rows.Count)
+
+        ' Borrar el contrato: todas sus visitas, también la que tiene OT, sus equipos y él mismo.
+        Assert.Equal("", Contrato.f_str_eliminarContrato(l_int_contrato, l_int_usuario.ToString()))
+        Assert.False(New cnt_contrato(l_int_contrato, 1).a_bol_active)
+        Assert.False(New cnt_contratoEquipo(l_int_ce2, 1).a_bol_active)
+        Assert.Equal(0, cnt_visitaFija.f_dttcnt_visitaFijas("active=1 and id_contratoEquipo in (" & l_int_ce1 & "," & l_int_ce2 & ")", "", "id", c_str_eid).Rows.Count)
+        Assert.Equal(l_int_usuario, New cnt_visitaFija(l_obj_conOT.a_int_id, 1).f_int_getIdUsuarioModifico())
+    End Sub
+#End Region
+
 End Class
