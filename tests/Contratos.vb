@@ -264,6 +264,13 @@ Public Class Contratos
                                                            c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
         Assert.Equal("01-25,02-22,03-29", f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_ultimo, l_int_eq2)))
 
+        ' Mensual, el segundo martes (estrategia Segundo, dia 2).
+        Dim l_int_segundo As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #3/31/2030#)
+        l_obj_detalle = f_obj_detalle(l_int_segundo, 2, enu_estrategiaVisita.Segundo, 2, 1, False, l_int_usuario)
+        Assert.Equal("", New Contrato().f_str_generarVisitas(l_obj_detalle, l_int_tempario, f_dtt_equipos(l_int_eq1, 0), New DataTable, True, -1, #1/1/2030#,
+                                                           c_str_eid, c_str_eid, c_str_uid, False, l_int_usuario))
+        Assert.Equal("01-08,02-12,03-12", f_str_fechas("id_contratoEquipo=" & f_int_contratoEquipoDe(l_int_segundo, l_int_eq1)))
+
         ' Mensual, el día 31 (el último día en febrero); el 31 de marzo es domingo y va al día hábil previo.
         Dim l_int_dia As Integer = f_int_contrato(l_int_usuario, l_int_cliente, #1/1/2030#, #3/31/2030#)
         l_obj_detalle = f_obj_detalle(l_int_dia, 2, enu_estrategiaVisita.DiaCalendario, 31, 1, False, l_int_usuario, enu_diaHabil.Previo)
