@@ -535,7 +535,6 @@ Public Class Contratos
         Assert.Equal("", l_obj_equipo.f_strActualizar())
         s_config("con", "actualizarVisitas", CInt(enu_tipoTraza.horometroEquipo).ToString)
         Dim l_str_err As String = New Contrato().f_str_actualizarVisitasEquipo(l_obj_equipo, l_int_usuario, c_str_eid, c_str_uid)
-        tablas.f_dtt_ejecutarcomando("delete from gen_config where eid='01' and modulo='con' and config='actualizarVisitas'")
         Assert.Equal("", l_str_err)
         Assert.Equal(20, New cnt_contratoEquipo(l_intV_ce(0), 1).a_dbl_promedio)
         Assert.Equal("01-16,01-30,02-11,02-24,03-08,03-21", f_str_fechas("id_contratoEquipo=" & l_intV_ce(0)))
