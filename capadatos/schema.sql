@@ -2898,10 +2898,6 @@ CREATE TRIGGER cat_catalogo_tempario_nombre_ins BEFORE INSERT ON `cat_catalogo.t
   SET NEW.`catalogo.tempario` = IFNULL((SELECT c.catalogo FROM cat_catalogo c WHERE c.id = NEW.id), NEW.`catalogo.tempario`);
 CREATE TRIGGER cat_catalogo_tempario_nombre_upd AFTER UPDATE ON `cat_catalogo` FOR EACH ROW
   UPDATE `cat_catalogo.tempario` SET `catalogo.tempario` = NEW.catalogo WHERE id = NEW.id;
--- La prioridad MEDIA de solicitudes (1) y órdenes de trabajo (2) que toman las que nacen de una
--- visita (Contrato.f_int_prioridadMedia).
-INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta, id_tipoDocumento)
-  VALUES ('01', 'Media', 'MEDIA', 24, 1), ('01', 'Media', 'MEDIA', 24, 2);
 -- aju_planeaOTDesdeVisita (Contrato.s_planearOT): la OT hecha desde visitas del cronograma toma de
 -- ellas su planeación, para no depender de las visitas: la fecha sugerida es la de la primera visita
 -- activa ligada a la OT, la duración estimada la suma de las duraciones de sus servicios (tempario) y

@@ -413,7 +413,7 @@ Public Class Equipos
         Finally
             s_sql("delete from gen_config where eid='01' and modulo='con' and config='actualizarVisitas'")
         End Try
-        Assert.False(New cnt_visitaFija(obj_visita.a_int_id, c_int_usr).a_bol_active)
+        Assert.Equal(0, cnt_visitaFija.f_dttcnt_visitaFijas("id=" & obj_visita.a_int_id, "", "id", "").Rows.Count)
         Dim dtt As DataTable = cnt_visitaFija.f_dttcnt_visitaFijas("active=1 and id_contratoEquipo=" & obj_ce.a_int_id, "fecha_ff", "horometro, fecha_ff", "01")
         Assert.Equal(1250.0, CDbl(dtt.Rows(0)("horometro")))
         Assert.Equal(s_dat_base.Date.AddDays(15), CDate(dtt.Rows(0)("fecha_ff")).Date)
