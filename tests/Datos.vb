@@ -1,3 +1,6 @@
+' Las pruebas comparten una base y sus parámetros generales (gen_config): corren una tras otra.
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
 ''' <summary>
 ''' Datos de prueba comunes, creados por la capa de datos. Cada prueba crea los suyos y los
 ''' distingue con una marca única, porque todas comparten la misma base.
