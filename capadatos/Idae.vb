@@ -51,12 +51,7 @@ Namespace samm_datos
 
         ''' <summary>Ejecuta una sentencia sin resultado. Devuelve "" o el mensaje del error.</summary>
         Public Shared Function f_str_ejecutarComandoSQL(ByVal p_str_sql As String) As String
-            Try
-                conexion.f_obj_escalar(traductorSQL.f_str_traducir(p_str_sql), Nothing)
-                Return ""
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+            Return conexion.f_str_ejecutar(traductorSQL.f_str_traducir(p_str_sql), Nothing)
         End Function
 
         ''' <summary>Las llaves guardadas: (0, i) el hash del nombre y (1, i) el valor cifrado.</summary>
@@ -75,13 +70,8 @@ Namespace samm_datos
         ''' Devuelve "" o el mensaje del error.
         ''' </summary>
         Public Shared Function f_str_guardarValor(ByVal p_str_hashClave As String, ByVal p_str_valor As String, ByVal p_int_idUsuarioAutenticado As Integer) As String
-            Try
-                conexion.f_obj_escalar("UPDATE seg_clave SET valor = @p0, id_usuario_modifico = @p1, fechaModificacion = @p2 WHERE hashClave = @p3",
+            Return conexion.f_str_ejecutar("UPDATE seg_clave SET valor = @p0, id_usuario_modifico = @p1, fechaModificacion = @p2 WHERE hashClave = @p3",
                                        Nothing, p_str_valor, p_int_idUsuarioAutenticado, Now, p_str_hashClave)
-                Return ""
-            Catch ex As Exception
-                Return ex.Message
-            End Try
         End Function
     End Class
 

@@ -35,6 +35,16 @@ Namespace samm_datos
             Return f_obj_ejecutar(p_str_sql, p_obj_transaccion, "", False, p_objV_valores)
         End Function
 
+        ''' <summary>Ejecuta una sentencia sin resultado. Devuelve "" o el mensaje del error.</summary>
+        Friend Shared Function f_str_ejecutar(ByVal p_str_sql As String, ByVal p_obj_transaccion As DbTransaction, ByVal ParamArray p_objV_valores() As Object) As String
+            Try
+                f_obj_ejecutar(p_str_sql, p_obj_transaccion, "", False, p_objV_valores)
+                Return ""
+            Catch ex As Exception
+                Return ex.Message
+            End Try
+        End Function
+
         ''' <summary>
         ''' Ejecuta la sentencia en la conexión de la transacción, o en una conexión propia que se
         ''' cierra al terminar. Los valores van como parámetros @p0, @p1...

@@ -476,15 +476,10 @@ Namespace samm_datos
         ''' del contrato-equipo, activa o no (Contrato.f_bol_fechaOtasignada).
         ''' </summary>
         Public Shared Function f_str_eliminarVisitas(ByVal p_int_id As Integer, ByVal p_dbl_horometro As Double, ByVal p_dat_fechaBorrar As Date, ByVal p_bol_soloPorTrabajo As Boolean, ByVal p_str_eid As String) As String
-            Try
-                conexion.f_obj_escalar("DELETE FROM " & ayudaRutinas.f_str_tablaSQL("cnt_visitaFija") & " " &
-                                       "WHERE id_contratoEquipo = @p0 AND `id_documento.ot` = 0 AND id_contratoDetalleVisita > 0 AND eid LIKE @p1 " &
-                                       "AND (esPorTrabajo = 1 OR @p2 = 0) AND (fecha_ff >= @p3 OR (esPorTrabajo = 1 AND @p4 > 0 AND horometro > @p4))",
-                                       Nothing, p_int_id, If(p_str_eid, "") & "%", If(p_bol_soloPorTrabajo, 1, 0), p_dat_fechaBorrar.Date, p_dbl_horometro)
-                Return ""
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+            Return conexion.f_str_ejecutar("DELETE FROM " & ayudaRutinas.f_str_tablaSQL("cnt_visitaFija") & " " &
+                                          "WHERE id_contratoEquipo = @p0 AND `id_documento.ot` = 0 AND id_contratoDetalleVisita > 0 AND eid LIKE @p1 " &
+                                          "AND (esPorTrabajo = 1 OR @p2 = 0) AND (fecha_ff >= @p3 OR (esPorTrabajo = 1 AND @p4 > 0 AND horometro > @p4))",
+                                          Nothing, p_int_id, If(p_str_eid, "") & "%", If(p_bol_soloPorTrabajo, 1, 0), p_dat_fechaBorrar.Date, p_dbl_horometro)
         End Function
     End Class
 #End Region

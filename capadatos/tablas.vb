@@ -51,32 +51,22 @@ Namespace samm_datos
 
         ''' <summary>UPDATE tabla SET campos WHERE id: los campos son texto SQL ("a=1, b='x'").</summary>
         Public Shared Function f_str_actualizar(ByVal p_str_tabla As String, ByVal p_str_campos As String, ByVal p_int_id As Integer) As String
-            Try
-                conexion.f_obj_escalar(traductorSQL.f_str_traducir("UPDATE [" & p_str_tabla & "] SET " & p_str_campos & " WHERE id = " & p_int_id), Nothing)
-                Return ""
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+            Return conexion.f_str_ejecutar(traductorSQL.f_str_traducir("UPDATE [" & p_str_tabla & "] SET " & p_str_campos & " WHERE id = " & p_int_id), Nothing)
         End Function
 
         ''' <summary>Pasa las filas de la tabla de una empresa a otra: la columna pasa del eid viejo al nuevo.</summary>
         Public Shared Function f_str_actualizarXEID(ByVal p_str_tabla As String, ByVal p_str_columna As String, ByVal p_str_viejoEID As String, ByVal p_str_nuevoEID As String) As String
-            Try
-                conexion.f_obj_escalar("UPDATE `" & p_str_tabla & "` SET `" & p_str_columna & "` = @p0 WHERE `" & p_str_columna & "` = @p1", Nothing, p_str_nuevoEID, p_str_viejoEID)
-                Return ""
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+            Return f_str_cambiarValor(p_str_tabla, p_str_columna, p_str_viejoEID, p_str_nuevoEID)
         End Function
 
         ''' <summary>Pasa las filas que apuntan al registro origen para que apunten al destino.</summary>
         Public Shared Function f_str_actualizarXForanea(ByVal p_str_tabla As String, ByVal p_str_columna As String, ByVal p_int_idOrigen As Integer, ByVal p_int_idDestino As Integer) As String
-            Try
-                conexion.f_obj_escalar("UPDATE `" & p_str_tabla & "` SET `" & p_str_columna & "` = @p0 WHERE `" & p_str_columna & "` = @p1", Nothing, p_int_idDestino, p_int_idOrigen)
-                Return ""
-            Catch ex As Exception
-                Return ex.Message
-            End Try
+            Return f_str_cambiarValor(p_str_tabla, p_str_columna, p_int_idOrigen, p_int_idDestino)
+        End Function
+
+        ''' <summary>UPDATE tabla SET columna = nuevo WHERE columna = viejo.</summary>
+        Private Shared Function f_str_cambiarValor(ByVal p_str_tabla As String, ByVal p_str_columna As String, ByVal p_obj_viejo As Object, ByVal p_obj_nuevo As Object) As String
+            Return conexion.f_str_ejecutar("UPDATE `" & p_str_tabla & "` SET `" & p_str_columna & "` = @p0 WHERE `" & p_str_columna & "` = @p1", Nothing, p_obj_nuevo, p_obj_viejo)
         End Function
     End Class
 
