@@ -333,8 +333,13 @@ Public Class Alquileres
 
     <Fact>
     Public Sub ALQ_1_creaElAlquilerDesdeLaCotizacionAprobada()
-        s_flujo(4, 42, 16)
+        ' La regla del flujo se busca por los subtipos (no por el estado): la cotización lleva un
+        ' subtipo propio para que la regla leída sea la de esta prueba.
+        Dim l_int_subtipoCot As Integer = f_int_id("insert into doc_subtipoDocumento (eid, active, subtipoDocumento, prefijo, id_tipoDocumento) values ('01', 1, 'Cotización " & m_str & "', 'COT', 4)")
+        s_flujo(l_int_subtipoCot, 42, 16)
         Dim l_obj_cot As doc_documento_cotizacion = f_obj_cotizacion(16)
+        l_obj_cot.a_int_id_subtipoDocumento = l_int_subtipoCot
+        s_ok(l_obj_cot.f_strActualizar())
         Dim l_int_prioridad As Integer = CInt(f_obj_valor("select id from doc_prioridadDocumento where prioridadDocumento_codigo='ALTA'"))
 
         Dim l_str_id As String = Alquiler.f_str_crearAlquiler("0", "5", 42, f_dat(3, 1), 16, 1, l_obj_cot.a_int_id, c_int_u, c_str_eid, c_str_uid, l_obj_cot, l_int_prioridad, True, True, "Aprobada por el cliente")

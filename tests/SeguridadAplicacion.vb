@@ -539,8 +539,9 @@ Public Class SeguridadAplicacion
         Assert.Equal(2, l_dtt_comentarios.Rows.Count)
         Assert.Equal(l_intV_comentarios(1), CInt(l_dtt_comentarios.Rows(0)("id_documentocomentario")))
 
-        ' Un equipo lleva su modelo y sus temparios; otro documento, solo su genealogía.
-        Assert.Equal(4, Aplicacion.f_strV_propiedadesArchivos("equ_equipo", l_obj_equipo.a_int_id, c_str_eid).Length)
+        ' Un equipo lleva su modelo y sus temparios, y al final los comentarios con el id del registro
+        ' (de otras pruebas, si algún documento tiene ese mismo id); otro documento, solo su genealogía.
+        Assert.Equal(4 + Aplicacion.f_dtt_comentarios(l_obj_equipo.a_int_id, "").Rows.Count, Aplicacion.f_strV_propiedadesArchivos("equ_equipo", l_obj_equipo.a_int_id, c_str_eid).Length)
         Assert.Equal({"doc_documento_requisicion@" & l_int_requisicion & "@1@@0", "doc_documento_ot@" & l_obj_ot.a_int_id & "@0@-0 @2", "doc_documento_solicitud@" & l_int_solicitud & "@0@SOL-5 Falla@2"},
                      Aplicacion.f_strV_propiedadesArchivos("doc_documento_requisicion", l_int_requisicion, c_str_eid))
     End Sub
