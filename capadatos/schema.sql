@@ -1638,8 +1638,7 @@ CREATE TABLE `gen_empresa` (
   id_usuario_creo INT NOT NULL DEFAULT 0,
   id_usuario_modifico INT NOT NULL DEFAULT 0,
   `empresa` TEXT NOT NULL DEFAULT '',
-  `codigo` TEXT NOT NULL DEFAULT '',
-  `multiempresa` BOOLEAN NOT NULL DEFAULT 0
+  `codigo` TEXT NOT NULL DEFAULT ''
 );
 CREATE TABLE `gen_envioCorreo` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,
@@ -2658,6 +2657,8 @@ BEGIN
     DELETE FROM tmp_columna; DELETE FROM tmp_union;
     INSERT INTO tmp_columna (alias, expr)
       SELECT column_name, NULL FROM information_schema.columns WHERE table_schema = DATABASE() AND table_name = LOWER(v_tabla) ORDER BY ordinal_position;
+    -- multiempresa: la empresa del registro, que el buscador genérico muestra primero.
+    INSERT INTO tmp_columna (alias, expr) VALUES ('multiempresa', '(SELECT e.empresa FROM gen_empresa e WHERE e.codigo = t.eid LIMIT 1)');
     SET v_uniones = '';
     IF v_padre IS NOT NULL THEN
       SET v_uniones = CONCAT('JOIN `', v_padre, '` p ON p.id = t.id JOIN `view_', v_padre, '` pv ON pv.id = t.id ');
@@ -2928,6 +2929,11 @@ INSERT INTO rep_reporte (eid, reporte, reporte_codigo, esformato) VALUES ('01', 
 -- Seguridad, aplicación, terceros y taxonomía.
 -- Columnas de la grilla del buscador genérico (ordengrilla > 0 se muestra, en ese orden).
 INSERT INTO gen_columnaGrilla (tabla, columna, ordenGrilla) VALUES ('gen_empresa', 'codigo', 1), ('gen_empresa', 'empresa', 2);
+-- En las demás tablas, su columna principal (la que lleva el nombre de la tabla sin prefijo).
+INSERT INTO gen_columnaGrilla (tabla, columna, ordenGrilla)
+  SELECT t.tabla, c.column_name, 1 FROM gen_tabla t JOIN information_schema.columns c
+    ON c.table_schema = DATABASE() AND c.table_name = LOWER(t.tabla) AND c.column_name = SUBSTRING(t.tabla, 5)
+  WHERE t.tabla <> 'gen_empresa';
 
 
 -- Notificaciones.

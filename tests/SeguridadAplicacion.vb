@@ -410,6 +410,19 @@ Public Class SeguridadAplicacion
         Assert.Equal("codigo no existe", Aplicacion.f_str_campoxRegistro(l_int_sede, "gen_empresa", "codigo", l_bol_activo))
         Assert.Null(Aplicacion.f_dtt_datosXtabla("gen_noExiste", "", "id", l_str_codigo))
 
+        ' Otra tabla: la columna principal en la grilla con su etiqueta, y la empresa de cada fila.
+        Dim l_int_tercero1 As Integer = f_int_tercero("T1" & l_str_codigo), l_int_tercero2 As Integer = f_int_tercero("T2" & l_str_codigo)
+        f_int_sucursal(l_int_tercero1, "S1" & l_str_codigo)
+        f_int_sucursal(l_int_tercero1, "S2" & l_str_codigo)
+        f_int_sucursal(l_int_tercero2, "S3" & l_str_codigo)
+        Assert.Equal({"id", "sucursal"}, Aplicacion.f_dtt_columnasGrilla("ter_sucursal", True).Rows.Cast(Of DataRow).Select(Function(r) r("columna").ToString).ToArray())
+        l_str_columnas = Aplicacion.f_str_todasColumnas("ter_sucursal", True)
+        Assert.Equal("multiempresa, id , sucursal ", l_str_columnas)
+        Assert.Equal({"Multiempresa", "Sucursal"}, {"multiempresa", "sucursal"}.Select(Function(c) Aplicacion.f_str_textoRecursoColumna(c, "ter_sucursal")).ToArray())
+        Assert.Equal("Sucursal", Aplicacion.f_str_textoRecursoColumna("sucursal", "ter_sucursal", False))
+        l_dtt = Aplicacion.f_dtt_datosXtabla("ter_sucursal", "id_tercero in (" & l_int_tercero1 & "," & l_int_tercero2 & ")", l_str_columnas, "sucursal", c_str_eid)
+        Assert.Equal({"Empresa principal|S1", "Empresa principal|S2", "Empresa principal|S3"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) r("multiempresa").ToString & "|" & r("sucursal").ToString.Substring(0, 2)).ToArray())
+
         ' Nombres de tablas y columnas.
         Assert.True(Aplicacion.f_bol_tablaMultiempresa("gen_empresa"))
         Assert.Equal("gen_empresa", Aplicacion.f_str_nombreTabla("empresa"))
