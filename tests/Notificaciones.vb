@@ -231,6 +231,11 @@ Public Class Notificaciones
         Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.ordenTrabajo, 22)
         Dim l_int_idRegla As Integer = f_int_regla("4_cambioEstado", "Documento [prefijo]-[documento_numero] " & m_str_marca, "doc_documento", {l_int_idCargo}, 22, enu_subTipoDocumento.ordenTrabajo)
         Dim l_int_idReglaVacia As Integer = f_int_regla("4_cambioEstado", "Sin destinatarios " & m_str_marca, "doc_documento", {}, 23, enu_subTipoDocumento.ordenTrabajo)
+        ' Los archivos propios de la regla, en su carpeta bajo el sitio.
+        Dim l_str_carpetaRegla As String = Path.Combine(PeticionWeb.CarpetaSitio, "archivos", "gen_envioCorreo", l_int_idRegla.ToString)
+        Dim l_str_propio As String = "condiciones_" & m_str_marca & ".txt"
+        Directory.CreateDirectory(l_str_carpetaRegla)
+        File.WriteAllText(Path.Combine(l_str_carpetaRegla, l_str_propio), "Condiciones del servicio")
         Try
             Dim l_strV_adjuntos As String() = {f_str_archivo("acta", "Acta de entrega"), f_str_archivo("fotos", "Fotos del equipo")}
             Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario,
@@ -245,6 +250,8 @@ Public Class Notificaciones
             Assert.Contains("El documento <b>" & l_str_numero & "</b> cambió de estado", l_str_correo)
             Assert.Equal("Acta de entrega", File.ReadAllText(Path.Combine(l_str_carpeta, Path.GetFileName(l_strV_adjuntos(0)))))
             Assert.Equal("Fotos del equipo", File.ReadAllText(Path.Combine(l_str_carpeta, Path.GetFileName(l_strV_adjuntos(1)))))
+            Assert.Equal("Condiciones del servicio", File.ReadAllText(Path.Combine(l_str_carpeta, l_str_propio)))
+            Assert.Equal(Path.GetFileName(l_strV_adjuntos(0)) & "," & Path.GetFileName(l_strV_adjuntos(1)) & "," & l_str_propio, f_str_campo(l_str_correo, "Adjuntos"))
             Dim l_dtt_detalle As DataTable = f_dtt_detalleEnvio(l_int_idRegla)
             Assert.Equal(1, l_dtt_detalle.Rows.Count)
             Assert.Equal(l_obj_doc.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
@@ -260,6 +267,7 @@ Public Class Notificaciones
             Assert.Contains("El correo no tiene destinatarios válidos", l_dtt_detalle.Rows(0)("detalleRegistroEnvio").ToString)
         Finally
             s_borrarReglas(l_int_idRegla, l_int_idReglaVacia)
+            Directory.Delete(l_str_carpetaRegla, True)
         End Try
     End Sub
 
@@ -593,20 +601,26 @@ Public Class Notificaciones
         Dim l_int_idCargo As Integer = f_int_cargo()
         f_int_usuario("ana", l_int_idCargo)
         Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.cotizacion, 42)
-        ' Una regla cuyo código no tiene plantilla y otra que sí; quien envía no tiene sesión.
-        Dim l_intV_reglas As Integer() = {f_int_regla("4_sinPlantilla", "Sin plantilla " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion),
-                                          f_int_regla("4_cambioEstado", "Sin sesion " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion)}
+        ' En este orden: una regla sin destinatarios, una cuyo código no tiene plantilla y una que envía.
+        Dim l_intV_reglas As Integer() = {f_int_regla("4_cambioEstado", "Sin destinatarios " & m_str_marca, "doc_documento", {}, 42, enu_subTipoDocumento.cotizacion),
+                                          f_int_regla("4_sinPlantilla", "Sin plantilla " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion),
+                                          f_int_regla("4_cambioEstado", "Enviado " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion)}
         Try
-            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, f_int_usuario("sinsesion", 0, False)))
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, f_int_usuario("envia")))
 
-            Assert.Empty(f_strL_correosApi())
-            Dim l_dtr_sinPlantilla As DataRow = f_dtt_detalleEnvio(l_intV_reglas(0)).Rows(0)
+            Assert.Equal({"Enviado " & m_str_marca}, f_strL_correosApi().Select(Function(c) f_str_campo(c, "Asunto")).ToArray())
+            Dim l_dtr_sinDestinatarios As DataRow = f_dtt_detalleEnvio(l_intV_reglas(0)).Rows(0)
+            Assert.False(CBool(l_dtr_sinDestinatarios("enviado")))
+            Assert.EndsWith(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorServidor") & "El correo no tiene destinatarios válidos<br>", l_dtr_sinDestinatarios("detalleRegistroEnvio").ToString)
+            ' Cada regla guarda solo sus propios errores, y sus direcciones sin la coma final.
+            Dim l_dtr_sinPlantilla As DataRow = f_dtt_detalleEnvio(l_intV_reglas(1)).Rows(0)
             Assert.False(CBool(l_dtr_sinPlantilla("enviado")))
             Assert.Equal(f_str_correo("ana"), l_dtr_sinPlantilla("email"))
             Assert.Equal(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorAplicacion") & Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorPlantilla") & "<br>", l_dtr_sinPlantilla("detalleRegistroEnvio"))
-            Dim l_dtr_sinSesion As DataRow = f_dtt_detalleEnvio(l_intV_reglas(1)).Rows(0)
-            Assert.False(CBool(l_dtr_sinSesion("enviado")))
-            Assert.EndsWith(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "gen_registroEnvio_errorServidor") & "No existe sesion de este usuario para enviar correo<br>", l_dtr_sinSesion("detalleRegistroEnvio").ToString)
+            Dim l_dtr_enviado As DataRow = f_dtt_detalleEnvio(l_intV_reglas(2)).Rows(0)
+            Assert.True(CBool(l_dtr_enviado("enviado")))
+            Assert.Equal(f_str_correo("ana"), l_dtr_enviado("email"))
+            Assert.Equal("", l_dtr_enviado("detalleRegistroEnvio").ToString)
         Finally
             s_borrarReglas(l_intV_reglas)
         End Try

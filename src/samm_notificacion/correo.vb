@@ -192,7 +192,7 @@ Namespace samm_notificacion
         Private Function f_obj_agregarArchivo(p_str_ruta As String) As ArchivosCorreoModel
             Dim l_obj_archivo As New ArchivosCorreoModel
             l_obj_archivo.nombre = p_str_ruta
-            Dim l_strV_array As String() = (p_str_ruta.Split("\"))
+            Dim l_strV_array As String() = (p_str_ruta.Split("\"c, "/"c))
             l_obj_archivo.nombre = l_strV_array.GetValue(l_strV_array.Length - 1)
             l_obj_archivo.base64 = Miscelanea.f_str_convertirArchivoToBase64(p_str_ruta)
             Return l_obj_archivo
@@ -277,7 +277,7 @@ Namespace samm_notificacion
             Dim l_obj_archivo As New ArchivosCorreoModel
             l_obj_archivo.nombre = p_str_ruta
             If p_bol_convertABase64 Then
-                Dim l_strV_array As String() = (p_str_ruta.Split("\"))
+                Dim l_strV_array As String() = (p_str_ruta.Split("\"c, "/"c))
                 l_obj_archivo.nombre = l_strV_array.GetValue(l_strV_array.Length - 1)
                 l_obj_archivo.base64 = Miscelanea.f_str_convertirArchivoToBase64(p_str_ruta)
             End If
@@ -398,7 +398,7 @@ Namespace samm_notificacion
                         End If
                     End If
 
-                    l_str_textoError &= Me.f_str_validarCorreosDestinatarios(l_str_destinatarios)
+                    l_str_textoError = Me.f_str_validarCorreosDestinatarios(l_str_destinatarios)
                     If l_str_textoError = "" Then
                         l_dtt_datosPrincipal.Rows(0)("email_tercero") = l_str_destinatarios.Substring(0, l_str_destinatarios.Length - 1)
                     Else
@@ -440,7 +440,7 @@ Namespace samm_notificacion
 
                     l_str_file_dir = HttpContext.Current.Server.MapPath("~/")
 
-                    l_str_file_dir = l_str_file_dir + "archivos\gen_envioCorreo\" + l_int_id.ToString
+                    l_str_file_dir = Path.Combine(l_str_file_dir, "archivos", "gen_envioCorreo", l_int_id.ToString)
                     If Directory.Exists(l_str_file_dir) Then
                         Dim l_strV_listaArchivos As System.Collections.ObjectModel.ReadOnlyCollection(Of String)
                         l_strV_listaArchivos = My.Computer.FileSystem.GetFiles(l_str_file_dir)

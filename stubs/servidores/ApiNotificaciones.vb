@@ -58,6 +58,10 @@ Namespace Global.servidores
             End If
         End Sub
 
+        Private Shared Function f_str_ultimaParte(ByVal p_str_ruta As String) As String
+            Return p_str_ruta.Substring(p_str_ruta.LastIndexOfAny({"/"c, "\"c}) + 1)
+        End Function
+
         Private Sub s_recibirCorreo(ByVal p_str_canal As String, ByVal p_str_sesion As String, ByVal p_str_json As String, ByVal p_res As HttpListenerResponse)
             Dim l_obj_correo As JObject = JObject.Parse(p_str_json)
             Dim l_strL_para As List(Of String) = f_strL_direcciones(l_obj_correo("Receptores"))
@@ -66,7 +70,8 @@ Namespace Global.servidores
                 s_responderApi(p_res, 200, 400, "El correo no tiene destinatarios válidos")
                 Return
             End If
-            ' Los adjuntos: su nombre es lo que sigue a la última barra; sin base64, la ruta se lee aquí.
+            ' Los adjuntos: con base64, su nombre es el que llega; sin base64, es una ruta que se lee aquí y
+            ' el nombre es lo que sigue a su última barra. Cada archivo se escribe con lo que sigue a la última barra.
             Dim l_lst_adjuntos As New List(Of KeyValuePair(Of String, Byte()))
             If l_obj_correo("Archivos") IsNot Nothing Then
                 For Each l_obj_archivo As JToken In l_obj_correo("Archivos")
@@ -81,7 +86,7 @@ Namespace Global.servidores
                         s_responderApi(p_res, 200, 400, "No se encontró el adjunto " & l_str_nombre)
                         Return
                     End If
-                    l_lst_adjuntos.Add(New KeyValuePair(Of String, Byte())(l_str_nombre.Substring(l_str_nombre.LastIndexOfAny({"/"c, "\"c}) + 1), l_bytV))
+                    l_lst_adjuntos.Add(New KeyValuePair(Of String, Byte())(If(String.IsNullOrEmpty(l_str_base64), f_str_ultimaParte(l_str_nombre), l_str_nombre), l_bytV))
                 Next
             End If
             Dim l_str_cuerpo As String = Encoding.UTF8.GetString(Convert.FromBase64String(CStr(l_obj_correo("Cuerpo"))))
@@ -91,7 +96,7 @@ Namespace Global.servidores
                 Directory.CreateDirectory(l_str_carpeta)
             End SyncLock
             For Each l_par In l_lst_adjuntos
-                File.WriteAllBytes(Path.Combine(l_str_carpeta, l_par.Key), l_par.Value)
+                File.WriteAllBytes(Path.Combine(l_str_carpeta, f_str_ultimaParte(l_par.Key)), l_par.Value)
             Next
             Dim l_sb As New StringBuilder()
             l_sb.AppendLine("Canal: " & p_str_canal)
