@@ -47,7 +47,7 @@ Partial Public Class Documento
             l_str_sql &= f_str_actualizarItemsPreliquidacion(p_int_idPreliquidacion, l_obj_ot, p_int_idUsuario, p_str_eid, p_str_uid)
         Next
 
-        l_str_sql = f_str_guardarDetalleDocumento(f_dtt_validarDatos(l_obj_pre, p_int_idUsuario, Nothing, p_str_eid, p_str_uid), p_int_idPreliquidacion,
+        l_str_sql &= f_str_guardarDetalleDocumento(f_dtt_validarDatos(l_obj_pre, p_int_idUsuario, Nothing, p_str_eid, p_str_uid), p_int_idPreliquidacion,
                                                   p_str_uid, p_str_eid, p_int_idUsuario, l_obj_pre.a_int_id_tipodocumento())
         Return l_str_sql
     End Function

@@ -693,26 +693,32 @@ Public Class Documentos1
 
     <Fact>
     Public Sub DOC_10_cierraVariasOTsEnUnaSolaPreliquidacion()
+        tablas.f_dtt_ejecutarcomando("create procedure if not exists val_docConItems(p_id INT, p_eid VARCHAR(20), p_usuario INT) select case when (select count(*) from doc_itemDocumento where id_documento = p_id and active = 1) = 0 then 'sinItems' else '' end as mensaje")
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTM")
         s_flujo(l_int_subtipo, 23, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado)
+        s_transicion(l_int_subtipo, 23, 24, "Cerrar val_docConItems")
         Dim l_int_pre As Integer = f_int_cotizacion(0, New Random().Next(100000, 999999), 1, 5, 41)
         Dim l_intL_ots As New List(Of Integer)
-        For i As Integer = 1 To 2
+        For i As Integer = 1 To 3
             Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
             l_obj_ot.a_dbl_porcentajeCliente = 100
             Dim l_int_ot As Integer = f_int_documento(l_obj_ot, l_int_subtipo, 23)
-            Dim l_int_item As Integer = f_int_item(l_int_ot, f_int_catalogo("Revisión " & i & " " & l_str_marca, 3), i, 100)
-            tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado = cantidadPlaneado, valorUnitarioEjecutado = valorUnitarioPlaneado where id = " & l_int_item)
+            ' La última no tiene líneas: la validación de su cierre la rechaza.
+            If i < 3 Then
+                Dim l_int_item As Integer = f_int_item(l_int_ot, f_int_catalogo("Revisión " & i & " " & l_str_marca, 3), i, 100)
+                tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado = cantidadPlaneado, valorUnitarioEjecutado = valorUnitarioPlaneado where id = " & l_int_item)
+            End If
             l_intL_ots.Add(l_int_ot)
         Next
         Dim l_dtt_reportes As New DataTable
         l_dtt_reportes.Columns.Add("idOT", GetType(Integer))
         l_dtt_reportes.Columns.Add("URL_reporte", GetType(String))
 
-        Assert.Equal("", Documento.f_str_replicarItemsCierreMasivoOTS(l_int_pre, String.Join(",", l_intL_ots), "Cierre del mes", c_int_usuario, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_uid, l_dtt_reportes))
+        Assert.Equal("val_sinItems", Documento.f_str_replicarItemsCierreMasivoOTS(l_int_pre, String.Join(",", l_intL_ots), "Cierre del mes", c_int_usuario, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_uid, l_dtt_reportes))
 
-        For Each l_int_ot As Integer In l_intL_ots
+        Assert.Equal(23, f_int_estado(l_intL_ots(2)))
+        For Each l_int_ot As Integer In l_intL_ots.Take(2)
             Assert.Equal(24, f_int_estado(l_int_ot))
             Assert.Equal("Cierre del mes", f_dtt_historico(l_int_ot).Rows(0)("notas"))
             ' Cada OT queda como una cabecera con sus líneas debajo.
