@@ -2743,13 +2743,47 @@ INSERT INTO doc_estadoTipoDocumento (id, eid, id_tipoDocumento, estadoTipoDocume
 INSERT INTO doc_prioridadDocumento (eid, prioridadDocumento, prioridadDocumento_codigo, tiempoRespuesta)
   VALUES ('01', 'Alta', 'ALTA', 8), ('01', 'Media', 'MEDIA', 24), ('01', 'Baja', 'BAJA', 72);
 
+-- Los parámetros (gen_config) que lee la librería, para la empresa 01 con el valor con que empieza
+-- una instalación nueva: el neutro o apagado donde el código lo da, el que el código toma cuando
+-- falta, y si no el usual. Varios se leen sin mirar si existen (CInt, CBool, Rows(0), in(...)).
+INSERT INTO gen_config (eid, modulo, config, Valor) VALUES
+  -- general: decimales de cantidades y valores; los adjuntos de las reglas de correo van como archivos.
+  ('01', 'general', 'decimalesFloat', '2'), ('01', 'general', 'archivosEnBD', '0'),
+  -- documentos
+  ('01', 'documentos', 'devolverElementosOT', '0'), ('01', 'documentos', 'administrarContactosXJerarquia', '0'),
+  ('01', 'documentos', 'CotClientesAsociados', '0'), ('01', 'documentos', 'usarSoporteItem', '0'),
+  ('01', 'documentos', 'usarRecordatorio', '0'), ('01', 'documentos', 'encabezadoPreliquidacion', ''),
+  ('01', 'documentos', 'costearValorIngreso', '0'), ('01', 'documentos', 'crearDocAtributoObligatorio', '0'),
+  -- ots: el horario de programación (inicio antes que fin: Documento.4.vb los toma por posición),
+  -- la preliquidación del schema para cliente, distribuidor y fabricante, sin recargos ni horario
+  -- nocturno (HoraFinNocturno, el que rutinas toma cuando falta), cobro de actividades por hora.
+  ('01', 'ots', 'horaInicioProgramacion', '08:00'), ('01', 'ots', 'horaFinProgramacion', '18:00'),
+  ('01', 'ots', 'subtipoPreliquidacionCliente', '5'), ('01', 'ots', 'subtipoPreliquidacionDistribuidor', '5'),
+  ('01', 'ots', 'subtipoPreliquidacionFabricante', '5'), ('01', 'ots', 'aprobarAlCrearOT', '0'),
+  ('01', 'ots', 'consolidaPreliquidacion', ''), ('01', 'ots', 'costeoGastos', '1'), ('01', 'ots', 'cierreOT', ''),
+  ('01', 'ots', 'cobroActividadHora', '1'), ('01', 'ots', 'RecargoFestivo', '0'), ('01', 'ots', 'recargoNocturno', '0'),
+  ('01', 'ots', 'RecargoSabado', '0'), ('01', 'ots', 'HoraInicioNocturno', ''), ('01', 'ots', 'HoraFinNocturno', '06:00'),
+  -- catalogo: costo promedio ponderado en bodega (sin el parámetro el costo queda en -1).
+  ('01', 'catalogo', 'estrategiaCosto', '1'), ('01', 'catalogo', 'manejaAlmacen', '0'), ('01', 'catalogo', 'facturaTodo', ''),
+  -- con: días hábiles de lunes (1) a viernes (5).
+  ('01', 'con', 'crearusuariocon', '0'), ('01', 'con', 'diasDisponibles', '1,2,3,4,5'),
+  ('01', 'con', 'actualizarVisitas', ''), ('01', 'con', 'proyectaSoloAfiliados', '0'),
+  ('01', 'equipos', 'cmm', ''),
+  -- param: campos visibles de equipos, OT y solicitudes ("" no oculta ninguno).
+  ('01', 'param', 'CamposEquipos', ''), ('01', 'param', 'camposOT', ''), ('01', 'param', 'camposSolicitud', ''),
+  ('01', 'tecnicos', 'perfilTecnicoExterno', '0'), ('01', 'tecnicos', 'cargoTecnicoExterno', '0'),
+  -- seguridad: clave sin exigencias ni vencimiento (-1), sesiones de 60 minutos.
+  ('01', 'seguridad', 'claveExigeMayusculas', '0'), ('01', 'seguridad', 'claveExigeNumeros', '0'),
+  ('01', 'seguridad', 'claveExigeSimbolos', '0'), ('01', 'seguridad', 'claveLongitudMinima', '0'),
+  ('01', 'seguridad', 'claveDiasExpiracion', '-1'), ('01', 'seguridad', 'minutosSesion', '60'),
+  -- otros: el envío de correos apagado (noenviarmail) hasta configurar el servidor; puerto SMTP 25.
+  ('01', 'otros', 'correoServidor', 'noenviarmail'), ('01', 'otros', 'correoRemitente', ''),
+  ('01', 'otros', 'correoCertificado', '0'), ('01', 'otros', 'correoPuerto', '25'),
+  ('01', 'otros', 'correoCredenciales', ''), ('01', 'otros', 'proxy', '');
+
 -- Filas de referencia, procedimientos y funciones de cada área.
 
 -- Documentos.
--- El cambio de estado lee devolverElementosOT sin comprobar que exista (Documento.5.vb).
-INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'documentos', 'devolverElementosOT', '0', 1);
--- Los movimientos de inventario y los valores de los ítems redondean a decimalesFloat, leído como entero.
-INSERT INTO gen_config (eid, modulo, config, valor, active) VALUES ('01', 'general', 'decimalesFloat', '2', 1);
 -- Al guardar ítems, un tipo que no puede ser ni mayor ni menor exige la cantidad de la línea padre (Documento.18.vb):
 -- los tipos de documento admiten cualquier cantidad.
 UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1;
@@ -2937,9 +2971,6 @@ INSERT INTO gen_columnaGrilla (tabla, columna, ordenGrilla)
 
 
 -- Notificaciones.
--- Parámetros que el motor de correo lee sin mirar si existen: correoCertificado (el constructor de
--- samm_notificacion.Correo le aplica CBool) y archivosEnBD (Rows(0) al juntar los adjuntos).
-INSERT INTO gen_config (eid, modulo, config, Valor) VALUES ('01', 'otros', 'correoCertificado', '0'), ('01', 'general', 'archivosEnBD', '0');
 -- Los alquileres con el correo de su cliente como email_tercero: la tabla de las reglas de correo
 -- "7_" (notificacionAlquiler), que Correo.f_strenviarCorreoAlquileres lee por su nombre ("v_").
 CREATE VIEW v_notificacionAlquiler AS

@@ -651,6 +651,17 @@ Public Class Documentos1
         l_obj_ot = New doc_documento_ot(l_int_ot, c_int_usuario)
         Assert.Equal("", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, True))
         Assert.Equal("", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, False))
+
+        ' En la empresa 01, con los parámetros de una instalación nueva: una OT que pagan cliente y
+        ' distribuidor avisa por cada uno que falta el flujo a su preliquidación, hasta que existe.
+        Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTP")
+        Dim l_obj_otPagos As New doc_documento_ot(c_int_usuario)
+        l_obj_otPagos.a_dbl_porcentajeCliente = 60
+        l_obj_otPagos.a_dbl_porcentajeDistribuidor = 40
+        l_obj_otPagos = New doc_documento_ot(f_int_documento(l_obj_otPagos, l_int_subtipo, 21), c_int_usuario)
+        Assert.Equal("evaluacionPendientes|faltaequipo|faltaReporte|errorFlujoDocumentoerrorFlujoDocumento|", OT.f_str_permitirCierreOT(l_obj_otPagos, "", Datos.c_str_eid, Datos.c_str_eid, False))
+        s_flujo(l_int_subtipo, 21, 5, 24, enu_replicarItems.ejecutadoAPlaneado)
+        Assert.Equal("evaluacionPendientes|faltaequipo|faltaReporte|", OT.f_str_permitirCierreOT(l_obj_otPagos, "", Datos.c_str_eid, Datos.c_str_eid, False))
     End Sub
 
     <Fact>
