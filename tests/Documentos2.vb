@@ -952,10 +952,7 @@ Public Class Documentos2
     <Fact>
     Public Sub DOC_28_fechaLimiteSegunLaEstrategiaDeLaPrioridad()
         Dim l_str_marca As String = f_str_marca()
-        ' La fecha límite solo se calcula con el horario de programación configurado (sin borrar el que haya).
-        For Each l_par In {({"horaInicioProgramacion", "08:00"}), ({"horaFinProgramacion", "18:00"})}
-            If gen_config.f_dttgen_configes("config='" & l_par(0) & "'", "", "id", c_str_eid).Rows.Count = 0 Then Datos.s_config("ots", l_par(0), l_par(1))
-        Next
+        ' La fecha límite se calcula con el horario de programación que trae el schema.
         Dim l_obj_estrategia As New doc_estrategiaPrioridad(c_int_usuario)
         For Each l_str_dia As String In {"lunes", "martes", "miercoles", "jueves", "viernes", "sabado", "domingo", "festivo"}
             l_obj_estrategia.GetType().GetProperty("a_dat_" & l_str_dia & "Ini_hh").SetValue(l_obj_estrategia, New Date(1900, 1, 1, 8, 0, 0))
