@@ -124,12 +124,6 @@ Public Class Alquileres
               p_int_subtipoOrigen & " and id_estadoTipoDocumento_origen=" & p_int_estadoOrigen & " and id_subTipoDocumento_destino=" & p_int_subtipoDestino & ")")
     End Sub
 
-    ''' <summary>Los parámetros generales que el cambio de estado de un documento lee siempre.</summary>
-    Private Shared Sub s_configCambioEstado()
-        Datos.s_config("documentos", "devolverElementosOT", "0")
-        Datos.s_config("otros", "correoCertificado", "0")
-    End Sub
-
     ''' <summary>Un ítem de catálogo (otro) de un tipo que mueve inventario.</summary>
     Private Shared Function f_int_catalogo(ByVal p_str_nombre As String, ByVal p_dbl_precio As Double, Optional ByVal p_int_periodoAlquiler As Integer = 0) As Integer
         Dim l_obj_tipo As New cat_tipoCatalogo(c_int_u) With {.a_bol_afectaInventario = True}
@@ -442,7 +436,6 @@ Public Class Alquileres
                      doc_Alquiler.f_str_validaralquileres(l_dtt, m_int_alq, c_str_eid))
 
         ' Quitar la reserva cancela la OT del equipo y desactiva sus líneas.
-        s_configCambioEstado()
         s_ok(doc_Alquiler.f_str_eliminarEquipoReservado(l_int_eq1, m_int_alq, True, c_str_eid, c_int_u, c_str_uid))
         Assert.Equal(25, New doc_documento(l_int_ot1, c_int_u).a_int_id_estadoTipoDocumento)
         s_cuenta(0, "equ_detalleAlquiler where active=1 and id_equipo=" & l_int_eq1)
@@ -500,7 +493,6 @@ Public Class Alquileres
 
     <Fact>
     Public Sub ALQ_6_despachaPorOTYValidaLasLecturasAntes()
-        s_configCambioEstado()
         Dim l_int_eq1 As Integer = f_int_eq("O1", 100)
         Dim l_int_eq2 As Integer = f_int_eq("O2", 300)
         Dim l_intV_ots As Integer() = {f_int_ot(l_int_eq1), f_int_ot(l_int_eq2)}
@@ -1088,7 +1080,6 @@ Public Class Alquileres
         s_ok(doc_Alquiler.f_str_puedecerrarDOCALQ(l_int_rs, l_int_alq, f_dat(7, 1), c_int_u, c_str_eid, c_str_uid))
 
         ' Con preliquidaciones del alquiler fechadas después del corte tampoco.
-        Datos.s_config("ots", "subtipoPreliquidacionCliente", "5")
         s_insertar(New doc_documento_cotizacion(c_int_u) With {.a_int_id_subtipoDocumento = 5, .a_int_id_documento = l_int_alq, .a_dat_fecha_fh = f_dat(6, 20)})
         Assert.Equal("val_" & l_str_nomovalq, doc_Alquiler.f_str_puedecerrarDOCOCALQ(l_int_rs, l_int_alq, f_dat(6, 10), c_int_u, c_str_eid, c_str_uid))
         s_cuenta(2, "doc_documentoComentario where cerrada=1 and id_documento=" & l_int_rs)

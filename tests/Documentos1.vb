@@ -667,8 +667,6 @@ Public Class Documentos1
     <Fact>
     Public Sub DOC_9_cierraLaOTConLasPreliquidacionesDeQuienesPagan()
         Dim l_str_marca As String = Datos.f_str_marca()
-        Datos.s_config("ots", "subtipoPreliquidacionCliente", "5")
-        Datos.s_config("ots", "subtipoPreliquidacionDistribuidor", "5")
         Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTC")
         s_transicion(5, 41, 42)
         s_flujo(l_int_subtipo, 23, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado)

@@ -572,7 +572,6 @@ Public Class Notificaciones
 
     <Fact>
     Public Sub DOC_1_elCambioDeEstadoEnviaElCorreoDeSuRegla()
-        If Aplicacion.f_str_parametroGeneral("devolverElementosOT", "documentos", "01") = "" Then Datos.s_config("documentos", "devolverElementosOT", "0")
         Dim l_int_idCargo As Integer = f_int_cargo()
         f_int_usuario("ana", l_int_idCargo)
         f_int_usuario("luis", l_int_idCargo)

@@ -11,15 +11,6 @@ Public Class Programaciones
     Private Const c_str_uid As String = Datos.c_str_uid
 
 #Region "Ayudas"
-    ''' <summary>
-    ''' La configuración que leen estos caminos: la del correo (su constructor) y la del cambio de
-    ''' estado de la OT (devolverElementosOT).
-    ''' </summary>
-    Friend Shared Sub s_configurar()
-        If Aplicacion.f_str_parametroGeneral("correoCertificado", "otros", c_str_eid) = "" Then Datos.s_config("otros", "correoCertificado", "0")
-        If Aplicacion.f_str_parametroGeneral("devolverElementosOT", "documentos", c_str_eid) = "" Then Datos.s_config("documentos", "devolverElementosOT", "0")
-    End Sub
-
     ''' <summary>Una OT (tipo 2, subtipo 2) en el estado dado, con su número.</summary>
     Friend Shared Function f_int_ot(Optional ByVal p_int_estado As Integer = 21, Optional ByVal p_int_idEquipo As Integer = 0, Optional ByVal p_dbl_duracionEstimada As Double = 0) As Integer
         Dim l_obj As New doc_documento_ot(1)
@@ -137,7 +128,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_2_programaDosTecnicosPorActividadEnLaOT()
-        s_configurar()
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_ot As Integer = f_int_ot()
         Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
@@ -172,7 +162,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_3_programaLaOTEnElPrimerEspacioLibreDelMejorTecnico()
-        s_configurar()
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_obj_zona As New gen_zona(1)
         Assert.Equal("", l_obj_zona.f_strInsertar(c_str_uid, c_str_eid))
@@ -220,7 +209,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_4_reprogramaCambiandoTecnicoFechaYActividades()
-        s_configurar()
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
         Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
@@ -257,7 +245,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_4_reprogramaDesdeElTableroAplazandoOParaVariosTecnicos()
-        s_configurar()
         PeticionWeb.s_iniciar()
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
@@ -288,7 +275,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_5_cancelaUnaProgramacionOTodoSuGrupoConElMotivo()
-        s_configurar()
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
         Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
@@ -340,7 +326,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_7_generaProgramacionesRecurrentesYBloquesPorSemanas()
-        s_configurar()
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_coordinador As Integer = Datos.f_int_usuario("c" & l_str_marca)
         Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
@@ -391,7 +376,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_8_programaVariasOTsParaVariosTecnicosEnCadaFecha()
-        s_configurar()
         PeticionWeb.s_iniciar()
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_t1 As Integer = Datos.f_int_usuario("a" & l_str_marca)
@@ -419,7 +403,6 @@ Public Class Programaciones
 
     <Fact>
     Public Sub PRG_9_reparteLasOTsEnLosDiasHabilesDelPeriodo()
-        s_configurar()
         PeticionWeb.s_iniciar()
         Dim l_cul_anterior As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
         Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("es-CO")

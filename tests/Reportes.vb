@@ -17,7 +17,6 @@ Public Class Reportes
         Public inicio As New Date(2024, 3, 4, 8, 0, 0)
 
         Public Sub New()
-            Programaciones.s_configurar()
             ot = Programaciones.f_int_ot()
             t1 = Datos.f_int_usuario("a" & marca, 2, 10000)
             t2 = Datos.f_int_usuario("b" & marca, 2, 20000)
