@@ -16,7 +16,7 @@ Public Class Alquiler
         ' that would all total zero.
         Dim dtt_equipos As DataTable = samm_datos.equ_detalleAlquiler.f_dttequ_detalleAlquileres("id_Alquiler=" & p_obj_alquiler.a_int_id, "1", "sum(valorperiodo) as cantidad", p_eid)
         If dtt_equipos.Rows.Count > 0 Then
-            If dtt_equipos.Rows(0).Item("cantidad") > 0 Then
+            If Not IsDBNull(dtt_equipos.Rows(0).Item("cantidad")) AndAlso dtt_equipos.Rows(0).Item("cantidad") > 0 Then
                 ' Only equipment with a dispatch date after the 1900-01-01 placeholder gets
                 ' payment lines. Equipment that is not yet dispatched is left out of every
                 ' payment.
@@ -37,7 +37,7 @@ Public Class Alquiler
 
                     ' The payment must be inserted first, because the detail lines below read
                     ' objPago.a_int_id as their parent.
-                    strInserto = objPago.f_strInsertar(p_uid, p_eid)
+                    strInserto &= objPago.f_strInsertar(p_uid, p_eid)
                     ' The total is passed by reference. Visual Basic copies a property passed
                     ' ByRef back into the property when the call returns, so the sum of the lines
                     ' lands in a_dbl_valorPorCobrar.
@@ -72,7 +72,7 @@ Public Class Alquiler
             objDetallePago.a_int_id_equipo = row("id_equipo")
             objDetallePago.a_int_id_pagoAlquiler = p_id_pago
             p_valorCobrar += row("valorPeriodo")
-            strInserto = objDetallePago.f_strInsertar(p_uid, p_eid)
+            strInserto &= objDetallePago.f_strInsertar(p_uid, p_eid)
 
         Next
         If strInserto = "" Then
@@ -196,10 +196,10 @@ Public Class Alquiler
         For Each row As DataRow In dtt_detalles.Rows
             Dim objDetalle As New samm_datos.equ_detallePagoAlquiler(row("id"), p_idUsuario)
             objDetalle.a_bol_active = False
-            strInserto = objDetalle.f_strActivar
+            strInserto &= objDetalle.f_strActivar
         Next
         objPago.a_bol_active = False
-        strInserto = objPago.f_strActivar
+        strInserto &= objPago.f_strActivar
         If strInserto = "" Then
             Return strInserto
         Else
@@ -848,9 +848,11 @@ Public Class Alquiler
                             objEquipo.a_dat_ultimaLectura_fh = rowEquipo(0).Item("ultimaLectura")
                         End If
                     End If
-                    ' Unlike f_afiliarEquipo, the trace date here is always taken from
-                    ' ultimaLectura, whether or not the equipment has a meter.
-                    .a_dat_fecha_ff = rowEquipo(0).Item("ultimaLectura")
+                    ' Unlike f_afiliarEquipo, the trace date here is taken from ultimaLectura
+                    ' whenever it holds a valid date, whether or not the equipment has a meter.
+                    If IsDate(rowEquipo(0).Item("ultimaLectura")) Then
+                        .a_dat_fecha_ff = rowEquipo(0).Item("ultimaLectura")
+                    End If
 
                     .a_int_id_equipo = objEquipo.a_int_id
                     .a_int_id_sucursal = objEquipo.a_int_id_sucursal
