@@ -223,10 +223,11 @@ Public Class Aplicacion
             m_dtt_empresas = gen_empresa.f_dttgen_empresas("codigo like '" & Replace(p_eid, "'", "''") & "%'", "codigo", "empresa,codigo", "")
         End If
 
-        For Each dtr_empresa As DataRow In m_dtt_empresas.Rows
+        Dim dtt_listado As DataTable = m_dtt_empresas.Copy()
+        For Each dtr_empresa As DataRow In dtt_listado.Rows
             dtr_empresa.Item("empresa") = dtr_empresa.Item("empresa").ToString.PadLeft(dtr_empresa.Item("empresa").ToString.Length + dtr_empresa.Item("codigo").ToString.Length - 2, ".")
         Next dtr_empresa
-        Return New DataView(m_dtt_empresas, "", "codigo", DataViewRowState.CurrentRows)
+        Return New DataView(dtt_listado, "", "codigo", DataViewRowState.CurrentRows)
     End Function
 
     ' Trae el id del perfil de administrador de la seguridad
