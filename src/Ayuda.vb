@@ -43,7 +43,7 @@ Public Class Ayuda
                         Dim long_nombre As Integer = nombrehtml.Length - nombrehtml.LastIndexOf("\")
                         r("nombrehtml") = p_str_sitioweb & "/ayuda/" & System.Globalization.CultureInfo.CurrentCulture.Name & "/" & nombrehtml.Substring(nombrehtml.LastIndexOf("\") + 1, long_nombre - 1)
                         r("posicion") = int.ToString
-                        ind = p_strV_html(int_arreglo).LastIndexOf(" ", int - 10, 10)
+                        ind = If(int >= 10, p_strV_html(int_arreglo).LastIndexOf(" ", int - 10, Math.Min(10, int - 9)), -1)
                         ind2 = p_strV_html(int_arreglo).IndexOf(" ", int)
                         If f_bool_buscaretiqueta(int, p_strV_html(int_arreglo)) Then
                             If ind <> -1 And (ind2 - ind > 0) Then
