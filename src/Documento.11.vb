@@ -342,12 +342,14 @@ Partial Public Class Documento
         l_obj_ordenT.a_bol_enTaller = p_bol_enTaller
         t_str_error = t_str_error & l_obj_ordenT.f_strInsertar(p_str_uid, p_str_eid, Nothing)
 
-        ' Records the work order's initial state in its state history. The result of this insert
-        ' is not checked.
-        l_obj_estadoTipoDocumento = New doc_documento_estadoTipoDocumento(p_int_idUsuario)
-        l_obj_estadoTipoDocumento.a_int_id_documento = l_obj_ordenT.a_int_id
-        l_obj_estadoTipoDocumento.a_int_id_estadoTipoDocumento = l_obj_ordenT.a_int_id_estadoTipoDocumento
-        l_obj_estadoTipoDocumento.f_strInsertar(p_str_uid, p_str_eid, Nothing)
+        ' Records the work order's initial state in its state history once the work order was
+        ' inserted. The result of this insert is added to t_str_error.
+        If t_str_error = "" Then
+            l_obj_estadoTipoDocumento = New doc_documento_estadoTipoDocumento(p_int_idUsuario)
+            l_obj_estadoTipoDocumento.a_int_id_documento = l_obj_ordenT.a_int_id
+            l_obj_estadoTipoDocumento.a_int_id_estadoTipoDocumento = l_obj_ordenT.a_int_id_estadoTipoDocumento
+            t_str_error = t_str_error & l_obj_estadoTipoDocumento.f_strInsertar(p_str_uid, p_str_eid, Nothing)
+        End If
 
         If t_str_error = "" Then
             t_str_error = t_str_error & f_str_replicarItems(l_obj_ordenT, p_obj_cotizacion, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.planeadoAPlaneado, p_str_uid, p_str_eid, p_int_idUsuario, enu_tipoPreliquidacion.ninguno, False, True)
