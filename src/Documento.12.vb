@@ -86,7 +86,7 @@ Partial Public Class Documento
         v_obj_estado = New samm_datos.doc_documento_estadoTipoDocumento(p_int_idUsuario)
         v_obj_estado.a_int_id_documento = v_obj_requisicion.a_int_id
         v_obj_estado.a_int_id_estadoTipoDocumento = v_obj_requisicion.a_int_id_estadoTipoDocumento
-        v_obj_estado.f_strInsertar(p_str_uid, p_str_eid)
+        t_str_error &= v_obj_estado.f_strInsertar(p_str_uid, p_str_eid)
 
         ' t_str_error is ByRef and only appended to. Any text the caller passed in, or a failed
         ' insert, skips all item, attribute and comment replication below.
@@ -123,18 +123,18 @@ Partial Public Class Documento
 
 
                     ' Flow rows from the order's subtype and current state to the requisition's
-                    ' subtype. Only id_estadoTipoDocumento_origen is read below.
+                    ' subtype. Only id_estadoTipoDocumento_resultado is read below.
                     v_dttr_flujo = samm_datos.doc_flujoDocumento.f_dttdoc_flujoDocumentos("id_subtipoDocumento_origen=" & v_obj_do.a_int_id_subtipoDocumento & _
                                                                                           "and id_subtipoDocumento_destino=" & New samm_datos.doc_documento(v_obj_requisicion.a_int_id, p_int_idUsuario).a_int_id_subtipoDocumento & _
                                                                                           " and id_estadoTipoDocumento_origen=" & v_obj_do.a_int_id_estadoTipoDocumento, _
                                                                                           , "id_estadoTipoDocumento_origen,replicarItems,id_estadoTipoDocumento_resultado", p_str_eid)
 
-                    ' Keeps the origin state of the last flow row. The filter already pins the
-                    ' origin to the order's current state, so every row carries that value. With
-                    ' no matching flow row it stays 0, and 0 is written as the order's state at
-                    ' the next steps.
+                    ' Keeps the result state of the last flow row. The filter already pins the
+                    ' origin to the order's current state. With no matching flow row the order
+                    ' keeps its current state at the next steps.
+                    v_int_idEstadoIn = v_obj_do.a_int_id_estadoTipoDocumento
                     For Each r_obj_item_ori In v_dttr_flujo.Rows
-                        v_int_idEstadoIn = r_obj_item_ori("id_estadoTipoDocumento_origen")
+                        v_int_idEstadoIn = r_obj_item_ori("id_estadoTipoDocumento_resultado")
                     Next
                     v_obj_estadoO = New samm_datos.doc_documento_estadoTipoDocumento(p_int_idUsuario)
 
@@ -161,7 +161,7 @@ Partial Public Class Documento
                     If r_obj_item("id_itemdocumento") = r_obj_item_ori.Item("id_itemdocumento") Then
                         v_obj_doc_ddi = New samm_datos.doc_itemDocumento(r_obj_item.Item("id"), p_int_idUsuario)
                         v_obj_doc_ddi.a_int_id_itemDocumento = r_obj_item_ori.Item("id")
-                        v_obj_doc_ddi.f_strActualizar()
+                        t_str_error &= v_obj_doc_ddi.f_strActualizar()
                         Exit For
                     End If
                 Next
@@ -182,9 +182,8 @@ Partial Public Class Documento
                 v_obj_documento = New samm_datos.doc_documento(p_obj_cotizacion.a_int_id_documento, p_int_idUsuario)
             End If
 
-            ' In this branch the requisition's parent is the quote, so this reloads the quote as a
-            ' plain document for replication.
-            Dim v_obj_docRQ As New samm_datos.doc_documento(v_obj_requisicion.a_int_id_documento, p_int_idUsuario)
+            ' Replication uses the quote, or its parent document when the quote has no items.
+            Dim v_obj_docRQ As samm_datos.doc_documento = v_obj_documento
 
             If f_bol_validarReplicarItems(v_obj_docRQ.a_int_id_subtipoDocumento, _
                                       New samm_datos.doc_documento(v_obj_requisicion.a_int_id, p_int_idUsuario).a_int_id_subtipoDocumento, _
