@@ -45,7 +45,7 @@ Partial Public Class Documento
           ' every call. This happens even when costearValorIngreso is not "1".
           s_limpiarEjecutadoEnItem(v_obj_itemDoc)
           s_PlaneadoAEjecutado(v_obj_itemDoc)
-          v_obj_itemDoc.f_strActualizar()
+          v_str_resultado &= v_obj_itemDoc.f_strActualizar()
 
           v_obj_catalogo = New cat_catalogo(v_dtr_dtr("id_catalogo"), p_int_idUsuario)
 
@@ -267,7 +267,7 @@ Partial Public Class Documento
 
       'Crea la entrada de todos los items con cantidad positiva
       v_obj_entrada = Nothing
-      v_str_resultado = f_str_crearEntrada(p_idOC, p_int_tipoEntrada, p_str_observaciones, v_obj_entrada, p_str_docEntradaCodigo, p_idUsuario, p_str_eid, p_str_uid)
+      If v_str_resultado = "" Then v_str_resultado = f_str_crearEntrada(p_idOC, p_int_tipoEntrada, p_str_observaciones, v_obj_entrada, p_str_docEntradaCodigo, p_idUsuario, p_str_eid, p_str_uid)
 
 
       If v_str_resultado = "" Then
@@ -352,7 +352,7 @@ Partial Public Class Documento
         v_str_resultado &= v_obj_item.f_strActualizar()
       Next
 
-      v_str_resultado = Documento.f_str_validarSalidasRojo(p_idRQ, p_dtt, p_str_eid)
+      If v_str_resultado = "" Then v_str_resultado = Documento.f_str_validarSalidasRojo(p_idRQ, p_dtt, p_str_eid)
       If v_str_resultado = "" Then
         'Crea la salida de todos los items
         v_obj_salida = Nothing
