@@ -29,10 +29,10 @@ Partial Public Class Documento
                     hora_actual = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, Now.Minute - 1, 0)
                 ElseIf Now.Minute > 0 And Now.Minute < 2 Then
                     hora_anterior = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, Now.Minute + 1, 0)
-                    hora_actual = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour - 1, 59, 0)
+                    hora_actual = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, 0, 0).AddMinutes(-1)
                 ElseIf Now.Minute = 0 Then
                     hora_actual = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, 1, 0)
-                    hora_anterior = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour - 1, 59, 0)
+                    hora_anterior = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, 0, 0).AddMinutes(-1)
                 ElseIf Now.Minute = 2 Then
                     hora_anterior = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, Now.Minute + 1, 0)
                     hora_actual = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, 1, 0)
@@ -40,7 +40,7 @@ Partial Public Class Documento
                     hora_anterior = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour + 1, 1, 0)
                     hora_actual = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, Now.Minute - 1, 0)
                 ElseIf Now.Minute = 59 Then
-                    hora_anterior = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour + 1, 0, 0)
+                    hora_anterior = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, 0, 0).AddHours(1)
                     hora_actual = New DateTime(Now.Year, Now.Month, Now.Day, Now.Hour, Now.Minute - 1, 0)
                 End If
 
