@@ -110,9 +110,11 @@ Partial Public Class Documento
                     Else
                         If Not rw_bodega("existencia") Is DBNull.Value Then
                             ' When the caller passes quantities to deliver, the "entregar" value
-                            ' replaces the planned quantity as the amount being taken out.
+                            ' replaces the planned quantity as the amount being taken out. An item
+                            ' missing from that table is not delivered, so nothing is taken out for it.
                             If Not p_dtt_elementosAentregar Is Nothing AndAlso p_dtt_elementosAentregar.Columns.Contains("entregar") Then
-                                cantidadInventario = Math.Round(rw_bodega("existencia"), int_decimalesFloat) - Math.Round(p_dtt_elementosAentregar.Select("id=" & rw_bodega("id_item"))(0)("entregar"), int_decimalesFloat)
+                                cantidadInventario = Math.Round(rw_bodega("existencia"), int_decimalesFloat)
+                                If rws_elemento.Length > 0 Then cantidadInventario -= Math.Round(rws_elemento(0)("entregar"), int_decimalesFloat)
                             Else
                                 cantidadInventario = Math.Round(rw_bodega("existencia"), int_decimalesFloat) - Math.Round(rw_bodega("cantidadPlaneada"), int_decimalesFloat)
                             End If
