@@ -194,9 +194,8 @@ Partial Public Class Documento
                 If dtt_itemsCatalogo.Columns.Contains("vlrbase") Then
                     'validacion de vacio diferente de cadena vacia
                     If drw("vlrbase").ToString <> "" Then
-                        ' CInt rounds to the nearest integer with halves to even, so 12.6 becomes
-                        ' 13 and 12.5 becomes 12.
-                        .a_dbl_vrbase = CInt(drw("vlrbase"))
+                        ' CDbl keeps the decimals, so 12.6 stays 12.6.
+                        .a_dbl_vrbase = CDbl(drw("vlrbase"))
                     End If
                 End If
 
@@ -259,7 +258,7 @@ Partial Public Class Documento
                    
                     ' Only one limit is off here. A quantity that fails the comparison with
                     ' cantidadPadre is stored as -1.
-                    If CDbl(drw("cantidadPadre")) < CDbl(drw("cantidad")) Then                        
+                    If CDbl(drw("cantidadPadre")) >= CDbl(drw("cantidad")) Then
                         .a_dbl_cantidadPlaneado = drw("cantidad")
                     Else
                         
@@ -268,7 +267,7 @@ Partial Public Class Documento
                 Else
                     If Not bol_puedeSerMenor Then
                         
-                        If CDbl(drw("cantidadPadre")) > CDbl(drw("cantidad")) Then                            
+                        If CDbl(drw("cantidadPadre")) <= CDbl(drw("cantidad")) Then
                             itd.a_dbl_cantidadPlaneado = drw("cantidad")
                         Else                            
                             itd.a_dbl_cantidadPlaneado = -1
@@ -308,6 +307,7 @@ Partial Public Class Documento
             For Each drw As Data.DataRow In dtt_itemsNOCatalogo.Rows
                 'CREAR ITEMS DE DOCUMENTO.
                 itd = New capadatos.samm_datos.doc_itemDocumento(drw("id"), p_idUsuario)
+                bol_facturarTodoTempario = False
                 dve_catalogo_tempario.RowFilter = "id_itemDocumento='" & drw("id") & "'"
                 If dve_catalogo_tempario.ToTable.Rows.Count > 0 Then
                     bol_facturarTodoTempario = dve_catalogo_tempario.ToTable.Rows(0)("cat_catalogo.tempario_facturaTodo")
