@@ -125,21 +125,23 @@ Public Overloads Shared Function f_int_tipoPreliquidacion(ByVal p_tipoPre As enu
 End Function
 Private Shared Sub s_redistribuirItems(ByRef p_dttitems As DataTable, ByVal p_obj_OT As capadatos.samm_datos.doc_documento_ot, ByVal p_int_idUsuario As Integer)
     Dim obj_itemdocOT As doc_itemDocumento
+    Dim str_error As String = ""
     If p_obj_OT.a_bol_distribuyeCentros Then
         Dim int_numRows As Integer = p_dttitems.Select("id_catalogo>0").Length
         ' The header percentage is split evenly over the rows with a catalog, then divided by
         ' each item's planned quantity. For example, a client percentage of 30 over 3 catalog
-        ' rows gives 10, and a quantity of 2 gives 5. The loop writes to every row, including
-        ' rows without a catalog.
+        ' rows gives 10, and a quantity of 2 gives 5. The loop writes to every row with a nonzero
+        ' planned quantity, including rows without a catalog, when any catalog row exists.
         Dim dbl_precioPreventa As Double = p_obj_OT.a_dbl_porcentajeCliente / int_numRows
         Dim dbl_precioCliente As Double = p_obj_OT.a_dbl_porcentajeDistribuidor / int_numRows
         Dim dbl_precioProveedor As Double = p_obj_OT.a_dbl_porcentajeFabricante / int_numRows
         For Each row As DataRow In p_dttitems.Rows
             obj_itemdocOT = New doc_itemDocumento(CInt(row.Item("id")), p_int_idUsuario)
+            If int_numRows = 0 OrElse obj_itemdocOT.a_dbl_cantidadPlaneado = 0 Then Continue For
             obj_itemdocOT.a_dbl_porcentajeCliente = dbl_precioPreventa / obj_itemdocOT.a_dbl_cantidadPlaneado
             obj_itemdocOT.a_dbl_porcentajeDistribuidor = dbl_precioCliente / obj_itemdocOT.a_dbl_cantidadPlaneado
             obj_itemdocOT.a_dbl_porcentajeFabricante = dbl_precioProveedor / obj_itemdocOT.a_dbl_cantidadPlaneado
-            obj_itemdocOT.f_strActualizar(Nothing)
+            str_error &= obj_itemdocOT.f_strActualizar(Nothing)
         Next
     Else
         ' Without center distribution, every item copies the header percentages unchanged.
@@ -148,8 +150,11 @@ Private Shared Sub s_redistribuirItems(ByRef p_dttitems As DataTable, ByVal p_ob
             obj_itemdocOT.a_dbl_porcentajeCliente = p_obj_OT.a_dbl_porcentajeCliente
             obj_itemdocOT.a_dbl_porcentajeDistribuidor = p_obj_OT.a_dbl_porcentajeDistribuidor
             obj_itemdocOT.a_dbl_porcentajeFabricante = p_obj_OT.a_dbl_porcentajeFabricante
-            obj_itemdocOT.f_strActualizar(Nothing)
+            str_error &= obj_itemdocOT.f_strActualizar(Nothing)
         Next
+    End If
+    If str_error <> "" Then
+        Throw New Exception("problema al redistribuir items: " & str_error)
     End If
 End Sub
 Private Shared Sub s_preliquidarTempario(ByRef p_dtt_items As DataTable)
@@ -218,9 +223,9 @@ Private Shared Function bln_quitarHijosPreliquidacion(ByVal t_int_idItem As Inte
     If cont = dtt_hijos.Rows.Count Then
         Dim obj_catalogo As New cat_catalogo(New doc_itemDocumento(t_int_idItem, 0).a_int_id_catalogo, 0)
         If obj_catalogo.a_int_id > 0 Then
-            ' An item with a catalog is removed only if its catalog consolidates at
-            ' pre-settlement, even when p_bln_eliminaItemActual is False.
-            If f_bln_consolidarAlPreliquidar(obj_catalogo) Then
+            ' An item with a catalog is removed only below the top call, and only if its
+            ' catalog consolidates at pre-settlement.
+            If p_bln_eliminaItemActual AndAlso f_bln_consolidarAlPreliquidar(obj_catalogo) Then
                 If p_dtt_estructura.Select("id=" & t_int_idItem).Length > 0 Then
                     p_dtt_estructura.Rows.RemoveAt(p_dtt_estructura.Rows.IndexOf(p_dtt_estructura.Select("id=" & t_int_idItem)(0)))
                     ' AcceptChanges commits every pending change in the table, not just this
