@@ -128,6 +128,7 @@ Namespace samm_datos
         telefono = 9
         departamentoSolicitud = 10
         medio = 11
+        contacto = 12
     End Enum
 
     ''' <summary>Campos ocultables del equipo.</summary>

@@ -54,9 +54,8 @@ Partial Public Class Documento
                 Else
                     obj_localizacion.a_int_existencia += _dtr_row("cantidad")
                 End If
-                ' The message is overwritten on every row, so only the result of the last row is
-                ' returned.
-                str = obj_localizacion.f_strActualizar()
+                ' The message of every row is appended, so an error from any row is returned.
+                str &= obj_localizacion.f_strActualizar()
             Else
                 obj_localizacion = New gen_localizacion(p_int_usuario)
                 With obj_localizacion
@@ -72,7 +71,7 @@ Partial Public Class Documento
                     .a_int_existenciaMaxima = p_obj_catalogoBodega.a_dbl_existenciaMaxima
                     ' The new location keeps the name of the location the row points to.
                     .a_str_localizacion = New gen_localizacion(CInt(_dtr_row("id_localizacion")), -1).a_str_localizacion
-                    str = .f_strInsertar(p_str_uid, p_str_eid)
+                    str &= .f_strInsertar(p_str_uid, p_str_eid)
                 End With
             End If
 
@@ -228,7 +227,7 @@ Partial Public Class Documento
                     _str_campos &= "email, "
                 End If
                 'validar si necesita ocultar contacto
-                If f_bln_ocultarCampo(enu_campos.fechaCompromiso, _str_ocultos) Then
+                If f_bln_ocultarCampo(enu_campos.contacto, _str_ocultos) Then
                     _str_campos &= "doc_documento_solicitud_ter_tercero_cliente_contacto, "
                     _str_campos &= "ter_sucursal_contacto, "
                     _str_campos &= "equ_equipo_nombreContacto, "

@@ -999,7 +999,7 @@ Public Class Documentos2
         Assert.False(Documento.f_bol_documentoConAtributosObligatorios(2, c_str_eid))
 
         ' Se muestran todos los campos menos el número de la solicitud (2) y, en la OT, el estado (3).
-        Datos.s_config("param", "camposSolicitud", "1,3,4,5,6,7,8,9,10,11")
+        Datos.s_config("param", "camposSolicitud", "1,3,4,5,6,7,8,9,10,11,12")
         Datos.s_config("param", "camposOT", "1,2,4,5,6,7,8,9,10,11,12,13")
         Assert.Equal("doc_documento_solicitud_doc_estadoTipoDocumento_estadoTipoDocumento_codigo, doc_documento_solicitud_documento_codigo, ", Documento.f_str_camposOcultosSolicitud(c_str_eid))
         Assert.Equal("doc_documento_ot_doc_estadoTipoDocumento_estadoTipoDocumento_codigo, ", OT.f_str_camposOcultos(c_str_eid))
