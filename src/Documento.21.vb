@@ -195,7 +195,7 @@ Partial Public Class Documento
             v_str_resultado = "errorGuardar: " & v_str_resultado
         Else
             v_str_resultado = f_str_accionesAlCrearDocumento(v_obj_doc_documento_cotizacion.a_int_id, p_int_idUsuario, p_str_eid, p_str_uid)
-            If p_int_iddocPadre > 0 Then
+            If v_str_resultado = "" And p_int_iddocPadre > 0 Then
                 Dim documentoPadre As New doc_documento(p_int_iddocPadre, -1)
                 'verifica q el documento padre solo genere una cotizacion del mismo subtipo
                 If documentoPadre.a_int_id_tipodocumento() = 4 Then
@@ -203,7 +203,7 @@ Partial Public Class Documento
                         ' Reloaded from storage so the update carries the values written by the
                         ' insert and the creation actions.
                         v_obj_doc_documento_cotizacion = New doc_documento_cotizacion(v_obj_doc_documento_cotizacion.a_int_id, p_int_idUsuario)
-                        v_obj_doc_documento_cotizacion.a_int_documento_numero = documento_numero
+                        If documento_numero <> "" Then v_obj_doc_documento_cotizacion.a_int_documento_numero = documento_numero
                         v_obj_doc_documento_cotizacion.a_int_id_documento = documentoPadre.a_int_id_documento
                         v_str_resultado = v_obj_doc_documento_cotizacion.f_strActualizar(Nothing)
                     End If
