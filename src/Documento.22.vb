@@ -177,11 +177,11 @@ Partial Public Class Documento
         r_enu_replicarItem = f_int_validaReplicarItemsEnFlujoDocumento(r_obj_doc_Padre.a_int_id_subtipoDocumento, r_obj_doc_Padre.a_int_id_estadoTipoDocumento, r_obj_documento_entrada.a_int_id_subtipoDocumento, p_str_eid)
 
         If r_enu_replicarItem <> enu_replicarItems.sinConfiguracion Then
-            ' This check applies only when the new subtype is 14 and the parent loads as a
-            ' doc_documento_ot. That parent must have an equipment (id_equipo not 0), or the
-            ' insert is skipped.
-            If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 AndAlso TypeOf r_obj_doc_Padre Is doc_documento_ot Then
-                If DirectCast(r_obj_doc_Padre, doc_documento_ot).a_int_id_equipo = 0 Then
+            ' This check applies only when the new subtype is 14 and the parent is a work order,
+            ' loaded as a doc_documento_ot. That parent must have an equipment (id_equipo not 0),
+            ' or the insert is skipped.
+            If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 AndAlso r_obj_doc_Padre.a_int_id_tipodocumento = p_k_enu_tipoDocumento_ot Then
+                If New doc_documento_ot(r_obj_documento_entrada.a_int_id_documento, -1).a_int_id_equipo = 0 Then
                     r_Str_resultado = "OTsinEquipo"
                 End If
             End If
@@ -349,8 +349,8 @@ Partial Public Class Documento
         r_enu_replicarItem = f_int_validaReplicarItemsEnFlujoDocumento(r_obj_doc_Padre.a_int_id_subtipoDocumento, r_obj_doc_Padre.a_int_id_estadoTipoDocumento, r_obj_documento_entrada.a_int_id_subtipoDocumento, p_str_eid)
 
         If r_enu_replicarItem <> enu_replicarItems.sinConfiguracion Then
-            If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 AndAlso TypeOf r_obj_doc_Padre Is doc_documento_ot Then
-                If DirectCast(r_obj_doc_Padre, doc_documento_ot).a_int_id_equipo = 0 Then
+            If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 AndAlso r_obj_doc_Padre.a_int_id_tipodocumento = p_k_enu_tipoDocumento_ot Then
+                If New doc_documento_ot(r_obj_documento_entrada.a_int_id_documento, -1).a_int_id_equipo = 0 Then
                     r_Str_resultado = "OTsinEquipo"
                 End If
             End If
@@ -373,7 +373,7 @@ Partial Public Class Documento
             If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 Then
                 r_Str_resultado = f_str_generarTrazabilidadDocumentoEntrada(p_int_iddocPadre, r_obj_documento_entrada.a_int_id, p_idEquipo, p_int_idUsuario, p_str_eid, p_str_uid)
             End If
-            r_Str_resultado = f_str_accionesAlCrearDocumento(r_obj_documento_entrada.a_int_id, p_int_idUsuario, p_str_eid, p_str_uid)
+            If r_Str_resultado = "" Then r_Str_resultado = f_str_accionesAlCrearDocumento(r_obj_documento_entrada.a_int_id, p_int_idUsuario, p_str_eid, p_str_uid)
         End If
 
         If r_Str_resultado = "" Then
@@ -449,7 +449,8 @@ Partial Public Class Documento
                 End If
             End If
         End If
-        ' The creation actions run in every case, and this call's result is the value returned.
+        ' The creation actions run only when duplication succeeded, and this call's result is the value returned.
+        If r_Str_resultado <> "" Then Return r_Str_resultado
         Return f_str_accionesAlCrearDocumento(p_int_idDocumento, p_int_idUsuario, p_str_eid, p_str_uid)
     End Function
 
