@@ -217,8 +217,8 @@ Partial Public Class Documento
         Dim l_str_tieneParciales As Boolean = False
         Dim l_dtr_registro As DataRow
         Dim l_dtt_doc As DataTable
-        ' Reads with the fixed eid "01" and uses the last row returned.
-        Dim l_doc_Actual As DataTable = samm_datos.doc_documento.f_dttdoc_documentos("id=" & P_int_docActual & " ", , "id_subtipoDocumento as subtipoDocActual", "01")
+        ' Reads with the given eid and uses the last row returned.
+        Dim l_doc_Actual As DataTable = samm_datos.doc_documento.f_dttdoc_documentos("id=" & P_int_docActual & " ", , "id_subtipoDocumento as subtipoDocActual", p_eid)
         If l_doc_Actual.Rows.Count > 0 Then
             l_dtr_registro = l_doc_Actual.Rows(l_doc_Actual.Rows.Count - 1)
             Dim l_int_subtipoDocumento As Integer = CInt(CStr(l_dtr_registro("subtipodocactual")))
@@ -360,9 +360,11 @@ Partial Public Class Documento
                 p_obj_item.a_dbl_valorUnitarioEjecutado = p_obj_item.a_dbl_valorUnitarioPlaneado
             End If
             If p_int_idTipodocumento = p_k_enu_tipoDocumento_ot Then l_str_retorno = str_entregarEnContrato(p_obj_item, p_int_idUsuario)
+            If l_str_retorno <> "" Then Return l_str_retorno
             ' The parent-item link must be set before the insert or update below so that it is
             ' stored with the item.
             l_str_retorno = f_str_enlazarItemPadre(p_obj_item, p_int_idTipodocumento)
+            If l_str_retorno <> "" Then Return l_str_retorno
             If p_obj_item.a_int_id = 0 Then p_obj_item.a_dbl_porciva = New samm_datos.gen_impuesto(l_obj_catalogo.a_int_id_impuesto, 0).a_dbl_valor
 
 
@@ -426,9 +428,16 @@ Partial Public Class Documento
         ' itself.
         If p_obj_item.a_int_id = 0 And l_doc_documento.a_int_id_tipodocumento = p_k_enu_tipoDocumento_requisicion Then
             p_obj_item.a_int_id_documento = l_doc_documentoPadre.a_int_id
+            Dim l_dbl_costoEjecutado As Double = p_obj_item.a_dbl_costoEjecutado
+            Dim l_dbl_cantidadEjecutado As Double = p_obj_item.a_dbl_cantidadEjecutado
+            Dim l_dbl_valorUnitarioEjecutado As Double = p_obj_item.a_dbl_valorUnitarioEjecutado
             s_limpiarEjecutadoEnItem(p_obj_item)
             l_str_retorno = p_obj_item.f_strInsertar(l_doc_documento.f_str_getUid(), l_doc_documento.f_str_getEid())
             p_obj_item.a_int_id_documento = l_doc_documento.a_int_id
+            p_obj_item.a_dbl_costoEjecutado = l_dbl_costoEjecutado
+            p_obj_item.a_dbl_cantidadEjecutado = l_dbl_cantidadEjecutado
+            p_obj_item.a_dbl_valorUnitarioEjecutado = l_dbl_valorUnitarioEjecutado
+            If l_str_retorno <> "" Then Return l_str_retorno
             p_obj_item.a_int_id_itemDocumento = p_obj_item.a_int_id
             p_obj_item.a_int_id = 0
         End If
