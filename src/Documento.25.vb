@@ -154,7 +154,7 @@ Partial Public Class Documento
 
             Dim l_bol_cobroActividadHora As Boolean = (Aplicacion.f_str_parametroGeneral(enu_config.cobroActividadHora.ToString, "ots", p_str_eid) = CStr(1))
 
-            Dim l_dtt_itemDocumento As DataTable = samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("cat_catalogo_id_subtipoCatalogo in (select id from cat_subtipoCatalogo where id_tipocatalogo=" & enu_tipoCatalogo.Actividad & ") and id_documento=" & p_obj_documento.a_int_id, , "id,id_itemDocumento_superior as id_sup,id_catalogo,cantidadPlaneado as cantidad", p_str_eid)
+            Dim l_dtt_itemDocumento As DataTable = samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("cat_catalogo_id_subtipoCatalogo in (select id from cat_subtipoCatalogo where id_tipocatalogo=" & enu_tipoCatalogo.Actividad & ") and id_documento=" & p_obj_documento.a_int_id & " and active=1", , "id,id_itemDocumento_superior as id_sup,id_catalogo,cantidadPlaneado as cantidad", p_str_eid)
             Dim l_dtt_itemDocumento_tempario As DataTable = samm_datos.doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("id_documento=" & p_obj_documento.a_int_id & " and active=1", "[id_catalogo.tempario]", "id,id_itemdocumento,[id_catalogo.tempario] as id_tempario", p_str_eid)
 
             For Each l_dtr_fila As DataRow In l_dtt_itemDocumento_tempario.Rows
@@ -296,11 +296,11 @@ Partial Public Class Documento
             l_dbl_porcentajeSabado = CDbl(Aplicacion.f_str_parametroGeneral(enu_config.RecargoSabado.ToString, "ots", l_str_eidCab)) / 100
             ' Saturday hours that fall on a holiday are taken out, counting from the start of
             ' Saturday, so they are surcharged only as festive.
-            sabado -= Aplicacion.f_dbl_horasFestivas(sabado, f_dat_inicioSabado(p_obj_programacion.a_dat_desde_fh), l_str_eidCab)
+            sabado -= Aplicacion.f_dbl_horasFestivas(sabado, f_dat_inicioSabado(p_obj_programacion.a_dat_desde_fh), l_str_eid)
 
             ' Night hours inside the Saturday span, again counted from the start of Saturday, are
             ' added to the Saturday hours.
-            If sabado > 0 Then sabado += Aplicacion.f_dbl_horasNocturnas(sabado, f_dat_inicioSabado(p_obj_programacion.a_dat_desde_fh), l_str_eidCab)
+            If sabado > 0 Then sabado += Aplicacion.f_dbl_horasNocturnas(sabado, f_dat_inicioSabado(p_obj_programacion.a_dat_desde_fh), l_str_eid)
         End If
 
         Dim l_dbl_valorHoraTemporal As Double = 0
@@ -385,7 +385,7 @@ Partial Public Class Documento
 
             If objcatalogo.a_int_id_tipoCatalogo = enu_tipoCatalogo.Tempario Then
                 ''Verificar en itemDocumentoTempario
-                Dim l_dtt_catalogoTempario As DataTable = samm_datos.doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("[id_catalogo.tempario]=" & p_obj_item.a_int_id_catalogo & " and id_documento=" & p_obj_item.a_int_id_documento, , "id", l_eid)
+                Dim l_dtt_catalogoTempario As DataTable = samm_datos.doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("[id_catalogo.tempario]=" & p_obj_item.a_int_id_catalogo & " and id_documento=" & p_obj_item.a_int_id_documento & " and id_itemDocumento=" & p_obj_item.a_int_id, , "id", l_eid)
                 If l_dtt_catalogoTempario.Rows.Count > 0 Then
                     samm_datos.doc_documento_catalogo_tempario.f_strActivarXID(l_dtt_catalogoTempario.Rows(0)("id"), False, p_int_idUsuario)
                 End If
@@ -445,7 +445,7 @@ Partial Public Class Documento
             l_dtt_hijos = samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("id_itemDocumento_superior=" & p_obj_item.a_int_id & " and id_documento=" & p_obj_item.a_int_id_documento, , "id", p_obj_item.f_str_getEid)
 
             For Each l_dtr_hijo As DataRow In l_dtt_hijos.Rows
-                f_str_eliminarHijos = f_str_eliminarItemDocumento(New samm_datos.doc_itemDocumento(l_dtr_hijo("id"), p_int_idUsuario), p_int_idUsuario)
+                f_str_eliminarHijos &= f_str_eliminarItemDocumento(New samm_datos.doc_itemDocumento(l_dtr_hijo("id"), p_int_idUsuario), p_int_idUsuario)
             Next
         End If
 
