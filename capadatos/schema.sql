@@ -355,7 +355,8 @@ CREATE TABLE `cat_tarifa` (
   `id_cargo` INT NOT NULL DEFAULT 0,
   `precio` DOUBLE NOT NULL DEFAULT 0,
   `prioridad` INT NOT NULL DEFAULT 0,
-  `valorporunidad` DOUBLE NOT NULL DEFAULT 0
+  `valorporunidad` DOUBLE NOT NULL DEFAULT 0,
+  `minimo` DOUBLE NOT NULL DEFAULT 0
 );
 CREATE TABLE `cat_tarifaRango` (
   id INT NOT NULL AUTO_INCREMENT PRIMARY KEY,

@@ -28,16 +28,15 @@ Partial Public Class Documento
                         '---verifico que el producto cargado en el gasto sea el mismo del producto del item que seq quiere facturar
                         If dtr_producto("idCatalogo") = p_obj_item.a_int_id_catalogo Then
                             'buscar producto que no es equipamiento en gastos
-                            If int_contador = 0 Then
+                            If str_detalleGasto = "" Then
                                 str_detalleGasto = dtr_producto("detallegasto")
                             Else
                                 str_detalleGasto += " - " & dtr_producto("detallegasto")
                             End If
                             int_contador = int_contador + 1
                         Else
-                            ' A row with a different catalogue entry resets the count, so the next
-                            ' matching row replaces the text gathered so far instead of appending
-                            ' to it.
+                            ' A row with a different catalogue entry resets the count, but the
+                            ' text gathered so far is kept and the next matching row appends to it.
                             int_contador = 0
                         End If
                     End If
@@ -255,7 +254,7 @@ Partial Public Class Documento
         Dim dtt_itemCobradoTR As DataTable = capadatos.samm_datos.cat_catalogo.f_dttcat_catalogos("catalogo_codigo='" & enu_catalogoPredeterminado.SAMMTF.ToString & "'", "", "id", p_eid)
         If dtt_itemCobradoTR.Rows.Count > 0 Then
             ' Tariffs are sorted by prioridad, and only the first row is applied.
-            Dim dtt_tarifa As DataTable = capadatos.samm_datos.cat_tarifa.f_dttcat_tarifas(f_str_filtroTarifas(p_obj_itemDocumento), "prioridad", "precio,estrategia,id_cargo,valorporunidad", p_eid)
+            Dim dtt_tarifa As DataTable = capadatos.samm_datos.cat_tarifa.f_dttcat_tarifas(f_str_filtroTarifas(p_obj_itemDocumento), "prioridad", "id,eid,precio,estrategia,id_cargo,valorporunidad,minimo", p_eid)
             If dtt_tarifa.Rows.Count > 0 Then
                 Dim dbl_precio As Double = f_dbl_valorCobroTarifa(dtt_tarifa.Rows(0), New capadatos.samm_datos.doc_documento(p_obj_itemDocumento.a_int_id_documento, -1))
                 Dim int_idCatalogo As Integer = dtt_itemCobradoTR.Rows(0)("id")
@@ -303,14 +302,14 @@ Partial Public Class Documento
                         If p_dtr_tarifa("id_cargo") = 0 Then '--- esto para la opcion "cargo del tecnico" (id_cargo=0)
                             dbl_precio += dr_programacion("duracion") * New capadatos.samm_datos.seg_cargo(CInt(dr_programacion("seg_usuario_id_cargo")), -1).a_dbl_valorHora
                         Else                                 '--- Para los cargos fijos           (id_cargo!=0)
-                            dbl_precio += dr_programacion("duracion") * New capadatos.samm_datos.seg_cargo(CInt(p_dtr_tarifa("seg_usuario_id_cargo")), -1).a_dbl_valorHora
+                            dbl_precio += dr_programacion("duracion") * New capadatos.samm_datos.seg_cargo(CInt(p_dtr_tarifa("id_cargo")), -1).a_dbl_valorHora
                         End If
                     Next
                     '-filtro 3.1.2 valor por unidad
                     If p_dtr_tarifa("valorporunidad") Then
                         ' Below the minimum hours, the price becomes a single hour at the tariff's
                         ' cargo rate.
-                        If dbl_horas < p_dtr_tarifa("minimo") Then dbl_precio = New capadatos.samm_datos.seg_cargo(CInt(p_dtr_tarifa("seg_usuario_id_cargo")), -1).a_dbl_valorHora
+                        If dbl_horas < p_dtr_tarifa("minimo") Then dbl_precio = New capadatos.samm_datos.seg_cargo(CInt(p_dtr_tarifa("id_cargo")), -1).a_dbl_valorHora
                     Else ' si es por rangos
                         ' Range bounds are exclusive, so hours equal to rangoinicio or rangofin
                         ' match no range.
