@@ -87,9 +87,11 @@ Partial Public Class Documento
         Dim dtt_temparios As DataTable = capadatos.samm_datos.doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("id_documento=" & p_obj_item.a_int_id_documento, "", "id_itemDocumento,[id_Catalogo.tempario] as idTempario", p_obj_item.f_str_getEid)
         Dim idTempario As Integer = -1
         Dim idItemsuperior As Integer = 0
+        Dim dtr_propias As DataRow() = dtt_temparios.Select("id_itemdocumento=" & p_obj_item.a_int_id)
+        If dtr_propias.Length > 0 Then Return CInt(dtr_propias(0)("idTempario"))
         For Each dtrFila As DataRow In dtt_temparios.Rows
-            ' Rows are checked in table order and the loop stops at the first hit, so a row
-            ' matching the parent can win over a later row matching the item itself.
+            ' Rows are checked in table order and the loop stops at the first hit. A row
+            ' matching the item itself is taken before this loop.
             If dtrFila("id_itemdocumento") = p_obj_item.a_int_id Then
                 idTempario = dtrFila("idTempario")
                 Exit For
@@ -142,12 +144,15 @@ Partial Public Class Documento
 
             For Each dtrFila As DataRow In dttItems.Rows
 
-                ' Both branches return, so only the first child row is examined at each level and
-                ' the search follows that first child downward.
+                ' A matching child is returned at once; otherwise its subtree is searched and the
+                ' next child is tried when nothing is found there.
                 If dtrFila("id_catalogo") = p_obj_catalogo.a_int_id Then
                     Return New capadatos.samm_datos.doc_itemDocumento(dtrFila("id"), p_int_idUsuario)
                 Else
-                    Return f_obj_itemCorrespondienteaTempario(CInt(dtrFila("id")), p_obj_catalogo, p_eid, p_int_idUsuario)
+                    Dim obj_encontrado As Object = f_obj_itemCorrespondienteaTempario(CInt(dtrFila("id")), p_obj_catalogo, p_eid, p_int_idUsuario)
+                    If obj_encontrado IsNot Nothing Then
+                        Return obj_encontrado
+                    End If
                 End If
             Next
         End If
@@ -177,7 +182,7 @@ Partial Public Class Documento
         Dim str_Resultado As String = ""
         If dtt_documentos.Rows.Count = 0 Then
             str_Resultado += capadatos.samm_datos.doc_itemDocumento.f_strActivarXID(p_int_idSuperior, "0", p_int_idUsuario)
-            Return ""
+            Return str_Resultado
         Else
             For Each dtr_fila As DataRow In dtt_documentos.Rows
                 ' Only rows with catalog 0 are descended into. A row with a catalog keeps the
