@@ -118,8 +118,8 @@ Partial Public Class Documento
 
                 ' With cost centres, the quantity is scaled by share over total. For example,
                 ' share 40, quantity 5 and total 200 give 40 * 5 / 200 = 1. IIf evaluates both
-                ' branches, so a zero total yields Infinity or NaN, and the share being above 0
-                ' only decides which result is kept.
+                ' branches, so a zero total yields Infinity or NaN, and only a share above 0 with
+                ' a nonzero total keeps that result; otherwise 0 is kept.
                 Dim dblCantidad As Double
                 Dim dblTotal As Double
 
@@ -130,21 +130,21 @@ Partial Public Class Documento
 
                     Select Case p_tipoPreliquidacion
                         Case enu_tipoPreliquidacion.cliente
-                            obj_itemDocumento.a_dbl_cantidadPlaneado = IIf(obj_itemDocumento.a_dbl_porcentajeCliente > 0, obj_itemDocumento.a_dbl_porcentajeCliente * dblCantidad / dblTotal, 0)
+                            obj_itemDocumento.a_dbl_cantidadPlaneado = IIf(obj_itemDocumento.a_dbl_porcentajeCliente > 0 AndAlso dblTotal <> 0, obj_itemDocumento.a_dbl_porcentajeCliente * dblCantidad / dblTotal, 0)
                         Case enu_tipoPreliquidacion.distribuidor
-                            obj_itemDocumento.a_dbl_cantidadPlaneado = IIf(obj_itemDocumento.a_dbl_porcentajeDistribuidor > 0, obj_itemDocumento.a_dbl_porcentajeDistribuidor * dblCantidad / dblTotal, 0)
+                            obj_itemDocumento.a_dbl_cantidadPlaneado = IIf(obj_itemDocumento.a_dbl_porcentajeDistribuidor > 0 AndAlso dblTotal <> 0, obj_itemDocumento.a_dbl_porcentajeDistribuidor * dblCantidad / dblTotal, 0)
                         Case enu_tipoPreliquidacion.fabricante
-                            obj_itemDocumento.a_dbl_cantidadPlaneado = IIf(obj_itemDocumento.a_dbl_porcentajeFabricante > 0, obj_itemDocumento.a_dbl_porcentajeFabricante * dblCantidad / dblTotal, 0)
+                            obj_itemDocumento.a_dbl_cantidadPlaneado = IIf(obj_itemDocumento.a_dbl_porcentajeFabricante > 0 AndAlso dblTotal <> 0, obj_itemDocumento.a_dbl_porcentajeFabricante * dblCantidad / dblTotal, 0)
                     End Select
 
                 Else
                     Select Case p_tipoPreliquidacion
                         Case enu_tipoPreliquidacion.cliente
-                            obj_itemDocumento.a_dbl_cantidadEjecutado = IIf(obj_itemDocumento.a_dbl_porcentajeCliente > 0, obj_itemDocumento.a_dbl_porcentajeCliente * dblCantidad / dblTotal, 0)
+                            obj_itemDocumento.a_dbl_cantidadEjecutado = IIf(obj_itemDocumento.a_dbl_porcentajeCliente > 0 AndAlso dblTotal <> 0, obj_itemDocumento.a_dbl_porcentajeCliente * dblCantidad / dblTotal, 0)
                         Case enu_tipoPreliquidacion.distribuidor
-                            obj_itemDocumento.a_dbl_cantidadEjecutado = IIf(obj_itemDocumento.a_dbl_porcentajeDistribuidor > 0, obj_itemDocumento.a_dbl_porcentajeDistribuidor * dblCantidad / dblTotal, 0)
+                            obj_itemDocumento.a_dbl_cantidadEjecutado = IIf(obj_itemDocumento.a_dbl_porcentajeDistribuidor > 0 AndAlso dblTotal <> 0, obj_itemDocumento.a_dbl_porcentajeDistribuidor * dblCantidad / dblTotal, 0)
                         Case enu_tipoPreliquidacion.fabricante
-                            obj_itemDocumento.a_dbl_cantidadEjecutado = IIf(obj_itemDocumento.a_dbl_porcentajeFabricante > 0, obj_itemDocumento.a_dbl_porcentajeFabricante * dblCantidad / dblTotal, 0)
+                            obj_itemDocumento.a_dbl_cantidadEjecutado = IIf(obj_itemDocumento.a_dbl_porcentajeFabricante > 0 AndAlso dblTotal <> 0, obj_itemDocumento.a_dbl_porcentajeFabricante * dblCantidad / dblTotal, 0)
                     End Select
 
                 End If
@@ -297,12 +297,14 @@ Partial Public Class Documento
             Dim objItem As capadatos.samm_datos.doc_itemDocumento
             If p_bol_agruparCentros Then
                 'Si se va a agrupar los centros de costo, se crea un item con la descripcion de cada centro de cost y se agrupan los items en él.
+                Dim lst_grupos As New ArrayList
                 For Each drwCentroCosto As DataRow In dttCentroCosto.Rows
                     objItem = New capadatos.samm_datos.doc_itemDocumento(p_int_idUsuario)
                     objItem.a_str_itemDocumento = drwCentroCosto.Item("doc_centroCosto_centroCosto").ToString
                     objItem.a_int_id_documento = p_obj_documentoOrigen.a_int_id
                     objItem.f_strInsertar(p_str_uid, p_str_eid, Nothing)
                     Dim intSuperior As Integer = objItem.a_int_id
+                    lst_grupos.Add(intSuperior)
                     For Each drwItems As DataRow In dttItems.Rows
                         objItem = New capadatos.samm_datos.doc_itemDocumento(drwItems.Item("id"), p_int_idUsuario)
                         If objItem.a_int_id_catalogo > 0 Then
@@ -311,7 +313,7 @@ Partial Public Class Documento
                             ' example, cost 1000 and 30% give 300.
                             objItem.a_dbl_costoPlaneado = (CDbl(drwItems.Item("a_dbl_costoPlaneado")) * (CDbl(drwCentroCosto.Item("porcentaje")) / 100))
                         End If
-                        If objItem.a_int_id_itemDocumento_superior = 0 Then
+                        If objItem.a_int_id_itemDocumento_superior = 0 OrElse lst_grupos.Contains(objItem.a_int_id_itemDocumento_superior) Then
                             objItem.a_int_id_itemDocumento_superior = intSuperior
                         End If
                         ' The flag is set once outside the centre loop. Only the first item of the
@@ -321,7 +323,7 @@ Partial Public Class Documento
                             bolPrimerElemento = False
                             objItem.f_strActualizar(Nothing)
                         Else
-                            If objItem.a_int_id_itemDocumento_superior > 0 Then
+                            If objItem.a_int_id_itemDocumento_superior > 0 AndAlso objItem.a_int_id_itemDocumento_superior <> intSuperior Then
                                 ' The parent must already be in p_intV_origen. IndexOf returns -1
                                 ' otherwise, and the ArrayList indexer throws.
                                 objItem.a_int_id_itemDocumento_superior = p_intV_nuevo(p_intV_origen.IndexOf(objItem.a_int_id_itemDocumento_superior))
@@ -362,7 +364,7 @@ Partial Public Class Documento
                                 objItem.a_dbl_costoPlaneado = (CDbl(drwItems.Item("a_dbl_costoPlaneado")) * (CDbl(drwCentroCosto.Item("porcentaje")) / 100))
                             End If
                             If objItem.a_int_id_itemDocumento_superior > 0 Then
-                                objItem.a_int_id_itemDocumento_superior = p_intV_nuevo(p_intV_origen.IndexOf(objItem.a_int_id_itemDocumento_superior))
+                                objItem.a_int_id_itemDocumento_superior = p_intV_nuevo(p_intV_origen.LastIndexOf(objItem.a_int_id_itemDocumento_superior))
                             End If
                             objItem.a_int_id_documento = p_obj_documentoOrigen.a_int_id
                             p_intV_origen.Add(objItem.a_int_id)
