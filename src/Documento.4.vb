@@ -39,7 +39,7 @@ Partial Public Class Documento
                 objEstadoDocumento.a_int_orden = CInt(dtr_oden("orden")) + 1
                 r_str_msg &= objEstadoDocumento.f_strActualizar()
             Next
-        Else
+        ElseIf dst_documentos.Rows.Count > 0 Then
             ' No state sits at or after the requested order, so the new state goes after the
             ' highest one. Rows(0) is the highest because of the "orden desc" sort. With a maximum
             ' of 3 it gets 4.
@@ -213,7 +213,7 @@ Partial Public Class Documento
         ' Both config rows must exist, because Rows(1) is read next to Rows(0). The dd/MM/yyyy
         ' text is read by CDate with the current culture, so that culture must put the day first.
         dtt_configProgramacion = gen_config.f_dttgen_configes("config='horaFinProgramacion' or config='horaInicioProgramacion'", "", "Valor", str_eid)
-        If Not dtt_configProgramacion Is Nothing AndAlso dtt_configProgramacion.Rows.Count > 0 Then
+        If Not dtt_configProgramacion Is Nothing AndAlso dtt_configProgramacion.Rows.Count > 1 Then
             ' Comparing with Nothing means comparing with Date.MinValue, so any convertible time
             ' passes. In effect the check needs a non-empty value that CDate can read.
             If dtt_configProgramacion.Rows(0)("Valor") <> "" AndAlso _
@@ -310,6 +310,7 @@ Partial Public Class Documento
                 If p_obj_documento.a_int_id_tipodocumento = 6 And p_obj_documento.a_int_id_documento > 0 And New capadatos.samm_datos.doc_documento(p_obj_documento.a_int_id_documento, -1).a_int_id_tipodocumento = 2 Then
                     r_str_msg = capadatos.samm_datos.doc_documento.f_str_ajustarCantidadesCostosejecutados(p_obj_documento.a_int_id_documento)
                 End If
+                If r_str_msg <> "" Then Return r_str_msg
                 Dim OBJSamm_notificacion As New samm_notificacion.Correo(Aplicacion.f_str_sitioWeb, p_eid)
                 'Agrega el estado al histórico
                 r_str_msg = f_str_agregarHistorico(p_obj_documento, p_int_idEstado, p_eid, p_uid, p_int_idUsuario, p_str_notas, p_bol_comentario)
