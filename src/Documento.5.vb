@@ -56,9 +56,8 @@ Partial Public Class Documento
                 l_str_SPFinal = l_dtt_estadoSPFinal.Rows(0)("sp_ejecucionfinal").ToString
             End If
         End If
-        ' With no reason selected, -1 keeps the IN list from being empty, which would be invalid
-        ' SQL.
-        Dim l_dtt_configuraciones As DataTable = doc_motivoestado.f_dttdoc_motivoestados("id_estadoTipoDocumento in (" & If(p_obj_documento.a_int_id_motivoestado = 0, -1, p_obj_documento.a_int_id_motivoestado) & ")", "", "id,id_estadoTipoDocumento,motivoEstado", p_eid)
+        ' Reasons configured for the target state.
+        Dim l_dtt_configuraciones As DataTable = doc_motivoestado.f_dttdoc_motivoestados("id_estadoTipoDocumento in (" & l_obj_estado.a_int_id & ")", "", "id,id_estadoTipoDocumento,motivoEstado", p_eid)
 
         Dim l_dtt_flujoDocumento As DataTable
         ' This check replaces whatever f_str_ejecutarValidacion returned. The reason check below
@@ -177,9 +176,11 @@ Partial Public Class Documento
                     'crear las salidas y actualiza el costo
                     Call f_str_actualizarBodegaItems(l_obj_traslado.a_int_id, l_obj_traslado.a_int_id_bodega_origen, p_eid, p_int_idUsuario)
                     l_str_retorno = f_str_actualizarExistencias(p_obj_documento.a_int_id, True, p_eid, p_uid, p_int_idUsuario, l_str_eidEstadoActual, l_dtt_detallesAlquiler)
-                    'crear las entradas y actualiza el costo
-                    Call f_str_actualizarBodegaItems(l_obj_traslado.a_int_id, l_obj_traslado.a_int_id_bodega_destino, p_eid, p_int_idUsuario)
-                    l_str_retorno = f_str_actualizarExistencias(p_obj_documento.a_int_id, False, p_eid, p_uid, p_int_idUsuario, l_str_eidEstadoActual, l_dtt_detallesAlquiler)
+                    If l_str_retorno = "" Then
+                        'crear las entradas y actualiza el costo
+                        Call f_str_actualizarBodegaItems(l_obj_traslado.a_int_id, l_obj_traslado.a_int_id_bodega_destino, p_eid, p_int_idUsuario)
+                        l_str_retorno = f_str_actualizarExistencias(p_obj_documento.a_int_id, False, p_eid, p_uid, p_int_idUsuario, l_str_eidEstadoActual, l_dtt_detallesAlquiler)
+                    End If
                 Else
                     l_str_retorno = f_str_actualizarExistencias(p_obj_documento.a_int_id, l_obj_tipoDocumento.a_bol_esSalida, p_eid, p_uid, p_int_idUsuario, l_str_eidEstadoActual, l_dtt_detallesAlquiler)
                 End If
@@ -257,15 +258,17 @@ Partial Public Class Documento
                 If p_obj_documento.a_int_id_tipodocumento = 6 And p_obj_documento.a_int_id_documento > 0 And (New doc_documento(p_obj_documento.a_int_id_documento, -1)).a_int_id_tipodocumento = 2 Then
                     l_str_retorno = doc_documento.f_str_ajustarCantidadesCostosejecutados(p_obj_documento.a_int_id_documento)
                 End If
-                Dim l_obj_correo As New samm_notificacion.Correo(Aplicacion.f_str_sitioWeb, p_eid)
-                'Agerar historico
-                l_str_retorno = f_str_agregarHistorico(p_obj_documento, p_int_idEstado, p_eid, p_uid, p_int_idUsuario, p_str_notas, p_bol_comentario)
+                If l_str_retorno = "" Then
+                    Dim l_obj_correo As New samm_notificacion.Correo(Aplicacion.f_str_sitioWeb, p_eid)
+                    'Agerar historico
+                    l_str_retorno = f_str_agregarHistorico(p_obj_documento, p_int_idEstado, p_eid, p_uid, p_int_idUsuario, p_str_notas, p_bol_comentario)
 
-                If l_obj_correo.f_bol_validarEnviodeCorreos Then
-                    ' The mail result is not kept, so a failed notice does not stop the later
-                    ' steps. At the remission notice further down it is kept, and a failure there
-                    ' does stop them.
-                    l_obj_correo.f_str_enviarCorreoCambioEstado(p_obj_documento, p_eid, p_uid, p_int_idUsuario, p_dtt_correosAlternativos, p_strV_rutaReporte, p_strV_rutaAdjuntos, p_str_responderA)
+                    If l_obj_correo.f_bol_validarEnviodeCorreos Then
+                        ' The mail result is not kept, so a failed notice does not stop the later
+                        ' steps. At the remission notice further down it is kept, and a failure there
+                        ' does stop them.
+                        l_obj_correo.f_str_enviarCorreoCambioEstado(p_obj_documento, p_eid, p_uid, p_int_idUsuario, p_dtt_correosAlternativos, p_strV_rutaReporte, p_strV_rutaAdjuntos, p_str_responderA)
+                    End If
                 End If
 
             End If
