@@ -65,7 +65,7 @@ Partial Public Class Documento
 	Public Function f_str_consumirPuntoIntegracionXEstadoDocumento(ByVal p_obj_documento As doc_documento, ByVal p_int_idEstado As Integer, ByVal p_str_notas As String, ByVal p_bol_comentario As Boolean, ByVal p_str_token As String, ByVal p_int_idUsuario As Integer, ByVal p_eid As String, ByVal p_uid As String) As String
 
 		' The history row is inserted first because its id is needed below. The integration point
-		' is called only when that insert, or the comment insert, returned no message.
+		' is called only when neither that insert nor the comment insert returned a message.
 		Dim ls_msg As String = f_str_agregarHistorico(p_obj_documento, p_int_idEstado, p_eid, p_uid, p_int_idUsuario, p_str_notas, p_bol_comentario)
 
 		If String.IsNullOrEmpty(ls_msg) Then
@@ -127,48 +127,48 @@ Partial Public Class Documento
 		Dim l_obj_ItemALQ As alq_detallealquiler_itemdocumento = Nothing
 		Dim l_obj_detalleALQ As equ_detalleAlquiler = Nothing
 		Dim l_obj_equipo As equ_equipo = Nothing
+		Dim ls_msg As String = ""
 
-		If l_dtt_informacionItemALQ.Rows.Count > 0 Then
+		For Each l_dr_itemALQ As DataRow In l_dtt_informacionItemALQ.Rows
 
-			l_obj_ItemALQ = New alq_detallealquiler_itemdocumento(l_dtt_informacionItemALQ.Rows(0)("id"), p_int_idUsuario)
+			l_obj_ItemALQ = New alq_detallealquiler_itemdocumento(l_dr_itemALQ("id"), p_int_idUsuario)
 			l_obj_detalleALQ = New equ_detalleAlquiler(l_obj_ItemALQ.a_int_id_detallealquiler, p_int_idUsuario)
 			l_obj_equipo = New equ_equipo(l_obj_detalleALQ.a_int_id_equipo, p_int_idUsuario)
 
 
 			' If the items have rental details in state 2 (dispatched), the reservation is
 			' reverted to state 1 and the dispatch date is reset to 1/1/1900.
-			Select Case l_dtt_informacionItemALQ.Select("equ_detalleAlquiler_estadoalquiler = 2").Length
-				Case Is > 0
+			Select Case CInt(l_dr_itemALQ("equ_detalleAlquiler_estadoalquiler"))
+				Case 2
 					'Revierto la reserva de los equipos tomados
 					l_obj_ItemALQ.a_bol_active = False
-					l_obj_ItemALQ.f_strActualizar(Nothing)
+					ls_msg &= l_obj_ItemALQ.f_strActualizar(Nothing)
 
 					l_obj_detalleALQ.a_int_estadoalquiler = 1
 					l_obj_detalleALQ.a_str_detalleAlquiler_codigo = enu_estadosAlquiler.RES.ToString
 					l_obj_detalleALQ.a_dat_fechaDespacho_ff = #1/1/1900#
-					l_obj_detalleALQ.f_strActualizar(Nothing)
+					ls_msg &= l_obj_detalleALQ.f_strActualizar(Nothing)
 
 			End Select
 
-			' This runs after the state 2 block and uses the same objects, all taken from the
-			' first row. When both states are present, the detail ends in state 2 / ALQ with both
-			' dates reset.
-			Select Case l_dtt_informacionItemALQ.Select("equ_detalleAlquiler_estadoalquiler = 3").Length
-				Case Is > 0
+			' This runs for the same row and uses the objects built from it. A row in state 3 has
+			' its return reverted to state 2 / ALQ and its return date reset.
+			Select Case CInt(l_dr_itemALQ("equ_detalleAlquiler_estadoalquiler"))
+				Case 3
 					'Revierto la devolucion de los equipos retomados
 					l_obj_ItemALQ.a_bol_active = False
-					l_obj_ItemALQ.f_strActualizar(Nothing)
+					ls_msg &= l_obj_ItemALQ.f_strActualizar(Nothing)
 					l_obj_detalleALQ.a_int_estadoalquiler = 2
 					l_obj_detalleALQ.a_str_detalleAlquiler_codigo = enu_estadosAlquiler.ALQ.ToString
 					l_obj_detalleALQ.a_dat_fechaDevolucion_ff = #1/1/1900#
-					l_obj_detalleALQ.f_strActualizar(Nothing)
+					ls_msg &= l_obj_detalleALQ.f_strActualizar(Nothing)
 
 			End Select
 
-		End If
+		Next
 
-		' Always returns empty. Errors from the updates above are not reported.
-		Return ""
+		' Returns the messages of the updates above joined together; empty when none failed.
+		Return ls_msg
 	End Function
 
 	''' <summary>
@@ -232,7 +232,7 @@ Partial Public Class Documento
 
 	''' <summary>
 	''' Inserts a state history row and, optionally, a comment. With p_bol_comentario set and notes
-	''' present, the comment insert result replaces the history insert result as the return value.
+	''' present, the comment insert result is appended to the history insert result in the return value.
 	''' </summary>
 	Public Function f_str_agregarHistorico(ByVal p_obj_documento As doc_documento, ByVal p_int_idEstado As Integer, ByVal p_eid As String, ByVal p_uid As String, ByVal p_int_idUsuario As Integer, ByVal p_str_notas As String, ByVal p_bol_comentario As Boolean) As String
 		Dim ls_msg As String = ""
@@ -274,7 +274,7 @@ Partial Public Class Documento
 				' parentheses when the document has a motive greater than 0.
 				l_obj_documentoComentario.a_str_documentoComentario = New doc_estadoTipoDocumento(p_int_idEstado, -1).a_str_estadoTipoDocumento & IIf(p_obj_documento.a_int_id_motivoestado > 0, "(" & New doc_motivoestado(p_obj_documento.a_int_id_motivoestado, -1).a_str_motivoestado & ")", "")
 				l_obj_documentoComentario.a_str_comentario = p_str_notas
-				ls_msg = l_obj_documentoComentario.f_strInsertar(p_uid, p_eid, Nothing)
+				ls_msg &= l_obj_documentoComentario.f_strInsertar(p_uid, p_eid, Nothing)
 				l_obj_documentoComentario = Nothing
 
 			End If
@@ -338,12 +338,13 @@ Partial Public Class Documento
 					Dim l_dtt_itemBodega As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & p_obj_documento.a_int_id, "id_bodega", "distinct id_bodega", p_eid)
 					If l_dtt_itemBodega.Rows.Count > 0 Then
 						Dim l_dtt_bodegaUsuario As DataTable = gen_bodega_usuario.f_dttgen_bodega_usuarios("active=1 and id_usuario=" & p_int_usuario & " and id_bodega in (" & Miscelanea.f_str_campoToComas(l_dtt_itemBodega, "id_bodega", ",") & ")" & l_str_validacionBodega, "", "id,gen_bodega_bodega", p_eid)
+						Dim l_str_arregloBodegas As String = ""
 						If l_dtt_bodegaUsuario.Rows.Count > 0 Then
-							Dim l_str_arregloBodegas As String = ""
 							Dim l_dtt_bodegas As DataTable = gen_bodega_usuario.f_dttgen_bodega_usuarios("active=1 and id_usuario=" & p_int_usuario & l_str_validacionBodega, "id_bodega", " distinct id_bodega ", p_eid)
 							For Each l_dr_bodega As DataRow In l_dtt_bodegas.Rows
 								l_str_arregloBodegas &= "," & l_dr_bodega("id_bodega")
 							Next
+						End If
 							If l_str_arregloBodegas <> "" Then
 								' Drops the leading comma, for example ",3,5" becomes "3,5".
 								l_str_arregloBodegas = l_str_arregloBodegas.Remove(0, 1)
@@ -395,7 +396,6 @@ Partial Public Class Documento
 								l_dtv_itemDoc = Nothing
 
 							End If
-						End If
 					End If
 				End If
 			End If

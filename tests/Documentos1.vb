@@ -301,6 +301,11 @@ Public Class Documentos1
         Dim l_str_marca As String = Datos.f_str_marca()
         Dim l_int_cat As Integer = f_int_catalogo("Andamio " & l_str_marca)
         Dim l_int_bodega As Integer = f_int_bodega(True, l_int_cat, 20, 10)
+        ' El usuario mueve la bodega, que está en una sucursal para alquiler.
+        Dim l_int_patio As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Patio " & l_str_marca), "Patio " & l_str_marca)
+        tablas.f_dtt_ejecutarcomando("update ter_sucursal set paraAlquiler=1 where id=" & l_int_patio)
+        tablas.f_dtt_ejecutarcomando("update gen_bodega set id_sucursal=" & l_int_patio & " where id=" & l_int_bodega)
+        tablas.f_dtt_ejecutarcomando("insert into gen_bodega_usuario (eid, uid, active, id_bodega, id_usuario) values ('01', 'lic', 1, " & l_int_bodega & ", " & c_int_usuario & ")")
         Dim l_int_alquiler As Integer = f_int_documento(New doc_documento_alquiler(c_int_usuario), 16, 91)
         Dim l_int_salida As Integer = f_int_documento(New doc_documento_salida(c_int_usuario), 7, 61, l_int_alquiler)
         f_int_item(l_int_salida, l_int_cat, 5, 10, l_int_bodega)
