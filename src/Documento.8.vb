@@ -16,18 +16,19 @@ Partial Public Class Documento
         Dim l_str_resultado As String = ""
         Dim l_obj_nuevoItem As doc_itemDocumento
         Dim l_obj_itemPadre As doc_itemDocumento
+        Dim l_dbl_incremento As Double
         For Each dr As DataRow In p_dtt_items.Rows
             l_obj_nuevoItem = New doc_itemDocumento(CInt(dr("id")), p_int_idUsuario)
+            l_dbl_incremento = l_obj_nuevoItem.a_dbl_cantidadEjecutado
             Do While l_obj_nuevoItem.a_int_id_itemDocumento > 0
                 l_obj_itemPadre = New doc_itemDocumento(l_obj_nuevoItem.a_int_id_itemDocumento, p_int_idUsuario)
                 With l_obj_itemPadre
-                    .a_dbl_cantidadEjecutado += l_obj_nuevoItem.a_dbl_cantidadEjecutado
+                    .a_dbl_cantidadEjecutado += l_dbl_incremento
                 End With
 
                 l_str_resultado &= f_str_guardarItemDocumento(l_obj_itemPadre, False, p_uid, p_eid, p_int_idUsuario, True, 0, "")
-                ' The parent is read again after saving. The next step then adds the parent's
-                ' stored executed total, not only the increment from this step, and follows the
-                ' parent's own link.
+                ' The parent is read again after saving. The next step adds the same increment
+                ' and follows the parent's own link.
                 l_obj_nuevoItem = New doc_itemDocumento(l_obj_itemPadre.a_int_id, p_int_idUsuario)
                 If New doc_documento(l_obj_nuevoItem.a_int_id_documento, p_int_idUsuario).a_int_id_tipodocumento = enu_doc_tipoDoc.espacio_trabajo Then
                     ' Clearing the link only in memory ends the loop. The work-space item is
@@ -190,7 +191,7 @@ Partial Public Class Documento
                         ' this system hang under it.
                         l_int_idItemSubtipo = l_obj_itemPadre.a_int_id
                         ' Restarts subtype grouping under each new system item.
-                        l_int_subtipoPadre = 0
+                        l_int_subtipoPadre = -1
                         l_int_idSubtipo = l_dr_tempario("id_subtipoCatalogo")
                         If Not l_int_subtipoPadre = l_int_idSubtipo Then
                             l_obj_subtipoCatalogo = New cat_subtipoCatalogo(l_int_idSubtipo, p_idUsuario)
