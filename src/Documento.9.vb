@@ -227,9 +227,9 @@ Partial Public Class Documento
                             drw.Item("descuento") = New doc_itemDocumento(CInt(drw.Item("id")), -1).a_dbl_porcdto
                         End If
                     End If
-                    ' Limits of 0 mean no commission range was found. If either limit is 0, the
+                    ' Limits of 0 mean no commission range was found. If both limits are 0, the
                     ' children keep their discount without clamping.
-                    If t_dbl_maximo <> 0 And t_dbl_minimo <> 0 Then
+                    If t_dbl_maximo <> 0 Or t_dbl_minimo <> 0 Then
                         If CDbl(drw.Item("descuento")) > t_dbl_maximo Then
                             drw.Item("descuento") = t_dbl_maximo
                         End If
