@@ -80,7 +80,7 @@ Partial Public Class Documento
                     l_str_sql = f_str_totalizarDocumento(p_obj_documento_destino.a_int_id, False, p_str_eid, p_int_idUsuario)
                 Else
                     l_str_sql = f_str_guardarDetalleDocumento(p_obj_documento_destino.a_int_id, p_str_uid, p_str_eid, p_int_idUsuario, p_obj_documento_destino.a_int_id_tipodocumento, p_bol_aprobarCotizacion)
-                    l_str_sql = f_str_totalizarDocumento(p_obj_documento_destino.a_int_id, True, p_str_eid, p_int_idUsuario)
+                    If l_str_sql = "" Then l_str_sql = f_str_totalizarDocumento(p_obj_documento_destino.a_int_id, True, p_str_eid, p_int_idUsuario)
                 End If
 
 
@@ -170,7 +170,7 @@ Partial Public Class Documento
                 ' The id is cleared after loading the origin attribute, so the record is inserted
                 ' under the destination document rather than saved over the origin.
                 l_doc_documentoAtributo.a_int_id = 0
-                l_doc_documentoAtributo.f_strInsertar(p_str_uid, p_str_eid)
+                l_str_sql &= l_doc_documentoAtributo.f_strInsertar(p_str_uid, p_str_eid)
             End If
 
         Next
@@ -206,7 +206,7 @@ Partial Public Class Documento
                 l_doc_documentoAtributo = New doc_documentoAtributo(l_dtr_doc_atributo.Item("id"), p_int_idUsuario)
                 l_doc_documentoAtributo.a_int_id_documento = p_obj_documento_destino.a_int_id
                 l_doc_documentoAtributo.a_int_id = 0
-                l_doc_documentoAtributo.f_strInsertar(p_str_uid, p_str_eid)
+                l_str_sql &= l_doc_documentoAtributo.f_strInsertar(p_str_uid, p_str_eid)
             End If
 
         Next
