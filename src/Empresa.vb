@@ -35,17 +35,26 @@ Public Class Empresa
                         v_obj_configuracion = New capadatos.samm_datos.gen_config(v_drw_fila("id"), p_int_idUsuario)
                         If p_bol_eliminar Then
                             v_obj_configuracion.a_bol_active = False
-                            v_obj_configuracion.f_strActivar(Nothing)
+                            v_str_resultado = v_obj_configuracion.f_strActivar(Nothing)
                         Else
                             ' A new uid is generated so the copy does not clash with the original
                             ' row.
-                            v_obj_configuracion.f_strInsertar(v_obj_configuracion.f_str_getUid, p_str_NuevoEID, Nothing)
+                            v_str_resultado = v_obj_configuracion.f_strInsertar(v_obj_configuracion.f_str_getUid, p_str_NuevoEID, Nothing)
+                        End If
+                        If v_str_resultado <> "" Then
+                            Exit For
                         End If
                     Next
+                    If v_str_resultado <> "" Then
+                        Exit For
+                    End If
                 End If
             Else
                 If p_bol_eliminar Then
                     v_str_resultado = capadatos.samm_datos.tablas.f_str_actualizarXEID(v_drw_tablaItem("tabla").ToString, "eid", p_str_ViejoEID, p_str_NuevoEID)
+                    If v_str_resultado <> "" Then
+                        Exit For
+                    End If
                 End If
             End If
         Next
