@@ -16,14 +16,14 @@ Partial Public Class Equipo
         ' every OT and checklist.
         If p_int_idOT > 0 Then l_str_condicionOT = " and [id_documento.ot]=" & p_int_idOT
         If p_int_idCheckList > 0 Then l_str_condicionCheckList = " and id_pruebaCheckList=" & p_int_idCheckList
-        Dim l_dtv_atributosEquipo As New DataView(equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & p_int_idEquipo & l_str_condicionOT & l_str_condicionCheckList, "", "id,id_atributo,equipoAtributo,id_opcionAtributo,equ_opcionatributo_opcionatributo as valorOpcion,fecha_ff as fecha", p_str_eid))
+        Dim l_dtv_atributosEquipo As New DataView(equ_equipoAtributo.f_dttequ_equipoAtributos("id_equipo=" & p_int_idEquipo & l_str_condicionOT & l_str_condicionCheckList, "fecha_ff desc", "id,id_atributo,equipoAtributo,id_opcionAtributo,equ_opcionatributo_opcionatributo as valorOpcion,fecha_ff as fecha", p_str_eid))
         Dim i As Integer
         p_dtt.Columns.Add("id", GetType(Integer))
         p_dtt.Columns.Add("fechaToma", GetType(Date))
         p_dtt.Columns.Add("atributo", GetType(String))
         For Each row As DataRow In p_dtt.Rows
             ' Only the first row of the view is read for id, option, text and date. The data layer
-            ' is given no sort, so which value counts as first follows its row order.
+            ' sorts by date, newest first, so the first row is the latest stored value.
             l_dtv_atributosEquipo.RowFilter = "id_atributo=" & row.Item("id_atributo")
             row.Item("valor") = ""
             ' Single-value attributes take the first stored value. Multiple selection, or no
