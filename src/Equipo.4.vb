@@ -404,7 +404,7 @@ Partial Public Class Equipo
                 Dim obj_equipoPadre As New capadatos.samm_datos.equ_equipo(p_int_idEquipo_padre, p_int_idUsuario)
                 str_resultado &= f_str_insertarTrazaEquiposPadre(p_obj_documento, _
                                                     p_int_idEquipo_padre, _
-                                                    f_int_idEquipoPadre(obj_equipoPadre.a_int_id_equipo, _
+                                                    f_int_idEquipoPadre(p_int_idEquipo_padre, _
                                                                         p_obj_documento.a_dat_fecha_fh, _
                                                                         p_str_eid) _
                                                                         , p_str_eid _
