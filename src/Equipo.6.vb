@@ -228,9 +228,9 @@ Partial Public Class Equipo
             Dim obj_overhall As New equ_overhall(int_idOverhall, -1)
             dt_trazabilidad = equ_trazabilidad.f_dttequ_trazabilidades("fecha_ff=" & Idae.f_str_fechaBD_hora(obj_overhall.a_dat_fecha_ff) & " and  id_equipo >0 and id_equipo=" & obj_overhall.a_int_id_equipo, "", "", p_eid)
             ' Expects at least one movement of the equipment at exactly the overhaul's date and
-            ' time. With none, Rows(Count - 1) is Rows(-1) and throws. No sort is given, so the
+            ' time. With none, no cycle is read and Nothing is returned. No sort is given, so the
             ' row taken is the last one the query returns.
-            obj_ciclo = New equ_cicloHorometro(dt_trazabilidad.Rows(dt_trazabilidad.Rows.Count - 1).Item("id_cicloHorometro"), -1)
+            If dt_trazabilidad.Rows.Count > 0 Then obj_ciclo = New equ_cicloHorometro(dt_trazabilidad.Rows(dt_trazabilidad.Rows.Count - 1).Item("id_cicloHorometro"), -1)
         End If
         Return obj_ciclo
     End Function
