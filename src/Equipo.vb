@@ -271,7 +271,7 @@ IIf(lobj_traza.a_int_id = 0, enu_tipoTraza.horometroEquipo, lobj_traza.a_int_id_
                                                                                         " and active=1", "fecha_ff desc", "top 1 fecha_ff,equipoAtributo", p_str_eid)
 
             If ldtt_equipoAtributoTMP.Rows.Count > 0 Then
-                lrow_foreach.Item("ultimovalor") = CDbl(ldtt_equipoAtributoTMP.Rows(0).Item("equipoAtributo"))
+                If IsNumeric(ldtt_equipoAtributoTMP.Rows(0).Item("equipoAtributo")) Then lrow_foreach.Item("ultimovalor") = CDbl(ldtt_equipoAtributoTMP.Rows(0).Item("equipoAtributo"))
 
                 ' The date is stored as text, since this column was added without a type.
                 lrow_foreach.Item("fecha_ff") = Format(ldtt_equipoAtributoTMP.Rows(0).Item("fecha_ff"), "dd/MM/yyyy")
@@ -370,7 +370,7 @@ IIf(lobj_traza.a_int_id = 0, enu_tipoTraza.horometroEquipo, lobj_traza.a_int_id_
                                                                                         " and active=1 and id = " & lrow_foreach.Item("id") & " ", "fecha_ff desc", "top 1 fecha_ff,equipoAtributo", p_str_eid)
 
             If ldtt_equipoAtributoTMP.Rows.Count > 0 Then
-                lrow_foreach.Item("ultimovalor") = CDbl(ldtt_equipoAtributoTMP.Rows(0).Item("equipoAtributo"))
+                If IsNumeric(ldtt_equipoAtributoTMP.Rows(0).Item("equipoAtributo")) Then lrow_foreach.Item("ultimovalor") = CDbl(ldtt_equipoAtributoTMP.Rows(0).Item("equipoAtributo"))
 
                 ' Unlike f_dtt_variables, the date keeps hours and minutes here, since several
                 ' readings can share a day.
