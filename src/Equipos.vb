@@ -93,6 +93,10 @@ Partial Public Class Equipo
                 Else
                     str_estado = f_str_registrarMovimientoHaciaEquipo(obj_equipo, fila_horometro("id_equipoDes"), obj_equipo.a_int_id_sistema, fila_horometro("ot"), fila_horometro("ultimaLectura"), "", p_int_usuario, 0, p_obj_alquiler.a_int_id)
                 End If
+                If str_estado <> "" Then
+                    dtt_base.Rows.Add(fila_horometro("id_equipo"), str_estado)
+                    str_estado = ""
+                End If
                 ' Runs for every row in both branches, so any hour meter, reading date and
                 ' location changes set above are saved.
                 obj_equipo.f_strActualizar()
@@ -147,8 +151,9 @@ Partial Public Class Equipo
                 str_estado = "Equipo no encontrado, duplicado, sin control de horometro o datos invalidos en Excel"
             End If
             ' One line per file row, numbered from 1 in row order, for example "Linea 2:
-            ' Procesado". IIf evaluates both branches, so the serial column is read for every row.
-            str_resumen &= "Linea " & int_linea & ": " & IIf(str_estado = "", "Procesado", "SERIAL [" & fila_horometro("serial") & "] ") & str_estado & vbCrLf
+            ' Procesado". IIf evaluates both branches, so the serial column is read for every row
+            ' when the file has one.
+            str_resumen &= "Linea " & int_linea & ": " & IIf(str_estado = "", "Procesado", "SERIAL [" & If(p_dtt_datos.Columns.Contains("serial"), fila_horometro("serial").ToString, "") & "] ") & str_estado & vbCrLf
             int_linea += 1
         Next
         str_base = str_resumen & str_base
@@ -393,7 +398,7 @@ Partial Public Class Equipo
         Dim int_idResultado As Integer = 0
         Dim obj_evento As New dis_evento(p_int_evento, 0)
         Dim dtt_resultado As DataTable = equ_trazabilidad.f_dttequ_trazabilidades(" id in ( select  equ_trazabilidad.id as traza from dis_evento inner join equ_trazabilidad on " &
-                                                                                  Quavavan.f_str_fechaBD_hora(obj_evento.a_dat_fechaHoraInicio_ff) & ">= equ_trazabilidad .fecha_ff  and   equ_trazabilidad .fecha_ff <= " & Quavavan.f_str_fechaBD_hora(obj_evento.a_dat_duracion_hh) &
+                                                                                  Quavavan.f_str_fechaBD_hora(obj_evento.a_dat_fechaHoraInicio_ff) & "<= equ_trazabilidad .fecha_ff  and   equ_trazabilidad .fecha_ff <= " & Quavavan.f_str_fechaBD_hora(obj_evento.a_dat_duracion_hh) &
                                                                                   " and  equ_trazabilidad.id_equipo =dis_evento.id_equipo and equ_trazabilidad.active=1 and equ_trazabilidad.id_equipo>0 and equ_trazabilidad .[id_documento.alquiler]>0 and equ_trazabilidad.id_equipo= " & p_int_equipo &
                                                                                   ") and active=1 and [id_documento.alquiler]>0", , "top 1 id,[id_documento.alquiler] as alquiler ")
         If dtt_resultado.Rows.Count > 0 Then
