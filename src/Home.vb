@@ -118,11 +118,11 @@ Public Class Home
     Private Function f_str_FormatoFinal(p_dat_fecha As Date, p_int_estrategia As Integer) As String
         Select Case p_int_estrategia
             Case samm_datos.enu_estrategiaFecha.Hora
-                Return Format(p_dat_fecha, "hh:mm")
+                Return Format(p_dat_fecha, "HH:mm")
             Case samm_datos.enu_estrategiaFecha.Dia
-                Return Format(p_dat_fecha, "ddd dd hh:mm")
+                Return Format(p_dat_fecha, "ddd dd HH:mm")
             Case samm_datos.enu_estrategiaFecha.Semana
-                Return Format(p_dat_fecha, "dd hh:mm")
+                Return Format(p_dat_fecha, "dd HH:mm")
             Case samm_datos.enu_estrategiaFecha.Mes
                 Return Format(p_dat_fecha, "dd-MMMM")
             Case samm_datos.enu_estrategiaFecha.Año
@@ -208,11 +208,11 @@ Public Class Home
 
                             t_str_filtroC = t_str_filtroC & "[" & t_str_campo & "]=" & t_dtr_fila.Item(COL_IDUSUARIO) & ""
                         Else
-                            t_str_filtroC = t_str_filtroC & "[" & t_str_campo & "]='" & t_dtr_fila.Item(t_str_campo) & "'"
+                            t_str_filtroC = t_str_filtroC & "[" & t_str_campo & "]='" & t_dtr_fila.Item(t_str_campo).ToString.Replace("'", "''") & "'"
                         End If
                     Case enu_tipoCampo.datetime
                         If TypeOf t_dtr_fila.Item(t_str_campo) Is Date Then
-                            t_str_filtroC = t_str_filtroC & t_str_campo & "='" & Format(t_dtr_fila.Item(t_str_campo), "yyyyMMdd HH") & "%3A" & Format(t_dtr_fila.Item(t_str_campo), "mm") & "%3A" & Format(t_dtr_fila.Item(t_str_campo), "ss") & "'"
+                            t_str_filtroC = t_str_filtroC & t_str_campo & "='" & Format(t_dtr_fila.Item(t_str_campo), "yyyyMMdd HH") & ":" & Format(t_dtr_fila.Item(t_str_campo), "mm") & ":" & Format(t_dtr_fila.Item(t_str_campo), "ss") & "'"
                         Else
                             If t_dtr_fila.Item(t_str_campo).ToString.Length = 23 Then
                                 t_dat_fecha1 = t_dtr_fila.Item(t_str_campo).ToString.Substring(6, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(0, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(3, 2)
@@ -237,13 +237,13 @@ Public Class Home
                     Case enu_tipoCampo.Estado
                         t_str_filtroC = t_str_filtroC & t_str_campo & "=" & t_dtr_fila.Item(t_str_campo)
                     Case enu_tipoCampo.texto
-                        t_str_filtroC = t_str_filtroC & t_str_campo & "='" & t_dtr_fila.Item(t_str_campo) & "'"
+                        t_str_filtroC = t_str_filtroC & t_str_campo & "='" & t_dtr_fila.Item(t_str_campo).ToString.Replace("'", "''") & "'"
                 End Select
 
                 Dim t_dtr_resultado As DataRow = t_dtt_resultado.NewRow
                 Dim t_str_filtroRamificacion As String
                 If t_detalle.a_int_tipoCampo = enu_tipoCampo.ListBase Then
-                    t_str_filtroRamificacion = "id in(select id_documento from doc_documentoAtributo inner join equ_opcionAtributo on equ_opcionAtributo.id=doc_documentoAtributo.id_opcionAtributo inner join cat_atributo on cat_atributo.id = equ_opcionAtributo.id_atributo where doc_documentoAtributo.active=1 and equ_opcionAtributo.opcionAtributo='" & t_dtr_fila.Item("opcionAtributo") & "'  and cat_atributo.atributo='" & t_detalle.a_str_detalleBloqueHome & "')"
+                    t_str_filtroRamificacion = "id in(select id_documento from doc_documentoAtributo inner join equ_opcionAtributo on equ_opcionAtributo.id=doc_documentoAtributo.id_opcionAtributo inner join cat_atributo on cat_atributo.id = equ_opcionAtributo.id_atributo where doc_documentoAtributo.active=1 and equ_opcionAtributo.opcionAtributo='" & t_dtr_fila.Item("opcionAtributo").ToString.Replace("'", "''") & "'  and cat_atributo.atributo='" & t_detalle.a_str_detalleBloqueHome & "')"
                     t_dtr_resultado.Item("texto") = t_dtr_fila.Item("opcionAtributo")
                     t_dtr_resultado.Item("link") = "~/forms/" & Left(t_bloqueHome.a_str_nombreControl, 3) & "/" & t_bloqueHome.a_str_nombreControl.Replace(".", "_") & ".aspx?qry=" & t_str_filtroC & t_str_filtroRamificacion
 

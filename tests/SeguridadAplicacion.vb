@@ -647,7 +647,7 @@ Public Class SeguridadAplicacion
         Try
             Dim l_dtt_formato As DataTable = l_obj_home.f_dtt_formatoAdecuado(l_dtt_fechas, "fecha_fh", enu_estrategiaFecha.Dia)
             Dim l_dtr_hoy As DataRow = l_dtt_formato.Rows.Cast(Of DataRow).Single(Function(r) r("fecha_fh").ToString = l_str_hoy)
-            Assert.Equal(Format(l_dat_principal.AddDays(-1), "ddd dd hh:mm") & " - " & Format(l_dat_principal.AddHours(1), "ddd dd hh:mm"), l_dtr_hoy("textoP"))
+            Assert.Equal(Format(l_dat_principal.AddDays(-1), "ddd dd HH:mm") & " - " & Format(l_dat_principal.AddHours(1), "ddd dd HH:mm"), l_dtr_hoy("textoP"))
             Assert.True(CBool(l_dtr_hoy("creaLink")))
             Assert.Equal(If(l_dat_principal.AddDays(-2).Month = l_dat_principal.Month, 2, 3), l_dtt_formato.Rows.Count)
         Finally
