@@ -167,15 +167,15 @@ Public Class OT
 
         For Each LFilaPrestamoBodega As DataRow In l_dtt_trazaPrestamoBodega.Rows
             ' The OT's own equipment is excluded, so only support equipment is compared.
-            l_dtt_trazaEquiposDevueltos = equ_trazabilidad.f_dttequ_trazabilidades("id_documento=" & LFilaPrestamoBodega("id") & "and " &
-                                        "id_equipo <>" & p_obj_OT.a_int_id_equipo, "", "id,esSoporte,id_equipo", p_obj_OT.f_str_getEid())
+            l_dtt_trazaEquiposDevueltos = f_dtt_unirTablas(l_dtt_trazaEquiposDevueltos, equ_trazabilidad.f_dttequ_trazabilidades("id_documento=" & LFilaPrestamoBodega("id") & "and " &
+                                        "id_equipo <>" & p_obj_OT.a_int_id_equipo, "", "id,esSoporte,id_equipo", p_obj_OT.f_str_getEid()))
         Next
 
 
 
         For Each LFilaSoporteSalida As DataRow In l_dtt_soporteSalida.Rows
-            l_dtt_salida = equ_trazabilidad.f_dttequ_trazabilidades("id_documento=" & LFilaSoporteSalida("id") & "and " &
-                                        "id_equipo <>" & p_obj_OT.a_int_id_equipo, "", "id,esSoporte,id_equipo", p_obj_OT.f_str_getEid())
+            l_dtt_salida = f_dtt_unirTablas(l_dtt_salida, equ_trazabilidad.f_dttequ_trazabilidades("id_documento=" & LFilaSoporteSalida("id") & "and " &
+                                        "id_equipo <>" & p_obj_OT.a_int_id_equipo, "", "id,esSoporte,id_equipo", p_obj_OT.f_str_getEid()))
         Next
 
         ' There is no error when there are no repair outputs for the OT. When there are outputs
@@ -204,6 +204,17 @@ Public Class OT
             End If
         End If
         Return validacionIndividual
+    End Function
+
+    ''' <summary>
+    ''' Agrega las filas de la tabla nueva a la tabla acumulada
+    ''' </summary>
+    Private Shared Function f_dtt_unirTablas(p_dtt_acumulada As DataTable, p_dtt_nueva As DataTable) As DataTable
+        If p_dtt_acumulada Is Nothing Then
+            Return p_dtt_nueva
+        End If
+        p_dtt_acumulada.Merge(p_dtt_nueva)
+        Return p_dtt_acumulada
     End Function
 
     ''' <summary>
@@ -611,7 +622,7 @@ Public Class OT
         Dim l_int_replicarItems As enu_replicarItems
         Dim l_bol_esPlaneado As Boolean
 
-        l_int_subtipoPreliquidacion = Aplicacion.f_str_parametroGeneral("subtipoPreliquidacionCliente", "ots", p_str_eidFlujo)
+        l_int_subtipoPreliquidacion = Aplicacion.f_str_parametroGeneral(IIf(p_enu_tipoPreq = enu_tipoPreliquidacion.distribuidor, "subtipoPreliquidacionDistribuidor", IIf(p_enu_tipoPreq = enu_tipoPreliquidacion.fabricante, "subtipoPreliquidacionFabricante", "subtipoPreliquidacionCliente")), "ots", p_str_eidFlujo)
         l_int_replicarItems = Documento.f_int_validaReplicarItemsEnFlujoDocumento(m_obj_OT.a_int_id_subtipoDocumento, m_obj_OT.a_int_id_estadoTipoDocumento, l_int_subtipoPreliquidacion, p_str_eidFlujo)
 
         l_int_sumaitems = (m_obj_OT.a_dbl_porcentajeDistribuidor + m_obj_OT.a_dbl_porcentajeFabricante + m_obj_OT.a_dbl_porcentajeCliente)
@@ -823,7 +834,7 @@ Public Class OT
 
             If l_int_tercero > 0 Then
                 l_doc_pre = f_doc_crearPreliquidacion(p_ot, l_enu_tipoPre, l_int_tercero, p_int_idUsuario, p_str_eid, p_str_uid)
-                l_str_advertencia = Documento.f_str_replicarItems(l_doc_pre, p_ot, l_enu_replicarItems, l_enu_replicarItemsActividades, p_str_uid, p_str_eid, p_int_idUsuario, l_enu_tipoPre, l_bol_agruparCentros, True)
+                l_str_advertencia = l_str_advertencia & Documento.f_str_replicarItems(l_doc_pre, p_ot, l_enu_replicarItems, l_enu_replicarItemsActividades, p_str_uid, p_str_eid, p_int_idUsuario, l_enu_tipoPre, l_bol_agruparCentros, True)
             End If
 
         End If
@@ -843,7 +854,7 @@ Public Class OT
 
             If l_int_tercero > 0 Then
                 l_doc_pre = f_doc_crearPreliquidacion(p_ot, l_enu_tipoPre, l_int_tercero, p_int_idUsuario, p_str_eid, p_str_uid)
-                l_str_advertencia = Documento.f_str_replicarItems(l_doc_pre, p_ot, l_enu_replicarItems, l_enu_replicarItemsActividades, p_str_uid, p_str_eid, p_int_idUsuario, l_enu_tipoPre, l_bol_agruparCentros, True)
+                l_str_advertencia = l_str_advertencia & Documento.f_str_replicarItems(l_doc_pre, p_ot, l_enu_replicarItems, l_enu_replicarItemsActividades, p_str_uid, p_str_eid, p_int_idUsuario, l_enu_tipoPre, l_bol_agruparCentros, True)
             End If
         End If
         Return l_str_advertencia
