@@ -314,7 +314,7 @@ Public Class PlantillaCheckList
             End If
         Else
             l_obj_pruebaCheckListAtributo.a_bol_active = p_dtr_atributo("active")
-            l_obj_pruebaCheckListAtributo.f_strActivar()
+            l_str_query = l_obj_pruebaCheckListAtributo.f_strActivar()
         End If
 
         Return l_str_query
@@ -322,17 +322,20 @@ Public Class PlantillaCheckList
 
     Public Shared Function f_str_replicarDependientes(ByVal p_int_idCheckList As Integer, ByVal p_str_idsAtributosReplicar As String, ByVal p_int_cantidad As Integer, ByVal p_int_idListaCondicional As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As String
         Dim l_arr_opciones As New ArrayList
+        Dim l_str_query As String = ""
         For l_int_index As Integer = 1 To p_int_cantidad
             Dim l_obj_opcionAtributo As New equ_opcionAtributo(p_int_idUsuario)
             l_obj_opcionAtributo.a_str_opcionAtributo = l_int_index
             l_obj_opcionAtributo.a_int_orden = l_int_index
             l_obj_opcionAtributo.a_int_id_atributo = p_int_idListaCondicional
-            l_obj_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+            l_str_query = l_obj_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+            If l_str_query <> "" Then Return l_str_query
 
             l_arr_opciones.Add(l_obj_opcionAtributo.a_int_id)
         Next
-        Dim l_dtt_ultimoOrden As DataTable = cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("id_pruebaCheckList = " & p_int_idCheckList, " id desc", "top 1 * ", p_str_eid)
-        Dim l_int_ultimoOrden As Integer = l_dtt_ultimoOrden.Rows(0)("orden")
+        Dim l_dtt_ultimoOrden As DataTable = cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("id_pruebaCheckList = " & p_int_idCheckList, " orden desc", "top 1 * ", p_str_eid)
+        Dim l_int_ultimoOrden As Integer = 0
+        If l_dtt_ultimoOrden.Rows.Count > 0 Then l_int_ultimoOrden = l_dtt_ultimoOrden.Rows(0)("orden")
         Dim l_dtt_atributos As DataTable = cat_atributo.f_dttcat_atributos("id in (" & f_str_listaEnteros(p_str_idsAtributosReplicar) & ")", "id", , p_str_eid)
         For Each l_dtr_atributo As DataRow In l_dtt_atributos.Rows
             l_int_ultimoOrden += 1
@@ -341,33 +344,39 @@ Public Class PlantillaCheckList
                 Dim l_obj_atributo As New cat_atributo(l_dtr_atributo("id"), p_int_idUsuario)
                 l_obj_atributo.a_str_atributo = l_dtr_atributo("atributo") & " - " & l_int_index
                 l_obj_atributo.a_str_atributo_codigo = l_dtr_atributo("atributo_codigo") & "-" & l_int_index
-                l_obj_atributo.f_strInsertar(p_str_uid, p_str_eid)
+                l_str_query = l_obj_atributo.f_strInsertar(p_str_uid, p_str_eid)
+                If l_str_query <> "" Then Return l_str_query
 
                 Dim l_obj_atributo_PCL As New cat_pruebaCheckList_atributo(p_int_idUsuario)
                 l_obj_atributo_PCL.a_int_id_atributo = l_obj_atributo.a_int_id
                 l_obj_atributo_PCL.a_int_id_pruebaCheckList = p_int_idCheckList
-                l_obj_atributo_PCL.f_strInsertar(p_str_uid, p_str_eid)
+                l_str_query = l_obj_atributo_PCL.f_strInsertar(p_str_uid, p_str_eid)
+                If l_str_query <> "" Then Return l_str_query
                 l_obj_atributo_PCL.a_int_orden = l_int_ordenPregunta
-                l_obj_atributo_PCL.f_strActualizar()
+                l_str_query = l_obj_atributo_PCL.f_strActualizar()
+                If l_str_query <> "" Then Return l_str_query
 
                 If (l_obj_atributo.a_int_id_tipoAtributo = enu_pcl_listaAtributos.listaSimple Or _
                         l_obj_atributo.a_int_id_tipoAtributo = enu_pcl_listaAtributos.listaMultiple Or _
                         l_obj_atributo.a_int_id_tipoAtributo = enu_pcl_listaAtributos.listaFotorreferencia Or _
                         l_obj_atributo.a_int_id_tipoAtributo = enu_pcl_listaAtributos.condicional) Then
-                    f_str_crearOpcionesAtributo(l_dtr_atributo("id"), l_obj_atributo.a_int_id, l_obj_atributo.a_int_id_tipoAtributo, _
+                    l_str_query = f_str_crearOpcionesAtributo(l_dtr_atributo("id"), l_obj_atributo.a_int_id, l_obj_atributo.a_int_id_tipoAtributo, _
                                                 l_int_index, l_int_ordenPregunta, p_int_idCheckList, p_str_uid, p_str_eid, p_int_idUsuario)
+                    If l_str_query <> "" Then Return l_str_query
                 End If
                 For l_int_i As Integer = l_int_index To p_int_cantidad
                     Dim l_obj_atributo_opcionAtributo As New cat_atributo_opcionAtributo(p_int_idUsuario)
                     l_obj_atributo_opcionAtributo.a_int_id_atributo = l_obj_atributo.a_int_id
                     l_obj_atributo_opcionAtributo.a_int_id_opcionAtributo = l_arr_opciones(l_int_i - 1)
-                    l_obj_atributo_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+                    l_str_query = l_obj_atributo_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+                    If l_str_query <> "" Then Return l_str_query
                 Next
                 l_int_ordenPregunta += l_dtt_atributos.Rows.Count
 
 
             Next
-            f_str_inactivarAtributoCheckList(l_dtr_atributo("id"), p_int_idCheckList, 0, p_str_eid, p_int_idUsuario)
+            l_str_query = f_str_inactivarAtributoCheckList(l_dtr_atributo("id"), p_int_idCheckList, 0, p_str_eid, p_int_idUsuario)
+            If l_str_query <> "" Then Return l_str_query
             tablas.f_dtt_ejecutarcomando("update [equ_opcionAtributo] set active = 0 where id_atributo = " & l_dtr_atributo("id"))
 
         Next
@@ -397,13 +406,14 @@ Public Class PlantillaCheckList
                                                         ByVal p_int_idUsuario As Integer, _
                                                         Optional ByVal p_int_idSeccion As Integer = 0) As String
         Dim l_dtt_opciones As DataTable = equ_opcionAtributo.f_dttequ_opcionAtributos("id_atributo = " & p_int_idAtributoOrigen, "id", , p_str_eid)
+        Dim l_str_error As String = ""
         For Each l_dtr_opcion As DataRow In l_dtt_opciones.Rows
             Dim l_obj_opcion As New equ_opcionAtributo(p_int_idUsuario)
             l_obj_opcion.a_str_opcionAtributo = l_dtr_opcion("opcionAtributo") & " - " & p_int_numReplica
             l_obj_opcion.a_str_opcionAtributo_codigo = l_dtr_opcion("opcionAtributo_codigo") & "-" & p_int_numReplica
             l_obj_opcion.a_int_orden = l_dtr_opcion("orden")
             l_obj_opcion.a_int_id_atributo = p_int_idAtributoNuevo
-            l_obj_opcion.f_strInsertar(p_str_uid, p_str_eid)
+            l_str_error &= l_obj_opcion.f_strInsertar(p_str_uid, p_str_eid)
 
             If p_int_idTipoAtributo = enu_pcl_listaAtributos.condicional Then
                 Dim l_dtt_preguntas As DataTable = cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_opcionAtributo = " & l_dtr_opcion("id") & " and active = 1", "id", , p_str_eid)
@@ -413,48 +423,48 @@ Public Class PlantillaCheckList
                     l_obj_pregunta.a_str_atributo = l_dtr_pregunta("cat_atributo_atributo") & " - " & p_int_numReplica & " - " & l_obj_opcion.a_str_opcionAtributo
                     l_obj_pregunta.a_str_atributo_codigo = l_dtr_pregunta("cat_atributo_atributo_codigo") & "-" & p_int_numReplica
                     l_obj_pregunta.a_int_id_seccionAtributo = IIf(p_int_idSeccion = 0, l_dtr_pregunta("cat_atributo_id_seccionAtributo"), p_int_idSeccion)
-                    l_obj_pregunta.f_strInsertar(p_str_uid, p_str_eid)
+                    l_str_error &= l_obj_pregunta.f_strInsertar(p_str_uid, p_str_eid)
 
                     If (l_obj_pregunta.a_int_id_tipoAtributo = enu_pcl_listaAtributos.listaSimple Or _
                         l_obj_pregunta.a_int_id_tipoAtributo = enu_pcl_listaAtributos.listaMultiple Or _
                         l_obj_pregunta.a_int_id_tipoAtributo = enu_pcl_listaAtributos.listaFotorreferencia Or _
                         l_obj_pregunta.a_int_id_tipoAtributo = enu_pcl_listaAtributos.condicional) Then
-                        f_str_crearOpcionesAtributo(l_dtr_pregunta("id_atributo"), l_obj_pregunta.a_int_id, l_obj_pregunta.a_int_id_tipoAtributo, _
+                        l_str_error &= f_str_crearOpcionesAtributo(l_dtr_pregunta("id_atributo"), l_obj_pregunta.a_int_id, l_obj_pregunta.a_int_id_tipoAtributo, _
                                                 p_int_numReplica, p_int_ordenInterno, p_int_idCheckList, p_str_uid, p_str_eid, p_int_idUsuario, IIf(p_int_idSeccion = 0, Nothing, p_int_idSeccion))
                     End If
 
                     Dim l_obj_atributo_opcionAtributo As New cat_atributo_opcionAtributo(p_int_idUsuario)
                     l_obj_atributo_opcionAtributo.a_int_id_atributo = l_obj_pregunta.a_int_id
                     l_obj_atributo_opcionAtributo.a_int_id_opcionAtributo = l_obj_opcion.a_int_id
-                    l_obj_atributo_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+                    l_str_error &= l_obj_atributo_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
 
                     Dim l_obj_atributo_pcl As New cat_pruebaCheckList_atributo(p_int_idUsuario)
                     l_obj_atributo_pcl.a_int_id_atributo = l_obj_pregunta.a_int_id
                     l_obj_atributo_pcl.a_int_id_pruebaCheckList = p_int_idCheckList
-                    l_obj_atributo_pcl.f_strInsertar(p_str_uid, p_str_eid)
+                    l_str_error &= l_obj_atributo_pcl.f_strInsertar(p_str_uid, p_str_eid)
                     l_obj_atributo_pcl.a_int_orden = p_int_ordenInterno
-                    l_obj_atributo_pcl.f_strActualizar()
-                    If p_int_idSeccion = 0 Then f_str_inactivarAtributoCheckList(l_dtr_pregunta("id_atributo"), p_int_idCheckList, l_dtr_pregunta("id"), p_str_eid, p_int_idUsuario)
+                    l_str_error &= l_obj_atributo_pcl.f_strActualizar()
+                    If p_int_idSeccion = 0 Then l_str_error &= f_str_inactivarAtributoCheckList(l_dtr_pregunta("id_atributo"), p_int_idCheckList, l_dtr_pregunta("id"), p_str_eid, p_int_idUsuario)
                 Next
 
             End If
         Next
-        Return ""
+        Return l_str_error
     End Function
 
     Private Shared Function f_str_inactivarAtributoCheckList(ByVal p_int_idAtributo As Integer, ByVal p_int_idCheckList As Integer, ByVal p_int_idAtributoOpcionAtributo As Integer, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As String
         Dim l_obj_atributo As New cat_atributo(p_int_idAtributo, p_int_idUsuario)
         l_obj_atributo.a_bol_active = False
-        l_obj_atributo.f_strActivar()
+        Dim l_str_error As String = l_obj_atributo.f_strActivar()
         Dim l_dtt_consulta As DataTable = cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("id_atributo = " & p_int_idAtributo & " and id_pruebaCheckList = " & p_int_idCheckList, , "id", p_str_eid)
 
         Dim l_obj_pruebaChecklist_atributo As New cat_pruebaCheckList_atributo(l_dtt_consulta.Rows(0)("id"), p_int_idUsuario)
         l_obj_pruebaChecklist_atributo.a_bol_active = False
-        l_obj_pruebaChecklist_atributo.f_strActivar()
+        l_str_error &= l_obj_pruebaChecklist_atributo.f_strActivar()
 
         tablas.f_dtt_ejecutarcomando("update [cat_catalogo.equipo_atributo] set active = 0 where id_atributo = " & p_int_idAtributo)
 
-        Return ""
+        Return l_str_error
     End Function
 
     Public Shared Function f_str_duplicarChecklist(ByVal p_int_idCheckList As Integer, ByVal p_str_nombreCheckList As String, ByVal p_str_codigo As String, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As String
@@ -465,7 +475,8 @@ Public Class PlantillaCheckList
     Public Shared Function f_str_duplicarSeccion(ByVal p_int_idCheckList As Integer, ByVal p_int_idSeccion As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As String
         Dim l_obj_seccion As New cat_seccionAtributo(p_int_idSeccion, p_int_idUsuario)
         l_obj_seccion.a_str_seccionAtributo = l_obj_seccion.a_str_seccionAtributo & " (Duplicada)"
-        l_obj_seccion.f_strInsertar(p_str_uid, p_str_eid)
+        Dim l_str_query As String = l_obj_seccion.f_strInsertar(p_str_uid, p_str_eid)
+        If l_str_query <> "" Then Return l_str_query
         Dim l_dtt_relacionAtributosOpciones As New DataTable
         l_dtt_relacionAtributosOpciones.Columns.Add("id_opcionAtributoOriginal")
         l_dtt_relacionAtributosOpciones.Columns.Add("id_atributoOriginal")
@@ -478,7 +489,8 @@ Public Class PlantillaCheckList
             l_obj_atributo.a_str_atributo = l_dtr_atributo("atributo")
             l_obj_atributo.a_str_atributo_codigo = l_dtr_atributo("atributo_codigo")
             l_obj_atributo.a_int_id_seccionAtributo = l_obj_seccion.a_int_id
-            l_obj_atributo.f_strInsertar(p_str_uid, p_str_eid)
+            l_str_query = l_obj_atributo.f_strInsertar(p_str_uid, p_str_eid)
+            If l_str_query <> "" Then Return l_str_query
 
             Dim l_dtt_atributos_opcionesAtributo As DataTable = cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_atributo = " & l_dtr_atributo("id") & " and active = 1", , , p_str_eid)
 
@@ -509,7 +521,8 @@ Public Class PlantillaCheckList
                     l_obj_opcionAtributo.a_str_opcionAtributo_codigo = l_dtr_opcion("opcionAtributo_codigo")
                     l_obj_opcionAtributo.a_int_orden = l_dtr_opcion("orden")
                     l_obj_opcionAtributo.a_int_id_atributo = l_obj_atributo.a_int_id
-                    l_obj_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+                    l_str_query = l_obj_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+                    If l_str_query <> "" Then Return l_str_query
 
                     If l_obj_atributo.a_int_id_tipoAtributo = enu_pcl_listaAtributos.condicional Then
                         Dim l_dtt_condicional As DataTable = cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_opcionAtributo = " & l_dtr_opcion("id") & " and active = 1", , , p_str_eid)
@@ -534,7 +547,8 @@ Public Class PlantillaCheckList
             l_obj_pruebaChecklist_atributo.a_int_id_atributo = l_obj_atributo.a_int_id
             l_obj_pruebaChecklist_atributo.a_int_id_pruebaCheckList = p_int_idCheckList
             l_obj_pruebaChecklist_atributo.a_int_orden = cat_pruebaCheckList_atributo.f_dttcat_pruebaCheckList_atributos("id_atributo = " & l_dtr_atributo("id") & " and id_pruebaCheckList = " & p_int_idCheckList, , "orden", p_str_eid).Rows(0)("orden")
-            l_obj_pruebaChecklist_atributo.f_strInsertar(p_str_uid, p_str_eid)
+            l_str_query = l_obj_pruebaChecklist_atributo.f_strInsertar(p_str_uid, p_str_eid)
+            If l_str_query <> "" Then Return l_str_query
 
         Next
 
@@ -542,7 +556,8 @@ Public Class PlantillaCheckList
             Dim l_obj_atriubto_opcionAtributo As New cat_atributo_opcionAtributo(p_int_idUsuario)
             l_obj_atriubto_opcionAtributo.a_int_id_atributo = l_dtr_fila("id_atributoCopia")
             l_obj_atriubto_opcionAtributo.a_int_id_opcionAtributo = l_dtr_fila("id_opcionAtributoCopia")
-            l_obj_atriubto_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+            l_str_query = l_obj_atriubto_opcionAtributo.f_strInsertar(p_str_uid, p_str_eid)
+            If l_str_query <> "" Then Return l_str_query
         Next
 
         Return ""
@@ -607,9 +622,9 @@ Public Class PlantillaCheckList
                                 End If
 
                             Else
-                                Dim l_dtt_atributo As DataTable = cat_atributo.f_dttcat_atributos("id = " & l_str_idAtributo, , , p_str_eid)
-                                Dim l_str_categoria As String = l_dtt_atributo.Rows(0)("cat_seccionAtributo_seccionAtributo_codigo").Substring(0, 3).ToLower
+                                Dim l_dtt_atributo As DataTable = cat_atributo.f_dttcat_atributos("id = " & Integer.Parse(l_str_idAtributo), , , p_str_eid)
                                 If l_dtt_atributo.Rows.Count > 0 Then
+                                    Dim l_str_categoria As String = l_dtt_atributo.Rows(0)("cat_seccionAtributo_seccionAtributo_codigo").Substring(0, 3).ToLower
                                     If l_dtt_atributo.Rows(0)("atributo_codigo").contains("dfl-") Then
                                         Select Case l_str_categoria
                                             Case "suc"
@@ -710,7 +725,7 @@ Public Class PlantillaCheckList
             Case "fh_marcha"
                 p_obj_equipo.a_dat_fechaPuestaMarcha_fh = p_dtr_infoAtributo("texto")
             Case "estado"
-                Dim l_dtt_estado As DataTable = equ_estadoEquipo.f_dttequ_estadoEquipos("estadoEquipo_codigo = " & p_dtr_infoAtributo("id_opciones_seleccionadas"), , , p_str_eid)
+                Dim l_dtt_estado As DataTable = equ_estadoEquipo.f_dttequ_estadoEquipos("estadoEquipo_codigo = '" & p_dtr_infoAtributo("id_opciones_seleccionadas").ToString().Replace("'", "''") & "'", , , p_str_eid)
                 p_obj_equipo.a_int_id_estadoEquipo = l_dtt_estado.Rows(0)("id")
         End Select
 
@@ -728,7 +743,7 @@ Public Class PlantillaCheckList
             Case "fh_marcha"
                 p_obj_componente.a_dat_fechaPuestaMarcha_fh = p_dtr_infoAtributo("texto")
             Case "estado"
-                Dim l_dtt_estado As DataTable = equ_estadoEquipo.f_dttequ_estadoEquipos("estadoEquipo_codigo = " & p_dtr_infoAtributo("id_opciones_seleccionadas"), , , p_str_eid)
+                Dim l_dtt_estado As DataTable = equ_estadoEquipo.f_dttequ_estadoEquipos("estadoEquipo_codigo = '" & p_dtr_infoAtributo("id_opciones_seleccionadas").ToString().Replace("'", "''") & "'", , , p_str_eid)
                 p_obj_componente.a_int_id_estadoEquipo = l_dtt_estado.Rows(0)("id")
         End Select
 
