@@ -171,12 +171,12 @@ Partial Public Class Programacion
 
             v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, v_tim_ini1, v_tim_fin1, p_str_eid)
 
-            ' While the slot does not fit the allowed hours of the current day, this retries from
-            ' midnight and moves the booking date forward one day at a time.
+            ' While the slot does not fit the allowed hours of the current day, this moves the
+            ' booking date forward one day at a time and retries each new day from midnight.
             If v_tim_ini1 = v_bol_fechaEnEstrategia Then
-                Do While v_tim_ini1 = v_bol_fechaEnEstrategia
-                    v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, New TimeSpan(0, 0, 0), v_tim_fin1, p_str_eid)
+                Do While v_tim_ini1 = v_bol_fechaEnEstrategia And p_obj.a_dat_desde_fh <= p_dat_fechaHasta
                     p_obj.a_dat_desde_fh = p_obj.a_dat_desde_fh.AddDays(1)
+                    v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, New TimeSpan(0, 0, 0), New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0), p_str_eid)
                 Loop
                 ' Stop once the search has passed the last allowed date.
                 If p_obj.a_dat_desde_fh > p_dat_fechaHasta Then Exit For
@@ -187,7 +187,7 @@ Partial Public Class Programacion
 
             ' Rows come ordered by desde_fh, so the first gap before the next booking is the
             ' earliest valid start.
-            If v_tim_fin1 < v_tim_ini2 And p_obj.a_dat_desde_fh.DayOfYear <= CDate(v_dra_fila.Item("desde_fh")).DayOfYear Then
+            If v_tim_fin1 < v_tim_ini2 And p_obj.a_dat_desde_fh.Date <= CDate(v_dra_fila.Item("desde_fh")).Date Then
                 Exit For
             End If
 
@@ -204,6 +204,11 @@ Partial Public Class Programacion
         ' With no bookings to avoid, the start only needs to be aligned to the allowed hours.
         If v_dtt.Rows.Count = 0 Then
             v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, v_tim_ini1, v_tim_fin1, p_str_eid)
+            Do While v_tim_ini1 = v_bol_fechaEnEstrategia And p_obj.a_dat_desde_fh <= p_dat_fechaHasta
+                p_obj.a_dat_desde_fh = p_obj.a_dat_desde_fh.AddDays(1)
+                v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, New TimeSpan(0, 0, 0), New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0), p_str_eid)
+            Loop
+            If v_tim_ini1 = v_bol_fechaEnEstrategia Or p_obj.a_dat_desde_fh > p_dat_fechaHasta Then Return v_dat_fechaValida
             v_tim_span = New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0)
             v_tim_fin1 = v_tim_ini1.Add(v_tim_span)
 
@@ -221,8 +226,9 @@ Partial Public Class Programacion
 
         Else
             ' If the last row checked still overlaps, no date is set and the default DateTime is
-            ' returned, which callers must read as "no slot found".
-            If Not (v_tim_fin1 > v_tim_ini2 And v_tim_fin2 > v_tim_ini1) Then
+            ' returned, which callers must read as "no slot found". The same holds once the search
+            ' has passed the last allowed date.
+            If Not (v_tim_fin1 > v_tim_ini2 And v_tim_fin2 > v_tim_ini1) And p_obj.a_dat_desde_fh <= p_dat_fechaHasta Then
                 v_dat_fechaValida = New DateTime(v_tim_ini1.Ticks)
                 v_dat_fechaValida = v_dat_fechaValida.AddYears(p_obj.a_dat_desde_fh.Year - 1)
                 v_dat_fechaValida = v_dat_fechaValida.AddMonths(p_obj.a_dat_desde_fh.Month - 1)
@@ -250,7 +256,7 @@ Partial Public Class Programacion
             ' An end hour of 0 marks the day as closed.
             If p_obj_estrategia.a_dat_festivoFin_hh.Hour = 0 Then Return v_tim_cero
             ' A start before opening is moved to the opening time.
-            If p_obj_estrategia.a_dat_festivoIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_festivoIni_hh.TimeOfDay
+            If p_obj_estrategia.a_dat_festivoIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_festivoIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_festivoFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_festivoIni_hh.TimeOfDay)
             If p_obj_estrategia.a_dat_festivoFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
             Return p_tim_horaIni1
 
@@ -258,43 +264,43 @@ Partial Public Class Programacion
             ' Each weekday follows the same three checks as the holiday branch, in the same order.
             If p_dat_desde_fh.DayOfWeek = DayOfWeek.Monday Then
                 If p_obj_estrategia.a_dat_lunesFin_hh.Hour = 0 Then Return v_tim_cero
-                If p_obj_estrategia.a_dat_lunesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_lunesIni_hh.TimeOfDay
+                If p_obj_estrategia.a_dat_lunesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_lunesIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_lunesFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_lunesIni_hh.TimeOfDay)
                 If p_obj_estrategia.a_dat_lunesFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
                 Return p_tim_horaIni1
 
             ElseIf p_dat_desde_fh.DayOfWeek = DayOfWeek.Tuesday Then
                 If p_obj_estrategia.a_dat_martesFin_hh.Hour = 0 Then Return v_tim_cero
-                If p_obj_estrategia.a_dat_martesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_martesIni_hh.TimeOfDay
+                If p_obj_estrategia.a_dat_martesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_martesIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_martesFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_martesIni_hh.TimeOfDay)
                 If p_obj_estrategia.a_dat_martesFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
                 Return p_tim_horaIni1
 
             ElseIf p_dat_desde_fh.DayOfWeek = DayOfWeek.Wednesday Then
                 If p_obj_estrategia.a_dat_miercolesFin_hh.Hour = 0 Then Return v_tim_cero
-                If p_obj_estrategia.a_dat_miercolesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_miercolesIni_hh.TimeOfDay
+                If p_obj_estrategia.a_dat_miercolesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_miercolesIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_miercolesFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_miercolesIni_hh.TimeOfDay)
                 If p_obj_estrategia.a_dat_miercolesFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
                 Return p_tim_horaIni1
 
             ElseIf p_dat_desde_fh.DayOfWeek = DayOfWeek.Thursday Then
                 If p_obj_estrategia.a_dat_juevesFin_hh.Hour = 0 Then Return v_tim_cero
-                If p_obj_estrategia.a_dat_juevesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_juevesIni_hh.TimeOfDay
+                If p_obj_estrategia.a_dat_juevesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_juevesIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_juevesFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_juevesIni_hh.TimeOfDay)
                 If p_obj_estrategia.a_dat_juevesFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
                 Return p_tim_horaIni1
 
             ElseIf p_dat_desde_fh.DayOfWeek = DayOfWeek.Friday Then
                 If p_obj_estrategia.a_dat_viernesFin_hh.Hour = 0 Then Return v_tim_cero
-                If p_obj_estrategia.a_dat_viernesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_viernesIni_hh.TimeOfDay
+                If p_obj_estrategia.a_dat_viernesIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_viernesIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_viernesFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_viernesIni_hh.TimeOfDay)
                 If p_obj_estrategia.a_dat_viernesFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
                 Return p_tim_horaIni1
 
             ElseIf p_dat_desde_fh.DayOfWeek = DayOfWeek.Saturday Then
                 If p_obj_estrategia.a_dat_sabadoFin_hh.Hour = 0 Then Return v_tim_cero
-                If p_obj_estrategia.a_dat_sabadoIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_sabadoIni_hh.TimeOfDay
+                If p_obj_estrategia.a_dat_sabadoIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_sabadoIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_sabadoFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_sabadoIni_hh.TimeOfDay)
                 If p_obj_estrategia.a_dat_sabadoFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
                 Return p_tim_horaIni1
 
             ElseIf p_dat_desde_fh.DayOfWeek = DayOfWeek.Sunday Then
                 If p_obj_estrategia.a_dat_domingoFin_hh.Hour = 0 Then Return v_tim_cero
-                If p_obj_estrategia.a_dat_domingoIni_hh.TimeOfDay > p_tim_horaIni1 Then Return p_obj_estrategia.a_dat_domingoIni_hh.TimeOfDay
+                If p_obj_estrategia.a_dat_domingoIni_hh.TimeOfDay > p_tim_horaIni1 Then Return If(p_obj_estrategia.a_dat_domingoIni_hh.TimeOfDay.Add(p_tim_horaFin1 - p_tim_horaIni1) > p_obj_estrategia.a_dat_domingoFin_hh.TimeOfDay, v_tim_cero, p_obj_estrategia.a_dat_domingoIni_hh.TimeOfDay)
                 If p_obj_estrategia.a_dat_domingoFin_hh.TimeOfDay < p_tim_horaFin1 Then Return v_tim_cero
                 Return p_tim_horaIni1
             Else
