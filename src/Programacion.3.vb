@@ -180,7 +180,7 @@ Partial Public Class Programacion
                     arrl_espacios.Add(dtr_("desde_fh"))
                     int_cont_ += 1
                 End If
-                If int_cont_ > int_diasRestantes Then
+                If int_cont_ >= int_diasRestantes Then
                     bln_espacioEncontrado = True
                     Exit For
                 End If
@@ -204,6 +204,7 @@ Partial Public Class Programacion
                             arrl_espacios.Add(dat_fechaEncontrada)
                             ort_programacion_.a_dat_desde_fh = dat_fechaEncontrada
                             bln_espacioEncontrado = True
+                            p_dat_fechaDesde = dat_fechaEncontrada.Date.AddDays(1)
                         End If
                     Else
                         bln_espacioEncontrado = False
@@ -250,7 +251,7 @@ Partial Public Class Programacion
         ' Returns the earliest start among entries linked to the report, or Nothing unless exactly
         ' one row comes back. The schema is fixed at "01" here.
         Dim dtt_ As DataTable = ort_programacion.f_dttort_programaciones("id_reporteTecnico=" & p_int_idReporteTecnico, "desde_fh", "min(desde_fh) as desde_fh", "01")
-        If dtt_.Rows.Count = 1 Then
+        If dtt_.Rows.Count = 1 AndAlso Not IsDBNull(dtt_.Rows(0)(0)) Then
             Return CDate(dtt_.Rows(0)(0))
         Else
             Return Nothing
@@ -323,6 +324,7 @@ Partial Public Class Programacion
         p_str_actividades As String) As Integer
 
         Dim int_validacionHorarios As Integer
+        Dim int_validacionFallida As Integer = 0
         Dim arrl_actividades As ArrayList
         Dim bln_envioCorreo, val_boo_bandTecRepetido, bln_horarioOcupado As Boolean
         Dim po_not As samm_notificacion.Correo
@@ -382,6 +384,7 @@ Partial Public Class Programacion
 
         ' p_str_tecnicos lista de IDS
         For Each int_tecnico As Integer In (p_str_tecnicos).Split(",")
+            bln_horarioOcupado = False
 
             If p_str_actividades <> "" Then
                 For Each str_actividad As String In (p_str_actividades).Split("|")
@@ -397,7 +400,7 @@ Partial Public Class Programacion
                             If Not arrl_actividades.Contains(CInt(str_actividad.Split("@")(0))) Then
                                 val_boo_bandTecRepetido = True
                             Else
-                                val_boo_bandTecRepetido = True
+                                val_boo_bandTecRepetido = False
                             End If
                         End If
 
@@ -421,7 +424,7 @@ Partial Public Class Programacion
                                         ' hours in proportion to that duration. Example: "2@2|3@1"
                                         ' with 6 h gives a sum of 3, so activity 2 gets 2 * 6 / 3
                                         ' = 4 h and activity 3 gets 1 * 6 / 3 = 2 h.
-                                        .a_dbl_duracion = (CDbl(val_dat_View.ToTable.Rows(0)("duracion")) * (p_dbl_duracion - (val_int_ActividadesConDuracion))) / val_dbl_Suma_ActividadProgamada
+                                        .a_dbl_duracion = (CDbl(val_dat_View.ToTable.Rows(0)("duracion")) * p_dbl_duracion) / val_dbl_Suma_ActividadProgamada
 
                                     End If
 
@@ -451,10 +454,10 @@ Partial Public Class Programacion
 
                             .a_dat_desde_fh = p_dat_diaPuntual
                             ' Activities are placed back to back, each starting where the previous
-                            ' one ends. p_dat_diaPuntual is not reset per technician, so the next
-                            ' technician's activities start after the last one here. Example:
-                            ' 08:00 with 4 h and 2 h gives 08:00 and 12:00, and the next
-                            ' technician starts at 14:00.
+                            ' one ends. p_dat_diaPuntual is not reset per technician; an activity
+                            ' already placed for an earlier technician reuses its stored start.
+                            ' Example: 08:00 with 4 h and 2 h gives 08:00 and 12:00, and the next
+                            ' technician gets the same starts.
                             p_dat_diaPuntual = p_dat_diaPuntual.AddHours(.a_dbl_duracion) 'Nueva actividad de fecha por la duracion
 
                         Else
@@ -499,10 +502,13 @@ Partial Public Class Programacion
                 '--se valida el horario de cada programacion
                 For Each ort_programacionValidar As ort_programacion In arrl_programaciones
                     ' Every entry for this technician is validated before any is inserted, so one
-                    ' clash blocks the whole set. bln_horarioOcupado is never cleared, so later
-                    ' technicians are blocked too.
+                    ' clash blocks the whole set. bln_horarioOcupado is cleared for each
+                    ' technician.
                     int_validacionHorarios = f_int_validarHorario(ort_programacionValidar, CStr(enu_tipoProgramacion.noProgramado) & "," & CStr(enu_tipoProgramacion.programadoSinTecnico), p_str_eid, False)
-                    If int_validacionHorarios > 0 Then bln_horarioOcupado = True
+                    If int_validacionHorarios > 0 Then
+                        bln_horarioOcupado = True
+                        int_validacionFallida = int_validacionHorarios
+                    End If
                 Next
 
                 If Not bln_horarioOcupado Then
@@ -567,20 +573,24 @@ Partial Public Class Programacion
                             int_idProgramacion = .a_int_id
                             val_int_cont = 1
                         End If
+                    Else
+                        bln_horarioOcupado = True
+                        int_validacionFallida = int_validacionHorarios
                     End If
                 End With
             End If
 
             '--debe mostrarme el error generado cuando intente crear al programacion
-            If str_sentencia = "" Then
+            If str_sentencia = "" AndAlso Not bln_horarioOcupado Then
                 bln_envioCorreo = True
                 str_sentencia &= po_not.f_str_envioCorreoProgramacion(ort_programacion_, p_str_carpetaTemp, p_str_eid, p_str_uid, p_int_idUsuario)
             End If
 
         Next
 
-        ' int_validacionHorarios holds only the last validation result, and the status change
-        ' depends on it.
+        ' int_validacionHorarios holds the last failing validation result if any, otherwise the
+        ' last one, and the status change depends on it.
+        If int_validacionFallida <> 0 Then int_validacionHorarios = int_validacionFallida
         If int_validacionHorarios = 0 Then
             If p_str_codigoEstado <> "" Then
                 str_sentencia &= f_str_cambiarEstadoDespuesDeProgramar(p_int_idOT, p_str_codigoEstado, p_int_idUsuario, p_str_uid, p_str_eid)
@@ -590,8 +600,8 @@ Partial Public Class Programacion
         ' Any collected error text is raised, so the return is reached only when all inserts,
         ' e-mails and the status change succeeded.
         If str_sentencia <> "" Then Throw New Exception(str_sentencia)
-        ' The value comes directly from the last f_int_validarHorario call, where 0 means no
-        ' clash.
+        ' The value comes from a failing f_int_validarHorario call if any, otherwise the last
+        ' one, where 0 means no clash.
         Return int_validacionHorarios
     End Function
 

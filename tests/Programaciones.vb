@@ -138,22 +138,22 @@ Public Class Programaciones
 
         Assert.Equal(0, Programacion.f_bln_agregarProgramacionUnitaria(l_int_ot, l_int_t1 & "," & l_int_t2, l_dat_inicio, 6, "Visita", "CUR", 1, c_str_uid, c_str_eid, Path.GetTempPath(), l_int_a1 & "@2|" & l_int_a2 & "@1"))
 
-        ' Cada técnico queda con una fila por actividad, repartiendo las 6 h por lo pedido, en cadena.
+        ' Cada técnico queda con una fila por actividad, repartiendo las 6 h por lo pedido, en cadena; el segundo comparte las horas del primero.
         Dim l_dtt As DataTable = f_dtt_programaciones("[id_documento.ot]=" & l_int_ot)
         Assert.Equal(4, l_dtt.Rows.Count)
         Dim l_obj_ot As New doc_documento(l_int_ot, 1)
         For i As Integer = 0 To 3
             Assert.Equal(CInt(enu_tipoProgramacion.ot_asignada), CInt(l_dtt.Rows(i)("id_tipoProgramacion")))
-            Assert.Equal(If(i < 2, l_int_t1, l_int_t2), CInt(l_dtt.Rows(i)("id_usuario")))
-            Assert.Equal(If(i Mod 2 = 0, 4.0, 2.0), CDbl(l_dtt.Rows(i)("duracion")))
-            Assert.Equal(l_dat_inicio.AddHours({0, 4, 6, 10}(i)), CDate(l_dtt.Rows(i)("desde_fh")))
-            Assert.Equal(If(i < 2, "a", "b") & l_str_marca & "_OT-" & l_obj_ot.a_int_documento_numero, l_dtt.Rows(i)("programacion"))
+            Assert.Equal(If(i Mod 2 = 0, l_int_t1, l_int_t2), CInt(l_dtt.Rows(i)("id_usuario")))
+            Assert.Equal(If(i < 2, 4.0, 2.0), CDbl(l_dtt.Rows(i)("duracion")))
+            Assert.Equal(l_dat_inicio.AddHours({0, 0, 4, 4}(i)), CDate(l_dtt.Rows(i)("desde_fh")))
+            Assert.Equal(If(i Mod 2 = 0, "a", "b") & l_str_marca & "_OT-" & l_obj_ot.a_int_documento_numero, l_dtt.Rows(i)("programacion"))
         Next
         ' La OT pasa al estado pedido.
         Assert.Equal(23, New doc_documento(l_int_ot, 1).a_int_id_estadoTipoDocumento)
         ' La segunda actividad de cada técnico cuelga de la primera.
-        Assert.Equal(CInt(l_dtt.Rows(0)("id")), CInt(l_dtt.Rows(1)("id_programacion")))
-        Assert.Equal(CInt(l_dtt.Rows(2)("id")), CInt(l_dtt.Rows(3)("id_programacion")))
+        Assert.Equal(CInt(l_dtt.Rows(0)("id")), CInt(l_dtt.Rows(2)("id_programacion")))
+        Assert.Equal(CInt(l_dtt.Rows(1)("id")), CInt(l_dtt.Rows(3)("id_programacion")))
 
         ' Otra programación del primer técnico a la misma hora se cruza: devuelve la que estorba.
         Dim l_int_cruce As Integer = Programacion.f_bln_agregarProgramacionUnitaria(f_int_ot(), CStr(l_int_t1), l_dat_inicio.AddHours(1), 2, "", "", 1, c_str_uid, c_str_eid, Path.GetTempPath(), "")
