@@ -163,7 +163,7 @@ Partial Public Class Programacion
                         If Not _arrayLi_usuariosAgendados.Contains(CInt(_str_actividad.Split("@")(0))) Then
                             _bol_primeraFecha = True
                         Else
-                            _bol_primeraFecha = True
+                            _bol_primeraFecha = False
                         End If
 
                     End If
@@ -176,13 +176,13 @@ Partial Public Class Programacion
                             If _dbl_tiempoTotal > 0 Then
                                 If CDbl(_obj_dtv_programaciones.ToTable.Rows(0)("duracion")) = 0 Then
                                     ' Zero-hour activities get one unit's share of the whole
-                                    ' duration, and the others share what is left after the
-                                    ' reserved hours. With the example above, activity 1 gets
-                                    ' 6 / 4 = 1.5 h and activity 2 gets 3 * (6 - 3) / 4 = 2.25
-                                    ' h.
+                                    ' duration, and the others get their hours' share of it,
+                                    ' so the shares add up to the duration. With the example
+                                    ' above, activity 1 gets 6 / 4 = 1.5 h and activity 2 gets
+                                    ' 3 * 6 / 4 = 4.5 h.
                                     _ort_programacionAuxiliar.a_dbl_duracion = (1 * p_dbl_duracion) / _dbl_tiempoTotal
                                 Else
-                                    _ort_programacionAuxiliar.a_dbl_duracion = (CDbl(_obj_dtv_programaciones.ToTable.Rows(0)("duracion")) * (p_dbl_duracion - _dbl_tiempoTotalAgendado)) / _dbl_tiempoTotal
+                                    _ort_programacionAuxiliar.a_dbl_duracion = (CDbl(_obj_dtv_programaciones.ToTable.Rows(0)("duracion")) * p_dbl_duracion) / _dbl_tiempoTotal
                                 End If
 
                             Else
@@ -211,8 +211,8 @@ Partial Public Class Programacion
 
                         _ort_programacionAuxiliar.a_dat_desde_fh = p_dat_diaPuntual
                         ' Activities are laid end to end, so the next one starts where this
-                        ' one ends. p_dat_diaPuntual is not reset between technicians, so each
-                        ' further technician continues from the previous one's end time.
+                        ' one ends. p_dat_diaPuntual is not reset between technicians; an activity
+                        ' already placed for an earlier technician reuses its stored start.
                         p_dat_diaPuntual = p_dat_diaPuntual.AddHours(_ort_programacionAuxiliar.a_dbl_duracion)
                     Else
                         If _obj_dtv_programaciones.ToTable.Rows.Count > 0 Then
@@ -305,8 +305,8 @@ Partial Public Class Programacion
                 _obj_envioCorreo.f_str_envioCorreoProgramacion(_ort_programacion, p_str_carpetaTemp, p_str_eid, p_str_uid, p_int_idUsuario)
             End If
 
-            ' Runs for each technician whose rows were all new inserts. The original
-            ' programming is reloaded, deactivated and a cancellation mail is sent.
+            ' Runs for each technician while no row so far has updated the original in place.
+            ' The original programming is reloaded, deactivated and a cancellation mail is sent.
             If Not _bol_actualizadoSoloProgramacion Then
 
                 _ort_programacion = New samm_datos.ort_programacion(p_int_idProgramacion, p_int_idUsuario)
@@ -316,8 +316,6 @@ Partial Public Class Programacion
 
                 _obj_envioCorreo.f_str_envioCorreoCancelaProgramacion(_ort_programacion, p_str_eid, p_str_uid, p_int_idUsuario)
             End If
-
-            _bol_actualizadoSoloProgramacion = False
 
         Next
 
@@ -417,10 +415,8 @@ Partial Public Class Programacion
 
         _obj_programacion.a_int_id_catalogo_actividad = p_int_actividad
         _obj_programacion.a_bol_active = True
-        ' The duration goes through text with the point turned into a comma, so it parses as
-        ' intended only where the current culture uses the comma as decimal separator. The
-        ' result is rounded to 3 places.
-        _obj_programacion.a_dbl_duracion = Math.Round(CDbl(p_int_duracion.ToString.Replace(".", ",")), 3)
+        ' The duration is rounded to 3 places.
+        _obj_programacion.a_dbl_duracion = Math.Round(p_int_duracion, 3)
         _obj_programacion.a_dat_desde_fh = p_str_fechaInicio
         _obj_programacion.a_int_id_documento_ot = p_int_ot
         _obj_programacion.a_str_programacion = "mob|" & p_int_reporte
@@ -488,9 +484,9 @@ Partial Public Class Programacion
 
                                 ' An end hour before the start hour means the slot runs past
                                 ' midnight. Without an explicit duration, the length computed
-                                ' here is 24 hours.
+                                ' here runs to the end hour on the next day.
                                 If p_dat_horaFin < p_dat_horaInicial Then
-                                    Dim _dat_fechaAuxiliarUno As Date = p_dat_horaInicial.AddDays(1)
+                                    Dim _dat_fechaAuxiliarUno As Date = p_dat_horaFin.AddDays(1)
                                     If p_dbl_duracion <> 0 Then
                                         .a_dbl_duracion = p_dbl_duracion
                                     Else
@@ -607,7 +603,7 @@ Partial Public Class Programacion
                             Dim _int_programciones As Integer
 
                             If p_dat_horaFin < p_dat_horaInicial Then
-                                Dim _dat_fechaAuxiliarUno As Date = p_dat_horaInicial.AddDays(1)
+                                Dim _dat_fechaAuxiliarUno As Date = p_dat_horaFin.AddDays(1)
                                 If p_dbl_duracion <> 0 Then
                                     _dbl_duracionPorMedia = p_dbl_duracion
                                 Else
