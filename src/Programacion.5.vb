@@ -142,7 +142,7 @@ Partial Public Class Programacion
                 progArray.Add(prog)
             Next
             For Each pro As samm_datos.ort_programacion In progArray
-                int_cruce = f_int_validarHorario(pro, "2,3", p_str_eid, False)
+                If int_cruce = 0 Then int_cruce = f_int_validarHorario(pro, "2,3", p_str_eid, False)
                 If int_cruce > 0 Then
                     bln_existeCruce = True
                 End If
@@ -234,9 +234,9 @@ Partial Public Class Programacion
     'Retorna las programaciones de una semana dada una fecha cualquiera dentro de esa semana
     Public Function f_dtt_infoProgramaciones(ByVal p_dat_fecha As Date, ByVal p_str_eid As String, ByVal p_bol_soloUnDia As Boolean, ByVal p_str_tiposProg As String, ByVal p_str_filtroOT As String, ByVal p_str_filtroUsuario As String) As DataTable
         'fecha+-dia de la semana  | dia de la semana
-        Dim diaInicio As Integer = IIf(p_bol_soloUnDia, 0, 0 - CInt(p_dat_fecha.DayOfWeek) + 1)
+        Dim diaInicio As Integer = IIf(p_bol_soloUnDia, 0, 0 - ((CInt(p_dat_fecha.DayOfWeek) + 6) Mod 7))
         ' dia de la semana | fecha+-dia de la semana  
-        Dim diaFin As Integer = IIf(p_bol_soloUnDia, 1, 8 - CInt(p_dat_fecha.DayOfWeek))
+        Dim diaFin As Integer = IIf(p_bol_soloUnDia, 1, 7 - ((CInt(p_dat_fecha.DayOfWeek) + 6) Mod 7))
         Dim dtt_programaciones As DataTable
 
         dtt_programaciones = samm_datos.ort_programacion.f_dtt_infoProgramaciones( _
@@ -291,9 +291,9 @@ Partial Public Class Programacion
                 int_idProg = miRow("id")
             End If
             If Not list_idprogramacion.Contains(int_idProg) Then
-                list_idprogramacion.Add(miRow("id"))
+                list_idprogramacion.Add(int_idProg)
                 'Busca las actividades planeadas que existen para el día
-                dgv.RowFilter = "id_tipoprogramacion='" & enu_tipoProgramacion.ot_asignada & "' and id_catalogo.actividad > 0 and (id='" & miRow("id") & "' or id_programacion='" & miRow("id") & "')"
+                dgv.RowFilter = "id_tipoprogramacion='" & enu_tipoProgramacion.ot_asignada & "' and [id_catalogo.actividad] > 0 and (id='" & int_idProg & "' or id_programacion='" & int_idProg & "')"
 
                 If dgv.ToTable.Rows.Count > 0 Then
                     For Each miRow2 In dgv.ToTable.Rows
@@ -316,11 +316,13 @@ Partial Public Class Programacion
     Public Shared Sub s_eliminarprogramado(ByVal p_int_prog As Integer, Optional ByVal p_int_usuario As Integer = 0)
         Dim prog As samm_datos.ort_programacion = Nothing
         Dim dtt_progs As DataTable = samm_datos.ort_programacion.f_dttort_programaciones(" id_programacion=" & p_int_prog, "", "id", "")
+        Dim str_msjActivar As String = ""
         For Each dtr_progs As DataRow In dtt_progs.Rows
             prog = New samm_datos.ort_programacion(dtr_progs("id"), p_int_usuario)
             prog.a_bol_active = False
-            prog.f_strActivar(Nothing)
+            str_msjActivar &= prog.f_strActivar(Nothing)
         Next
+        If str_msjActivar <> "" Then Throw New Exception(str_msjActivar)
     End Sub
 
     Public Shared Function f_str_editarProgramacion( _
@@ -393,7 +395,8 @@ Partial Public Class Programacion
             str_msj = f_int_validarHorario(IIf(bln_estado_cancel = True, prog_nuevo, prog_vieja), "2,3", p_str_eid, False)
 
             If bln_mas_de_una_prog = False AndAlso p_int_motivoCancelacion > 0 AndAlso str_msj = "0" Then
-                prog_nuevo.f_strInsertar(p_uid, p_str_eid, Nothing)
+                str_msj = prog_nuevo.f_strInsertar(p_uid, p_str_eid, Nothing)
+                If str_msj = "" Then str_msj = "0"
             End If
 
             If str_msj = "0" Then
