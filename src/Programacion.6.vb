@@ -147,9 +147,9 @@ Partial Public Class Programacion
                                     If l_prog_anterior.a_dat_desde_fh = CDate(row("desde_fh")) Then
                                         ' Same date rule as above, then chained through
                                         ' f_dat_calcularFecha so activities follow one another.
-                                        .a_dat_desde_fh = f_dat_calcularFecha(l_arr_nuevasPROG, p_dat_fecha, .a_int_id_catalogo_actividad)
+                                        .a_dat_desde_fh = f_dat_calcularFecha(f_arr_programacionesDia(l_arr_nuevasPROG, p_dat_fecha), p_dat_fecha, .a_int_id_catalogo_actividad)
                                     Else
-                                        .a_dat_desde_fh = f_dat_calcularFecha(l_arr_nuevasPROG, Date.Parse(CDate(row("desde_fh")).ToString("dd/MM/yyyy") & " " & p_dat_fecha.ToString("HH:mm")), .a_int_id_catalogo_actividad)
+                                        .a_dat_desde_fh = f_dat_calcularFecha(f_arr_programacionesDia(l_arr_nuevasPROG, CDate(row("desde_fh"))), Date.Parse(CDate(row("desde_fh")).ToString("dd/MM/yyyy") & " " & p_dat_fecha.ToString("HH:mm")), .a_int_id_catalogo_actividad)
                                     End If
 
                                     l_arr_nuevasPROG.Add(l_PROG)
@@ -391,12 +391,19 @@ Partial Public Class Programacion
                                     & "desde_fh>=" & Quavavan.f_str_fechaBD_hora(p_dat_fechaDesde) & " and  " _
                                   & "desde_fh<" & Quavavan.f_str_fechaBD_hora(p_dat_fechaDesde.AddHours(p_dbl_duracion)) & " and " _
                                   & "id_usuario=" & p_int_usuario
-        Dim l_dt_tiposProgramacion As DataTable = samm_datos.ort_programacion.f_dttort_programaciones(l_str_Where & IIf(l_str_idsPROG <> "", " and ( id  not in(" & l_str_idsPROG & ") or id_programacion not in(" & l_str_idsPROG & "))", " "), "desde_fh", "id,desde_fh,duracion,id_usuario,id_tipoprogramacion", p_str_eid)
+        Dim l_dt_tiposProgramacion As DataTable = samm_datos.ort_programacion.f_dttort_programaciones(l_str_Where & IIf(l_str_idsPROG <> "", " and ( id  not in(" & l_str_idsPROG & ") and id_programacion not in(" & l_str_idsPROG & "))", " "), "desde_fh", "id,desde_fh,duracion,id_usuario,id_tipoprogramacion", p_str_eid)
         If l_dt_tiposProgramacion.Rows.Count > 0 Then
             Return l_dt_tiposProgramacion.Rows(0)("id")
         Else
             Return 0
         End If
+    End Function
+    Private Shared Function f_arr_programacionesDia(ByVal p_arr_programacion As ArrayList, ByVal p_dat_fecha As Date) As ArrayList
+        Dim l_arr_dia As New ArrayList
+        For Each itempar As samm_datos.ort_programacion In p_arr_programacion
+            If itempar.a_dat_desde_fh.Date = p_dat_fecha.Date Then l_arr_dia.Add(itempar)
+        Next
+        Return l_arr_dia
     End Function
     ''' <summary>
     ''' Each item is re-parsed as Integer, so only numeric text is joined into the filter. A blank
