@@ -131,6 +131,9 @@ Partial Public Class Programacion
                         ' This leaves the For, so all orders not yet placed are dropped.
                         Exit For
                     End If
+                ElseIf dat_momentoProgramacion >= p_dat_fin Then
+                    ' With orders for all technicians the period is shared, so nothing more fits.
+                    Exit For
                 End If
 
             End While
