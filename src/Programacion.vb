@@ -7,11 +7,11 @@ Partial Public Class Programacion
   ''' Consulta la programación
   ''' </summary>
   Public Function f_dtt_tecnicosPorSemana(ByVal p_dat_fecha As Date, ByVal p_str_eid As String, ByVal p_bol_soloUnDia As Boolean, ByVal p_str_tiposProg As String, ByVal p_str_filtroOT As String, ByVal p_str_filtroUsuario As String) As DataTable
-    m_dat_fecha = p_dat_fecha
+    m_dat_fecha = p_dat_fecha.AddDays(0 - ((CInt(p_dat_fecha.DayOfWeek) + 6) Mod 7))
     Dim dtt As DataTable
     Dim dtt_final As DataTable
-    Dim int_desdeRelAddDay As Integer = IIf(p_bol_soloUnDia, 0, 0 - p_dat_fecha.DayOfWeek + 1)
-    Dim int_hastaRelAddDay As Integer = IIf(p_bol_soloUnDia, 1, 8 - p_dat_fecha.DayOfWeek)
+    Dim int_desdeRelAddDay As Integer = IIf(p_bol_soloUnDia, 0, 0 - ((CInt(p_dat_fecha.DayOfWeek) + 6) Mod 7))
+    Dim int_hastaRelAddDay As Integer = IIf(p_bol_soloUnDia, 1, 7 - ((CInt(p_dat_fecha.DayOfWeek) + 6) Mod 7))
     dtt = f_dtt_agrupadaProgramaciones(ort_programacion.f_dttort_programaciones( _
                                        "hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_desdeRelAddDay), "dd/MM/yyyy") & "',103) " & _
                                        "and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_hastaRelAddDay), "dd/MM/yyyy") & "',103) " & _
@@ -30,7 +30,7 @@ Partial Public Class Programacion
     If p_bol_soloUnDia Then
       dtt.Columns.Add("item", GetType(String))
       dtt_final = f_dtt_agruparReportadas(New DataView(dtt))
-      dtt_final.Columns.Add(Format(p_dat_fecha.AddDays(0 - p_dat_fecha.DayOfWeek + 1), "dddd"), GetType(String))
+      dtt_final.Columns.Add(Format(p_dat_fecha, "dddd"), GetType(String))
       Return dtt_final
     End If
     For a As Byte = 1 To 7
