@@ -74,7 +74,7 @@ Partial Public Class Reporte
                     l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(l_dtv_programaciones(l_int_idActividad).Item("duracion"), l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
                     l_obj_soporteItem.a_dbl_horasFestivas += l_dbl_Festivas
                     l_obj_soporteItem.a_dbl_horasNocturnas += l_dbl_nocturnas
-                    l_obj_soporteItem.a_dbl_horasOrdinales += l_obj_soporteItem.a_dbl_duracionEjecutada - l_dbl_nocturnas - l_dbl_Festivas
+                    l_obj_soporteItem.a_dbl_horasOrdinales += l_dtv_programaciones(l_int_idActividad).Item("duracion") - l_dbl_nocturnas - l_dbl_Festivas
                     ' Each total is floored at zero before saving, so a negative duration
                     ' difference can reduce a record but never drive it below zero.
                     If l_obj_soporteItem.a_dbl_duracionEjecutada < 0 Then
@@ -93,7 +93,7 @@ Partial Public Class Reporte
                 Else
                     l_obj_soporteItem = New samm_datos.doc_soporteItemDocumento(p_int_idUsuario)
                     With l_obj_soporteItem
-                        .a_dbl_Costo = Documento.f_dbl_costearActividad(p_objV_programaciones.Item(l_int_idActividad), False)
+                        .a_dbl_Costo = Documento.f_dbl_costearActividad(p_objV_programaciones.Item(l_dtv_programaciones.Table.Rows.IndexOf(l_dtv_programaciones(l_int_idActividad).Row)), False)
                         .a_dbl_duracionEjecutada = l_dtv_programaciones(l_int_idActividad).Item("duracion")
                         l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(.a_dbl_duracionEjecutada, l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
                         l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(.a_dbl_duracionEjecutada, l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
@@ -131,7 +131,7 @@ Partial Public Class Reporte
                     l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(l_dbl_dura, l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
                     l_obj_soporteItem.a_dbl_horasFestivas += l_dbl_Festivas
                     l_obj_soporteItem.a_dbl_horasNocturnas += l_dbl_nocturnas
-                    l_obj_soporteItem.a_dbl_horasOrdinales = l_dbl_dura - l_dbl_nocturnas - l_dbl_Festivas
+                    l_obj_soporteItem.a_dbl_horasOrdinales += l_dbl_dura - l_dbl_nocturnas - l_dbl_Festivas
                     If l_obj_soporteItem.a_dbl_duracionEjecutada < 0 Then
                         l_obj_soporteItem.a_dbl_duracionEjecutada = 0
                     End If
@@ -335,7 +335,7 @@ Partial Public Class Reporte
         For Each l_int_idItemDocumento As Integer In l_arr_idItems
             Dim l_obj_itemDoc As New samm_datos.doc_itemDocumento(l_int_idItemDocumento, p_int_idUsuario)
             If l_obj_itemDoc.a_int_id_itemDocumento_superior > 0 Then
-                l_str_respuesta = f_str_actualizarCategorias(l_bol_inicio, New samm_datos.doc_itemDocumento(l_int_idItemDocumento, p_int_idUsuario), l_obj_itemDoc.a_int_id_itemDocumento_superior, p_int_idUsuario, p_str_uid, p_str_eid)
+                l_str_respuesta &= f_str_actualizarCategorias(l_bol_inicio, New samm_datos.doc_itemDocumento(l_int_idItemDocumento, p_int_idUsuario), l_obj_itemDoc.a_int_id_itemDocumento_superior, p_int_idUsuario, p_str_uid, p_str_eid)
             End If
             l_bol_inicio = False
         Next
@@ -372,7 +372,7 @@ Partial Public Class Reporte
         ' The recursion climbs until an item has no superior. It always passes False, so levels
         ' above the first are never reset by the start flag.
         If l_obj_itemDocumento.a_int_id_itemDocumento_superior > 0 Then
-            l_str_respuesta = f_str_actualizarCategorias(False, l_obj_itemDocumento, l_obj_itemDocumento.a_int_id_itemDocumento_superior, p_int_idUsuario, p_str_uid, p_str_eid)
+            l_str_respuesta &= f_str_actualizarCategorias(False, l_obj_itemDocumento, l_obj_itemDocumento.a_int_id_itemDocumento_superior, p_int_idUsuario, p_str_uid, p_str_eid)
         End If
         Return l_str_respuesta
     End Function
