@@ -102,7 +102,7 @@ Partial Public Class Reporte
 
             If l_str_errores = "" Then
                 l_str_errores = f_str_agregaItemDocumentoActividad(l_arr_programaciones_actualizar, p_int_idUsuario, p_str_eid, p_str_uid, l_dic_duracionByid_actividad)
-                l_str_errores = f_str_actualizarProgramacionesBD(l_arr_programaciones_actualizar, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
+                l_str_errores += f_str_actualizarProgramacionesBD(l_arr_programaciones_actualizar, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
             End If
         End If
         ' The Boolean returned by f_bol_liquidarOTREP is not used, so the returned string only
@@ -304,7 +304,7 @@ Partial Public Class Reporte
         End While
 
         l_str_errores = f_str_agregaItemDocumentoActividad(l_arr_programaciones_actualizar, p_int_idUsuario, p_str_eid, p_str_uid, l_dic_duracionByid_actividad)
-        l_str_errores = f_str_actualizarProgramacionesBD(l_arr_programaciones_actualizar, p_int_idUsuario, p_str_eid, p_str_uid, False)
+        l_str_errores += f_str_actualizarProgramacionesBD(l_arr_programaciones_actualizar, p_int_idUsuario, p_str_eid, p_str_uid, False)
 
         If l_str_errores = "" Then
 
