@@ -28,11 +28,11 @@ Partial Public Class Reporte
         'Total horas de las actividades
         Dim l_dbl_actividadesHoras As Double = 0
         ' Drops the "0@0" placeholder items before totalling.
-        If p_str_actividades.Contains("0@0") Then p_str_actividades = p_str_actividades.Replace("0@0|", "")
+        If p_str_actividades.Contains("0@0") Then p_str_actividades = String.Join("|", Array.FindAll(p_str_actividades.Split("|"), Function(s) s <> "0@0"))
         ' Each distinct activity counts once, and an hours value of 0 counts as 1. Example:
         ' "5@2|7@0|5@3" gives 2 + 1 = 3, because the second 5 is skipped.
         For Each dtr As String In p_str_actividades.Split("|")
-            If Not dtr.Contains("0@0") Then
+            If dtr <> "0@0" Then
                 If dtr.Contains("@") AndAlso Not l_arr_actividadesAgregar.Contains(dtr.Split("@")(0)) Then
                     l_arr_actividadesAgregar.Add(dtr.Split("@")(0))
                     If dtr.Split("@")(1) = 0 Then
@@ -58,7 +58,10 @@ Partial Public Class Reporte
 
                 l_dt_actividades = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_reporteTecnico=" & p_obj_programacion.a_int_id_reporteTecnico & " and [id_documento.ot]=" & p_obj_programacion.a_int_id_documento_ot & "and id_usuario=" & ldr_usuario("id"), "desde_fh asc ", "id,[id_catalogo.actividad],desde_fh,duracion", p_str_eid)
 
+                Dim l_arr_actividadesExtendidas As New ArrayList
                 For Each l_str_actividad As String In p_str_actividades.Split("|")
+                    If l_arr_actividadesExtendidas.Contains(l_str_actividad.Split("@")(0)) Then Continue For
+                    l_arr_actividadesExtendidas.Add(l_str_actividad.Split("@")(0))
                     l_dt_actividades.DefaultView.RowFilter = "id_catalogo.actividad='" & l_str_actividad.Split("@")(0) & "'"
                     l_dt_actividades.DefaultView.RowStateFilter = DataViewRowState.CurrentRows
                     If l_dt_actividades.DefaultView.ToTable.Rows.Count > 0 Then
@@ -78,21 +81,21 @@ Partial Public Class Reporte
 
 
                             ' Records the added hours per row id. Dictionary.Add throws if the
-                            ' same row id arrives twice, as when an activity is repeated in the
-                            ' input.
+                            ' same row id arrives twice.
                             l_dic_datosOriginales.Add(l_obj_programacion.a_int_id, p_dbl_masTiempo / l_dbl_actividadesHoras)
                         Next
                         ' Replaces the activity filter and selects every row that starts after the
                         ' last extended row, so those rows can be shifted back.
-                        l_dt_actividades.DefaultView.RowFilter = " desde_fh > #" & l_obj_programacion.a_dat_desde_fh.ToString("MM/dd/yyyy hh:mm:ss") & "#"
+                        l_dt_actividades.DefaultView.RowFilter = " desde_fh > #" & l_obj_programacion.a_dat_desde_fh.ToString("MM/dd/yyyy HH:mm:ss") & "#"
                         If l_dt_actividades.DefaultView.ToTable.Rows.Count > 0 Then
 
+                            l_int_ultimoCod = 0
                             For I As Integer = 0 To l_dt_actividades.DefaultView.ToTable.Rows.Count - 1
                                 Dim l_obj_programacionSiguiente As ort_programacion = New ort_programacion(l_dt_actividades.DefaultView.ToTable.Rows(I)("id"), p_int_idUsuario)
 
-                                ' l_int_ultimoCod is never reset, so only the first following row
-                                ' in the whole call starts at the estimated end. Later rows chain
-                                ' from the row before them.
+                                ' l_int_ultimoCod is reset before each run, so the first following
+                                ' row starts at the estimated end. Later rows chain from the row
+                                ' before them.
                                 If l_int_ultimoCod = 0 Then
                                     l_obj_programacionSiguiente.a_dat_desde_fh = l_dat_desdeCorridoEstimado
                                     l_int_ultimoCod = l_obj_programacionSiguiente.a_int_id_catalogo_actividad
@@ -143,22 +146,22 @@ Partial Public Class Reporte
                 For Each l_dtr_actividad As DataRow In l_dt_actividades.Rows
                     l_obj_programacion = New ort_programacion(l_dtr_actividad("id"), p_int_idUsuario)
 
-                    l_arr_actividadesAgregar.Add(l_obj_programacion.a_int_id_catalogo_actividad)
+                    l_arr_actividadesAgregar.Add(l_obj_programacion.a_int_id_catalogo_actividad.ToString)
                 Next
 
                 For Each l_str_actividad As String In p_str_actividades.Split("|")
-                    If Not l_str_actividad.Contains("0@0") Then
+                    If l_str_actividad <> "0@0" Then
                         If Not l_arr_actividadesAgregar.Contains(l_str_actividad.Split("@")(0)) Then
                             l_arr_actividadesAgregar.Add(l_str_actividad.Split("@")(0))
                             l_obj_programacion = New ort_programacion(0, p_int_idUsuario)
                             With l_obj_programacion
                                 ' Duration scales by the activity's share of the total. Example: a
                                 ' total of 3 and 6 extra hours give 2 hours for an item with hours
-                                ' 0, and 2/3 × 2 ≈ 1.33 for an item with hours 2.
+                                ' 0, and 2 × 2 = 4 for an item with hours 2.
                                 If l_str_actividad.Split("@")(1) = 0 Then
                                     .a_dbl_duracion = p_dbl_masTiempo / l_dbl_actividadesHoras
                                 Else
-                                    .a_dbl_duracion = l_str_actividad.Split("@")(1) / l_dbl_actividadesHoras * (p_dbl_masTiempo / l_dbl_actividadesHoras)
+                                    .a_dbl_duracion = l_str_actividad.Split("@")(1) * (p_dbl_masTiempo / l_dbl_actividadesHoras)
                                 End If
 
                                 .a_int_id_catalogo_actividad = l_str_actividad.Split("@")(0)
@@ -303,12 +306,12 @@ Partial Public Class Reporte
                         Else
                             If l_str_actividadesOcultas = "" Then
                                 l_str_actividadesOcultas &= (New cat_catalogo_actividad(l_str_actividad.Split("@")(0), p_int_idUsuario)).a_str_catalogo & ","
-                                l_str_actividadesAgregadas &= l_str_actividad.Split("@")(0)
+                                l_str_actividadesAgregadas &= l_str_actividad.Split("@")(0) & ","
                             Else
                                 If l_str_actividadesAgregadas <> "" Then
                                     For Each l_str_x As String In l_str_actividadesAgregadas.Split(",")
                                         If l_str_x <> "" Then
-                                            If l_str_actividadesAgregadas = l_str_actividad.Split("@")(0) Then
+                                            If l_str_x = l_str_actividad.Split("@")(0) Then
                                                 l_bol_bien = True
 
                                             End If
@@ -318,7 +321,7 @@ Partial Public Class Reporte
 
                                 If Not l_bol_bien Then
                                     l_str_actividadesOcultas &= (New cat_catalogo_actividad(l_str_actividad.Split("@")(0), p_int_idUsuario)).a_str_catalogo & ","
-                                    l_str_actividadesAgregadas &= l_str_actividad.Split("@")(0)
+                                    l_str_actividadesAgregadas &= l_str_actividad.Split("@")(0) & ","
                                 End If
                             End If
                             l_bol_bien = False
@@ -327,17 +330,17 @@ Partial Public Class Reporte
                     End If
 
                 Next
-                ' String.Split returns at least one element, so this condition holds whenever this
-                ' branch runs.
-                If l_str_actividadesOcultas.Split(",").Length > 0 Then
-                    l_str_error &= "$Las siguientes actividades estan existentes en esta OT <br/>"
-                    For Each l_str_x As String In l_str_actividadesOcultas.Split(",")
-                        l_str_error &= l_str_x & "<br/>"
-                    Next
-                End If
 
             End If
         Next
+        ' The notice is emitted once, after all technicians, and only when some requested
+        ' activity already exists.
+        If l_str_actividadesOcultas <> "" Then
+            l_str_error &= "$Las siguientes actividades estan existentes en esta OT <br/>"
+            For Each l_str_x As String In l_str_actividadesOcultas.Split(",")
+                l_str_error &= l_str_x & "<br/>"
+            Next
+        End If
         ' The not-configured notice is built once, after all technicians.
         If l_arr_actividadesNoConfiguradas.Count > 0 Then
             l_str_error &= "$$" & "Las siguientes actividades no estan configuradas pero se agregaron con duracion 1 <br/>"
@@ -358,9 +361,9 @@ Partial Public Class Reporte
             '---Actualizacion de actividades
             For Each l_ort_programacion As ort_programacion In l_arr_programaciones
                 ' For queued rows whose catalog activity was requested, the map gets their full
-                ' duration keyed by row id. Dictionary.Add throws if that id is already there.
+                ' duration keyed by row id. A row id already there keeps its recorded change.
                 For Each l_str_actividad As String In p_str_actividades.Split("|")
-                    If l_ort_programacion.a_int_id_catalogo_actividad = l_str_actividad.Split("@")(0) Then
+                    If l_ort_programacion.a_int_id_catalogo_actividad = l_str_actividad.Split("@")(0) AndAlso Not l_dic_datosOriginales.ContainsKey(l_ort_programacion.a_int_id) Then
                         l_dic_datosOriginales.Add(l_ort_programacion.a_int_id, l_ort_programacion.a_dbl_duracion)
                     End If
                 Next

@@ -118,7 +118,7 @@ Public Class Reportes
 
         ' Una actividad nueva de 2 h cabe en las 6 h de cada técnico: las demás se encogen 6/8.
         Dim l_str_avisos As String = Reporte.f_str_agregarActividades(f_obj_fila(e.t1, e.a1), l_int_a3 & "@2", False, 0, e.inicio, e.reportador, c_str_eid, c_str_uid)
-        Assert.StartsWith("$Las siguientes actividades estan existentes", l_str_avisos)
+        Assert.Equal("", l_str_avisos)
         Assert.Equal({"0@3", "3@1.5", "4.5@1.5", "0@3", "3@1.5", "4.5@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
         Assert.Equal({6.0, 3.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
 
