@@ -61,7 +61,7 @@ Partial Public Class Reporte
                     v_objC_SoporteItemDocumento.a_dbl_duracionEjecutada -= v_objC_Programacion.a_dbl_duracion
                     v_objC_SoporteItemDocumento.a_dbl_horasFestivas -= Aplicacion.f_dbl_horasFestivas(v_objC_Programacion.a_dbl_duracion, v_objC_Programacion.a_dat_desde_fh, p_str_eid)
                     v_objC_SoporteItemDocumento.a_dbl_horasNocturnas -= Aplicacion.f_dbl_horasNocturnas(v_objC_Programacion.a_dbl_duracion, v_objC_Programacion.a_dat_desde_fh, p_str_eid)
-                    v_objC_SoporteItemDocumento.a_dbl_horasOrdinales -= (v_objC_Programacion.a_dbl_duracion - v_objC_SoporteItemDocumento.a_dbl_horasNocturnas - v_objC_SoporteItemDocumento.a_dbl_horasFestivas)
+                    v_objC_SoporteItemDocumento.a_dbl_horasOrdinales -= (v_objC_Programacion.a_dbl_duracion - Aplicacion.f_dbl_horasNocturnas(v_objC_Programacion.a_dbl_duracion, v_objC_Programacion.a_dat_desde_fh, p_str_eid) - Aplicacion.f_dbl_horasFestivas(v_objC_Programacion.a_dbl_duracion, v_objC_Programacion.a_dat_desde_fh, p_str_eid))
                     If v_objC_SoporteItemDocumento.a_dbl_duracionEjecutada < 0 Then v_objC_SoporteItemDocumento.a_dbl_duracionEjecutada = 0
                     If v_objC_SoporteItemDocumento.a_dbl_horasNocturnas < 0 Then v_objC_SoporteItemDocumento.a_dbl_horasNocturnas = 0
                     If v_objC_SoporteItemDocumento.a_dbl_horasFestivas < 0 Then v_objC_SoporteItemDocumento.a_dbl_horasFestivas = 0
@@ -121,9 +121,11 @@ Partial Public Class Reporte
         Next
         If v_str_resultado = "" Then
             If v_str_resultado = "" Then v_str_resultado = f_str_agregaItemDocumentoActividad(v_objC_programaciones, p_int_idUsuario, p_str_eid, p_str_uid, v_dic_catalogos_duracion)
-            v_str_resultado = f_str_actualizarProgramacionesBD(v_objC_programaciones, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
-            'se asume que los cambios realizados son perfectos(exactamente al 100%), por lo cual se ha tomado la desición de liquidar automáticamente
-            f_bol_liquidarOTREP(p_int_reporte, p_str_eid, p_int_idUsuario)
+            If v_str_resultado = "" Then
+                v_str_resultado = f_str_actualizarProgramacionesBD(v_objC_programaciones, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
+                'se asume que los cambios realizados son perfectos(exactamente al 100%), por lo cual se ha tomado la desición de liquidar automáticamente
+                f_bol_liquidarOTREP(p_int_reporte, p_str_eid, p_int_idUsuario)
+            End If
         End If
         Return v_str_resultado
     End Function
@@ -204,10 +206,10 @@ Partial Public Class Reporte
         End If
         If p_bol_enviarCorreo Then
             If Not p_bol_mobile Then
-                v_str_res = f_str_enviarCorreoReporteTecnico(CType(p_objV_programaciones(0), ort_programacion), p_str_eid, p_int_idUsuario)
+                v_str_res &= f_str_enviarCorreoReporteTecnico(CType(p_objV_programaciones(0), ort_programacion), p_str_eid, p_int_idUsuario)
             Else
                 If p_objV_programaciones.Count = v_int_nuevoAsignados Then
-                    v_str_res = f_str_enviarCorreoReporteTecnico(CType(p_objV_programaciones(0), ort_programacion), p_str_eid, p_int_idUsuario)
+                    v_str_res &= f_str_enviarCorreoReporteTecnico(CType(p_objV_programaciones(0), ort_programacion), p_str_eid, p_int_idUsuario)
                 End If
             End If
         End If
