@@ -27,7 +27,6 @@ Partial Public Class Reporte
 
         If Not p_dtt_eventos Is Nothing AndAlso p_dtt_eventos.Rows.Count > 0 Then
             'como p_iny_fallas solo tiene fallas nuevas, se saltan las que ya fueron 
-            If p_int_fallas.Length < p_dtt_eventos.Rows.Count Then
                 For Each l_drw_evento As DataRow In p_dtt_eventos.Rows
                     ' Each event is loaded to read its a_int_id_falla, so this costs one load per
                     ' event per pass.
@@ -69,9 +68,9 @@ Partial Public Class Reporte
                         Exit For
                     End If
                 Next
-            Else
-                ' With as many or more selected failures than events, this branch only inserts
-                ' events for failures that have none; no event is deactivated here.
+            If l_str_resultado = "" Then
+                ' After unselected events are deactivated, this branch inserts events for
+                ' failures that have none.
                 For Each l_int_falla As Integer In p_int_fallas
                     ' Every event is reloaded for every failure, so n failures and m events cost
                     ' n*m loads.
@@ -128,7 +127,7 @@ Partial Public Class Reporte
                                         ' Asks for the highest cycle id of the equipment; when
                                         ' none exists the id stays at the 0 set above.
                                         l_dtt_datos = samm_datos.equ_cicloHorometro.f_dttequ_cicloHorometros("id_equipo=" & l_eqe_equipo.a_int_id.ToString & " ) group by (id ", "", "max(id) as id ", p_obj_programacion.f_str_getEid())
-                                        If l_dtt_datos.Rows.Count > 0 Then .a_int_id_cicloHorometro = CInt(l_dtt_datos.Rows(0)("id"))
+                                        If l_dtt_datos.Rows.Count > 0 Then .a_int_id_cicloHorometro = CInt(l_dtt_datos.Compute("max(id)", ""))
 
                                         .a_dbl_horometro = l_eqe_equipo.a_dbl_horometroActual
 
@@ -192,7 +191,7 @@ Partial Public Class Reporte
                             Dim l_cqe_catalogoEquipo_aux As New samm_datos.cat_catalogo_equipo(l_eqe_equipo.a_int_id_catalogo_equipo, -1)
                             If l_cqe_catalogoEquipo_aux.a_bol_manejaHorometro Then
                                 l_dtt_datos = samm_datos.equ_cicloHorometro.f_dttequ_cicloHorometros("id_equipo=" & l_eqe_equipo.a_int_id.ToString & " ) group by (id ", "", "max(id) as id", p_obj_programacion.f_str_getEid())
-                                If l_dtt_datos.Rows.Count > 0 Then .a_int_id_cicloHorometro = CInt(l_dtt_datos.Rows(0)("id"))
+                                If l_dtt_datos.Rows.Count > 0 Then .a_int_id_cicloHorometro = CInt(l_dtt_datos.Compute("max(id)", ""))
 
                                 .a_dbl_horometro = l_eqe_equipo.a_dbl_horometroActual
 
@@ -306,8 +305,10 @@ Partial Public Class Reporte
             End If
             ' The schedules are saved after the document items are adjusted by each duration
             ' change, and the order is settled last.
-            l_str_resp = f_str_actualizarProgramacionesBD(l_arr_arrayEditaOt, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
-            Call f_bol_liquidarOTREP(p_int_reporte, p_str_eid, p_int_idUsuario)
+            If l_str_resp = "" Then
+                l_str_resp = f_str_actualizarProgramacionesBD(l_arr_arrayEditaOt, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
+                Call f_bol_liquidarOTREP(p_int_reporte, p_str_eid, p_int_idUsuario)
+            End If
         End If
 
         Return l_str_resp
