@@ -104,8 +104,8 @@ Partial Public Class Reporte
                                 l_str_programaciones &= .a_int_id_documento_ot & "|" & .a_int_id_catalogo_actividad & "|" & .a_dat_desde_fh & ","
                             Else
                                 For Each actv In l_str_programaciones.Split(CChar(","))
-                                    If Not (l_str_programaciones = "") Then
-                                        If CInt(l_str_programaciones.Split("|")(0)) = .a_int_id_documento_ot And CInt(l_str_programaciones.Split("|")(1)) = .a_int_id_catalogo_actividad Then
+                                    If Not (actv = "") Then
+                                        If CInt(actv.Split("|")(0)) = .a_int_id_documento_ot And CInt(actv.Split("|")(1)) = .a_int_id_catalogo_actividad Then
                                             l_bol_procesado = True
                                         End If
                                     End If
@@ -240,7 +240,7 @@ Partial Public Class Reporte
                     ' duration and start date, so the amounts subtracted depend on those values.
                     t_objp_itemDocumento.a_dbl_horasNocturnas -= Aplicacion.f_dbl_horasNocturnas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid)
                     t_objp_itemDocumento.a_dbl_horasFestivas -= Aplicacion.f_dbl_horasFestivas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid)
-                    t_objp_itemDocumento.a_dbl_horasOrdinales -= t_objp_programacion.a_dbl_duracion - t_objp_itemDocumento.a_dbl_horasFestivas - t_objp_itemDocumento.a_dbl_horasNocturnas
+                    t_objp_itemDocumento.a_dbl_horasOrdinales -= t_objp_programacion.a_dbl_duracion - Aplicacion.f_dbl_horasFestivas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid) - Aplicacion.f_dbl_horasNocturnas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid)
                     ' The item's own cost is not lowered here; the reduced total is passed to the
                     ' save call instead.
                     Dim t_dbl_nCostoTotalActividad = t_objp_itemDocumento.a_dbl_costoEjecutado - t_objp_programacion.a_dbl_costo
@@ -280,7 +280,7 @@ Partial Public Class Reporte
                     l_objs_soporteItemDocumento.a_dbl_duracionEjecutada -= t_objp_programacion.a_dbl_duracion
                     l_objs_soporteItemDocumento.a_dbl_horasFestivas -= Aplicacion.f_dbl_horasFestivas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid)
                     l_objs_soporteItemDocumento.a_dbl_horasNocturnas -= Aplicacion.f_dbl_horasNocturnas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid)
-                    l_objs_soporteItemDocumento.a_dbl_horasOrdinales -= l_objs_soporteItemDocumento.a_dbl_duracionEjecutada - l_objs_soporteItemDocumento.a_dbl_horasFestivas - l_objs_soporteItemDocumento.a_dbl_horasNocturnas
+                    l_objs_soporteItemDocumento.a_dbl_horasOrdinales -= t_objp_programacion.a_dbl_duracion - Aplicacion.f_dbl_horasFestivas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid) - Aplicacion.f_dbl_horasNocturnas(t_objp_programacion.a_dbl_duracion, t_objp_programacion.a_dat_desde_fh, p_str_eid)
                     l_objs_soporteItemDocumento.a_dbl_Costo -= t_objp_programacion.a_dbl_costo
 
                     If l_objs_soporteItemDocumento.a_dbl_duracionEjecutada < 0 Then
@@ -291,8 +291,10 @@ Partial Public Class Reporte
                     If l_objs_soporteItemDocumento.a_dbl_horasFestivas < 0 Then l_objs_soporteItemDocumento.a_dbl_horasFestivas = 0
                     If l_objs_soporteItemDocumento.a_dbl_horasOrdinales < 0 Then l_objs_soporteItemDocumento.a_dbl_horasOrdinales = 0
 
-                    ' This result replaces any earlier message for this row.
-                    l_str_mensaje = l_objs_soporteItemDocumento.f_strActualizar(Nothing)
+                    ' This result is taken only when no earlier message exists for this row.
+                    If l_str_mensaje = "" Then
+                        l_str_mensaje = l_objs_soporteItemDocumento.f_strActualizar(Nothing)
+                    End If
                 End If
 
                 If l_str_mensaje = "" Then
