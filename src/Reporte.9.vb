@@ -34,7 +34,7 @@ Partial Public Class Reporte
 
         Dim l_dtv_fechasUltima As New DataView(l_dtt_informacion, "", "", DataViewRowState.CurrentRows)
         Dim l_dtv_fechas As New DataView(l_dtt_informacion)
-        l_dtv_fechas.RowFilter = "id_documento.ot='" & p_int_OT & "'"
+        l_dtv_fechas.RowFilter = "[id_documento.ot]='" & p_int_OT & "'"
         l_dtv_fechas.RowStateFilter = DataViewRowState.CurrentRows
         ' Sorting by desde_fh descending puts the given OT's latest activity first. Its start plus
         ' duracion hours is the end time that later OTs are chained from.
@@ -336,9 +336,9 @@ Partial Public Class Reporte
                         ' Hourmeter data is filled only for equipment whose catalog manages an
                         ' hourmeter. Otherwise cycle and reading are 0.
                         If New capadatos.samm_datos.cat_catalogo_equipo(l_obj_equipo.a_int_id_catalogo_equipo, -1).a_bol_manejaHorometro Then
-                            ' Takes the highest hourmeter cycle id of the equipment. The filter
-                            ' closes a parenthesis to add "group by".
-                            l_dtt_ciclHo = capadatos.samm_datos.equ_cicloHorometro.f_dttequ_cicloHorometros("id_equipo=" & l_obj_equipo.a_int_id.ToString & " ) group by (id ", "", "max(id) as id", l_obj_documentoOT.f_str_getEid())
+                            ' Takes the highest hourmeter cycle id of the equipment. Rows are
+                            ' sorted by id descending, so the first row holds it.
+                            l_dtt_ciclHo = capadatos.samm_datos.equ_cicloHorometro.f_dttequ_cicloHorometros("id_equipo=" & l_obj_equipo.a_int_id.ToString, "id desc", "id", l_obj_documentoOT.f_str_getEid())
                             If l_dtt_ciclHo.Rows.Count > 0 Then
                                 .a_int_id_cicloHorometro = l_dtt_ciclHo.Rows(0).Item("id")
                             End If
@@ -391,10 +391,11 @@ Partial Public Class Reporte
     Public Shared Function f_bol_liquidarOTREP(ByVal p_int_reporte As Integer, ByVal p_str_eid As String, ByVal p_int_idUsuario As Integer) As Boolean
         Dim l_bol_retorno As Boolean = False
         Dim l_dtt_ots As DataTable = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_reportetecnico =" & p_int_reporte, "[id_documento.ot]", "distinct [id_documento.ot] as ot", p_str_eid)
+        l_bol_retorno = l_dtt_ots.Rows.Count > 0
         For Each l_dtr_ot As DataRow In l_dtt_ots.Rows
-            ' The returned value is the result for the last OT only, and False when the report has
-            ' no OTs.
-            l_bol_retorno = f_bol_liquidarOT(l_dtr_ot.Item("ot"), p_int_idUsuario)
+            ' The returned value is True only when every OT was settled, and False when the report
+            ' has no OTs.
+            If Not f_bol_liquidarOT(l_dtr_ot.Item("ot"), p_int_idUsuario) Then l_bol_retorno = False
         Next
         Return l_bol_retorno
     End Function
@@ -409,10 +410,12 @@ Partial Public Class Reporte
             ' one changes what that call receives.
             l_dtt_detalles = capadatos.samm_datos.doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and  id_documento=" & p_int_ot, "", "id,id_itemDocumento_superior as id_sup,id_catalogo,itemDocumento as item,valorUnitarioPlaneado as precio,cantidadPlaneado as cantidad,cantidadEjecutado as cantidad_E,porciva,porcdto as descuento,dtoPlaneado as descuento_P,dtoEjecutado as descuento_E,ivaPlaneado as iva_P,ivaEjecutado as iva_E,esUrgente as urgente,subtotalPlaneado as subtotal_P,subtotalEjecutado as subtotal_E,totalPlaneado as total_P,totalEjecutado as total_E,costoPlaneado as costo_P,costoEjecutado as costo_E,costear,doc_itemDocumento_padre_cantidadPlaneado as cantidadPadre,cantAuxiliar", l_obj_documentoOT.f_str_getEid)
             l_str_retorno = Documento.f_str_guardarDetalleDocumento(l_dtt_detalles, p_int_ot, l_obj_documentoOT.f_str_getUid, l_obj_documentoOT.f_str_getEid, p_int_idUsuario, enu_tipoDocumento.ot)
-            ' Each call overwrites the previous result, so only the last totalization decides the
-            ' return value.
-            l_str_retorno = Documento.f_str_totalizarDocumento(p_int_ot, True, l_obj_documentoOT.f_str_getEid, p_int_idUsuario)
-            l_str_retorno = Documento.f_str_totalizarDocumento(p_int_ot, False, l_obj_documentoOT.f_str_getEid, p_int_idUsuario)
+            ' Totalization runs only when the detail was saved. Each totalization overwrites the
+            ' previous result, so the last one decides the return value.
+            If l_str_retorno = "" Then
+                l_str_retorno = Documento.f_str_totalizarDocumento(p_int_ot, True, l_obj_documentoOT.f_str_getEid, p_int_idUsuario)
+                l_str_retorno = Documento.f_str_totalizarDocumento(p_int_ot, False, l_obj_documentoOT.f_str_getEid, p_int_idUsuario)
+            End If
         End If
         Return l_str_retorno = ""
     End Function
