@@ -22,7 +22,7 @@ Partial Public Class Reporte
         ' technician's rows below.
         Dim v_dttProgramacionesExistentes As DataTable = ort_programacion.f_dttort_programaciones("id_usuario = (select max(id_usuario) from ort_programacion where id_reportetecnico=" & p_obj_reporte.a_int_id & " and active=1) and id_reporteTecnico=" & p_obj_reporte.a_int_id, "1", "sum(duracion) as duracion", p_str_eid)
 
-        If v_dttProgramacionesExistentes.Rows.Count > 0 Then
+        If v_dttProgramacionesExistentes.Rows.Count > 0 AndAlso Not IsDBNull(v_dttProgramacionesExistentes.Rows(0).Item("duracion")) Then
 
             Dim v_dbl_duracionExistente As Double = v_dttProgramacionesExistentes.Rows(0).Item("duracion")
             Dim v_dbl_duracionNueva As Double = p_dbl_duracion
@@ -100,6 +100,7 @@ Partial Public Class Reporte
                             If v_intUsuario <> row("id_usuario") Then
                                 v_dat_fecha = p_dat_fecha
                                 v_intUsuario = row("id_usuario")
+                                tot = v_dttProgramacionesExistentes.Select("id_usuario=" & v_intUsuario).Length
                             End If
 
                             Dim v_obj_programacionActual As New ort_programacion(row("id"), p_int_idUsuario)
@@ -140,10 +141,11 @@ Partial Public Class Reporte
                             End If
 
                             Dim v_obj_programacionActual As New ort_programacion(row("id"), p_int_idUsuario)
+                            Dim v_dbl_duracionCalculada As Double = If(v_dbl_duracionExistente > 0, v_obj_programacionActual.a_dbl_duracion * v_dbl_duracionNueva / v_dbl_duracionExistente, v_dbl_duracionNueva / dataview.Count)
                             If Not v_dic_tiemposTecnicos.ContainsKey(v_obj_programacionActual.a_int_id) Then
-                                v_dic_tiemposTecnicos.Add(v_obj_programacionActual.a_int_id, v_obj_programacionActual.a_dbl_duracion * v_dbl_duracionNueva / v_dbl_duracionExistente - v_obj_programacionActual.a_dbl_duracion)
+                                v_dic_tiemposTecnicos.Add(v_obj_programacionActual.a_int_id, v_dbl_duracionCalculada - v_obj_programacionActual.a_dbl_duracion)
                             End If
-                            v_obj_programacionActual.a_dbl_duracion = v_obj_programacionActual.a_dbl_duracion * v_dbl_duracionNueva / v_dbl_duracionExistente
+                            v_obj_programacionActual.a_dbl_duracion = v_dbl_duracionCalculada
                             v_obj_programacionActual.a_dat_desde_fh = v_dat_fecha
                             v_objV_programaciones.Add(v_obj_programacionActual)
                             v_dat_fecha = v_dat_fecha.AddHours(v_obj_programacionActual.a_dbl_duracion)
@@ -152,6 +154,9 @@ Partial Public Class Reporte
                     End If
                 End If
             End If
+        Else
+            ' No active activity in the report: nothing to rescale.
+            v_str_error = "reporteSinProgramacion"
         End If
 
         ' Every rescheduled activity is checked for overlap before anything is written. The check
@@ -251,6 +256,7 @@ Partial Public Class Reporte
         If p_bln_actividadesSonItems Then
             'en la lista de actividades viene id de items, se extraen los id de catalogo_actividades sobre los cuales se reportaran
             v_str_actividades = f_str_actividadesDesdeItems(p_str_actividades)
+            If v_str_actividades <> "" Then v_str_actividades = v_str_actividades.Replace(" ", "").Replace(",", "@0|") & "@0"
         Else
             v_str_actividades = p_str_actividades
         End If
@@ -298,10 +304,14 @@ Partial Public Class Reporte
                     v_str_error = f_str_agregaItemDocumentoActividad(v_objV_programaciones, p_int_idUsuario, p_str_eid, p_str_uid, Nothing)
                 End If
 
-                v_str_error = f_str_actualizarProgramacionesBD(v_objV_programaciones, p_obj_reporte, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
+                If v_str_error = "" Then
+                    v_str_error = f_str_actualizarProgramacionesBD(v_objV_programaciones, p_obj_reporte, p_int_idUsuario, p_str_eid, p_str_uid, p_bol_mobile)
+                End If
 
-                f_bol_liquidarOTREP(p_obj_reporte.a_int_id, p_str_eid, p_int_idUsuario)
-                s_editarCampoPrincipal(p_obj_reporte)
+                If v_str_error = "" Then
+                    f_bol_liquidarOTREP(p_obj_reporte.a_int_id, p_str_eid, p_int_idUsuario)
+                    s_editarCampoPrincipal(p_obj_reporte)
+                End If
             End If
         End If
 
@@ -364,7 +374,7 @@ Partial Public Class Reporte
 
         Dim v_dbl_duracionAcum As Double
         Dim v_actNoRepetidas As New ArrayList
-        ' Counts every entry, repeats included.
+        ' Reset below to the number of distinct entries.
         Dim v_int_totalActividades As Integer = p_str_actividades.Split("|").Length
 
         ' Entries have the form "catalogueId@hours|catalogueId@hours". Only the first occurrence
@@ -376,6 +386,7 @@ Partial Public Class Reporte
             End If
         Next
 
+        v_int_totalActividades = v_actNoRepetidas.Count
         v_actNoRepetidas = New ArrayList
 
         For Each v_str_actividad As String In p_str_actividades.Split("|")
