@@ -2,7 +2,7 @@ Public Class Serializador
 
     Public Function f_str_serializar(ByVal p_str_ruta As String, ByVal p_str_nombreObjeto As String, ByVal p_obj As Object) As String
 
-        Dim l_fstream As System.IO.FileStream
+        Dim l_fstream As System.IO.FileStream = Nothing
         Try
 
             ' Open a file for writing.
@@ -19,6 +19,8 @@ Public Class Serializador
 
         Catch l_exc As Exception
             Return l_exc.Message
+        Finally
+            If Not l_fstream Is Nothing Then l_fstream.Close()
         End Try
 
     End Function
@@ -30,8 +32,11 @@ Public Class Serializador
             System.IO.FileMode.Open)
         Dim formatter As New _
             System.Runtime.Serialization.Formatters.Binary.BinaryFormatter
-        l_obj = formatter.Deserialize(l_fsStream)
-        l_fsStream.Close()
+        Try
+            l_obj = formatter.Deserialize(l_fsStream)
+        Finally
+            l_fsStream.Close()
+        End Try
         Return l_obj
     End Function
 End Class
