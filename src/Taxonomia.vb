@@ -132,7 +132,8 @@ Public Class Taxonomia
             ' f_str_devolverTaxonomia, leading "0,0" included, or an unchanged choice still
             ' rewrites every row. When they are equal nothing is written and "" is returned.
             If l_str_taxonomiaActual.Trim <> p_str_valorTaxonomia.Trim Then
-                f_str_borrarTaxonomiaActual(p_str_tabla, p_int_idObjeto, p_int_idUsuarioModifico, p_str_eid)
+                l_str_insert = f_str_borrarTaxonomiaActual(p_str_tabla, p_int_idObjeto, p_int_idUsuarioModifico, p_str_eid)
+                If l_str_insert <> "" Then Throw New Exception(l_str_insert)
                 Dim l_obj_objetoTax As samm_datos.tax_objetoTax
                 For Each l_drw_nivel As DataRow In f_dtt_nivelesTaxonomia(p_str_eid).Rows
                     If l_dic_taxonomia.ContainsKey(l_drw_nivel("id")) Then
@@ -193,7 +194,7 @@ Public Class Taxonomia
                 l_obj_objetoTax = New samm_datos.tax_objetoTax(l_drw_nivel("id"), p_int_idUsuarioModifico)
                 ' Clearing marks each row inactive; rows are not removed here.
                 l_obj_objetoTax.a_bol_active = False
-                l_obj_objetoTax.f_strActivar()
+                l_str_error &= l_obj_objetoTax.f_strActivar()
             Next
         Catch ex As Exception
             l_str_error = "f_str_borrarTaxonomiaActual : " & ex.Message
@@ -252,7 +253,7 @@ Public Class Taxonomia
 
                             If l_dtt_datosNivel.Rows.Count > 0 Then
                                 For Each l_str_campo As KeyValuePair(Of String, String) In l_dic_valoresCampos
-                                    l_str_idValorDependencia = l_str_campo.Value.Replace("[", "").Replace("n", "").Replace("]", "")
+                                    l_str_idValorDependencia = l_str_campo.Value.Replace("[", "").Replace("n", "").Replace("]", "").Trim
                                     ' Only empty slots are filled, so the equipment id and values
                                     ' already derived are never overwritten.
                                     If l_dic_taxonomiaSugerida.ContainsKey(l_str_idValorDependencia) AndAlso l_dic_taxonomiaSugerida(l_str_idValorDependencia) = "" Then
