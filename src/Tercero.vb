@@ -417,7 +417,7 @@ Public Class Tercero
 		l_obj_usuario.a_bol_accesoActivo = False
 		' The user is inserted first so its id exists for the contact's a_int_id_usuario. The
 		' login is the tercero's NIT, and access starts disabled.
-		l_obj_usuario.f_strInsertar(p_str_uid, p_str_eid, Nothing)
+		If l_obj_usuario.f_strInsertar(p_str_uid, p_str_eid, Nothing) <> "" Then Return ""
 
 
 		l_str_usuario = l_obj_usuario.a_str_usuario
@@ -439,10 +439,10 @@ Public Class Tercero
 		Dim l_str_error As String = ""
 		Dim l_str_id As String
 
-		' CInt throws on an empty item, so the list must have no blank entries. Only the last
-		' update's error is returned.
+		' CInt throws on an empty item, so the list must have no blank entries. Error texts
+		' from each update are concatenated.
 		For Each l_str_id In p_str_idContactos.Split(","c)
-			l_str_error = capadatos.samm_datos.tablas.f_str_actualizar("ter_contacto", p_str_campos, CInt(l_str_id))
+			l_str_error = l_str_error & capadatos.samm_datos.tablas.f_str_actualizar("ter_contacto", p_str_campos, CInt(l_str_id))
 		Next l_str_id
 		Return l_str_error
 	End Function
