@@ -124,7 +124,7 @@ Partial Public Class Documento
     End Function
     Public Shared Function f_str_agregarHistoricoContratos(p_obj_documento As capadatos.samm_datos.doc_documento, p_int_idEstado As Integer, p_str_eid As String, p_str_uid As String, p_int_idUsuario As Integer, p_str_notas As String, p_bol_comentarios As Boolean) As String
         ' This Shared entry point goes through a new instance to reach the six-argument overload.
-        Return New Documento().f_str_agregarHistorico(p_obj_documento, p_int_idEstado, p_str_eid, p_str_uid, p_int_idUsuario, "")
+        Return New Documento().f_str_agregarHistorico(p_obj_documento, p_int_idEstado, p_str_eid, p_str_uid, p_int_idUsuario, p_str_notas, p_bol_comentarios)
     End Function
 
     Public Function f_str_cambiarEstadoDocumento(ByRef p_obj_documento As capadatos.samm_datos.doc_documento, p_int_idEstado As Integer, p_eid As String, p_uid As String, p_int_idUsuario As Integer, _
@@ -138,7 +138,7 @@ Partial Public Class Documento
                                                 p_str_eid_configNOSEUSA As String, p_str_eidEstadosNOSEUSA As String, p_bol_comentario As Boolean, _
                                                 Optional p_str_notas As String = "", Optional p_dat_fechaCierre As Date = Nothing, Optional p_bol_cierreSOL As Boolean = True, Optional p_dtt_correosAlternativos As DataTable = Nothing, Optional p_strV_rutaReporte As String() = Nothing, Optional p_strV_rutaAdjuntos As String() = Nothing, Optional p_bol_afectarInventario As Boolean = True, Optional ByVal p_str_responderA As String = "") As String
 
-        Return Me.f_str_cambiarEstadoDocumentoAPI(p_obj_documento, p_int_idEstado, p_eid, p_uid, p_int_idUsuario, p_str_eid_configNOSEUSA, p_str_eidEstadosNOSEUSA, False, p_str_notas, p_dat_fechaCierre, p_bol_cierreSOL, p_dtt_correosAlternativos, p_strV_rutaReporte, p_strV_rutaAdjuntos, p_bol_afectarInventario, p_str_responderA, "")
+        Return Me.f_str_cambiarEstadoDocumentoAPI(p_obj_documento, p_int_idEstado, p_eid, p_uid, p_int_idUsuario, p_str_eid_configNOSEUSA, p_str_eidEstadosNOSEUSA, p_bol_comentario, p_str_notas, p_dat_fechaCierre, p_bol_cierreSOL, p_dtt_correosAlternativos, p_strV_rutaReporte, p_strV_rutaAdjuntos, p_bol_afectarInventario, p_str_responderA, "")
 
     End Function
 
@@ -239,18 +239,20 @@ Partial Public Class Documento
             obj_DocPadre = New capadatos.samm_datos.doc_documento(p_int_padre, p_int_usuario)
             dtt_flujoDOC = capadatos.samm_datos.doc_flujoDocumento.f_dttdoc_flujoDocumentos(" active=1 and id_subtipodocumento_origen=" & New capadatos.samm_datos.doc_documento(p_int_padre, enu_doc_solicitud.id).a_int_id_subtipoDocumento & " and id_estadoTipodocumento_origen=" & New capadatos.samm_datos.doc_documento(p_int_padre, enu_doc_solicitud.id).a_int_id_estadoTipoDocumento & " and id_subtipoDocumento_destino=" & New capadatos.samm_datos.doc_documento(p_int_doc, enu_doc_solicitud.id).a_int_id_subtipoDocumento, "", "id_estadoTipodocumento_resultado", "")
             ' Requires an active flow from the parent's current subtype and state to the child's
-            ' subtype. With no match, Rows(0) throws. The parent moves to that flow's result
-            ' state.
-            obj_DocPadre.a_int_id_estadoTipoDocumento = CInt(dtt_flujoDOC.Rows(0)("id_estadoTipodocumento_resultado"))
+            ' subtype. The parent moves to that flow's result state. With no match the parent is not
+            ' moved and the validation below rejects the association.
+            If dtt_flujoDOC.Rows.Count > 0 Then
+                obj_DocPadre.a_int_id_estadoTipoDocumento = CInt(dtt_flujoDOC.Rows(0)("id_estadoTipodocumento_resultado"))
 
-            str_error &= obj_DocPadre.f_strActualizar(Nothing)
-            Dim obj_docEstTipoDocHistorico As capadatos.samm_datos.doc_documento_estadoTipoDocumento = New capadatos.samm_datos.doc_documento_estadoTipoDocumento(p_int_usuario)
-            obj_docEstTipoDocHistorico.a_int_id_documento = p_int_padre
-            obj_docEstTipoDocHistorico.a_int_id_estadoTipoDocumento = CInt(dtt_flujoDOC.Rows(0)("id_estadoTipodocumento_resultado"))
-            ' The note reads "<mensaje> <usuario> el <current date-time>.", with the date in the
-            ' current culture's format.
-            obj_docEstTipoDocHistorico.a_str_notas = p_str_mensaje & " " & New capadatos.samm_datos.seg_usuario(p_int_usuario, enu_seg_usuario.id).a_str_usuario & " el " & Now.ToString & "."
-            str_error &= obj_docEstTipoDocHistorico.f_strInsertar(p_str_uid, p_str_eid, Nothing)
+                str_error &= obj_DocPadre.f_strActualizar(Nothing)
+                Dim obj_docEstTipoDocHistorico As capadatos.samm_datos.doc_documento_estadoTipoDocumento = New capadatos.samm_datos.doc_documento_estadoTipoDocumento(p_int_usuario)
+                obj_docEstTipoDocHistorico.a_int_id_documento = p_int_padre
+                obj_docEstTipoDocHistorico.a_int_id_estadoTipoDocumento = CInt(dtt_flujoDOC.Rows(0)("id_estadoTipodocumento_resultado"))
+                ' The note reads "<mensaje> <usuario> el <current date-time>.", with the date in the
+                ' current culture's format.
+                obj_docEstTipoDocHistorico.a_str_notas = p_str_mensaje & " " & New capadatos.samm_datos.seg_usuario(p_int_usuario, enu_seg_usuario.id).a_str_usuario & " el " & Now.ToString & "."
+                str_error &= obj_docEstTipoDocHistorico.f_strInsertar(p_str_uid, p_str_eid, Nothing)
+            End If
             ' Id 0 marks a history row that does not exist yet. It is inserted for the child
             ' further down.
             obj_DocEstHist = New capadatos.samm_datos.doc_documento_estadoTipoDocumento(0, p_int_usuario)
@@ -258,9 +260,9 @@ Partial Public Class Documento
             obj_DocEstHist = New capadatos.samm_datos.doc_documento_estadoTipoDocumento(CInt(dtt_DocEstHist.Rows(0)("id")), p_int_usuario)
         End If
         dtt_DocEstHist = Nothing
-        ' This is a plain assignment. Text returned by the parent update and history insert above
-        ' is dropped, and only the validation and the child's own saves reach the caller.
-        str_error = Documento.f_str_validarAsociacion(p_int_doc, p_int_padre, p_int_usuario, p_str_eid, p_str_uid)
+        ' Text returned by the parent update and history insert above is kept ahead of the
+        ' validation result.
+        str_error &= Documento.f_str_validarAsociacion(p_int_doc, p_int_padre, p_int_usuario, p_str_eid, p_str_uid)
         If str_error = "" Then
 
             If p_bol_asociar Then
