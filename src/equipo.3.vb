@@ -320,8 +320,13 @@ Partial Public Class Equipo
         dbl_horometroVencimiento = 0
         str_garantiaCancelada = Nothing
 
-        If p_dtt.Columns.Contains("vencimientoGarantiaDistribuidor_ff") And p_dtt.Columns.Contains("cat_catalogo.equipo_manejaHorometro") And p_dtt.Columns.Contains("horometroactual") And p_dtt.Columns.Contains("cat_catalogo.equipo_garantiaHoras") And p_dtt.Columns.Contains("garantiacancelada") Then
+        If p_dtt.Columns.Contains("vencimientoGarantiaDistribuidor_ff") And p_dtt.Columns.Contains("cat_catalogo.equipo_manejaHorometro") And p_dtt.Columns.Contains("horometroactual") And p_dtt.Columns.Contains("horasGarantia") And p_dtt.Columns.Contains("garantiacancelada") Then
             For Each obj As DataRow In p_dtt.Rows
+                dat_fechaVencimientoDistribuidor = Nothing
+                bln_maneframeHorometro = False
+                dbl_horometroActual = 0
+                dbl_horometroVencimiento = 0
+                str_garantiaCancelada = Nothing
                 If Not TypeOf obj.Item("vencimientoGarantiaDistribuidor_ff") Is DBNull Then
                     dat_fechaVencimientoDistribuidor = CType(obj.Item("vencimientoGarantiaDistribuidor_ff"), Date)
                 End If
@@ -334,8 +339,8 @@ Partial Public Class Equipo
                     dbl_horometroActual = CType(obj.Item("horometroactual"), Double)
                 End If
 
-                If Not TypeOf obj.Item("cat_catalogo.equipo_garantiaHoras") Is DBNull Then
-                    dbl_horometroVencimiento = CType(obj.Item("cat_catalogo.equipo_garantiaHoras"), Double)
+                If Not TypeOf obj.Item("horasGarantia") Is DBNull Then
+                    dbl_horometroVencimiento = CType(obj.Item("horasGarantia"), Double)
                 End If
 
                 If Not TypeOf obj.Item("garantiacancelada") Is DBNull Then
