@@ -420,6 +420,7 @@ Public Class Gasto
 
                         Else
                             'si ya encerro en una categoria existente entonces no agrega nada porque ya se colocó
+                            l_pry_ItemDocumento = New doc_itemDocumento(l_itemDocumento.Rows(0)("id"), p_int_idUsuario)
                         End If
 
                     Else
@@ -736,8 +737,8 @@ Public Class Gasto
             For Each drv_ot As DataRow In l_dtt_doc_itemdocument.Rows
                 ' Existing link rows for this OT and line are reconciled. Otherwise the else
                 ' branch creates a link.
-                If l_dtt_documento_ot_detalle.Select("id_documento.ot='" & drv_ot("ot") & "' and id_detallegasto='" & drv_detalleDetalleGasto("id") & "'").Length > 0 Then
-                    For Each drv As DataRow In l_dtt_documento_ot_detalle.Select("id_documento.ot=" & drv_ot("ot") & " and id_detallegasto=" & drv_detalleDetalleGasto("id"))
+                If l_dtt_documento_ot_detalle.Select("[id_documento.ot]='" & drv_ot("ot") & "' and id_detallegasto='" & drv_detalleDetalleGasto("id") & "'").Length > 0 Then
+                    For Each drv As DataRow In l_dtt_documento_ot_detalle.Select("[id_documento.ot]=" & drv_ot("ot") & " and id_detallegasto=" & drv_detalleDetalleGasto("id"))
                         'buscamos si la actividad existe en la tabla de items correspondiente a la ot de la actividad.
                         If l_dttdocumentotems.Select("id_documento=" & drv_ot("ot") & " and id =" & drv("id_itemdocumento")).Length > 0 Then
                             l_doc_itemdocumento = New doc_itemDocumento(drv("id_itemdocumento"), p_int_usuario)
@@ -783,7 +784,7 @@ Public Class Gasto
                                     l_doc_itemdocumento.a_int_id_catalogo = drv_detalleDetalleGasto("id_catalogo")
                                     l_doc_itemdocumento.a_str_itemDocumento = drv_detalleDetalleGasto("detallegasto")
                                     l_doc_itemdocumento.a_dbl_cantidadPlaneado = drv_detalleDetalleGasto("cantidad")
-                                    l_str_Mensaje = Documento.f_str_guardarItemDocumento(l_doc_itemdocumento, True, p_str_uid, p_str_eid, p_int_usuario, True, 0, "")
+                                    l_str_Mensaje &= Documento.f_str_guardarItemDocumento(l_doc_itemdocumento, True, p_str_uid, p_str_eid, p_int_usuario, True, 0, "")
                                     l_gas_documento_ot_detallegasto.a_int_id_itemDocumento = l_doc_itemdocumento.a_int_id
                                     l_gas_documento_ot_detallegasto.a_int_id_detalleGasto = drv_detalleDetalleGasto("id")
 
@@ -817,7 +818,7 @@ Public Class Gasto
                         l_doc_itemdocumento.a_int_id_catalogo = drv_detalleDetalleGasto("id_catalogo")
                         l_doc_itemdocumento.a_str_itemDocumento = drv_detalleDetalleGasto("detallegasto")
                         l_doc_itemdocumento.a_dbl_cantidadPlaneado = drv_detalleDetalleGasto("cantidad")
-                        l_str_Mensaje = Documento.f_str_guardarItemDocumento(l_doc_itemdocumento, True, p_str_uid, p_str_eid, p_int_usuario, True, 0, "")
+                        l_str_Mensaje &= Documento.f_str_guardarItemDocumento(l_doc_itemdocumento, True, p_str_uid, p_str_eid, p_int_usuario, True, 0, "")
                         l_gas_documento_ot_detallegasto.a_int_id_itemDocumento = l_doc_itemdocumento.a_int_id
                         l_gas_documento_ot_detallegasto.a_int_id_detalleGasto = drv_detalleDetalleGasto("id")
 
