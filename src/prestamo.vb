@@ -59,7 +59,7 @@ Public Class prestamo
                     End With
                 End If
             End If
-            res = Equipo.f_str_regMovimiento(trazabilidad, objEquipo, p_uid, p_eid)
+            res = res & Equipo.f_str_regMovimiento(trazabilidad, objEquipo, p_uid, p_eid)
         Next
         Return res
     End Function
@@ -104,7 +104,7 @@ Public Class prestamo
                 End With
             End If
 
-            res = Equipo.f_str_regMovimiento(trazabilidad, objEquipo, p_uid, p_eid)
+            res = res & Equipo.f_str_regMovimiento(trazabilidad, objEquipo, p_uid, p_eid)
             dv.RowFilter = "id_equipo=" & filah.Item("id")
             ' Every returned equipment id must be on this loan, or Rows(0) throws.
             Dim prestamoEquipo As New capadatos.samm_datos.equ_prestamo_equipo(dv.ToTable().Rows(0).Item("id"), p_idUsuario)
