@@ -105,9 +105,8 @@ Public Class WebServices
                 l_bt_responsebyte = l_obj_ws.UploadData(New Uri(l_str_urlConcatenada), p_str_metodo, l_byt_databyte) '' consume el url cliente
             End If
 
-            ' The reply is decoded with Encoding.Default, the machine's ANSI code page on .NET
-            ' Framework, while the request body is sent as UTF-8.
-            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.Default.GetString(l_bt_responsebyte) '' obtiene la respuesta
+            ' The reply is decoded as UTF-8, the same encoding used for the request body.
+            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_bt_responsebyte) '' obtiene la respuesta
 
             l_str_JsonRespuesta = l_str_RespuestaHTTP
             l_obj_ws.Dispose() '' libera el objeto
@@ -125,6 +124,7 @@ Public Class WebServices
                     sr = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                 End If
                 Dim mensaje = "mensaje: " & ex.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & sr & "; bodyRequest: " + p_str_body
+                respuestaerror.Close()
                 l_str_JsonRespuesta = mensaje
             Else
                 l_str_JsonRespuesta = ex.Message & "; bodyRequest: " + p_str_body
@@ -172,10 +172,10 @@ Public Class WebServices
             l_str_uriWsDocs = New System.Configuration.AppSettingsReader().GetValue("urlAPI", GetType(String))
         Catch ex As Exception
         End Try
-        ' IIf is a function and evaluates both arguments, so f_str_sitioWeb runs even when urlAPI
-        ' is set. This overload therefore needs HttpContext.Current in every case. No slash is
+        ' If evaluates only the chosen argument, so f_str_sitioWeb runs only when urlAPI is
+        ' empty. No slash is
         ' inserted, so the base and the state description must carry the separator between them.
-        l_str_uriWsDocs = IIf(Not String.IsNullOrEmpty(l_str_uriWsDocs), l_str_uriWsDocs, f_str_sitioWeb) & l_str_sitioWebAPI ''niega lo que trae en la bd la url
+        l_str_uriWsDocs = If(Not String.IsNullOrEmpty(l_str_uriWsDocs), l_str_uriWsDocs, f_str_sitioWeb()) & l_str_sitioWebAPI ''niega lo que trae en la bd la url
 
         ' The body is built outside the Try, so a Nothing DataTable or document throws to the
         ' caller.
@@ -188,7 +188,7 @@ Public Class WebServices
             l_obj_ws.Headers("authorization") = "Basic " & Convert.ToBase64String(Encoding.Default.GetBytes("token@cambioestado:" & p_str_token)) ''esquema de seguridad
             Dim l_byt_databyte As Byte() = System.Text.Encoding.UTF8.GetBytes(l_str_jsonBodyDoc)  '' Arma un requests 
             Dim l_bt_responsebyte As Byte() = l_obj_ws.UploadData(New Uri(l_str_uriWsDocs), "POST", l_byt_databyte) '' consume el url cliente
-            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.Default.GetString(l_bt_responsebyte) '' obtiene la respuesta
+            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_bt_responsebyte) '' obtiene la respuesta
             lm_str_respuestaWs = l_str_RespuestaHTTP
 
             l_obj_ws.Dispose() '' libera el objeto
@@ -197,6 +197,7 @@ Public Class WebServices
                 Dim respuestaerror As HttpWebResponse = CType(ex.Response, HttpWebResponse)
                 Dim str = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                 Dim mensaje = "mensaje: " & ex.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & str & "; bodyRequest: " + l_str_jsonBodyDoc
+                respuestaerror.Close()
 
                 lm_str_respuestaWs = "Fallo al consumir " + l_str_uriWsDocs & "|" & mensaje
 
@@ -223,7 +224,7 @@ Public Class WebServices
     '''------------------------------------------------------------------------------------------------------------------
     Public Function f_str_obtenerTokenSitio(ByVal p_str_url As String, ByVal p_str_usuario As String, ByVal p_str_clave As String) As String
         Dim l_str_JsonRespuesta As String = ""
-        Dim l_str_url As String = p_str_url & "/forms/publica/inbyser.aspx?u=" & p_str_usuario & "&" & "p=" & p_str_clave
+        Dim l_str_url As String = p_str_url & "/forms/publica/inbyser.aspx?u=" & System.Web.HttpUtility.UrlEncode(p_str_usuario) & "&" & "p=" & System.Web.HttpUtility.UrlEncode(p_str_clave)
         Dim l_stm_resp As IO.Stream
         Dim l_obj_rea As System.IO.StreamReader
         Dim l_obj_http As System.Net.HttpWebRequest
@@ -251,6 +252,7 @@ Public Class WebServices
                 Dim respuestaerror As HttpWebResponse = CType(ex.Response, HttpWebResponse)
                 Dim str = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                 Dim mensaje = "mensaje: " & ex.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & str
+                respuestaerror.Close()
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_url & "|" & mensaje
             Else
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_url & "|" & ex.Message
@@ -313,7 +315,7 @@ Public Class WebServices
             l_obj_ws.Headers("authorization") = l_str_token ''esquema de seguridad
             Dim l_byt_databyte As Byte() = System.Text.Encoding.UTF8.GetBytes(l_str_body) '' Arma un byte
             Dim l_lng_resultadoEnvio As Byte() = l_obj_ws.UploadData(New Uri(l_str_urlNuevo), "POST", l_byt_databyte)  '' consume el url cliente
-            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.Default.GetString(l_lng_resultadoEnvio)
+            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_lng_resultadoEnvio)
             ' Every "[" and "]" is removed, inner ones too, e.g. [{"a":[1]}] becomes {"a":1}.
             Dim l_str_sincorchetes = l_str_RespuestaHTTP.Replace("[", "")
             l_str_sincorchetes = l_str_sincorchetes.Replace("]", "")
@@ -331,7 +333,7 @@ Public Class WebServices
                 l_obj_ws.Headers("authorization") = l_str_token ''esquema de seguridad
                 Dim l_byt_databyte As Byte() = System.Text.Encoding.UTF8.GetBytes(l_str_body) '' Arma un byte
                 Dim l_lng_resultadoEnvio As Byte() = l_obj_ws.UploadData(New Uri(l_str_urlNuevo), "POST", l_byt_databyte)  '' consume el url cliente
-                Dim l_str_RespuestaHTTP As String = System.Text.Encoding.Default.GetString(l_lng_resultadoEnvio)
+                Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_lng_resultadoEnvio)
                 Dim l_str_sincorchetes = l_str_RespuestaHTTP.Replace("[", "")
                 l_str_sincorchetes = l_str_sincorchetes.Replace("]", "")
                 l_str_JsonRespuesta = l_str_sincorchetes
@@ -342,6 +344,7 @@ Public Class WebServices
                     Dim respuestaerror As HttpWebResponse = CType(ex2.Response, HttpWebResponse)
                     Dim str = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                     Dim mensaje = "mensaje: " & ex2.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & str
+                    respuestaerror.Close()
                     l_str_JsonRespuesta = "Fallo al consumir " + l_str_urlNuevo & "|" & mensaje
                 Else
                     l_str_JsonRespuesta = "Fallo al consumir " + l_str_urlNuevo & "|" & ex2.Message
@@ -381,6 +384,7 @@ Public Class WebServices
                 Dim respuestaerror As HttpWebResponse = CType(ex.Response, HttpWebResponse)
                 Dim str = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                 Dim mensaje = "mensaje: " & ex.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & str
+                respuestaerror.Close()
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_url & "|" & mensaje
             Else
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_url & "|" & ex.Message
@@ -411,7 +415,7 @@ Public Class WebServices
             ' The path is appended with a leading "/", so p_url must not end with "/".
             Dim l_str_url = l_str_urlNuevo & "/api/docs/solicitud"
             Dim l_bt_responsebyte As Byte() = l_obj_ws.UploadData(New Uri(l_str_url), "POST", l_byt_databyte)  '' consume el url cliente
-            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.Default.GetString(l_bt_responsebyte)
+            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_bt_responsebyte)
             Dim l_str_sincorchetes = l_str_RespuestaHTTP.Replace("[", "")
             l_str_sincorchetes = l_str_sincorchetes.Replace("]", "")
             l_str_JsonRespuesta = l_str_sincorchetes
@@ -422,6 +426,7 @@ Public Class WebServices
                 Dim respuestaerror As HttpWebResponse = CType(ex.Response, HttpWebResponse)
                 Dim str = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                 Dim mensaje = "mensaje: " & ex.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & str & "; bodyRequest: " + l_str_bodyJson
+                respuestaerror.Close()
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_urlNuevo & "|" & mensaje
             Else
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_urlNuevo & "|" & ex.Message & "; bodyRequest: " + l_str_bodyJson
@@ -450,7 +455,7 @@ Public Class WebServices
             ' The path is appended with a leading "/", so the base url must not end with "/".
             Dim l_str_url = l_str_urlNuevo & "/api/login/authenticate"
             Dim l_bt_responsebyte As Byte() = l_obj_ws.UploadData(New Uri(l_str_url), "POST", l_byt_databyte)  '' consume el url cliente
-            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.Default.GetString(l_bt_responsebyte) '' obtiene la respuesta
+            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_bt_responsebyte) '' obtiene la respuesta
 
             l_str_JsonRespuesta = l_str_RespuestaHTTP
             l_obj_ws.Dispose() '' libera el objeto
@@ -460,6 +465,7 @@ Public Class WebServices
                 Dim respuestaerror As HttpWebResponse = CType(ex.Response, HttpWebResponse)
                 Dim str = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                 Dim mensaje = "mensaje: " & ex.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & str & "; bodyRequest: " + l_str_bodyJson
+                respuestaerror.Close()
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_urlNuevo & "|" & mensaje
             Else
                 l_str_JsonRespuesta = "Fallo al consumir " + l_str_urlNuevo & "|" & ex.Message & "; bodyRequest: " + l_str_bodyJson
@@ -476,15 +482,17 @@ Public Class WebServices
         Dim l_str_body As String = ""
         Dim l_dr_row As DataRow
 
-        ' p_obj_data is read late-bound through Rows. Each row appends one full object with the
-        ' priority unquoted, e.g. a single row gives { "doc_documento_solicitud" : [{ ... }] }; no
-        ' rows give an empty body.
+        ' p_obj_data is read late-bound through Rows. Each row appends one item to the
+        ' doc_documento_solicitud array with the priority unquoted, e.g. a single row gives
+        ' { "doc_documento_solicitud" : [{ ... }] }; no rows give an empty body.
         For Each l_dr_row In p_obj_data.Rows
 
+            If l_str_body <> "" Then l_str_body = l_str_body & ", "
             l_str_body = l_str_body &
-            " { ""doc_documento_solicitud"" : [{ ""id_equipo"": " & f_str_jsonTexto(l_dr_row("id_equipo")) & ", " &
-            """id_subtipoDocumento"": " & enu_subTipoDocumento.solicitudServicio & "," & """id_prioridadDocumento"": " & l_dr_row("id_prioridadDocumento") & ", " & """motivoServicio"": " & f_str_jsonTexto(l_dr_row("motivoServicio")) & "}] }"
+            "{ ""id_equipo"": " & f_str_jsonTexto(l_dr_row("id_equipo")) & ", " &
+            """id_subtipoDocumento"": " & enu_subTipoDocumento.solicitudServicio & "," & """id_prioridadDocumento"": " & l_dr_row("id_prioridadDocumento") & ", " & """motivoServicio"": " & f_str_jsonTexto(l_dr_row("motivoServicio")) & "}"
         Next
+        If l_str_body <> "" Then l_str_body = " { ""doc_documento_solicitud"" : [" & l_str_body & "] }"
 
         Return "" & l_str_body & ""
 
@@ -555,7 +563,7 @@ Public Class WebServices
             ' UploadData always sends the body with the verb given.
             Dim l_bt_responsebyte As Byte() = l_obj_ws.UploadData(New Uri(l_str_url), p_str_metodo, l_byt_databyte)  '' consume el url cliente
 
-            Dim l_str_JsonRespuesta As String = System.Text.Encoding.Default.GetString(l_bt_responsebyte) '' obtiene la respuesta
+            Dim l_str_JsonRespuesta As String = System.Text.Encoding.UTF8.GetString(l_bt_responsebyte) '' obtiene la respuesta
             l_str_RespuestaHTTP = l_str_JsonRespuesta
             l_obj_ws.Dispose() '' libera el objeto
 
@@ -564,6 +572,7 @@ Public Class WebServices
                 Dim respuestaerror As HttpWebResponse = CType(ex.Response, HttpWebResponse)
                 Dim str = New StreamReader(respuestaerror.GetResponseStream()).ReadToEnd
                 Dim mensaje = "mensaje: " & ex.Message & "; statusCode: " & respuestaerror.StatusCode & "; bodyResponse: " & str & "; bodyRequest: " + parametros
+                respuestaerror.Close()
                 l_str_RespuestaHTTP = "Fallo al consumir " + p_str_url & "|" & mensaje
             Else
                 l_str_RespuestaHTTP = "Fallo al consumir " + p_str_url & "|" & ex.Message & "; bodyRequest: " + parametros
