@@ -211,6 +211,13 @@ Public Class Documentos1
         Assert.Equal("observacionObligatorio", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, l_int_revisado, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
         Assert.Equal(21, f_int_estado(l_int_ot))
 
+        ' Un estado con motivo obligatorio y motivos configurados no se alcanza sin motivo.
+        Dim l_int_conMotivo As Integer = f_int_estadoNuevo(2, "MOT")
+        tablas.f_dtt_ejecutarcomando("update doc_estadoTipoDocumento set motivoObligatorio=1 where id=" & l_int_conMotivo)
+        tablas.f_dtt_ejecutarcomando("insert into doc_motivoestado (eid, motivoestado, id_estadoTipoDocumento) values ('01', 'Motivo " & Datos.f_str_marca() & "', " & l_int_conMotivo & ")")
+        Assert.Equal("motivoObligatorio", New Documento().f_str_cambiarEstadoDocumento(l_obj_ot, l_int_conMotivo, Datos.c_str_eid, Datos.c_str_uid, c_int_usuario, "", ""))
+        Assert.Equal(21, f_int_estado(l_int_ot))
+
         ' Con manejo de almacén, una bodega sin salidas en rojo no entrega más de lo que tiene.
         Datos.s_config("catalogo", "manejaAlmacen", "1")
         Dim l_str_marca As String = Datos.f_str_marca()
@@ -753,7 +760,10 @@ Public Class Documentos1
         s_flujo(3, 31, l_int_subtipoSalida, 33, enu_replicarItems.planeadoAPlaneado)
         Dim l_int_cat1 As Integer = f_int_catalogo("Aceite " & l_str_marca)
         Dim l_int_cat2 As Integer = f_int_catalogo("Grasa " & l_str_marca)
-        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 10, 5, l_int_cat2, 10, 8)
+        ' Con manejo de almacén, la línea de un ítem sin existencias que no se entrega no impide entregar las demás.
+        Datos.s_config("catalogo", "manejaAlmacen", "1")
+        Dim l_int_cat3 As Integer = f_int_catalogo("Filtro " & l_str_marca)
+        Dim l_int_bodega As Integer = f_int_bodega(False, l_int_cat1, 10, 5, l_int_cat2, 10, 8, l_int_cat3, 0, 6)
         Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 23)
         Dim l_int_itemOT1 As Integer = f_int_item(l_int_ot, l_int_cat1, 2, 12)
         Dim l_int_itemOT2 As Integer = f_int_item(l_int_ot, l_int_cat2, 3, 15)
@@ -768,6 +778,7 @@ Public Class Documentos1
         l_dtt.Columns.Add("entregar", GetType(Double))
         l_dtt.Rows.Add(f_int_item(l_obj_rq.a_int_id, l_int_cat1, 2, 12, 0, l_int_itemOT1), 2)
         l_dtt.Rows.Add(f_int_item(l_obj_rq.a_int_id, l_int_cat2, 3, 15, 0, l_int_itemOT2), 1)
+        f_int_item(l_obj_rq.a_int_id, l_int_cat3, 1, 6, l_int_bodega)
         Dim l_int_recibe As Integer = Datos.f_int_usuario("recibe_" & l_str_marca)
 
         Assert.Equal("", Documento.f_str_entregarRQ(l_obj_rq.a_int_id, l_int_subtipoSalida, l_dtt, l_int_bodega, "Entrega parcial", "E-1", c_int_usuario, Datos.c_str_eid, Datos.c_str_uid, l_int_recibe))
