@@ -412,6 +412,14 @@ Public Class Alquileres
                 Assert.Equal(If(l_bol_doc, 0.0, 3.0), CDbl(l_dtr("valorPeriodo")))
             Next
         Next
+        ' Alquiler: un equipo sin horómetro cuya fila no trae última lectura (vacía) también se reserva.
+        Dim l_int_eq3 As Integer = f_int_eq("R3", 0, False)
+        Dim l_int_ot3 As Integer = f_int_ot(l_int_eq3)
+        Dim l_dtt3 As DataTable = f_dtt_equipos(m_int_suc, f_dat(5, 2), l_int_eq3, 0.0)
+        l_dtt3.Rows(0)("ultimaLectura") = DBNull.Value
+        s_ok(Alquiler.f_str_reservarEquipos(l_dtt3, New equ_alquiler(c_int_u) With {.a_int_id = m_int_alq, .a_dat_fechaCompromiso_ff = f_dat(5, 1)}, enu_periodoAlquiler.mes, c_int_u, c_str_eid, c_str_uid, l_int_ot3.ToString, c_str_eid, c_str_u, ""))
+        s_cuenta(1, "equ_trazabilidad where id_tipoTrazabilidad=16 and id_equipo=" & l_int_eq3 & " and id_documento=" & l_int_ot3)
+        s_cuenta(1, "equ_detalleAlquiler where fechaInicioFactura_fh='2025-05-01' and id_equipo=" & l_int_eq3)
         ' Sin OTs no se reserva nada.
         s_ok(doc_Alquiler.f_str_reservarEquipos(New DataTable, New equ_alquiler(c_int_u), c_int_u, c_str_eid, c_str_uid, "0", c_str_eid, "1", ""))
     End Sub
