@@ -453,6 +453,24 @@ Public Class Notificaciones
         Assert.Equal(CInt(enu_subTipoDocumento.solicitudServicio), CInt(l_obj_solicitud("id_subtipoDocumento")))
         Assert.Equal(CInt(doc_prioridadDocumento.f_dttdoc_prioridadDocumentos("id_tipoDocumento = 1 and prioridadDocumento_codigo = 'ALTA'", "", "id", "01").Rows(0)(0)), CInt(l_obj_solicitud("id_prioridadDocumento")))
         Assert.Equal("No cierra la OT " & m_str_marca, CStr(l_obj_solicitud("motivoServicio")))
+
+        ' La tabla del trabajo con dos filas (por WebServices, como la envía el trabajo): un solo cuerpo con las dos y dos solicitudes en el sitio.
+        Dim l_strV_soporte As String() = Configuration.ConfigurationManager.AppSettings("urlSoporte").Split(";"c)
+        Dim l_str_api As String = "http://127.0.0.1:" & s_obj_soporte.Puerto & "/apisoporte/"
+        Dim l_obj_ws As New WebServices("", "")
+        Dim l_dtt As New DataTable
+        For Each l_str As String In {"id_equipo", "id_prioridadDocumento", "motivoServicio"}
+            l_dtt.Columns.Add(l_str)
+        Next
+        l_dtt.Rows.Add(Datos.c_str_uid, CStr(l_obj_solicitud("id_prioridadDocumento")), "Primera " & m_str_marca)
+        l_dtt.Rows.Add(Datos.c_str_uid, CStr(l_obj_solicitud("id_prioridadDocumento")), "Segunda " & m_str_marca)
+        l_str_respuesta = l_obj_ws.f_str_comsumirAPISAMM(l_dtt, l_str_api, l_obj_ws.f_str_authenticateApi(l_str_api, l_strV_soporte(1), l_strV_soporte(2)))
+        Assert.False(l_str_respuesta.StartsWith("Fallo"), l_str_respuesta)
+        Dim l_arr_respuesta As Newtonsoft.Json.Linq.JArray = Newtonsoft.Json.Linq.JArray.Parse("[" & l_str_respuesta & "]")
+        Assert.Equal({"Primera " & m_str_marca, "Segunda " & m_str_marca}, l_arr_respuesta.Select(Function(r) CStr(r("motivoServicio"))).ToArray())
+        For Each l_obj_item As Newtonsoft.Json.Linq.JToken In l_arr_respuesta
+            Assert.Equal(CStr(l_obj_item("motivoServicio")), CStr(Newtonsoft.Json.Linq.JObject.Parse(File.ReadAllText(Path.Combine(s_obj_soporte.CarpetaSolicitudes, CStr(l_obj_item("numero")) & ".json")))("motivoServicio")))
+        Next
     End Sub
 
     <Fact>
