@@ -158,6 +158,13 @@ Public Class Programaciones
         ' Otra programación del primer técnico a la misma hora se cruza: devuelve la que estorba.
         Dim l_int_cruce As Integer = Programacion.f_bln_agregarProgramacionUnitaria(f_int_ot(), CStr(l_int_t1), l_dat_inicio.AddHours(1), 2, "", "", 1, c_str_uid, c_str_eid, Path.GetTempPath(), "")
         Assert.Equal(CInt(l_dtt.Rows(0)("id")), l_int_cruce)
+
+        ' Con dos técnicos, el cruce del primero no frena al segundo: este queda programado, se devuelve el cruce y la OT no cambia de estado.
+        Dim l_int_t3 As Integer = Datos.f_int_usuario("c" & l_str_marca)
+        Dim l_int_ot2 As Integer = f_int_ot()
+        Assert.Equal(CInt(l_dtt.Rows(0)("id")), Programacion.f_bln_agregarProgramacionUnitaria(l_int_ot2, l_int_t1 & "," & l_int_t3, l_dat_inicio.AddHours(1), 2, "", "CUR", 1, c_str_uid, c_str_eid, Path.GetTempPath(), l_int_a1 & "@1"))
+        Assert.Equal({l_int_t3}, f_dtt_programaciones("[id_documento.ot]=" & l_int_ot2).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_usuario"))).ToArray())
+        Assert.Equal(21, New doc_documento(l_int_ot2, 1).a_int_id_estadoTipoDocumento)
     End Sub
 
     <Fact>
@@ -205,6 +212,13 @@ Public Class Programaciones
         ' Un rango de fechas al revés no tiene espacio.
         Assert.Equal("espacioNoEncontrado", Programacion.f_str_programacionAutomatica(l_int_tB, l_obj_ot.a_int_id, 2, l_dat_lunes.AddDays(4), l_dat_lunes, False, False, False, c_str_eid, c_str_uid, 1))
         Assert.Equal(0, f_dtt_programaciones("id_usuario=" & l_int_tB).Rows.Count)
+
+        ' Con el viernes lleno se salta al siguiente día hábil: no cae en el sábado cerrado sino el lunes, tras su bloque.
+        Dim l_int_tC As Integer = Datos.f_int_usuario("c" & l_str_marca)
+        f_int_programacion(l_int_tC, 0, 2, l_dat_lunes.AddDays(4).AddHours(8), 9)
+        f_int_programacion(l_int_tC, 0, 2, l_dat_lunes.AddDays(7).AddHours(8), 2)
+        Assert.Equal("", Programacion.f_str_programacionAutomatica(l_int_tC, l_obj_ot.a_int_id, 2, l_dat_lunes.AddDays(4).AddHours(7), l_dat_lunes.AddDays(8), False, True, False, c_str_eid, c_str_uid, 1))
+        Assert.Equal({l_dat_lunes.AddDays(7).AddHours(10)}, f_dtt_programaciones("[id_documento.ot]=" & l_obj_ot.a_int_id & " and id_usuario=" & l_int_tC).Rows.Cast(Of DataRow).Select(Function(r) CDate(r("desde_fh"))).ToArray())
     End Sub
 
     <Fact>
@@ -241,6 +255,11 @@ Public Class Programaciones
         Dim l_int_bloque As Integer = f_int_programacion(l_int_t2, 0, 2, l_dat_lunes.AddDays(3).AddHours(8), 8)
         Assert.Equal(CStr(l_int_bloque), Programacion.f_str_editarProgramacion(l_int_nueva, CStr(l_int_t2), l_dat_lunes.AddDays(3).AddHours(9), 1, "", 1, c_str_uid, c_str_eid, Path.GetTempPath(), ""))
         Assert.Equal(l_dat_lunes.AddDays(2).AddHours(8), New ort_programacion(l_int_nueva, 1).a_dat_desde_fh)
+
+        ' El técnico original primero y otro más: la original se actualiza y sigue activa, y el segundo tiene la suya.
+        Assert.Equal("0", Programacion.f_str_editarProgramacion(l_int_nueva, l_int_t2 & "," & l_int_t1, l_dat_lunes.AddDays(4).AddHours(8), 2, "Dos", 1, c_str_uid, c_str_eid, Path.GetTempPath(), ""))
+        Assert.True(New ort_programacion(l_int_nueva, 1).a_bol_active)
+        Assert.Equal({l_int_t2, l_int_t1}, f_dtt_programaciones("[id_documento.ot]=" & l_int_ot).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id_usuario"))).ToArray())
     End Sub
 
     <Fact>
