@@ -143,6 +143,10 @@ Public Class Reportes
         Assert.Equal("", Reporte.f_str_quitarActividad(f_obj_fila(e.t1, e.a1), l_dtt_tiempos, 1, e.inicio.AddHours(2), e.reportador, c_str_eid, c_str_uid))
         Assert.Equal({"0@2", "2@1.5", "0@2", "2@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
         Assert.Equal({4.0, 0.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
+
+        ' Alargar una actividad que ya tienen los técnicos suma las horas a sus filas sin fallar.
+        Assert.Equal("", Reporte.f_str_agregarActividades(f_obj_fila(e.t1, e.a1), e.a1 & "@0", True, 2, e.inicio, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal({8.0, 0.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
     End Sub
 
     <Fact>
@@ -344,6 +348,14 @@ Public Class Reportes
         l_dtt_eventos.Rows.RemoveAt(1)
         Assert.Equal("", Reporte.f_str_guardarFallas({l_intV_fallas(0), l_intV_fallas(2)}, l_obj_prog, l_dtt_eventos))
         Assert.Equal({l_intV_fallas(0), l_intV_fallas(2)}, f_dtt_trazas().Rows.Cast(Of DataRow).Select(Function(r) CInt(r("falla"))).ToArray())
+
+        ' Con tantas fallas como eventos, cambiar la tercera por la segunda desactiva una y guarda la otra.
+        l_dtt_eventos.Clear()
+        For Each l_dtr As DataRow In f_dtt_trazas().Rows
+            l_dtt_eventos.Rows.Add(l_dtr("id_evento"), l_dtr("id"))
+        Next
+        Assert.Equal("", Reporte.f_str_guardarFallas({l_intV_fallas(0), l_intV_fallas(1)}, l_obj_prog, l_dtt_eventos))
+        Assert.Equal({l_intV_fallas(0), l_intV_fallas(1)}, f_dtt_trazas().Rows.Cast(Of DataRow).Select(Function(r) CInt(r("falla"))).ToArray())
 
         ' Desde el móvil: cada fila devuelve su id de traza junto al id del móvil.
         Dim l_dtt_movil As New DataTable
