@@ -1110,7 +1110,7 @@ Public Class Alquiler
                     ' p_bol_comentarioCotizacion is set, the text is not empty, and the flow has
                     ' replicarcomentario > 0.
                     If objAlquiler.a_int_id_documento > 0 And p_bol_comentarioCotizacion And p_str_comentario <> "" Then
-                        Dim estadoAprobada As Integer = Documento.f_int_estadoDocumento("APR", 4, p_str_eid)
+                        Dim estadoAprobada As Integer = Documento.f_int_estadoDocumento("APR", enu_tipoDocumento.cotizacion, p_str_eid)
                         Dim objComenCot As samm_datos.doc_documentoComentario = Nothing
 
                         objComenCot = New samm_datos.doc_documentoComentario(p_int_idUsuario)

@@ -1545,9 +1545,9 @@ Partial Public Class Contrato
 
         obj_solicitud = New doc_documento_solicitud(p_int_idUsuario)
         ' Falls back to state NUE when CUR is not found (0).
-        obj_solicitud.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("CUR", 1, p_str_eidEstadoTipoDocumento)
+        obj_solicitud.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("CUR", enu_tipoDocumento.solicitud, p_str_eidEstadoTipoDocumento)
         If obj_solicitud.a_int_id_estadoTipoDocumento = 0 Then
-            obj_solicitud.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("NUE", 1, p_str_eidEstadoTipoDocumento)
+            obj_solicitud.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("NUE", enu_tipoDocumento.solicitud, p_str_eidEstadoTipoDocumento)
         End If
         dat_horaInicio = CDate(Aplicacion.f_str_parametroGeneral(enu_config.horaInicioProgramacion.ToString, "ots", p_str_eidSOL))
         obj_solicitud.a_dat_fecha_fh = Now
@@ -1614,7 +1614,7 @@ Partial Public Class Contrato
             If obj_contrato.a_int_id_estadoTipoDocumento_inicial > 0 Then
                 obj_ot.a_int_id_estadoTipoDocumento = obj_contrato.a_int_id_estadoTipoDocumento_inicial
             Else
-                obj_ot.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("APR", 2, p_str_eidEstadoTipoDocumento)
+                obj_ot.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("APR", enu_tipoDocumento.ot, p_str_eidEstadoTipoDocumento)
             End If
 
             dat_horaInicio = CDate(Aplicacion.f_str_parametroGeneral(enu_config.horaInicioProgramacion.ToString, "ots", p_str_eidOT))

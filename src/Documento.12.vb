@@ -218,7 +218,7 @@ Partial Public Class Documento
 
         ' Moves the quote to the "APR" state. t_str_error is overwritten here, not appended to.
         t_str_error = v_obj_documento.f_str_cambiarEstadoDocumento(p_obj_cotizacion,
-                                                                   f_int_estadoDocumento("APR", 4, p_str_eid), p_str_eid, p_str_uid, p_int_idUsuario,
+                                                                   f_int_estadoDocumento("APR", enu_tipoDocumento.cotizacion, p_str_eid), p_str_eid, p_str_uid, p_int_idUsuario,
                                                                    p_str_eid, p_str_eid, p_bol_comentario:=p_bol_comentario, p_str_notas:=p_str_notas)
         ' Earlier versions are updated only when the state change succeeded.
         If t_str_error = "" Then

@@ -152,7 +152,7 @@ Partial Public Class Documento
                     ' For work orders the "aprobarAlCrearOT" setting of "1" starts them in the
                     ' "APR" state instead.
                     If Aplicacion.f_str_parametroGeneral(enu_config.aprobarAlCrearOT.ToString, "ots", p_str_eid) = "1" Then
-                        int_estado = f_int_estadoDocumento("APR", 2, p_str_eid)
+                        int_estado = f_int_estadoDocumento("APR", enu_tipoDocumento.ot, p_str_eid)
                     Else
                         int_estado = dst.Rows(0)("id_estadoTipoDocumento")
                     End If

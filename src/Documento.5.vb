@@ -207,7 +207,7 @@ Partial Public Class Documento
                         Dim l_bol_ejecutaCer_SobraRecibir As Boolean = l_dtt_detallesAlquiler.Rows.Count > 0 AndAlso (New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario)).a_int_id_tipodocumento = 7 AndAlso doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento = " & p_obj_documento.a_int_id_documento & " and cantidadPlaneado>cantidadEjecutado", "", "id", p_eid).Rows.Count = 0
                         If l_bol_ejecutaCer_SobraRecibir Then
                             Dim l_obj_Documento_cer = New Documento()
-                            Call l_obj_Documento_cer.f_str_cambiarEstadoDocumento(New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario), f_int_estadoDocumento("CER", 7, p_eid), p_eid, p_uid, p_int_idUsuario, "", "", "", Nothing, True, Nothing, Nothing, Nothing)
+                            Call l_obj_Documento_cer.f_str_cambiarEstadoDocumento(New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario), f_int_estadoDocumento("CER", enu_tipoDocumento.ordenCompra, p_eid), p_eid, p_uid, p_int_idUsuario, "", "", "", Nothing, True, Nothing, Nothing, Nothing)
                         End If
 
                         l_str_retorno = m_documentosContraFlujo
@@ -293,7 +293,7 @@ Partial Public Class Documento
                 l_str_retorno = l_str_retorno & Equipo.f_str_actualizarTrazasEquipoAlquiler(p_obj_documento, p_dat_fechaCierre, p_int_idUsuario)
                 Dim l_int_idEstadoAlquiler As Integer = 0
                 If p_obj_documento.a_int_id_tipodocumento = 6 Then
-                    l_int_idEstadoAlquiler = f_int_estadoDocumento("CUR", 9, p_eid)
+                    l_int_idEstadoAlquiler = f_int_estadoDocumento("CUR", enu_tipoDocumento.alquiler, p_eid)
                     l_strEstadoAlquiler = Aplicacion.f_str_textoRecurso("res_mensajes", "alquilerdespacho")
                 ElseIf p_obj_documento.a_int_id_tipodocumento = 5 Then
                     Dim l_doc_alquiler As New doc_documento(l_int_idAlquiler, p_int_idUsuario)
@@ -303,7 +303,7 @@ Partial Public Class Documento
                     ' Example: 4 equipment lines all at 3, with catalogue lines at 0 rented, gives
                     ' DEV. If one line is at 2, the rental is left as it is.
                     If l_dttDetallesAlquilerCerrado.Select("id_equipo > 0 and estadoalquiler = 3 and equ_equipo_id_tercero not  in (" & l_doc_alquiler.a_int_id_tercero_cliente & ")  ").Length = l_dttDetallesAlquilerCerrado.Select("id_equipo > 0").Length And l_dttDetallesAlquilerCerrado.Select("id_catalogo > 0 and cantidadalquilada >0  ").Length = 0 Then
-                        l_int_idEstadoAlquiler = f_int_estadoDocumento("DEV", 9, p_eid)
+                        l_int_idEstadoAlquiler = f_int_estadoDocumento("DEV", enu_tipoDocumento.alquiler, p_eid)
                         l_strEstadoAlquiler = Aplicacion.f_str_textoRecurso("res_mensajes", "alquilerdevuelto")
                     End If
                 Else
@@ -343,7 +343,7 @@ Partial Public Class Documento
                             Else
 
                                 l_str_retorno = doc_Alquiler.f_str_eliminarEquipoReservado(l_obj_doc_documento_ot.a_int_id_equipo, l_int_idAlquiler, False, p_eid, p_int_idUsuario, p_uid)
-                                l_int_idEstadoAlquilerInterno = f_int_estadoDocumento("NUE", 9, p_eid)
+                                l_int_idEstadoAlquilerInterno = f_int_estadoDocumento("NUE", enu_tipoDocumento.alquiler, p_eid)
 
                                 l_strEstadoAlquilerInterno = Aplicacion.f_str_textoRecurso("res_mensajes", "alquilercancelado")
                                 l_str_retorno = (New Documento).f_str_cambiarEstadoDocumento(l_obj_doc_documento_alquiler_interno, l_int_idEstadoAlquilerInterno, p_eid, p_uid, p_int_idUsuario, p_str_eid_configNOSEUSA, p_str_eid_configNOSEUSA, p_bol_comentario, l_strEstadoAlquilerInterno, Nothing, True, Nothing, Nothing, Nothing, True, "")
@@ -361,7 +361,7 @@ Partial Public Class Documento
                             Else
                                 l_str_retorno = doc_Alquiler.f_str_eliminarEquipoReservado(l_obj_doc_documento_ot.a_int_id_equipo, l_int_idAlquiler, False, p_eid, p_int_idUsuario, p_uid)
 
-                                l_int_idEstadoAlquilerInterno = f_int_estadoDocumento("CUR", 9, p_eid)
+                                l_int_idEstadoAlquilerInterno = f_int_estadoDocumento("CUR", enu_tipoDocumento.alquiler, p_eid)
                                 l_strEstadoAlquilerInterno = Aplicacion.f_str_textoRecurso("res_mensajes", "alquilerDevolucionCancelada")
 
                                 l_str_retorno = (New Documento).f_str_cambiarEstadoDocumento(l_obj_doc_documento_alquiler_interno, l_int_idEstadoAlquilerInterno, p_eid, p_uid, p_int_idUsuario, p_str_eid_configNOSEUSA, p_str_eid_configNOSEUSA, p_bol_comentario, l_strEstadoAlquilerInterno, Nothing, True, Nothing, Nothing, Nothing, True, "")

@@ -212,13 +212,13 @@ Partial Public Class Documento
 					'Si existen hijos cerrados
 					If li_int_hijosCerrados = l_dtt_docHijos.Rows.Count - 1 Then
 						'llamado a la funcion para cambiar estados del padre
-						Me.f_str_cambiarEstadoDocumento(l_doc_documento, Documento.f_int_estadoDocumento("CER", 1, p_str_eidEstados), p_eid, p_uid, p_int_idUsuario, "", p_str_eidEstados, "", DateTime.MinValue, True, Nothing, Nothing, Nothing)
+						Me.f_str_cambiarEstadoDocumento(l_doc_documento, Documento.f_int_estadoDocumento("CER", enu_tipoDocumento.solicitud, p_str_eidEstados), p_eid, p_uid, p_int_idUsuario, "", p_str_eidEstados, "", DateTime.MinValue, True, Nothing, Nothing, Nothing)
 					End If
 				Else
 					'Si existen hijos cerrados
 					If li_int_hijosCerrados = l_dtt_docHijos.Rows.Count Then
 						'llamado a la funcion para cambiar estados del padre
-						Me.f_str_cambiarEstadoDocumento(l_doc_documento, Documento.f_int_estadoDocumento("CER", 1, p_str_eidEstados), p_eid, p_uid, p_int_idUsuario, "", p_str_eidEstados, "", DateTime.MinValue, True, Nothing, Nothing, Nothing)
+						Me.f_str_cambiarEstadoDocumento(l_doc_documento, Documento.f_int_estadoDocumento("CER", enu_tipoDocumento.solicitud, p_str_eidEstados), p_eid, p_uid, p_int_idUsuario, "", p_str_eidEstados, "", DateTime.MinValue, True, Nothing, Nothing, Nothing)
 					End If
 
 				End If

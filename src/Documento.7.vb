@@ -254,7 +254,7 @@ Partial Public Class Documento
         'creamos los items del nuevo documento de salida
         Call f_str_crearItemsDelNuevoDocumento(t_obj_documento.a_int_id, t_obj_documentoSalida.a_int_id_tipodocumento, t_obj_documento.a_int_id_documento, t_obj_documentoSalida.a_int_id, t_obj_documento.f_str_getUid, t_obj_documento.f_str_getEid, p_int_idUsuario)
         'ahora cerramos el nuevo documento de salida
-        Call f_str_cambiarEstadoDocumento(t_obj_documentoSalida, f_int_estadoDocumento("CER", 6, t_obj_documento.f_str_getEid), t_obj_documento.f_str_getEid, t_obj_documento.f_str_getUid, p_int_idUsuario, "", "", "", Date.MinValue, True, Nothing, Nothing, Nothing)
+        Call f_str_cambiarEstadoDocumento(t_obj_documentoSalida, f_int_estadoDocumento("CER", enu_tipoDocumento.salida, t_obj_documento.f_str_getEid), t_obj_documento.f_str_getEid, t_obj_documento.f_str_getUid, p_int_idUsuario, "", "", "", Date.MinValue, True, Nothing, Nothing, Nothing)
         Return ""
     End Function
 

@@ -339,7 +339,7 @@ Partial Public Class Documento
         If dtt_estadoDoc.Rows.Count > 0 Then int_idCad = dtt_estadoDoc.Rows(0).Item("id")
         If dtt_estadoDoc.Rows.Count > 1 Then int_idVig = dtt_estadoDoc.Rows(1).Item("id")
         ' Versions already in either of those states or in APR are left alone.
-        int_idApr = Documento.f_int_estadoDocumento("APR", 4, p_str_eidEstadoDocumento)
+        int_idApr = Documento.f_int_estadoDocumento("APR", enu_tipoDocumento.cotizacion, p_str_eidEstadoDocumento)
         'Apropado lo toma ciclo
         dtt_docs = doc_documento.f_dttdoc_documentos("id_estadoTipoDocumento<>" & int_idCad & " and id_estadoTipoDocumento<>" & int_idVig & " and id_estadoTipoDocumento<>" & int_idApr & " and documento_numero=" & p_obj_cotizacion.a_int_documento_numero & " and prefijo='" & Replace(p_obj_cotizacion.a_str_prefijo, "'", "''") & "' and id <> " & p_obj_cotizacion.a_int_id, "", "id", p_str_eid)
 

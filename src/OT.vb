@@ -878,7 +878,7 @@ Public Class OT
         'Cerrar OT si no hay problemas en las preliquidaciones
         If l_str_msg = "" Then
             Dim l_doc As New Documento
-            l_str_msg = l_doc.f_str_cambiarEstadoDocumento(p_ot, Documento.f_int_estadoDocumento("CER", 2, p_str_eidDocumento), p_str_eidDocumento, p_str_uid, p_int_idUsuario, p_str_eidConfig, p_str_eidEstadoTipodocumento, "", Date.MinValue, True, Nothing, p_strV_rutaReporte, Nothing)
+            l_str_msg = l_doc.f_str_cambiarEstadoDocumento(p_ot, Documento.f_int_estadoDocumento("CER", enu_tipoDocumento.ot, p_str_eidDocumento), p_str_eidDocumento, p_str_uid, p_int_idUsuario, p_str_eidConfig, p_str_eidEstadoTipodocumento, "", Date.MinValue, True, Nothing, p_strV_rutaReporte, Nothing)
         End If
         ' The closing trace is written only after a successful state change, for an OT with
         ' equipment that does not handle an hour meter. That equipment has no hour-meter trace to

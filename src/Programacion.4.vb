@@ -24,7 +24,7 @@ Partial Public Class Programacion
         End If
 
         Dim _doc_documento_ot As New Documento
-        Dim _doc_estadoTipoSiguiente As New samm_datos.doc_estadoTipoDocumento(_doc_documento_ot.f_int_estadoDocumento(p_str_codigoEstado, 2, p_str_eid), p_int_idUsuario)
+        Dim _doc_estadoTipoSiguiente As New samm_datos.doc_estadoTipoDocumento(_doc_documento_ot.f_int_estadoDocumento(p_str_codigoEstado, enu_tipoDocumento.ot, p_str_eid), p_int_idUsuario)
 
         ' The state only moves forward by order. A target at or before the current state
         ' leaves the order untouched and returns the empty string, so once the order has

@@ -225,7 +225,7 @@ Partial Public Class Reporte
         Dim l_bol_retorno As Boolean = False
         Dim l_obj_gasto As New capadatos.samm_datos.gas_gasto(New capadatos.samm_datos.ort_reporteTecnico(p_int_reporte, p_int_usuario).a_int_id_gasto, p_int_usuario)
         ' True when the report's expense is in any state other than "CER".
-        l_bol_retorno = l_obj_gasto.a_int_id_estadoTipoDocumento <> Documento.f_int_estadoDocumento("CER", 0, p_str_eid)
+        l_bol_retorno = l_obj_gasto.a_int_id_estadoTipoDocumento <> Documento.f_int_estadoDocumento("CER", enu_tipoDocumento.gas_gasto, p_str_eid)
         Return l_bol_retorno
     End Function
     Private Shared Function f_str_enviarCorreoReporteTecnico(ByVal p_obj_programacion As capadatos.samm_datos.ort_programacion, ByVal p_str_eid As String, ByVal p_int_idUsuarioActual As Integer) As String
@@ -381,7 +381,7 @@ Partial Public Class Reporte
         Dim l_estadoOrigen As New capadatos.samm_datos.doc_estadoTipoDocumento(l_obj_documentoOt.a_int_id_estadoTipoDocumento, p_int_usuario)
         Dim l_estadoDestino As capadatos.samm_datos.doc_estadoTipoDocumento
         Dim frmDoc As New Documento
-        l_estadoDestino = New capadatos.samm_datos.doc_estadoTipoDocumento(Documento.f_int_estadoDocumento(p_str_codigoEstado, 2, p_str_eid), p_int_usuario)
+        l_estadoDestino = New capadatos.samm_datos.doc_estadoTipoDocumento(Documento.f_int_estadoDocumento(p_str_codigoEstado, enu_tipoDocumento.ot, p_str_eid), p_int_usuario)
         ' Only moves the OT forward by state orden. A target with the same or a lower orden is
         ' ignored without notice.
         If l_estadoOrigen.a_int_orden < l_estadoDestino.a_int_orden Then

@@ -248,7 +248,7 @@ Partial Public Class Reporte
         Dim v_obj_ot As New doc_documento_ot(p_int_OT, p_int_idUsuario)
 
         ' A cancelled or closed work order stops here, before anything is created.
-        If v_obj_ot.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("CAN", 2, p_str_eid) Or v_obj_ot.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("CER", 2, p_str_eid) Then
+        If v_obj_ot.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("CAN", enu_tipoDocumento.ot, p_str_eid) Or v_obj_ot.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("CER", enu_tipoDocumento.ot, p_str_eid) Then
             'si la ot fue cancelada o ya fue cerrada, no se pueden crear actividades
             Return "otabierta"
         End If

@@ -516,7 +516,7 @@ Public Class doc_Alquiler
                 If row_equipo.Item("ot") > 0 Then
                     Dim objalq As New Documento
                     obj_doc_documento_ot = New doc_documento(row_equipo.Item("ot"), p_int_usuarioActual)
-                    str_mensaje = objalq.f_str_cambiarEstadoDocumento(obj_doc_documento_ot, Documento.f_int_estadoDocumento("APR", 2, p_str_eid), p_str_eid, p_str_uid, p_int_usuarioActual, p_str_eid, p_str_eid, "", row_equipo.Item("fechadespacho"), True, Nothing, Nothing, Nothing)
+                    str_mensaje = objalq.f_str_cambiarEstadoDocumento(obj_doc_documento_ot, Documento.f_int_estadoDocumento("APR", enu_tipoDocumento.ot, p_str_eid), p_str_eid, p_str_uid, p_int_usuarioActual, p_str_eid, p_str_eid, "", row_equipo.Item("fechadespacho"), True, Nothing, Nothing, Nothing)
                 Else
                     obj_doc_documento_salida = New doc_documento_salida(p_int_idUsuario)
                     obj_doc_documento_salida.a_dat_fechaSugerida_fh = row_equipo.Item("fechaDespacho")
@@ -1228,7 +1228,7 @@ Public Class doc_Alquiler
 
             For Each fila_reservado As DataRow In dtt_alquilerFiltro.Rows
                 If p_bol_canOT Then
-                    str_error = str_error & (New Documento).f_str_cambiarEstadoDocumento(New doc_documento(fila_reservado.Item("id"), p_int_usuario), Documento.f_int_estadoDocumento("CAN", 2, p_str_eid), p_str_eid, p_str_uid, p_int_usuario, p_str_eid, p_str_eid, "", Date.MinValue, True, Nothing, Nothing, Nothing)
+                    str_error = str_error & (New Documento).f_str_cambiarEstadoDocumento(New doc_documento(fila_reservado.Item("id"), p_int_usuario), Documento.f_int_estadoDocumento("CAN", enu_tipoDocumento.ot, p_str_eid), p_str_eid, p_str_uid, p_int_usuario, p_str_eid, p_str_eid, "", Date.MinValue, True, Nothing, Nothing, Nothing)
                 End If
             Next
             ' Every detail line of the unit on the rental is deactivated, not deleted.
@@ -1678,7 +1678,7 @@ Public Class doc_Alquiler
                 If d_docSalida.a_int_id_sucursal = p_int_sucursal Then
                     Dim t_docHijo As New doc_documento(Row_cantidadItem.Item("id_docnorecibido"), 1)
                     Dim t_subtipoHijo As doc_subtipoDocumento = New doc_subtipoDocumento(t_docHijo.a_int_id_subtipoDocumento, 1)
-                    recalcularSaldo = t_subtipoHijo.a_int_id_tipoDocumento = enu_tipoDocumento.entrada And Documento.f_int_estadoDocumento("CAN", 5, "01")
+                    recalcularSaldo = t_subtipoHijo.a_int_id_tipoDocumento = enu_tipoDocumento.entrada And Documento.f_int_estadoDocumento("CAN", enu_tipoDocumento.entrada, "01")
                     If recalcularSaldo Then
                         If Not Row_cantidadItem.Item("norecibido") = 0 Then
                             d_tot_cantidad = Row_cantidadItem.Item("cantidadEjecutado") - Row_cantidadItem.Item("norecibido")
@@ -1909,7 +1909,7 @@ Public Class doc_Alquiler
                 If d_docSalida.a_int_id_sucursal = p_int_sucursal Then
                     Dim t_docHijo As New doc_documento(Row_cantidadItem.Item("id_docnorecibido"), 1)
                     Dim t_subtipoHijo As doc_subtipoDocumento = New doc_subtipoDocumento(t_docHijo.a_int_id_subtipoDocumento, 1)
-                    recalcularSaldo = t_subtipoHijo.a_int_id_tipoDocumento = enu_tipoDocumento.entrada And Documento.f_int_estadoDocumento("CAN", 5, "01")
+                    recalcularSaldo = t_subtipoHijo.a_int_id_tipoDocumento = enu_tipoDocumento.entrada And Documento.f_int_estadoDocumento("CAN", enu_tipoDocumento.entrada, "01")
                     If recalcularSaldo Then
                         d_tot_cantidad += Row_cantidadItem.Item("cantidadEjecutado") - 0
                     Else

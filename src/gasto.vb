@@ -37,7 +37,7 @@ Public Class Gasto
 
                 ' The state becomes CER only when settlement returned no message. The save
                 ' result is appended so the caller still sees a failure here.
-                p_gasto.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("CER", 0, p_str_eid)
+                p_gasto.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("CER", enu_tipoDocumento.gas_gasto, p_str_eid)
 
                 l_str_mensaje = l_str_mensaje & p_gasto.f_strActualizar()
 
@@ -55,7 +55,7 @@ Public Class Gasto
                 If p_gasto.a_int_id_tipogasto = 2 Then
                     p_gasto.a_int_id_usuario_aprobo = p_int_idUsuario
                 End If
-                p_gasto.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("CER", 0, p_str_eid)
+                p_gasto.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("CER", enu_tipoDocumento.gas_gasto, p_str_eid)
                 l_str_mensaje = l_str_mensaje & p_gasto.f_strActualizar()
             End If
         End If
@@ -76,7 +76,7 @@ Public Class Gasto
         Dim l_gas_documento_ot_detalleGAsto As gas_documento_ot_detalleGasto
         Dim l_str_mensaje As String = ""
         'Marcamos estado aprobado Y quedan solicitado
-        p_gasto.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("APR", 0, p_str_eid)
+        p_gasto.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("APR", enu_tipoDocumento.gas_gasto, p_str_eid)
         p_gasto.a_int_id_usuario_aprobo = p_int_idUsuario
         ' The expense is saved as approved before any item is built, so an error further down
         ' still leaves it approved. The error text is carried in the returned message.
@@ -565,7 +565,7 @@ Public Class Gasto
             l_gas_gasto.a_dat_fecha_ff() = p_dat_fecha
             ' Type 2 and state NUE mark a newly registered expense.
             l_gas_gasto.a_int_id_tipogasto() = 2
-            l_gas_gasto.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("NUE", 0, p_str_eid)
+            l_gas_gasto.a_int_id_estadoTipoDocumento = Documento.f_int_estadoDocumento("NUE", enu_tipoDocumento.gas_gasto, p_str_eid)
             l_gas_gasto.a_int_id_usuario_solicitante() = p_int_idUsuarioActual
             l_gas_gasto.a_bol_consignado() = False
             l_gas_gasto.f_strInsertar(p_str_uid, p_str_eid)
