@@ -195,9 +195,9 @@ Partial Public Class Documento
         Dim l_bol_esAseguirOT As Boolean = False
         Dim l_obj_cotizacion As New doc_documento_cotizacion(p_int_idCot, p_int_idUsuario)
         Dim l_obj_documento As New Documento
-        If l_obj_cotizacion.a_int_id_estadoTipoDocumento <> l_obj_documento.f_int_estadoDocumento("APR", enu_subTipoDocumento.cotizacion, p_str_eid) Then
+        If l_obj_cotizacion.a_int_id_estadoTipoDocumento <> l_obj_documento.f_int_estadoDocumento("APR", enu_tipoDocumento.cotizacion, p_str_eid) Then
             ' Replaces, not appends to, any text the caller passed in t_str_error.
-            t_str_error = l_obj_documento.f_str_cambiarEstadoDocumentoAprobarCot(l_obj_cotizacion, l_obj_documento.f_int_estadoDocumento("APR", enu_subTipoDocumento.cotizacion, p_str_eid), p_str_eid, p_str_uid, p_int_idUsuario, p_str_eid, p_str_eid, p_bol_comentario, p_str_notas, #12:00:00 AM#, True, Nothing, p_strV_rutaReporte, Nothing, True, "")
+            t_str_error = l_obj_documento.f_str_cambiarEstadoDocumentoAprobarCot(l_obj_cotizacion, l_obj_documento.f_int_estadoDocumento("APR", enu_tipoDocumento.cotizacion, p_str_eid), p_str_eid, p_str_uid, p_int_idUsuario, p_str_eid, p_str_eid, p_bol_comentario, p_str_notas, #12:00:00 AM#, True, Nothing, p_strV_rutaReporte, Nothing, True, "")
             If t_str_error = "" Then
                 ' Earlier versions are changed only after the approval itself succeeded.
                 t_str_error = New Documento().f_str_cambiarVersionesAnteriores(l_obj_cotizacion, l_obj_documento, p_str_eid, p_str_eid, p_str_eid, p_str_uid, p_int_idUsuario)
@@ -225,7 +225,7 @@ Partial Public Class Documento
 
     Public Function f_str_verificarAprobarCotizacion(ByVal p_int_idCot As Integer, ByVal p_str_crearOT As String, ByVal p_str_notas As String, ByVal p_int_idUsuario As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String) As String
         Dim l_dat_FechaCambioActual As Date
-        Dim l_int_estadoAprobado As Integer = f_int_estadoDocumento("APR", enu_subTipoDocumento.cotizacion, p_str_eid)
+        Dim l_int_estadoAprobado As Integer = f_int_estadoDocumento("APR", enu_tipoDocumento.cotizacion, p_str_eid)
         Dim l_obj_estadoAprobado As New doc_estadoTipoDocumento(l_int_estadoAprobado, p_int_idUsuario)
         Dim l_str_nombreEstado As String = l_obj_estadoAprobado.f_str_getEid
         Dim l_int_idTipoCat As Integer = 0
