@@ -283,7 +283,7 @@ Public Class Alquiler
             .a_dat_fechaSugerida_fh = p_alquiler.a_dat_fechaFin_ff
             ' The subtype must be set before the initial state and the prefix, which both depend
             ' on it.
-            .a_int_id_subtipoDocumento = 6
+            .a_int_id_subtipoDocumento = enu_subTipoDocumento.entrada
             .a_int_id_documento = p_int_idOT
             .a_int_id_estadoTipoDocumento = Documento.f_int_estadoInicial(.a_int_id_subtipoDocumento, p_str_eid)
             .a_int_id_moneda = 1
@@ -324,7 +324,7 @@ Public Class Alquiler
             If .a_dat_fechaSugerida_fh.Year = 1900 Then
                 .a_dat_fechaSugerida_fh = p_alquiler.a_dat_fechaCompromiso_ff
             End If
-            .a_int_id_subtipoDocumento = 15 'RS por devolución
+            .a_int_id_subtipoDocumento = enu_subTipoDocumento.salidaAlquiler 'RS por devolución
             .a_int_id_documento = p_int_idDocumento
             .a_int_id_estadoTipoDocumento = Documento.f_int_estadoInicial(.a_int_id_subtipoDocumento, p_str_eid)
             .a_int_id_moneda = 1

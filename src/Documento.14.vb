@@ -320,7 +320,7 @@ Partial Public Class Documento
 
             ' A zero id makes the save insert a new row instead of overwriting the source item.
             .a_int_id = 0
-            If l_obj_doc.a_int_id_subtipoDocumento = 12 Then
+            If l_obj_doc.a_int_id_subtipoDocumento = enu_subTipoDocumento.devolucion Then
                 ' Example: executed cost 500 over executed quantity 4 gives a unit value of 125. A
                 ' zero executed quantity gives Infinity or NaN.
                 .a_dbl_valorUnitarioPlaneado = .a_dbl_costoEjecutado / .a_dbl_cantidadEjecutado

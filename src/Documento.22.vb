@@ -180,7 +180,7 @@ Partial Public Class Documento
             ' This check applies only when the new subtype is 14 and the parent is a work order,
             ' loaded as a doc_documento_ot. That parent must have an equipment (id_equipo not 0),
             ' or the insert is skipped.
-            If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 AndAlso r_obj_doc_Padre.a_int_id_tipodocumento = p_k_enu_tipoDocumento_ot Then
+            If r_obj_documento_entrada.a_int_id_subtipoDocumento = enu_subTipoDocumento.entradaTaller AndAlso r_obj_doc_Padre.a_int_id_tipodocumento = p_k_enu_tipoDocumento_ot Then
                 If New doc_documento_ot(r_obj_documento_entrada.a_int_id_documento, -1).a_int_id_equipo = 0 Then
                     r_Str_resultado = "OTsinEquipo"
                 End If
@@ -349,7 +349,7 @@ Partial Public Class Documento
         r_enu_replicarItem = f_int_validaReplicarItemsEnFlujoDocumento(r_obj_doc_Padre.a_int_id_subtipoDocumento, r_obj_doc_Padre.a_int_id_estadoTipoDocumento, r_obj_documento_entrada.a_int_id_subtipoDocumento, p_str_eid)
 
         If r_enu_replicarItem <> enu_replicarItems.sinConfiguracion Then
-            If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 AndAlso r_obj_doc_Padre.a_int_id_tipodocumento = p_k_enu_tipoDocumento_ot Then
+            If r_obj_documento_entrada.a_int_id_subtipoDocumento = enu_subTipoDocumento.entradaTaller AndAlso r_obj_doc_Padre.a_int_id_tipodocumento = p_k_enu_tipoDocumento_ot Then
                 If New doc_documento_ot(r_obj_documento_entrada.a_int_id_documento, -1).a_int_id_equipo = 0 Then
                     r_Str_resultado = "OTsinEquipo"
                 End If
@@ -370,7 +370,7 @@ Partial Public Class Documento
         Else
             ' The traceability movement is recorded only for subtype 14. p_int_iddocPadre is
             ' passed as the work order id.
-            If r_obj_documento_entrada.a_int_id_subtipoDocumento = 14 Then
+            If r_obj_documento_entrada.a_int_id_subtipoDocumento = enu_subTipoDocumento.entradaTaller Then
                 r_Str_resultado = f_str_generarTrazabilidadDocumentoEntrada(p_int_iddocPadre, r_obj_documento_entrada.a_int_id, p_idEquipo, p_int_idUsuario, p_str_eid, p_str_uid)
             End If
             If r_Str_resultado = "" Then r_Str_resultado = f_str_accionesAlCrearDocumento(r_obj_documento_entrada.a_int_id, p_int_idUsuario, p_str_eid, p_str_uid)

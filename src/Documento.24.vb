@@ -105,7 +105,7 @@ Partial Public Class Documento
         l_doc_docSalida.a_dat_fecha_fh = Now
         l_doc_docSalida.a_dat_fechaSugerida_fh = l_doc_OT.a_dat_fechaSugerida_fh
         l_doc_docSalida.a_dat_fechaCierre_ff = l_doc_OT.a_dat_fechaCierre_ff
-        l_doc_docSalida.a_int_id_subtipoDocumento = 7
+        l_doc_docSalida.a_int_id_subtipoDocumento = enu_subTipoDocumento.remision
         l_doc_docSalida.a_int_id_tercero_cliente = l_doc_OT.a_int_id_tercero_cliente
         l_doc_docSalida.a_int_id_documento = p_int_idOT
         l_doc_docSalida.a_int_id_tercero_proveedor = l_doc_OT.a_int_id_tercero_proveedor
@@ -156,7 +156,7 @@ Partial Public Class Documento
             If l_str_retorno = "" Then
                 ' Only active transitions out of the initial state whose destination affects
                 ' inventory are considered, and the first row found is used.
-                Dim l_dtt_estados As DataTable = samm_datos.doc_estadoTipoDocumento_subtipoDocumento.f_dttdoc_estadoTipoDocumento_subtipoDocumentos("active=1 and id_subtipodocumento=" & 7 & " and doc_estadotipodocumento_destino_afectaInventario=1 and id_estadotipodocumento=" & l_doc_docSalida.a_int_id_estadoTipoDocumento)
+                Dim l_dtt_estados As DataTable = samm_datos.doc_estadoTipoDocumento_subtipoDocumento.f_dttdoc_estadoTipoDocumento_subtipoDocumentos("active=1 and id_subtipodocumento=" & enu_subTipoDocumento.remision & " and doc_estadotipodocumento_destino_afectaInventario=1 and id_estadotipodocumento=" & l_doc_docSalida.a_int_id_estadoTipoDocumento)
                 Dim l_enu_estado As Integer
                 If l_dtt_estados.Rows.Count > 0 Then
                     l_enu_estado = l_dtt_estados.Rows(0)("id_estadotipodocumento_destino")

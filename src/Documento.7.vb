@@ -189,7 +189,7 @@ Partial Public Class Documento
                     t_str_respuesta = f_actualizarItemsDocumento(t_obj_documento, t_obj_tipoDocumento, p_dtt_itemsAfectados, p_bol_planeado, p_uid, p_eid, p_int_idUsuario, IIf(a_bol_actualizarPadre, enu_actualizaDocumentosPadre.si, enu_actualizaDocumentosPadre.no))
                     ' Subtype 12 updates the parent items but skips orphan linking, the outgoing
                     ' note and recursion.
-                    If t_obj_documento.a_int_id_subtipoDocumento <> 12 Then
+                    If t_obj_documento.a_int_id_subtipoDocumento <> enu_subTipoDocumento.devolucion Then
                         If t_str_respuesta <> "_" Then
                             t_str_respuesta = f_str_confirmarItemsHuerfanos(t_obj_documento.a_int_id, t_obj_documentoPadre.a_int_id, p_eid, p_uid, p_int_idUsuario)
                             ' The outgoing note is created only here, after the return has updated
@@ -230,8 +230,8 @@ Partial Public Class Documento
         ' Initial state is looked up per company only when doc_estadoTipoDocumento is
         ' multi-company.
         t_obj_documentoSalida.a_int_id_estadoTipoDocumento = f_int_estadoInicial(enu_subTipoDocumento.remision, IIf(Aplicacion.f_bol_tablaMultiempresa("doc_estadoTipoDocumento"), t_obj_documento.f_str_getEid(), "01"))
-        t_obj_documentoSalida.a_int_id_subtipoDocumento = 7
-        t_obj_documentoSalida.a_str_prefijo = New doc_subtipoDocumento(7, p_int_idUsuario).a_str_prefijo
+        t_obj_documentoSalida.a_int_id_subtipoDocumento = enu_subTipoDocumento.remision
+        t_obj_documentoSalida.a_str_prefijo = New doc_subtipoDocumento(enu_subTipoDocumento.remision, p_int_idUsuario).a_str_prefijo
         t_obj_documentoSalida.a_dat_fecha_fh = t_obj_documentoPadre.a_dat_fecha_fh
         t_obj_documentoSalida.a_dat_fechaLimite_fh = t_obj_documentoPadre.a_dat_fechaLimite_fh
         t_obj_documentoSalida.a_dat_fechaSugerida_fh = t_obj_documentoPadre.a_dat_fechaSugerida_fh
