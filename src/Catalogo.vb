@@ -275,7 +275,7 @@ Public Module Catalogo
         Dim obj_tercero As New ter_tercero(obj_documento.a_int_id_tercero_cliente, "01")
         Dim int_id_listaprecio As String = ""
         'Facturas
-        If obj_documento.a_int_id_tipodocumento = 5 Or obj_documento.a_int_id_tipodocumento = 7 Or obj_documento.a_int_id_tipodocumento = 8 Or obj_documento.a_int_id_tipodocumento = 9 Or obj_documento.a_int_id_tipodocumento = 11 Then
+        If obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.entrada Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.ordenCompra Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.traslado Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.alquiler Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.gasto Then
             Dim str_ids As String
             Dim obj_listaprecio As cat_listaPrecio
             Dim dtt_listaprecioCatalogo As DataTable
@@ -299,7 +299,7 @@ Public Module Catalogo
                     If Not int_id_listaprecio = "" Then Exit For
                 Next
             End If
-        ElseIf obj_documento.a_int_id_tipodocumento = 1 Or obj_documento.a_int_id_tipodocumento = 2 Or obj_documento.a_int_id_tipodocumento = 3 Or obj_documento.a_int_id_tipodocumento = 3 Or obj_documento.a_int_id_tipodocumento = 4 Or obj_documento.a_int_id_tipodocumento = 6 Then
+        ElseIf obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.solicitud Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.ot Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.requisicion Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.requisicion Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion Or obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.salida Then
             'COMPRAS
 
             Dim str_ids_2 As String

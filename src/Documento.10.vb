@@ -228,7 +228,7 @@ Partial Public Class Documento
         'Se establece en APROBADO, porque hay dos estados que se visualizan el mismo lugar y con el mismo color, "aprobado" y "cerrado",
         'el estado que se debe ver en el Ready para el comercial es aprobado, Y en SSAM solo debe verse cerrado
         Dim l_obj_subtipoDocumento As New doc_subtipoDocumento(p_int_idSupTipoDocumento, 0)
-        If l_obj_subtipoDocumento.a_int_id_tipoDocumento = 4 And Not f_bol_esPreliquidacion(l_obj_subtipoDocumento, p_str_eid) Then
+        If l_obj_subtipoDocumento.a_int_id_tipoDocumento = enu_tipoDocumento.cotizacion And Not f_bol_esPreliquidacion(l_obj_subtipoDocumento, p_str_eid) Then
             l_str_codigoCerrado = "APR"
         End If
 

@@ -33,7 +33,7 @@ Partial Public Class Documento
 
     ' Only runs when the parent's type id is 2. For any other parent nothing is changed and an
     ' empty string is returned.
-    If New doc_documento(p_obj_documentoOC.a_int_id_documento, 0).a_int_id_tipodocumento = 2 Then
+    If New doc_documento(p_obj_documentoOC.a_int_id_documento, 0).a_int_id_tipodocumento = enu_tipoDocumento.ot Then
       For Each v_dtr_dtr In v_dtt_itemsOC.Rows
         v_dtv_itemsSOL = v_dtt_itemsSOL.DefaultView
         ' Parent items are matched to the order line by catalog id. Only the first match is
@@ -123,7 +123,7 @@ Partial Public Class Documento
     ' out the closing date here".
     If p_dat_fechaCierre = Nothing Then
       p_obj_documento.a_dat_fechaCierre_ff = Now
-      If p_obj_documento.a_int_id_tipodocumento = 2 Then
+      If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.ot Then
         Dim v_dtt_tabla As DataTable
         Dim v_arr_fechasFin As ArrayList
         Dim v_dat_fechaFin As DateTime
@@ -163,7 +163,7 @@ Partial Public Class Documento
 
     ' Requisitions are closed through their parent only when that parent exists and has type id 3.
     If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.requisicion And p_obj_documento.a_int_id_documento > 0 _
-       And New doc_documento(p_obj_documento.a_int_id_documento, 0).a_int_id_tipodocumento = 3 Then
+       And New doc_documento(p_obj_documento.a_int_id_documento, 0).a_int_id_tipodocumento = enu_tipoDocumento.requisicion Then
       s_cerrarRequisicion(New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario), p_obj_documento, p_eid, p_uid, p_int_idUsuario)
     End If
   End Sub

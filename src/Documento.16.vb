@@ -253,7 +253,7 @@ Partial Public Class Documento
         Dim int_pos As Integer = 0
 
         ' Only documents of type 4 have versions. Any other type returns Nothing.
-        If obj_documento.a_int_id_tipodocumento = 4 Then
+        If obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion Then
             ' This matches other versions with the same parent, prefix and number, newest version
             ' first.
             dtt_versionesAnteriores = doc_documento_cotizacion.f_dttdoc_documento_cotizaciones("version <>" & obj_documento.a_int_version & _

@@ -419,7 +419,7 @@ Partial Public Class Documento
                             Dim docCotizacion As New capadatos.samm_datos.doc_documento_cotizacion(p_idDocumento, p_idUsuario)
                             ' Only quotations of document type 4 marked AIU replace IVA with the
                             ' AIU percentages.
-                            If docCotizacion.a_int_id_tipodocumento = 4 Then
+                            If docCotizacion.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion Then
                                 If docCotizacion.a_bol_esAIU Then
                                     '1.4.1 - 190612
                                     .a_dbl_ivaPlaneado = 0

@@ -6,7 +6,7 @@ Private Shared Sub s_replicarCondicionesCotizacion(ByVal p_obj_documentoDestino 
     Dim dtt_condicion As DataTable = Nothing
     Dim str_error As String = ""
     ' Conditions are copied only when both origin and destination are type 4.
-    If Not (p_obj_documentoOrigen.a_int_id_tipodocumento = 4 And p_obj_documentoDestino.a_int_id_tipodocumento = 4) Then Exit Sub
+    If Not (p_obj_documentoOrigen.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion And p_obj_documentoDestino.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion) Then Exit Sub
     dtt_condicion = doc_documento_cotizacion_condicion.f_dttdoc_documento_cotizacion_condiciones("[id_documento.cotizacion]=" & p_obj_documentoOrigen.a_int_id, "1", "id", p_str_eid)
     If Not dtt_condicion Is Nothing Then
         For Each row As DataRow In dtt_condicion.Rows
@@ -89,7 +89,7 @@ End Function
 Private Shared Function f_bol_preliquidacionParaOT(p_obj_documento As capadatos.samm_datos.doc_documento, ByVal p_obj_documento_padre As capadatos.samm_datos.doc_documento, ByRef p_tipoPreliquidacion As enu_tipoPreliquidacion, ByVal p_str_eid As String) As Boolean
     ' This holds only for a type-4 document under a type-2 parent whose subtype is a
     ' pre-settlement subtype and equals the one resolved from the parent's subtype.
-    If p_obj_documento.a_int_id_tipodocumento = 4 And p_obj_documento_padre.a_int_id_tipodocumento = 2 Then
+    If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion And p_obj_documento_padre.a_int_id_tipodocumento = enu_tipoDocumento.ot Then
         If f_bol_esPreliquidacion(New capadatos.samm_datos.doc_subtipoDocumento(p_obj_documento.a_int_id_subtipoDocumento, -1), p_str_eid) AndAlso p_obj_documento.a_int_id_subtipoDocumento = f_int_tipoPreliquidacion(p_obj_documento_padre.a_int_id_subtipoDocumento, p_tipoPreliquidacion, p_str_eid) Then
             Return True
         End If

@@ -198,7 +198,7 @@ Partial Public Class Documento
             If v_str_resultado = "" And p_int_iddocPadre > 0 Then
                 Dim documentoPadre As New doc_documento(p_int_iddocPadre, -1)
                 'verifica q el documento padre solo genere una cotizacion del mismo subtipo
-                If documentoPadre.a_int_id_tipodocumento() = 4 Then
+                If documentoPadre.a_int_id_tipodocumento() = enu_tipoDocumento.cotizacion Then
                     If documentoPadre.a_int_id_subtipoDocumento = v_obj_doc_documento_cotizacion.a_int_id_subtipoDocumento Then
                         ' Reloaded from storage so the update carries the values written by the
                         ' insert and the creation actions.

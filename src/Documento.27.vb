@@ -305,7 +305,7 @@ Partial Public Class Documento
 
         ' True when the parent document has type 2 and the item's own document has subtype 12. And
         ' evaluates both sides.
-        Return New capadatos.samm_datos.doc_documento(New capadatos.samm_datos.doc_documento(p_obj_item.a_int_id_documento, -1).a_int_id_documento, -1).a_int_id_tipodocumento() = 2 And New capadatos.samm_datos.doc_documento(p_obj_item.a_int_id_documento, -1).a_int_id_subtipoDocumento = enu_subTipoDocumento.devolucion
+        Return New capadatos.samm_datos.doc_documento(New capadatos.samm_datos.doc_documento(p_obj_item.a_int_id_documento, -1).a_int_id_documento, -1).a_int_id_tipodocumento() = enu_tipoDocumento.ot And New capadatos.samm_datos.doc_documento(p_obj_item.a_int_id_documento, -1).a_int_id_subtipoDocumento = enu_subTipoDocumento.devolucion
 
     End Function
 

@@ -27,7 +27,7 @@ Partial Public Class Documento
             Dim v_dtt_listaprecioDESC As DataTable
             Dim v_dtt_listaprecioTercero As DataTable
             'el prefijo contiene pre entonces no hace nada. 
-            If Not v_obj_doc.a_str_prefijo.Contains("PRE") And v_obj_docpadre.a_int_id_tipodocumento <> 9 And (v_obj_doc.a_int_id_tipodocumento = 4 Or v_obj_doc.a_int_id_tipodocumento = 7) Then
+            If Not v_obj_doc.a_str_prefijo.Contains("PRE") And v_obj_docpadre.a_int_id_tipodocumento <> enu_tipoDocumento.alquiler And (v_obj_doc.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion Or v_obj_doc.a_int_id_tipodocumento = enu_tipoDocumento.ordenCompra) Then
                 ' Branch and customer come from the quotation view of the same document id.
                 Dim v_obj_cotizacion As New capadatos.samm_datos.doc_documento_cotizacion(v_obj_doc.a_int_id, -1)
                 Dim v_obj_sucursal As New capadatos.samm_datos.ter_sucursal(v_obj_cotizacion.a_int_id_sucursal, -1)

@@ -307,7 +307,7 @@ Partial Public Class Documento
             r_str_msg = p_obj_documento.f_strActualizar
             If r_str_msg = "" Then
                 'si es entregarequipo 
-                If p_obj_documento.a_int_id_tipodocumento = 6 And p_obj_documento.a_int_id_documento > 0 And New capadatos.samm_datos.doc_documento(p_obj_documento.a_int_id_documento, -1).a_int_id_tipodocumento = 2 Then
+                If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.salida And p_obj_documento.a_int_id_documento > 0 And New capadatos.samm_datos.doc_documento(p_obj_documento.a_int_id_documento, -1).a_int_id_tipodocumento = enu_tipoDocumento.ot Then
                     r_str_msg = capadatos.samm_datos.doc_documento.f_str_ajustarCantidadesCostosejecutados(p_obj_documento.a_int_id_documento)
                 End If
                 If r_str_msg <> "" Then Return r_str_msg

@@ -79,12 +79,12 @@ Partial Public Class Documento
         ' indexer throws IndexOutOfRangeException.
         l_str_devolverElementosOT = gen_config.f_dttgen_configes("modulo = 'documentos' and config='devolverElementosOT'", "eid", "id, config,valor", p_eid).Rows(0)("valor").ToString
         'VALIDACION DE ELEMENTOS
-        If (l_obj_estado.a_bol_afectaInventario Or l_obj_estado.a_str_estadoTipoDocumento_codigo = "CER" Or (p_obj_documento.a_int_id_tipodocumento = 4 And (l_obj_estado.a_str_estadoTipoDocumento_codigo = "APR" Or l_obj_estado.a_str_estadoTipoDocumento_codigo = "PER"))) Then
+        If (l_obj_estado.a_bol_afectaInventario Or l_obj_estado.a_str_estadoTipoDocumento_codigo = "CER" Or (p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion And (l_obj_estado.a_str_estadoTipoDocumento_codigo = "APR" Or l_obj_estado.a_str_estadoTipoDocumento_codigo = "PER"))) Then
 
             ' l_str_devolverElementosOT is a string compared with the number 1, so VB converts it
             ' numerically, and a non-numeric config value throws. This branch never calls
             ' s_cerrarDocumento, unlike the two branches below.
-            If l_str_devolverElementosOT = 1 And l_obj_estado.a_bol_afectaInventario And (New doc_subtipoDocumento(p_obj_documento.a_int_id_subtipoDocumento, -1)).a_str_subtipoDocumento_codigo = "DEV" And (New doc_documento(p_obj_documento.a_int_id_documento, -1)).a_int_id_tipodocumento() = 2 Then
+            If l_str_devolverElementosOT = 1 And l_obj_estado.a_bol_afectaInventario And (New doc_subtipoDocumento(p_obj_documento.a_int_id_subtipoDocumento, -1)).a_str_subtipoDocumento_codigo = "DEV" And (New doc_documento(p_obj_documento.a_int_id_documento, -1)).a_int_id_tipodocumento() = enu_tipoDocumento.ot Then
                 l_dtt_flujoDocumento = doc_estadoTipoDocumento_subtipoDocumento.f_dttdoc_estadoTipoDocumento_subtipoDocumentos("id_estadoTipoDocumento=" & p_obj_documento.a_int_id_estadoTipoDocumento & " and id_subtipoDocumento=" & p_obj_documento.a_int_id_subtipoDocumento & " and id_estadoTipoDocumento_destino=" & l_obj_estado.a_int_id & " and active=1", "", "id,estadoTipoDocumento_subtipoDocumento", p_eid)
                 If l_dtt_flujoDocumento.Rows.Count > 0 Then
                     l_str_retorno = doc_itemDocumento.f_str_ejecutar_devolverDeOT(p_obj_documento.a_int_id, "_devolverDeOT", p_eid, p_int_idUsuario)
@@ -109,7 +109,7 @@ Partial Public Class Documento
             End If
         End If
 
-        If l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = 2 Then
+        If l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.ot Then
             ' SE BORRAN LAS PROGRAMACIONES PENDIENTES ASOCIADAS AL CONSUMO INTERVALO
             Dim l_dttProgramaciones As DataTable = ort_programacion.f_dttort_programaciones("id_tipoprogramacion=" & 3 & " AND [id_documento.ot]=" & p_obj_documento.a_int_id, "", "id", p_eid)
             ' Cancelling a type 2 document cancels every programming of type 3 linked to it, one
@@ -122,7 +122,7 @@ Partial Public Class Documento
 
         'ajusta solicitud cancelada para documentos de recepcion de alquiler. 
         ' OJO PUEDE QUE PARA LOS OTROS TIPOS DE DOCUMENTO SE DEBA AJUSTAR
-        If l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = 5 Then
+        If l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.entrada Then
 
             Dim l_dtt_doc_documento_estadoTipoDocumento As DataTable = doc_documento_estadoTipoDocumento.f_dttdoc_documento_estadoTipoDocumentos("id_documento =" & p_obj_documento.a_int_id & " and id_estadoTipodocumento in (select id from doc_estadoTipoDocumento where active =1 and afectaInventario = 1) ", "", "top 1 id ", l_str_eidEstadoActual)
             If l_dtt_doc_documento_estadoTipoDocumento.Rows.Count > 0 Then
@@ -137,7 +137,7 @@ Partial Public Class Documento
 
             End If
 
-        ElseIf l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = 6 Then
+        ElseIf l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.salida Then
             Dim l_dtt_doc_documento_estadoTipoDocumento As DataTable = doc_documento_estadoTipoDocumento.f_dttdoc_documento_estadoTipoDocumentos("id_documento =" & p_obj_documento.a_int_id & " and id_estadoTipodocumento in (select id from doc_estadoTipoDocumento where active =1 and afectaInventario = 1) ", "", "top 1 id ", l_str_eidEstadoActual)
             If l_dtt_doc_documento_estadoTipoDocumento.Rows.Count > 0 Then
                 Call doc_documento.f_str_ajusteCantidadArrume(f_str_revisarPadresDev(p_obj_documento, p_int_idUsuario), p_int_idUsuario, p_eid)
@@ -146,7 +146,7 @@ Partial Public Class Documento
 
 
         'SI CIERRA UNA RECEPCION SE LLAMA A ACTUALIZAR ESTADO DE LOS ELEMENTOS 
-        If l_obj_estado.a_str_estadoTipoDocumento_codigo = "CUR" And p_obj_documento.a_int_id_tipodocumento = 4 Then
+        If l_obj_estado.a_str_estadoTipoDocumento_codigo = "CUR" And p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion Then
             ' Closing a type 4 document with CUR turns each item's planned values into executed
             ' ones.
             Dim l_dtt_itemsDocumento As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & p_obj_documento.a_int_id, "", "id", l_str_eidEstadoActual)
@@ -169,7 +169,7 @@ Partial Public Class Documento
 
                 ' Transfers run the origin leg as an exit (True) before the destination leg as an
                 ' entry (False). Each leg runs after the warehouse items of that side are updated.
-                If p_obj_documento.a_int_id_tipodocumento = 8 Then
+                If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.traslado Then
                     Dim l_obj_traslado As New doc_documento_traslado(p_obj_documento.a_int_id, p_int_idUsuario)
                     Dim l_dbl_costoItems_bodegaOrigen As Double = f_dbl_calcularCostoXItems(l_obj_traslado.a_int_id, l_obj_traslado.a_int_id_bodega_origen, p_eid, p_int_idUsuario)
                     Dim l_dbl_costoBodega_bodegaDestino As Double = f_dbl_calcularCostoBodega(l_obj_traslado.a_int_id_bodega_destino, p_eid, p_int_idUsuario)
@@ -191,7 +191,7 @@ Partial Public Class Documento
                         ' 6 documents alone. Type 5 and every other type skip the parent update
                         ' and leave l_str_retorno empty, so the save block below is skipped for
                         ' them.
-                        If Not p_obj_documento.a_int_id_tipodocumento = 5 And p_obj_documento.a_int_id_tipodocumento = 6 Then
+                        If Not p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.entrada And p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.salida Then
                             'ojo en entradas hay una descarga si y una entrada no.. y no es necesario actualizar
                             Call f_str_actualizarItemsPadre(p_obj_documento.a_int_id, False, p_uid, p_eid, p_int_idUsuario, l_dtt_detallesAlquiler, enu_actualizaDocumentosPadre.noestablecido)
                             l_str_retorno = m_documentosContraFlujo
@@ -204,7 +204,7 @@ Partial Public Class Documento
                         ' above. If none of them fills it, Rows throws here. When the referenced
                         ' document is type 7 and none of its items has planned above executed, it
                         ' is closed with CER, and the outcome of that call is ignored.
-                        Dim l_bol_ejecutaCer_SobraRecibir As Boolean = l_dtt_detallesAlquiler.Rows.Count > 0 AndAlso (New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario)).a_int_id_tipodocumento = 7 AndAlso doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento = " & p_obj_documento.a_int_id_documento & " and cantidadPlaneado>cantidadEjecutado", "", "id", p_eid).Rows.Count = 0
+                        Dim l_bol_ejecutaCer_SobraRecibir As Boolean = l_dtt_detallesAlquiler.Rows.Count > 0 AndAlso (New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario)).a_int_id_tipodocumento = enu_tipoDocumento.ordenCompra AndAlso doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento = " & p_obj_documento.a_int_id_documento & " and cantidadPlaneado>cantidadEjecutado", "", "id", p_eid).Rows.Count = 0
                         If l_bol_ejecutaCer_SobraRecibir Then
                             Dim l_obj_Documento_cer = New Documento()
                             Call l_obj_Documento_cer.f_str_cambiarEstadoDocumento(New doc_documento(p_obj_documento.a_int_id_documento, p_int_idUsuario), f_int_estadoDocumento("CER", enu_tipoDocumento.ordenCompra, p_eid), p_eid, p_uid, p_int_idUsuario, "", "", "", Nothing, True, Nothing, Nothing, Nothing)
@@ -235,7 +235,7 @@ Partial Public Class Documento
             ' these holds: the referenced rental runs returns, no rental reception is linked, or a
             ' type 5 document already has an inventory state in its history. Rows(0) below throws
             ' if that type has no NUE state.
-            If Not (l_obj_doc_documento_alquiler.a_bol_ejecutaDevolucion Or l_dtt_alquilerRecepcion.Rows.Count = 0 Or (p_obj_documento.a_int_id_tipodocumento = 5 And dtt_doc_documento_estadoTipoDocumento.Rows.Count > 0)) Then
+            If Not (l_obj_doc_documento_alquiler.a_bol_ejecutaDevolucion Or l_dtt_alquilerRecepcion.Rows.Count = 0 Or (p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.entrada And dtt_doc_documento_estadoTipoDocumento.Rows.Count > 0)) Then
                 p_int_idEstado = doc_estadoTipoDocumento.f_dttdoc_estadoTipoDocumentos("id_tipoDocumento = (select id_tipoDocumento from doc_subtipoDocumento where id = " & p_obj_documento.a_int_id_subtipoDocumento & ") and estadoTipoDocumento_codigo = 'NUE'", "", "id", "").Rows(0)("id")
             End If
 
@@ -255,7 +255,7 @@ Partial Public Class Documento
             ' l_str_retorno.
             l_str_retorno = p_obj_documento.f_strActualizar(Nothing)
             If l_str_retorno = "" Then
-                If p_obj_documento.a_int_id_tipodocumento = 6 And p_obj_documento.a_int_id_documento > 0 And (New doc_documento(p_obj_documento.a_int_id_documento, -1)).a_int_id_tipodocumento = 2 Then
+                If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.salida And p_obj_documento.a_int_id_documento > 0 And (New doc_documento(p_obj_documento.a_int_id_documento, -1)).a_int_id_tipodocumento = enu_tipoDocumento.ot Then
                     l_str_retorno = doc_documento.f_str_ajustarCantidadesCostosejecutados(p_obj_documento.a_int_id_documento)
                 End If
                 If l_str_retorno = "" Then
@@ -292,10 +292,10 @@ Partial Public Class Documento
                 'ACTUALIZA DETALLE DEL ALQUILER
                 l_str_retorno = l_str_retorno & Equipo.f_str_actualizarTrazasEquipoAlquiler(p_obj_documento, p_dat_fechaCierre, p_int_idUsuario)
                 Dim l_int_idEstadoAlquiler As Integer = 0
-                If p_obj_documento.a_int_id_tipodocumento = 6 Then
+                If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.salida Then
                     l_int_idEstadoAlquiler = f_int_estadoDocumento("CUR", enu_tipoDocumento.alquiler, p_eid)
                     l_strEstadoAlquiler = Aplicacion.f_str_textoRecurso("res_mensajes", "alquilerdespacho")
-                ElseIf p_obj_documento.a_int_id_tipodocumento = 5 Then
+                ElseIf p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.entrada Then
                     Dim l_doc_alquiler As New doc_documento(l_int_idAlquiler, p_int_idUsuario)
                     Dim l_dttDetallesAlquilerCerrado As DataTable = equ_detalleAlquiler.f_dttequ_detalleAlquileres("[id_documento.alquiler]=" & l_doc_alquiler.a_int_id, "", "", "")
                     ' DEV is set only when every equipment line has estadoalquiler 3 and does not
@@ -324,7 +324,7 @@ Partial Public Class Documento
                 Dim l_strEstadoAlquilerInterno As String = ""
                 Dim l_int_idEstadoAlquilerInterno As Integer = 0
                 ' si se cancela el despacho se cancela el alquiler 
-                If l_int_idAlquiler > 0 And l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = 2 Then
+                If l_int_idAlquiler > 0 And l_obj_estado.a_str_estadoTipoDocumento_codigo = "CAN" And p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.ot Then
                     ' Rental changes on cancellation happen only when this document's items are
                     ' linked to rental detail lines.
                     Dim l_dttitems As DataTable = alq_detallealquiler_itemdocumento.f_dttalq_detallealquiler_itemdocumentos(" active = 1 and doc_itemDocumento_id_documento = " & p_obj_documento.a_int_id, "", "", "")
@@ -427,7 +427,7 @@ Partial Public Class Documento
                             End If
                         End If
                         If l_str_retorno = "" Then
-                            If l_obj_doc_documento_recepcionOT.a_int_id_tipodocumento() = 2 Then
+                            If l_obj_doc_documento_recepcionOT.a_int_id_tipodocumento() = enu_tipoDocumento.ot Then
                                 Dim l_dtt_doc_itemDocumento As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento =" & l_obj_doc_documento_recepcionOT.a_int_id, "", "", p_eid)
                                 Dim l_obj_cat_catalagoItem As cat_catalogo
                                 Dim l_obj_cat_catalago_actividad As cat_catalogo_actividad
@@ -469,7 +469,7 @@ Partial Public Class Documento
         End If
 
         ' Serials of a type 5 document move only when the target state affects inventory.
-        If l_str_retorno = "" And p_obj_documento.a_int_id_tipodocumento = 5 And l_obj_estado.a_bol_afectaInventario Then
+        If l_str_retorno = "" And p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.entrada And l_obj_estado.a_bol_afectaInventario Then
             l_str_retorno = f_str_moverSerialesEntrada(p_obj_documento, p_int_idUsuario, p_eid)
         End If
 
@@ -483,7 +483,7 @@ Partial Public Class Documento
 
 
         If l_str_retorno = "" Then
-            If p_obj_documento.a_int_id_tipodocumento = 2 Then
+            If p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.ot Then
                 Dim l_dtt_doc_itemDocumento_solicitud = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento =" & p_obj_documento.a_int_id, "", "", p_eid)
                 Dim l_obj_cat_catalagoItem As cat_catalogo
                 Dim l_obj_cat_catalago_actividad As cat_catalogo_actividad

@@ -325,7 +325,7 @@ Partial Public Class Documento
 			l_str_validacionBodega = "  and gen_bodega_id_sucursal in (select ter_sucursal.id from ter_sucursal inner join ter_tercero on ter_sucursal.id_tercero=ter_tercero.id where ter_sucursal.active=1 and (ter_tercero.esempresapropia=1 or ter_sucursal.paraalquiler=1  ))"
 			l_bol_aliansAlq = True
 		End If
-		If Not p_obj_documento.a_int_id_tipodocumento = 8 Then
+		If Not p_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.traslado Then
 			Dim ls_param As String = Aplicacion.f_str_parametroGeneral(enu_config.manejaAlmacen.ToString, "catalogo", IIf(Aplicacion.f_bol_tablaMultiempresa("gen_config"), p_eid, "01"))
 			If ls_param = "1" Then
 				' Fails as soon as any inventory item still has id_bodega=0.

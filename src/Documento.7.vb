@@ -76,7 +76,7 @@ Partial Public Class Documento
                     Else
                         t_obj_catalogoBodega.a_dbl_existencia = Math.Round(t_obj_catalogoBodega.a_dbl_existencia + t_obj_itemDocumento.a_dbl_cantidadPlaneado, t_int_decimales)
                         If f_bln_esDevolucion(t_obj_itemDocumento) = False Then
-                            If t_obj_documento.a_int_id_tipodocumento = 8 Then
+                            If t_obj_documento.a_int_id_tipodocumento = enu_tipoDocumento.traslado Then
                                 ' For a transfer, only the destination warehouse gets a new cost.
                                 ' Any other warehouse on the document keeps its cost.
                                 If t_obj_catalogoBodega.a_int_id_bodega = New doc_documento_traslado(p_int_idDocumento, 0).a_int_id_bodega_destino Then
@@ -177,7 +177,7 @@ Partial Public Class Documento
                 If t_str_respuesta <> "_" Then
                     f_str_confirmarItemsHuerfanos(p_int_idDocumento, t_obj_documentoPadre.a_int_id, p_eid, p_uid, p_int_idUsuario)
                     ' Recursion stops once the parent is of type 1 or 2.
-                    If t_obj_documentoPadre.a_int_id_tipodocumento <> 2 And t_obj_documentoPadre.a_int_id_tipodocumento <> 1 Then
+                    If t_obj_documentoPadre.a_int_id_tipodocumento <> enu_tipoDocumento.ot And t_obj_documentoPadre.a_int_id_tipodocumento <> enu_tipoDocumento.solicitud Then
                         Call f_str_actualizarItemsPadre(t_obj_documento.a_int_id_documento, p_bol_planeado, p_uid, p_eid, p_int_idUsuario, f_dtt_itemsAfectados(p_dtt_itemsAfectados), enu_actualizaDocumentosPadre.noestablecido)
                     End If
                 End If

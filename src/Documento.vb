@@ -297,7 +297,7 @@ Partial Public Class Documento
         ' For this document-type pair, only active items are taken. Catalog entries already in
         ' active rental detail of the origin are excluded, and "otro" entries are taken only when
         ' they have no rental period.
-        If p_obj_documentoDestino.a_int_id_tipodocumento = 7 And p_obj_documentoOrigen.a_int_id_tipodocumento = 9 Then
+        If p_obj_documentoDestino.a_int_id_tipodocumento = enu_tipoDocumento.ordenCompra And p_obj_documentoOrigen.a_int_id_tipodocumento = enu_tipoDocumento.alquiler Then
             l_str_where &= " and active = 1 and id_catalogo not in(select id_catalogo from equ_detalleAlquiler where active = 1 and [id_documento.alquiler]= " & p_obj_documentoOrigen.a_int_id & ") and (id_catalogo in( select id from [cat_catalogo.repuesto] where active=1) or id_catalogo in ( select id from [cat_catalogo.actividad] where active=1) or id_catalogo in ( select id from [cat_catalogo.otro] where active=1 and (periodoAlquiler=0 or periodoAlquiler is null)))"
         End If
         'Modificación 11 de Marzo 2014.

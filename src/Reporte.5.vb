@@ -433,7 +433,7 @@ Partial Public Class Reporte
                     Next
                     ' Item values are reduced and the expense legalized again only when its state
                     ' has document type 0 and code "CER".
-                    If l_obj_documentoEstado.a_int_id_tipoDocumento = 0 And l_obj_documentoEstado.a_str_estadoTipoDocumento_codigo = "CER" Then
+                    If l_obj_documentoEstado.a_int_id_tipoDocumento = enu_tipoDocumento.gas_gasto And l_obj_documentoEstado.a_str_estadoTipoDocumento_codigo = "CER" Then
                         l_str_result &= f_str_disminuirValoresItemDocumentoGastos(l_arr_gastos, l_int_idDocumento, l_str_codigosDetalleGasto, p_str_eid, p_int_idUsuario, p_str_uid)
                         l_str_result &= Gasto.f_str_legalizar(l_obj_gasto, p_str_uid, p_str_eid, p_int_idUsuario)
                     End If

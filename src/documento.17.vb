@@ -31,7 +31,7 @@ Partial Public Class Documento
         ' state is APR). Or and And do not short-circuit, so the parameter and the APR state are
         ' looked up on every call. The state tested here is the destination document's, despite
         ' the variable name.
-        If obj_EstadoOrigen.a_str_estadoTipoDocumento_codigo = "NUE" Or Aplicacion.f_str_parametroGeneral(enu_config.aprobarAlCrearOT.ToString, "ots", p_str_eid) = "1" And obj_DOCdestino.a_int_id_tipodocumento = 2 And obj_DOCdestino.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("APR", enu_tipodocumento.ot, p_str_eid) Then
+        If obj_EstadoOrigen.a_str_estadoTipoDocumento_codigo = "NUE" Or Aplicacion.f_str_parametroGeneral(enu_config.aprobarAlCrearOT.ToString, "ots", p_str_eid) = "1" And obj_DOCdestino.a_int_id_tipodocumento = enu_tipoDocumento.ot And obj_DOCdestino.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("APR", enu_tipodocumento.ot, p_str_eid) Then
             ' The flow lookup below uses the origin document's state, not the destination's.
             int_EstadoAprobadoOT = obj_DOCorigen.a_int_id_estadoTipoDocumento
         Else
@@ -83,7 +83,7 @@ Partial Public Class Documento
         int_subtipoORIGEN = obj_DOCorigen.a_int_id_subtipoDocumento
         int_subtipoDESTINO = obj_DOCdestino.a_int_id_subtipoDocumento
         obj_EstadoOrigen = New capadatos.samm_datos.doc_estadoTipoDocumento(obj_DOCdestino.a_int_id_estadoTipoDocumento, enu_doc_estadoTipoDocumento.id)
-        If obj_EstadoOrigen.a_str_estadoTipoDocumento_codigo = "NUE" Or Aplicacion.f_str_parametroGeneral(enu_config.aprobarAlCrearOT.ToString, "ots", p_str_eid) = "1" And obj_DOCdestino.a_int_id_tipodocumento = 2 And obj_DOCdestino.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("APR", enu_tipodocumento.ot, p_str_eid) Then
+        If obj_EstadoOrigen.a_str_estadoTipoDocumento_codigo = "NUE" Or Aplicacion.f_str_parametroGeneral(enu_config.aprobarAlCrearOT.ToString, "ots", p_str_eid) = "1" And obj_DOCdestino.a_int_id_tipodocumento = enu_tipoDocumento.ot And obj_DOCdestino.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("APR", enu_tipodocumento.ot, p_str_eid) Then
             int_EstadoAprobadoOT = obj_DOCorigen.a_int_id_estadoTipoDocumento
         Else
             int_EstadoAprobadoOT = 0
