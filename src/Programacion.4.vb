@@ -223,7 +223,7 @@ Partial Public Class Programacion
                     _ort_programacionAuxiliar.a_int_id_catalogo_actividad = _str_actividad.Split("@")(0)
                     _ort_programacionAuxiliar.a_int_id_documento_ot = _int_idDocumentoOt
 
-                    _ort_programacionAuxiliar.a_int_id_tipoProgramacion = 3
+                    _ort_programacionAuxiliar.a_int_id_tipoProgramacion = enu_tipoProgramacion.programada
                     _ort_programacionAuxiliar.a_str_comentario = p_str_comentario
 
                     ' Every row after the first points at the id of the first saved row, which
@@ -420,7 +420,7 @@ Partial Public Class Programacion
         _obj_programacion.a_dat_desde_fh = p_str_fechaInicio
         _obj_programacion.a_int_id_documento_ot = p_int_ot
         _obj_programacion.a_str_programacion = "mob|" & p_int_reporte
-        _obj_programacion.a_int_id_tipoProgramacion = 6
+        _obj_programacion.a_int_id_tipoProgramacion = enu_tipoProgramacion.reporte_tecnico
         _obj_programacion.a_int_id_usuario = p_int_usuario
 
         _int_nuevoId = _obj_programacion.f_strInsertar(p_str_licencia, "01")

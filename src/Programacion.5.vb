@@ -174,7 +174,7 @@ Partial Public Class Programacion
                 .a_dat_desde_fh = p_dat_diaPuntual
                 .a_dbl_duracion = p_dbl_duracion
                 .a_int_id_usuario = p_int_tecnicoID
-                .a_int_id_tipoProgramacion = 3 'tipo ot
+                .a_int_id_tipoProgramacion = enu_tipoProgramacion.ProgramacionOT 'tipo ot
                 .a_str_comentario = p_str_comentario
             End With
             int_cruce = f_int_validarHorario(prog, "2,3", p_str_eid, False)
@@ -355,7 +355,7 @@ Partial Public Class Programacion
             str_msj = f_str_editarProgramacionMasiva(p_int_idPROG, p_dat_fecha, p_int_ot, p_dbl_duracion, p_str_tecnicos, p_str_actividades, p_tipoProgramacion, p_str_comentario, p_str_programacion, p_uid, p_id_usuario, p_str_eid, p_bol_fechasPROG, p_int_motivoCancelacion)
         Else
             If p_int_motivoCancelacion > 0 Then
-                prog_vieja.a_int_id_tipoProgramacion = 4
+                prog_vieja.a_int_id_tipoProgramacion = enu_tipoProgramacion.Aplazamiento
                 prog_vieja.a_int_id_motivoCancelacion = p_int_motivoCancelacion
 
 

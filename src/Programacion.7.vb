@@ -50,7 +50,7 @@ Partial Public Class Programacion
                         ' order starts 2 hours after the first. An empty order list skips the
                         ' loop, so Count is never zero here.
                         .a_dbl_duracion = (p_dbl_duracion / p_arr_ot.Count)
-                        .a_int_id_tipoProgramacion = 3
+                        .a_int_id_tipoProgramacion = enu_tipoProgramacion.ProgramacionTecnico
                         .a_str_comentario = p_str_comentario
                         .a_dat_desde_fh = l_dat_desde_fh
                         .a_int_id_catalogo_actividad = 0
@@ -314,7 +314,7 @@ Partial Public Class Programacion
                             .a_int_id_documento_ot = l_dtr_fila.Item("ot")
                             .a_dbl_duracion = l_dtr_fila.Item("duracion")
 
-                            .a_int_id_tipoProgramacion = 3
+                            .a_int_id_tipoProgramacion = enu_tipoProgramacion.ProgramacionTecnico
                             .a_str_comentario = p_str_comentario
                             .a_dat_desde_fh = l_dtr_fila.Item("fecha")
                             .a_int_id_catalogo_actividad = 0

@@ -167,7 +167,7 @@ Partial Public Class Reporte
                                 .a_int_id_catalogo_actividad = l_str_actividad.Split("@")(0)
                                 .a_int_id_documento_ot = p_obj_programacion.a_int_id_documento_ot
                                 .a_int_id_reporteTecnico = p_obj_programacion.a_int_id_reporteTecnico
-                                .a_int_id_tipoProgramacion = 6
+                                .a_int_id_tipoProgramacion = enu_tipoProgramacion.reporte_tecnico
                                 .a_int_id_usuario = ldr_usuario("id")
 
                                 ' With no existing rows, the start comes from
@@ -294,7 +294,7 @@ Partial Public Class Reporte
                                 .a_int_id_catalogo_actividad = l_str_actividad.Split("@")(0)
                                 .a_int_id_documento_ot = p_obj_programacion.a_int_id_documento_ot
                                 .a_int_id_reporteTecnico = p_obj_programacion.a_int_id_reporteTecnico
-                                .a_int_id_tipoProgramacion = 6
+                                .a_int_id_tipoProgramacion = enu_tipoProgramacion.reporte_tecnico
                                 .a_int_id_usuario = ldr_usuario("id")
 
                                 l_obj_programacion.a_dat_desde_fh = f_dat_fechaSiguienteProgramacion(l_arr_programaciones, l_obj_programacion, p_dat_fecha, p_str_eid)

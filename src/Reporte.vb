@@ -412,7 +412,7 @@ Partial Public Class Reporte
                     v_actNoRepetidas.Add(v_str_actividad.Split("@")(0))
                     .a_int_id_documento_ot = p_int_OT
                     .a_int_id_reporteTecnico = p_obj_reporte.a_int_id
-                    .a_int_id_tipoProgramacion = 6
+                    .a_int_id_tipoProgramacion = enu_tipoProgramacion.reporte_tecnico
                     .a_int_id_usuario = p_int_idTecnico
                     .a_str_comentario = p_str_comentario
                     ' The start time is computed before the activity is added, so it chains after
