@@ -611,7 +611,7 @@ Public Module Catalogo
         Dim int_idreporte As Integer = 0
 
         Dim obj_seg_usuario As New seg_usuario(p_int_idUsuario, p_int_idUsuario)
-        If obj_seg_usuario.a_int_id_perfil = 1 Then
+        If obj_seg_usuario.a_int_id_perfil = enu_perfil.superAdministrador Then
             dtt_reportes = rep_reporte_categoria.f_dttrep_reporte_categorias("reporte_categoria = 'cat_catalogo_tempario' and active = 1 and id_reporte in (select id from rep_reporte where esformato = 1)", "rep_reporte_orden asc", "", p_str_eid)
         Else
             dtt_reportes = rep_reporte_categoria.f_dttrep_reporte_categorias("reporte_categoria = 'cat_catalogo_tempario'" _

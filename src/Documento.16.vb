@@ -202,7 +202,7 @@ Partial Public Class Documento
         Dim dtt_permisos As DataTable = Nothing
         ' Users with profile id 1 pass no matter who wrote the comment; otherwise only the
         ' comment's original author passes.
-        If obj_usuario.a_int_id_perfil = 1 Then
+        If obj_usuario.a_int_id_perfil = enu_perfil.superAdministrador Then
             bol_puedeVer = True
         ElseIf obj_comentario.a_int_id_usuarioOriginal = p_int_usuario Then
             bol_puedeVer = True

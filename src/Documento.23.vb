@@ -163,7 +163,7 @@ Partial Public Class Documento
             l_str_sql = l_dtt_doc.Rows(0)("doc_subtipoDocumento_subtipoDocumento_codigo").ToString.Replace("'", "''")
             ' Profile 1 sees every format report. Other profiles see only reports whose
             ' functionality is active for their profile.
-            If l_obj_usr.a_int_id_perfil = 1 Then
+            If l_obj_usr.a_int_id_perfil = enu_perfil.superAdministrador Then
                 l_dtt_reporte = rep_reporte_categoria.f_dttrep_reporte_categorias("reporte_categoria ='" + l_str_sql + "' and active = 1 and id_reporte in (select id from rep_reporte where esformato = '1')", "rep_reporte_orden asc", "", p_str_eid)
             Else
                 l_dtt_reporte = rep_reporte_categoria.f_dttrep_reporte_categorias("reporte_categoria ='" + l_str_sql + "' and active = 1 and id_reporte in (select id from rep_reporte where esformato = '1' ) and rep_reporte_id_funcionalidad in (select id_funcionalidad from seg_perfil_funcionalidad where active = 1 and id_perfil = '" + CStr(l_obj_usr.a_int_id_perfil) + "')", "rep_reporte_orden asc", "", p_str_eid)

@@ -14,7 +14,7 @@ Partial Public Class Equipo
 
         Dim p_obj_seg_usuario As New samm_datos.seg_usuario(p_int_idUsuario, p_int_idUsuario)
         ' Profile 1 skips the functionality filter and may use any equipment format report.
-        If (p_obj_seg_usuario.a_int_id_perfil = 1) Then
+        If (p_obj_seg_usuario.a_int_id_perfil = enu_perfil.superAdministrador) Then
             dt = samm_datos.rep_reporte_categoria.f_dttrep_reporte_categorias("reporte_categoria = 'equ_equipo' and active = 1 and id_reporte in (select id from rep_reporte where esformato = 1) and id_categoria in (select id from rep_categoria where categoria = 'Equipos')", "rep_reporte_orden asc", "", p_str_eid)
         Else
 

@@ -278,7 +278,7 @@ Public Class Tercero
 		' Restriction applies only when the hierarchy parameter is "1", the profile is not 1
 		' and the cargo is not administrative. An empty result means no restriction.
 		If Aplicacion.f_str_parametroGeneral("administrarContactosXJerarquia", "documentos", p_eid_config) = "1" AndAlso
-		   l_ojb_seg_usuario.a_int_id_perfil <> 1 AndAlso
+		   l_ojb_seg_usuario.a_int_id_perfil <> enu_perfil.superAdministrador AndAlso
 		   Not New capadatos.samm_datos.seg_cargo(l_ojb_seg_usuario.a_int_id_cargo, -1).a_bol_esAdministrativo Then
 
 			l_str_filtroHijos = f_str_filtroUsuariosHijos(p_int_idUsuario, l_ojb_seg_usuario.f_str_getEid, "Hijos")
