@@ -325,7 +325,7 @@ Partial Public Class Documento
                 l_str_retorno = p_obj_item.f_strActualizar()
             End If
         Else
-            If Not p_obj_programacion Is Nothing AndAlso l_obj_catalogo.a_int_id_tipoCatalogo = 3 Then
+            If Not p_obj_programacion Is Nothing AndAlso l_obj_catalogo.a_int_id_tipoCatalogo = enu_tipoCatalogo.Actividades Then
                 If p_obj_item.a_int_id = 0 Then
                     p_obj_item.a_dbl_valorUnitarioPlaneado = f_dbl_cobrar(l_obj_catalogo, p_obj_item, p_int_idTipodocumento, p_uid, p_eid, p_int_idUsuario)
                 End If
@@ -377,7 +377,7 @@ Partial Public Class Documento
             End If
         End If
 
-        If l_obj_catalogo.a_int_id_tipoCatalogo = 4 Then
+        If l_obj_catalogo.a_int_id_tipoCatalogo = enu_tipoCatalogo.Tempario Then
             f_str_actualizarCatalogoTempario_Documento(p_obj_item.a_int_id_documento, l_obj_catalogo.a_int_id, p_obj_item.a_int_id, p_uid, p_eid, p_int_idUsuario)
         End If
 

@@ -440,7 +440,7 @@ Partial Public Class Equipo
     Public Shared Function f_bol_esComponente(ByRef p_equipo As capadatos.samm_datos.equ_equipo, _
                                               ByVal p_int_idUsuario As Integer) As Boolean
         Dim obj_catalogoEquipo As New capadatos.samm_datos.cat_catalogo(p_equipo.a_int_id_catalogo_equipo, p_int_idUsuario)
-        Return obj_catalogoEquipo.a_int_id_subTipoCatalogo = 11
+        Return obj_catalogoEquipo.a_int_id_subTipoCatalogo = enu_subTipoCatalogo.Componentes
     End Function
 
 

@@ -54,7 +54,7 @@ Public Class Variables
                     .a_int_id_equipo = eqo.a_int_id
                     .a_int_id_estadoEquipo = est_equipo
                     .a_int_id_reporteTecnico = id_reporteTecnico
-                    .a_int_id_tipoTrazabilidad = 0
+                    .a_int_id_tipoTrazabilidad = enu_tipoTraza.noTurno
                 End With
                 Equipo.f_str_regMovimiento(trazabilidad, eqo, uid, eid)
             End If

@@ -29,7 +29,7 @@ Public Class Gasto
             If l_str_mensaje = "" Then
                 'Si se sa legalizado el gasto se procede a aprobar el gasto que esta siendo legalizado
                 'Si es un gasto registrado entonces se registra como aprobado el  usuario actual 
-                If p_gasto.a_int_id_tipogasto = 2 Then
+                If p_gasto.a_int_id_tipogasto = enu_tipoGasto.registroGastos Then
                     ' Type 2 is the type s_crearGasto gives new expenses. For it, the settling
                     ' user is recorded as approver.
                     p_gasto.a_int_id_usuario_aprobo = p_int_idUsuario
@@ -52,7 +52,7 @@ Public Class Gasto
             ' Same closing steps as the direct path, run only when pro-rated settlement
             ' returned no message.
             If l_str_mensaje = "" Then
-                If p_gasto.a_int_id_tipogasto = 2 Then
+                If p_gasto.a_int_id_tipogasto = enu_tipoGasto.registroGastos Then
                     p_gasto.a_int_id_usuario_aprobo = p_int_idUsuario
                 End If
                 p_gasto.a_int_id_estadoTipoDocumento = f_int_estadoDocumento("CER", enu_tipoDocumento.gas_gasto, p_str_eid)
