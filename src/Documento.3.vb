@@ -24,7 +24,6 @@ Partial Public Class Documento
         'Esta funcion replica los itemas del documento origen de preliquidacion.
         '*****
 
-        Const CInt_pasoQuemado As Integer = 4
         'Definicion variables de trabajo
         Dim bol_replicarItemReal As Boolean
         Dim bol_cantidadPlaneada As Boolean
@@ -158,7 +157,7 @@ Partial Public Class Documento
                 ' unchanged.
                 dblCantidad = IIf(bol_cantidadPlaneada, obj_itemDocumento.a_dbl_cantidadPlaneado, obj_itemDocumento.a_dbl_cantidadEjecutado)
                 'Preliquidacion quemada
-                If (Not IsNothing(obj_catalogo)) AndAlso obj_catalogo.a_int_id_tipoCatalogo = CInt_pasoQuemado AndAlso New capadatos.samm_datos.cat_catalogo_tempario(obj_catalogo.a_int_id, -1).a_bol_facturaTodo Then
+                If (Not IsNothing(obj_catalogo)) AndAlso obj_catalogo.a_int_id_tipoCatalogo = enu_tipoCatalogo.Temparios AndAlso New capadatos.samm_datos.cat_catalogo_tempario(obj_catalogo.a_int_id, -1).a_bol_facturaTodo Then
 
                     obj_catalogo_tempario = New capadatos.samm_datos.cat_catalogo_tempario(obj_catalogo.a_int_id, -1)
 
@@ -174,7 +173,7 @@ Partial Public Class Documento
                     ' row's id_catalogo replaces it before the insert.
                     obj_itemDocumento.a_int_id_catalogo = obj_catalogo_tempario.a_int_id
 
-                    obj_itemDocumento.a_dbl_valorUnitarioPlaneado = f_dbl_cobrar(obj_catalogo_tempario, obj_itemDocumento, CInt_pasoQuemado, p_str_uid, p_str_eid, p_int_idUsuario)
+                    obj_itemDocumento.a_dbl_valorUnitarioPlaneado = f_dbl_cobrar(obj_catalogo_tempario, obj_itemDocumento, enu_tipoDocumento.cotizacion, p_str_uid, p_str_eid, p_int_idUsuario)
 
                 Else
                     If bol_replicarItemReal Then
