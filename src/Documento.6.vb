@@ -139,12 +139,12 @@ Partial Public Class Documento
 			' If the items have rental details in state 2 (dispatched), the reservation is
 			' reverted to state 1 and the dispatch date is reset to 1/1/1900.
 			Select Case CInt(l_dr_itemALQ("equ_detalleAlquiler_estadoalquiler"))
-				Case 2
+				Case doc_Alquiler.enu_estadoEquipo.alquilado
 					'Revierto la reserva de los equipos tomados
 					l_obj_ItemALQ.a_bol_active = False
 					ls_msg &= l_obj_ItemALQ.f_strActualizar(Nothing)
 
-					l_obj_detalleALQ.a_int_estadoalquiler = 1
+					l_obj_detalleALQ.a_int_estadoalquiler = doc_Alquiler.enu_estadoEquipo.reservado
 					l_obj_detalleALQ.a_str_detalleAlquiler_codigo = enu_estadosAlquiler.RES.ToString
 					l_obj_detalleALQ.a_dat_fechaDespacho_ff = #1/1/1900#
 					ls_msg &= l_obj_detalleALQ.f_strActualizar(Nothing)
@@ -154,11 +154,11 @@ Partial Public Class Documento
 			' This runs for the same row and uses the objects built from it. A row in state 3 has
 			' its return reverted to state 2 / ALQ and its return date reset.
 			Select Case CInt(l_dr_itemALQ("equ_detalleAlquiler_estadoalquiler"))
-				Case 3
+				Case doc_Alquiler.enu_estadoEquipo.devuelto
 					'Revierto la devolucion de los equipos retomados
 					l_obj_ItemALQ.a_bol_active = False
 					ls_msg &= l_obj_ItemALQ.f_strActualizar(Nothing)
-					l_obj_detalleALQ.a_int_estadoalquiler = 2
+					l_obj_detalleALQ.a_int_estadoalquiler = doc_Alquiler.enu_estadoEquipo.alquilado
 					l_obj_detalleALQ.a_str_detalleAlquiler_codigo = enu_estadosAlquiler.ALQ.ToString
 					l_obj_detalleALQ.a_dat_fechaDevolucion_ff = #1/1/1900#
 					ls_msg &= l_obj_detalleALQ.f_strActualizar(Nothing)
