@@ -12,8 +12,8 @@ Namespace samm_datos
     ''' </summary>
     Friend NotInheritable Class ayudaRutinas
 
-        Friend Const c_int_tipoEntrada As Integer = 5
-        Friend Const c_int_tipoSalida As Integer = 6
+        Friend Const c_int_tipoEntrada As Integer = Enumerados.enu_tipoDocumento.entrada
+        Friend Const c_int_tipoSalida As Integer = Enumerados.enu_tipoDocumento.salida
         Friend Const c_str_sesionCerrada As String = "ok"
 
         Private Shared ReadOnly s_objV_bloqueo As New Object
@@ -846,7 +846,7 @@ Namespace samm_datos
     Partial Public Class ort_programacion
         Private Const c_str_aplazar As String = "_AplazarProgramaciones"
         Private Const c_int_tipoOtAsignada As Integer = 3
-        Private Const c_int_tipoReportada As Integer = 6
+        Private Const c_int_tipoReportada As Integer = enu_ort_tipoProgramacion.reporte
 
         ''' <summary>Las programaciones activas que empiezan después de ahora y cumplen el filtro, de la empresa.</summary>
         Public Shared Function f_dtt_consultarProgramacionesFuturas(ByVal p_str_filtro As String, ByVal p_str_orden As String, ByVal p_Eid As String) As DataTable
@@ -971,7 +971,7 @@ Namespace samm_datos
 
 #Region "Idae"
     Partial Public Class Idae
-        Private Const c_int_tipoActividadReportada As Integer = 6
+        Private Const c_int_tipoActividadReportada As Integer = enu_ort_tipoProgramacion.reporte
 
         ''' <summary>
         ''' Liquida las actividades de la OT con lo reportado: cada línea de actividad queda con la
