@@ -87,7 +87,7 @@ Public Class Alquileres
 
     ''' <summary>Una OT (NUE) del equipo, del cliente, bajo el alquiler de la prueba o el documento dado.</summary>
     Private Function f_int_ot(ByVal p_int_equipo As Integer, Optional ByVal p_int_padre As Integer = -1) As Integer
-        Dim l_obj As New doc_documento_ot(c_int_u) With {.a_int_id_subtipoDocumento = 2, .a_int_id_estadoTipoDocumento = 21, .a_int_id_documento = If(p_int_padre = -1, m_int_alq, p_int_padre),
+        Dim l_obj As New doc_documento_ot(c_int_u) With {.a_int_id_subtipoDocumento = enu_subTipoDocumento.ordenTrabajo, .a_int_id_estadoTipoDocumento = 21, .a_int_id_documento = If(p_int_padre = -1, m_int_alq, p_int_padre),
             .a_int_id_equipo = p_int_equipo, .a_int_id_tercero_cliente = m_int_ter, .a_str_prefijo = "OT", .a_dat_fecha_fh = Now}
         s_insertar(l_obj)
         Return l_obj.a_int_id
@@ -310,7 +310,7 @@ Public Class Alquileres
 #Region "ALQ-1: alquiler desde una cotización aprobada"
     ''' <summary>Una cotización aprobada del cliente con dos líneas (2 x 100 y 1 x 300), un atributo que llevan los subtipos dados y un comentario.</summary>
     Private Function f_obj_cotizacion(ByVal ParamArray p_intV_subtipos() As Integer) As doc_documento_cotizacion
-        Dim l_obj As New doc_documento_cotizacion(c_int_u) With {.a_int_id_subtipoDocumento = 4, .a_int_id_estadoTipoDocumento = 42, .a_int_id_tercero_cliente = m_int_ter, .a_int_id_sucursal = m_int_suc,
+        Dim l_obj As New doc_documento_cotizacion(c_int_u) With {.a_int_id_subtipoDocumento = enu_subTipoDocumento.cotizacion, .a_int_id_estadoTipoDocumento = 42, .a_int_id_tercero_cliente = m_int_ter, .a_int_id_sucursal = m_int_suc,
             .a_int_id_moneda = 1, .a_int_id_usuario_asesor = 7, .a_str_prefijo = "COT", .a_str_documento = "Cot " & m_str, .a_str_notas = "Notas " & m_str, .a_dat_fecha_fh = Now,
             .a_dbl_totalPlaneado = 500, .a_dbl_descuentoPlaneado = 50, .a_int_id_prioridadDocumento = CInt(f_obj_valor("select id from doc_prioridadDocumento where prioridadDocumento_codigo='MEDIA'"))}
         s_insertar(l_obj)
@@ -611,7 +611,7 @@ Public Class Alquileres
         Dim l_int_patio As Integer = f_int_cliente("P" & m_str, l_int_ter2)
         Dim l_obj_bodega As New gen_bodega(c_int_u) With {.a_int_id_sucursal = l_int_patio, .a_str_bodega = "Patio " & m_str}
         s_insertar(l_obj_bodega)
-        Dim l_obj_entrada As New doc_documento_entrada(c_int_u) With {.a_int_id_documento = m_int_alq, .a_int_id_subtipoDocumento = 6, .a_int_id_sucursal = l_int_patio, .a_dat_fechaCierre_ff = Today.AddDays(-1)}
+        Dim l_obj_entrada As New doc_documento_entrada(c_int_u) With {.a_int_id_documento = m_int_alq, .a_int_id_subtipoDocumento = enu_subTipoDocumento.entrada, .a_int_id_sucursal = l_int_patio, .a_dat_fechaCierre_ff = Today.AddDays(-1)}
         s_insertar(l_obj_entrada)
         Dim l_intV_equipos As Integer() = {f_int_eq("N1", 100), f_int_eq("N2", 0, False)}
         Dim l_intV_lineas As Integer() = l_intV_equipos.Select(Function(e) f_int_lineaAlq(e, f_dat(1, 5))).ToArray()
@@ -697,7 +697,7 @@ Public Class Alquileres
 
             ' Alquiler: el subtipo y, al ejecutar el alquiler, la sucursal y el cliente del alquiler.
             l_obj_ot = New doc_documento_ot(c_int_u)
-            s_ok(Alquiler.f_str_crearOT(l_obj_ot, New equ_alquiler(c_int_u) With {.a_int_id_subtipoDocumento = 2, .a_int_id_sucursal = m_int_suc, .a_int_id_tercero = m_int_ter, .a_str_alquiler = "Alq " & m_str},
+            s_ok(Alquiler.f_str_crearOT(l_obj_ot, New equ_alquiler(c_int_u) With {.a_int_id_subtipoDocumento = enu_subTipoDocumento.ordenTrabajo, .a_int_id_sucursal = m_int_suc, .a_int_id_tercero = m_int_ter, .a_str_alquiler = "Alq " & m_str},
                                                     f_dat(12, 2), "Cambio de llantas", c_str_eid, c_str_uid, l_int_equipo, l_bol_ejecutar))
             l_obj = New doc_documento_ot(l_obj_ot.a_int_id, c_int_u)
             Assert.Equal({2, 21, If(l_bol_ejecutar, m_int_suc, l_int_suc2), If(l_bol_ejecutar, m_int_ter, l_int_ter2)}, {l_obj.a_int_id_subtipoDocumento, l_obj.a_int_id_estadoTipoDocumento, l_obj.a_int_id_sucursal, l_obj.a_int_id_tercero_cliente})
@@ -765,7 +765,7 @@ Public Class Alquileres
         Dim l_int_extra As Integer = f_int_item(m_int_alq, f_int_catalogo("Hora extra " & m_str, 70, 1), 1, 70)
         Dim l_obj_equipo As New equ_equipo(f_int_eq("H1", 1150), c_int_u)
         Dim l_int_linea As Integer = f_int_lineaAlq(l_obj_equipo.a_int_id, f_dat(3, 1))
-        s_insertar(New alq_tarifa(c_int_u) With {.a_int_id_detalleAlquiler = l_int_linea, .a_int_id_itemDocumento = l_int_horas, .a_int_id_tipoTarifa = 1, .a_dbl_horasIncluidas = 100})
+        s_insertar(New alq_tarifa(c_int_u) With {.a_int_id_detalleAlquiler = l_int_linea, .a_int_id_itemDocumento = l_int_horas, .a_int_id_tipoTarifa = enu_tipoTarifa.ElementoAlquilado, .a_dbl_horasIncluidas = 100})
         s_insertar(New alq_tarifa(c_int_u) With {.a_int_id_detalleAlquiler = l_int_linea, .a_int_id_itemDocumento = l_int_extra, .a_int_id_tipoTarifa = CInt(enu_tipoTarifa.PeriodoExtra)})
         s_sql("insert into equ_trazabilidad (eid, active, id_equipo, fecha_ff, horometro, id_tipoTrazabilidad) values ('01', 1, " & l_obj_equipo.a_int_id & ", '2025-02-28', 1000, 7)")
 
@@ -791,7 +791,7 @@ Public Class Alquileres
         Dim l_int_ot As Integer = f_int_ot(l_int_equipo, 0)
         ' Más de la mitad del promedio (4 h) el 2 y el 6 de marzo; menos el 3.
         For Each l_objV As Object() In {New Object() {New Date(2025, 3, 2, 8, 0, 0), 5}, New Object() {New Date(2025, 3, 3, 8, 0, 0), 2}, New Object() {New Date(2025, 3, 6, 9, 0, 0), 6}}
-            s_insertar(New ort_programacion(c_int_u) With {.a_int_id_documento_ot = l_int_ot, .a_dat_desde_fh = CDate(l_objV(0)), .a_dbl_duracion = CDbl(l_objV(1)), .a_int_id_tipoProgramacion = 3})
+            s_insertar(New ort_programacion(c_int_u) With {.a_int_id_documento_ot = l_int_ot, .a_dat_desde_fh = CDate(l_objV(0)), .a_dbl_duracion = CDbl(l_objV(1)), .a_int_id_tipoProgramacion = enu_tipoProgramacion.ot_asignada})
         Next
         Assert.Equal(1, doc_Alquiler.f_int_diasStandByXEquipo(l_int_equipo, New Date(2025, 3, 1, 15, 0, 0), New Date(2025, 3, 6, 9, 0, 0), c_str_eid))
         Assert.Equal(2, Alquiler.f_int_diasStandByXEquipo(l_int_equipo, f_dat(3, 1), f_dat(3, 7), c_str_eid))
@@ -811,7 +811,7 @@ Public Class Alquileres
         s_sql("insert into cat_catalogo_listaPrecio (eid, active, id_listaPrecio, id_catalogo, precioventa) values ('01', 1, " & l_int_lista & ", " & l_int_conPrecio & ", 800)")
         s_sql("insert into cat_tipoCatalogo_listaPrecio (eid, active, id_listaprecio, id_tipocatalogo, porcentaje) values ('01', 1, " & l_int_lista & ", " & New cat_catalogo(l_int_conDescuento, c_int_u).a_int_id_tipoCatalogo & ", 15)")
         Dim l_int_item As Integer = f_int_item(m_int_alq, l_int_conDescuento, 1, 300)
-        Dim l_obj_tarifa As New alq_tarifa(c_int_u) With {.a_int_id_detalleAlquiler = l_int_linea2, .a_int_id_itemDocumento = l_int_item, .a_int_id_tipoTarifa = 1, .a_dbl_horasIncluidas = 4}
+        Dim l_obj_tarifa As New alq_tarifa(c_int_u) With {.a_int_id_detalleAlquiler = l_int_linea2, .a_int_id_itemDocumento = l_int_item, .a_int_id_tipoTarifa = enu_tipoTarifa.ElementoAlquilado, .a_dbl_horasIncluidas = 4}
         s_insertar(l_obj_tarifa)
         Dim l_dtt As New DataTable
         For Each l_str As String In {"id", "id_itemdocumento", "id_catalogo", "id_detalle", "id_tipotarifa", "cantidadincluida", "horasincluida"}

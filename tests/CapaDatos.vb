@@ -93,7 +93,7 @@ Public Class CapaDatos
         Dim l_obj_ot As New doc_documento_ot(1)
         l_obj_ot.a_str_prefijo = "OT"
         l_obj_ot.a_int_documento_numero = 4711
-        l_obj_ot.a_int_id_tipodocumento = 2
+        l_obj_ot.a_int_id_tipodocumento = enu_tipoDocumento.ot
         l_obj_ot.a_int_id_estadoTipoDocumento = 21
         l_obj_ot.a_str_motivoServicio = "Revisión"
         Assert.Equal("", l_obj_ot.f_strInsertar("lic", "01"))

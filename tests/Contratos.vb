@@ -575,7 +575,7 @@ Public Class Contratos
         Dim l_obj_detalle As cnt_contratoDetalleVisita = f_obj_contratoSemanal(l_int_usuario, l_int_cliente, l_int_eq1, l_int_eq2)
         ' El contrato crea OT del subtipo OT (2), con un servicio del proveedor.
         Dim l_obj_contrato As New cnt_contrato(l_obj_detalle.a_int_id_contrato, l_int_usuario)
-        l_obj_contrato.a_int_id_subtipoDocumento = 2
+        l_obj_contrato.a_int_id_subtipoDocumento = enu_subTipoDocumento.ordenTrabajo
         l_obj_contrato.a_int_id_tercero_servicio = f_int_tercero("Proveedor " & l_str_marca)
         Assert.Equal("", l_obj_contrato.f_strActualizar())
         Dim l_int_ce1 As Integer = f_int_contratoEquipoDe(l_obj_contrato.a_int_id, l_int_eq1)
@@ -596,7 +596,7 @@ Public Class Contratos
         Assert.Equal(l_obj_contrato.a_int_id_tercero_servicio, l_obj_ot.a_int_id_tercero_proveedor)
         Assert.Equal(2, l_obj_ot.a_int_id_subtipoDocumento)
         Assert.Equal("OT", l_obj_ot.a_str_prefijo)
-        Assert.Equal(Documento.f_int_estadoDocumento("APR", 2, c_str_eid), l_obj_ot.a_int_id_estadoTipoDocumento)
+        Assert.Equal(Documento.f_int_estadoDocumento("APR", enu_tipoDocumento.ot, c_str_eid), l_obj_ot.a_int_id_estadoTipoDocumento)
         Assert.Equal("MEDIA", New doc_prioridadDocumento(l_obj_ot.a_int_id_prioridadDocumento, 1).a_str_prioridadDocumento_codigo)
         Assert.Equal(#1/14/2030 8:00:00 AM#, l_obj_ot.a_dat_fecha_fh)
         Assert.Equal(#1/15/2030#, l_obj_ot.a_dat_fechaLimite_fh)
@@ -625,7 +625,7 @@ Public Class Contratos
         Assert.Equal(l_int_sucursal, l_obj_sol.a_int_id_sucursal)
         Assert.Equal(l_int_cliente, l_obj_sol.a_int_id_tercero_cliente)
         Assert.Equal("SOL", l_obj_sol.a_str_prefijo)
-        Assert.Equal(Documento.f_int_estadoDocumento("CUR", 1, c_str_eid), l_obj_sol.a_int_id_estadoTipoDocumento)
+        Assert.Equal(Documento.f_int_estadoDocumento("CUR", enu_tipoDocumento.solicitud, c_str_eid), l_obj_sol.a_int_id_estadoTipoDocumento)
         Assert.Equal(#1/22/2030#, l_obj_sol.a_dat_fechaLimite_fh)
 
         ' Desligar la OT de sus visitas.

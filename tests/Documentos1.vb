@@ -768,7 +768,7 @@ Public Class Documentos1
         Dim l_int_itemOT1 As Integer = f_int_item(l_int_ot, l_int_cat1, 2, 12)
         Dim l_int_itemOT2 As Integer = f_int_item(l_int_ot, l_int_cat2, 3, 15)
         Dim l_obj_rq As New doc_documento_requisicion(c_int_usuario)
-        l_obj_rq.a_int_id_subtipoDocumento = 3
+        l_obj_rq.a_int_id_subtipoDocumento = enu_subTipoDocumento.requisicion
         l_obj_rq.a_int_id_estadoTipoDocumento = 31
         l_obj_rq.a_int_id_documento = l_int_ot
         l_obj_rq.a_str_documento_requisicion = "Repuestos " & l_str_marca
@@ -801,7 +801,7 @@ Public Class Documentos1
     <Fact>
     Public Sub DOC_11_sinFlujoHaciaLaSalidaNoSeEntrega()
         Dim l_obj_rq As New doc_documento_requisicion(c_int_usuario)
-        l_obj_rq.a_int_id_subtipoDocumento = 3
+        l_obj_rq.a_int_id_subtipoDocumento = enu_subTipoDocumento.requisicion
         l_obj_rq.a_int_id_estadoTipoDocumento = 32
         Assert.Equal("", l_obj_rq.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
         Dim l_dtt As New DataTable
@@ -1019,7 +1019,7 @@ Public Class Documentos1
 
         ' Una requisición solo pide elementos de inventario.
         Dim l_obj_rq As New doc_documento_requisicion(c_int_usuario)
-        l_obj_rq.a_int_id_subtipoDocumento = 3
+        l_obj_rq.a_int_id_subtipoDocumento = enu_subTipoDocumento.requisicion
         l_obj_rq.a_int_id_estadoTipoDocumento = 31
         l_obj_rq.a_int_id_documento = l_int_ot
         Assert.Equal("", l_obj_rq.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))

@@ -14,8 +14,8 @@ Public Class Documentos2
         Dim l_obj As New doc_documento_ot(c_int_usuario)
         l_obj.a_str_documento = "OT " & p_str_marca
         l_obj.a_str_prefijo = "OT"
-        l_obj.a_int_id_tipodocumento = 2
-        l_obj.a_int_id_subtipoDocumento = 2
+        l_obj.a_int_id_tipodocumento = enu_tipoDocumento.ot
+        l_obj.a_int_id_subtipoDocumento = enu_subTipoDocumento.ordenTrabajo
         l_obj.a_int_id_estadoTipoDocumento = p_int_estado
         l_obj.a_int_id_documento = p_int_idPadre
         l_obj.a_int_id_equipo = p_int_idEquipo
@@ -38,7 +38,7 @@ Public Class Documentos2
     Private Shared Function f_int_tempario(ByVal p_str_nombre As String, ByVal p_dbl_precio As Double, Optional ByVal p_dbl_duracion As Double = 0) As Integer
         Dim l_obj As New cat_catalogo_tempario(c_int_usuario)
         l_obj.a_str_catalogo = p_str_nombre
-        l_obj.a_int_id_tipoCatalogo = 4
+        l_obj.a_int_id_tipoCatalogo = enu_tipoCatalogo.Temparios
         l_obj.a_dbl_precioVenta = p_dbl_precio
         l_obj.a_dbl_duracionEstimada = p_dbl_duracion
         l_obj.a_bol_facturaTodo = True
@@ -200,8 +200,8 @@ Public Class Documentos2
         Dim l_int_idEquipo As Integer = f_int_equipo(f_int_sucursal(f_int_tercero("Cliente " & l_str_marca), "Sede " & l_str_marca), l_str_marca)
         Dim l_int_idOTAnterior As Integer = f_int_ot(l_str_marca, 24, 0, l_int_idEquipo)
         Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
-        l_obj_sol.a_int_id_tipodocumento = 1
-        l_obj_sol.a_int_id_subtipoDocumento = 1
+        l_obj_sol.a_int_id_tipodocumento = enu_tipoDocumento.solicitud
+        l_obj_sol.a_int_id_subtipoDocumento = enu_subTipoDocumento.solicitudServicio
         l_obj_sol.a_int_id_equipo = l_int_idEquipo
         Assert.Equal("", l_obj_sol.f_strInsertar(c_str_uid, c_str_eid))
         Dim l_intV_cat() As Integer = {f_int_catalogo("Filtro " & l_str_marca, 2, 0, 40), f_int_catalogo("Manguera " & l_str_marca, 2, 0, 70)}
@@ -279,8 +279,8 @@ Public Class Documentos2
         Dim l_intL_versiones As New List(Of Integer)
         For l_int_version As Integer = 1 To 3
             Dim l_obj_cot As New doc_documento_cotizacion(c_int_usuario)
-            l_obj_cot.a_int_id_tipodocumento = 4
-            l_obj_cot.a_int_id_subtipoDocumento = 4
+            l_obj_cot.a_int_id_tipodocumento = enu_tipoDocumento.cotizacion
+            l_obj_cot.a_int_id_subtipoDocumento = enu_subTipoDocumento.cotizacion
             l_obj_cot.a_str_prefijo = "COT"
             l_obj_cot.a_int_documento_numero = 77
             l_obj_cot.a_int_id_documento = l_int_ot
@@ -781,14 +781,14 @@ Public Class Documentos2
         l_obj_existente.a_int_consecutivo = 50
         Assert.Equal("", l_obj_existente.f_strActualizar())
         Dim l_obj As New doc_subtipoDocumento(c_int_usuario)
-        l_obj.a_int_id_tipoDocumento = 2
+        l_obj.a_int_id_tipoDocumento = enu_tipoDocumento.ot
         l_obj.a_str_prefijo = l_str_prefijo
         l_obj.a_int_consecutivo = 40
         Assert.False(Documento.f_bol_consecutivoValido(l_obj, c_str_eid))
         l_obj.a_int_consecutivo = 50
         Assert.True(Documento.f_bol_consecutivoValido(l_obj, c_str_eid))
         l_obj.a_int_consecutivo = 40
-        l_obj.a_int_id_tipoDocumento = 3
+        l_obj.a_int_id_tipoDocumento = enu_tipoDocumento.requisicion
         Assert.True(Documento.f_bol_consecutivoValido(l_obj, c_str_eid))
     End Sub
 #End Region
@@ -856,8 +856,8 @@ Public Class Documentos2
         f_dtt("insert into doc_flujoDocumento (eid, flujoDocumento_codigo, id_subtipoDocumento_origen, id_subTipoDocumento_destino) values ('01', 'N" & l_str_marca & "', 0, " & l_intV_rq(2) & ")")
         s_transicion(l_intV_rq(2), 31, 32)
         Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
-        l_obj_sol.a_int_id_tipodocumento = 1
-        l_obj_sol.a_int_id_subtipoDocumento = 1
+        l_obj_sol.a_int_id_tipodocumento = enu_tipoDocumento.solicitud
+        l_obj_sol.a_int_id_subtipoDocumento = enu_subTipoDocumento.solicitudServicio
         l_obj_sol.a_int_id_estadoTipoDocumento = 11
         Assert.Equal("", l_obj_sol.f_strInsertar(c_str_uid, c_str_eid))
         Dim l_obj_doc As New doc_documento(f_int_documento(2, l_int_sub, 21, "OT", 1, l_obj_sol.a_int_id), 1)
@@ -928,8 +928,8 @@ Public Class Documentos2
         Assert.Equal(31, Documento.f_int_estadoInicial(l_obj_sub.a_int_id, c_str_eid))
         Dim l_int_sinEstados As Integer = f_int_subtipo(3, "V" & l_str_marca)
         Assert.Equal("ERROR: configurar estados de los subtipos de documentos", Assert.Throws(Of Exception)(Function() Documento.f_int_estadoInicial(l_int_sinEstados, c_str_eid)).Message)
-        Assert.Equal(24, Documento.f_int_estadoDocumento("CER", 2, c_str_eid))
-        Assert.Equal(0, Documento.f_int_estadoDocumento("X'Y", 2, c_str_eid))
+        Assert.Equal(24, Documento.f_int_estadoDocumento("CER", enu_tipoDocumento.ot, c_str_eid))
+        Assert.Equal(0, Documento.f_int_estadoDocumento("X'Y", enu_tipoDocumento.ot, c_str_eid))
 
         ' La página ya cargó las columnas de las tablas cuando arma el formulario.
         Aplicacion.f_dtt_columnas("doc_documento.ot")
@@ -1056,8 +1056,8 @@ Public Class Documentos2
 
         ' Dos traslados del equipo en una salida de la OT: el destino de cada uno es el origen del siguiente.
         Dim l_obj_salida As New doc_documento_salida(c_int_usuario)
-        l_obj_salida.a_int_id_tipodocumento = 6
-        l_obj_salida.a_int_id_subtipoDocumento = 7
+        l_obj_salida.a_int_id_tipodocumento = enu_tipoDocumento.salida
+        l_obj_salida.a_int_id_subtipoDocumento = enu_subTipoDocumento.remision
         l_obj_salida.a_int_id_documento = l_obj_ot.a_int_id
         Assert.Equal("", l_obj_salida.f_strInsertar(c_str_uid, c_str_eid))
         Dim l_int_taller As Integer = f_int_tercero("Taller " & l_str_marca)
@@ -1078,7 +1078,7 @@ Public Class Documentos2
         Assert.Equal(1, Documento.f_str_numeroDocumentosOTCurso(l_int_equipo, c_str_eid))
         For Each l_int_estado As Integer In {11, 13, 14}
             Dim l_obj_sol As New doc_documento_solicitud(c_int_usuario)
-            l_obj_sol.a_int_id_tipodocumento = 1
+            l_obj_sol.a_int_id_tipodocumento = enu_tipoDocumento.solicitud
             l_obj_sol.a_int_id_estadoTipoDocumento = l_int_estado
             l_obj_sol.a_int_id_equipo = l_int_equipo
             Assert.Equal("", l_obj_sol.f_strInsertar(c_str_uid, c_str_eid))

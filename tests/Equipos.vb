@@ -1152,7 +1152,7 @@ Public Class Equipos
         ' Desde el histórico: el promedio ejecutado en las OT cerradas del periodo; los soportes se escalan.
         For Each dblV() As Double In {New Double() {24, 3}, New Double() {24, 5}, New Double() {21, 100}}
             Dim obj_ot As New doc_documento_ot(c_int_usr)
-            obj_ot.a_int_id_tipodocumento = 2
+            obj_ot.a_int_id_tipodocumento = enu_tipoDocumento.ot
             obj_ot.a_int_id_estadoTipoDocumento = CInt(dblV(0))
             obj_ot.a_dat_fechaCierre_ff = s_dat_base
             Dim obj_item As New doc_itemDocumento(c_int_usr)

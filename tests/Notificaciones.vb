@@ -385,7 +385,7 @@ Public Class Notificaciones
         Assert.Equal("", l_obj_tercero.f_strActualizar())
         Dim l_obj As New doc_documento_alquiler(1)
         l_obj.a_int_id_subtipoDocumento = 16
-        l_obj.a_int_id_tipodocumento = 9
+        l_obj.a_int_id_tipodocumento = enu_tipoDocumento.alquiler
         l_obj.a_int_id_estadoTipoDocumento = 93
         l_obj.a_str_prefijo = "ALQ"
         l_obj.a_int_documento_numero = New Random().Next(1000, 999999)
@@ -417,7 +417,7 @@ Public Class Notificaciones
         Dim l_obj_doc As doc_documento = f_obj_documento(enu_subTipoDocumento.ordenTrabajo, 21)
         ' El estado dice en su descripción la ruta de la API que recibe el aviso.
         Dim l_obj_estado As New doc_estadoTipoDocumento(1)
-        l_obj_estado.a_int_id_tipoDocumento = 2
+        l_obj_estado.a_int_id_tipoDocumento = enu_tipoDocumento.ot
         l_obj_estado.a_str_estadoTipoDocumento = "Integrado " & m_str_marca
         l_obj_estado.a_str_estadoTipoDocumento_codigo = "INT"
         l_obj_estado.a_str_descripcion = "api/documentos/notificarPuntosIntegracion"
@@ -550,7 +550,7 @@ Public Class Notificaciones
         Dim l_intV_tecnicos As Integer() = {f_int_usuario("tecuno", 0, False), f_int_usuario("tecdos", 0, False)}
         Dim l_obj_ot As New doc_documento_ot(1)
         l_obj_ot.a_int_id_subtipoDocumento = enu_subTipoDocumento.ordenTrabajo
-        l_obj_ot.a_int_id_tipodocumento = 2
+        l_obj_ot.a_int_id_tipodocumento = enu_tipoDocumento.ot
         l_obj_ot.a_int_id_estadoTipoDocumento = 22
         l_obj_ot.a_str_prefijo = "OT"
         l_obj_ot.a_int_documento_numero = New Random().Next(1000, 999999)

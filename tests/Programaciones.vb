@@ -16,8 +16,8 @@ Public Class Programaciones
         Dim l_obj As New doc_documento_ot(1)
         l_obj.a_str_prefijo = "OT"
         l_obj.a_int_documento_numero = New Random().Next(1000, 999999)
-        l_obj.a_int_id_tipodocumento = 2
-        l_obj.a_int_id_subtipoDocumento = 2
+        l_obj.a_int_id_tipodocumento = enu_tipoDocumento.ot
+        l_obj.a_int_id_subtipoDocumento = enu_subTipoDocumento.ordenTrabajo
         l_obj.a_int_id_estadoTipoDocumento = p_int_estado
         l_obj.a_int_id_equipo = p_int_idEquipo
         l_obj.a_dbl_duracionEstimada = p_dbl_duracionEstimada
@@ -102,10 +102,10 @@ Public Class Programaciones
         Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
         Dim l_int_ot As Integer = f_int_ot()
         Dim l_dat_lunes As New Date(2031, 3, 3)
-        Dim l_int_p1 As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(1).AddHours(8), 2)
-        Dim l_int_p2 As Integer = f_int_programacion(l_int_t1, 0, 2, l_dat_lunes.AddDays(3).AddHours(14), 1)
-        Dim l_int_p3 As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes.AddDays(2).AddHours(9.5), 1.5)
-        f_int_programacion(l_int_t2, l_int_ot, 5, l_dat_lunes.AddDays(2).AddHours(13), 1)
+        Dim l_int_p1 As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(1).AddHours(8), 2)
+        Dim l_int_p2 As Integer = f_int_programacion(l_int_t1, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddDays(3).AddHours(14), 1)
+        Dim l_int_p3 As Integer = f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(2).AddHours(9.5), 1.5)
+        f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.cancelada, l_dat_lunes.AddDays(2).AddHours(13), 1)
         Dim l_str_filtroUsuario As String = " and id_usuario in (" & l_int_t1 & "," & l_int_t2 & ")"
 
         Dim l_dtt As DataTable = New Programacion().f_dtt_tecnicosPorSemana(l_dat_lunes, c_str_eid, False, "1,2,3,6", "", l_str_filtroUsuario)
@@ -189,7 +189,7 @@ Public Class Programaciones
         l_obj_ot.a_int_id_tercero_cliente = l_int_tercero
         Assert.Equal("", l_obj_ot.f_strActualizar())
         Dim l_dat_lunes As New Date(2031, 3, 3)
-        f_int_programacion(l_int_tA, 0, 2, l_dat_lunes.AddHours(8), 4)
+        f_int_programacion(l_int_tA, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddHours(8), 4)
 
         ' A, con la duración de la OT, queda después de su bloque no disponible del lunes.
         Assert.Equal("", Programacion.f_str_programacionAutomatica(l_int_tA, l_obj_ot.a_int_id, 2, l_dat_lunes.AddHours(7), l_dat_lunes.AddDays(4), False, True, False, c_str_eid, c_str_uid, 1))
@@ -215,8 +215,8 @@ Public Class Programaciones
 
         ' Con el viernes lleno se salta al siguiente día hábil: no cae en el sábado cerrado sino el lunes, tras su bloque.
         Dim l_int_tC As Integer = Datos.f_int_usuario("c" & l_str_marca)
-        f_int_programacion(l_int_tC, 0, 2, l_dat_lunes.AddDays(4).AddHours(8), 9)
-        f_int_programacion(l_int_tC, 0, 2, l_dat_lunes.AddDays(7).AddHours(8), 2)
+        f_int_programacion(l_int_tC, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddDays(4).AddHours(8), 9)
+        f_int_programacion(l_int_tC, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddDays(7).AddHours(8), 2)
         Assert.Equal("", Programacion.f_str_programacionAutomatica(l_int_tC, l_obj_ot.a_int_id, 2, l_dat_lunes.AddDays(4).AddHours(7), l_dat_lunes.AddDays(8), False, True, False, c_str_eid, c_str_uid, 1))
         Assert.Equal({l_dat_lunes.AddDays(7).AddHours(10)}, f_dtt_programaciones("[id_documento.ot]=" & l_obj_ot.a_int_id & " and id_usuario=" & l_int_tC).Rows.Cast(Of DataRow).Select(Function(r) CDate(r("desde_fh"))).ToArray())
     End Sub
@@ -230,7 +230,7 @@ Public Class Programaciones
         Dim l_int_a1 As Integer = f_int_actividad("Limpieza")
         Dim l_int_a2 As Integer = f_int_actividad("Ajuste")
         Dim l_dat_lunes As New Date(2031, 3, 3)
-        Dim l_int_prog As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddHours(8), 2)
+        Dim l_int_prog As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddHours(8), 2)
 
         ' Otro técnico: la programación se crea para él y la original queda inactiva.
         Assert.Equal("0", Programacion.f_str_editarProgramacion(l_int_prog, CStr(l_int_t2), l_dat_lunes.AddDays(1).AddHours(10), 3, "Cambio", 1, c_str_uid, c_str_eid, Path.GetTempPath(), ""))
@@ -252,7 +252,7 @@ Public Class Programaciones
         Assert.Equal(l_int_nueva, CInt(l_dtt.Rows(1)("id_programacion")))
 
         ' Sobre un bloque no disponible del técnico no se guarda: devuelve el bloque.
-        Dim l_int_bloque As Integer = f_int_programacion(l_int_t2, 0, 2, l_dat_lunes.AddDays(3).AddHours(8), 8)
+        Dim l_int_bloque As Integer = f_int_programacion(l_int_t2, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddDays(3).AddHours(8), 8)
         Assert.Equal(CStr(l_int_bloque), Programacion.f_str_editarProgramacion(l_int_nueva, CStr(l_int_t2), l_dat_lunes.AddDays(3).AddHours(9), 1, "", 1, c_str_uid, c_str_eid, Path.GetTempPath(), ""))
         Assert.Equal(l_dat_lunes.AddDays(2).AddHours(8), New ort_programacion(l_int_nueva, 1).a_dat_desde_fh)
 
@@ -272,7 +272,7 @@ Public Class Programaciones
         Dim l_obj_motivo As New ort_motivoCancelacion(1)
         Assert.Equal("", l_obj_motivo.f_strInsertar(c_str_uid, c_str_eid))
         Dim l_dat_lunes As New Date(2031, 3, 3)
-        Dim l_int_prog As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddHours(8), 2)
+        Dim l_int_prog As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddHours(8), 2)
 
         ' Con motivo, la vieja queda aplazada y se crea la nueva.
         Assert.Equal("", Programacion.f_str_editarProgramacion(l_int_prog, l_dat_lunes.AddDays(1).AddHours(9), l_int_ot, 3, CStr(l_int_t1), "", enu_tipoProgramacion.ot_asignada, "Aplazada", "prog", c_str_uid, 1, c_str_eid, False, l_obj_motivo.a_int_id))
@@ -301,9 +301,9 @@ Public Class Programaciones
         Dim l_obj_motivo As New ort_motivoCancelacion(1)
         Assert.Equal("", l_obj_motivo.f_strInsertar(c_str_uid, c_str_eid))
         Dim l_dat_lunes As New Date(2031, 3, 3, 8, 0, 0)
-        Dim l_int_cabeza As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes, 2)
-        Dim l_int_h1 As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes, 2, l_int_cabeza)
-        Dim l_int_h2 As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(1), 2, l_int_cabeza)
+        Dim l_int_cabeza As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes, 2)
+        Dim l_int_h1 As Integer = f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes, 2, l_int_cabeza)
+        Dim l_int_h2 As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(1), 2, l_int_cabeza)
 
         ' Sin grupo solo se cancela la pedida.
         Assert.Equal("", Programacion.f_str_cancelarProgramacion(l_int_h1, l_obj_motivo.a_int_id, False, 1, c_str_eid))
@@ -322,10 +322,10 @@ Public Class Programaciones
         Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
         Dim l_int_ot As Integer = f_int_ot()
         Dim l_dat_lunes As New Date(2031, 3, 3, 8, 0, 0)
-        Dim l_int_cabeza As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes, 2)
-        Dim l_int_lunes As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes, 2, l_int_cabeza)
-        Dim l_int_martes As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(1), 2, l_int_cabeza)
-        Dim l_int_reportada As Integer = f_int_programacion(l_int_t2, l_int_ot, 6, l_dat_lunes, 1, l_int_cabeza)
+        Dim l_int_cabeza As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes, 2)
+        Dim l_int_lunes As Integer = f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes, 2, l_int_cabeza)
+        Dim l_int_martes As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(1), 2, l_int_cabeza)
+        Dim l_int_reportada As Integer = f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.reportada, l_dat_lunes, 1, l_int_cabeza)
         Dim f_bolV_activas As Func(Of Boolean()) = Function() {l_int_cabeza, l_int_lunes, l_int_martes, l_int_reportada}.Select(Function(i) New ort_programacion(i, 1).a_bol_active).ToArray()
 
         ' Desde una hija, solo su día del grupo.
@@ -336,8 +336,8 @@ Public Class Programaciones
         Assert.Equal({False, False, False, True}, f_bolV_activas())
 
         ' s_eliminarprogramado borra las hijas de una cabeza y deja la cabeza.
-        Dim l_int_cabeza2 As Integer = f_int_programacion(l_int_t1, l_int_ot, 3, l_dat_lunes.AddDays(2), 1)
-        Dim l_int_hija2 As Integer = f_int_programacion(l_int_t2, l_int_ot, 3, l_dat_lunes.AddDays(2), 1, l_int_cabeza2)
+        Dim l_int_cabeza2 As Integer = f_int_programacion(l_int_t1, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(2), 1)
+        Dim l_int_hija2 As Integer = f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(2), 1, l_int_cabeza2)
         Programacion.s_eliminarprogramado(l_int_cabeza2, 1)
         Assert.True(New ort_programacion(l_int_cabeza2, 1).a_bol_active)
         Assert.False(New ort_programacion(l_int_hija2, 1).a_bol_active)
@@ -353,7 +353,7 @@ Public Class Programaciones
         Dim l_int_ot As Integer = f_int_ot()
         Dim l_dat_lunes As New Date(2031, 3, 3)
         Dim l_dat_ocho As New Date(1900, 1, 1, 8, 0, 0)
-        Dim l_int_bloque As Integer = f_int_programacion(l_int_t2, 0, 2, l_dat_lunes.AddDays(2).AddHours(9), 1)
+        Dim l_int_bloque As Integer = f_int_programacion(l_int_t2, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddDays(2).AddHours(9), 1)
 
         ' Lunes y miércoles de dos semanas, para dos técnicos: el cruce con el bloque de B se informa y no se crea.
         Dim l_dtt As DataTable = Programacion.f_dtt_generarGrupoProgramacion(l_dat_lunes, l_dat_lunes.AddDays(13), l_dat_ocho, l_dat_ocho.AddHours(2), 1, l_int_t1 & "," & l_int_t2,
@@ -401,7 +401,7 @@ Public Class Programaciones
         Dim l_int_t2 As Integer = Datos.f_int_usuario("b" & l_str_marca)
         Dim l_arr_ot As New ArrayList From {CStr(f_int_ot()), CStr(f_int_ot())}
         Dim l_dat_lunes As New Date(2031, 3, 3, 8, 0, 0)
-        f_int_programacion(l_int_t2, 0, 2, l_dat_lunes.AddDays(2).AddHours(2.5), 1)
+        f_int_programacion(l_int_t2, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddDays(2).AddHours(2.5), 1)
 
         Dim l_str_resultado As String = Programacion.f_str_generarProgramacionMasiva(l_arr_ot, l_int_t1 & "," & l_int_t2, New ArrayList From {l_dat_lunes, l_dat_lunes.AddDays(2)}, 4, "Ronda", 1, c_str_eid, c_str_uid)
 
@@ -525,7 +525,7 @@ Public Class Programaciones
         ' Sin contactos, los que no tienen nada programado el día sugerido.
         Dim l_obj_ot3 As New doc_documento_ot(f_int_ot(), 1)
         l_obj_ot3.a_dat_fechaSugerida_fh = New Date(2031, 3, 4, 10, 0, 0)
-        f_int_programacion(l_int_tD, 0, 2, New Date(2031, 3, 4, 8, 0, 0), 1)
+        f_int_programacion(l_int_tD, 0, enu_tipoProgramacion.no_disponible, New Date(2031, 3, 4, 8, 0, 0), 1)
         Assert.Equal({l_int_tA, l_int_tB}, CType(Tecnico.f_dtt_Tecnicos(c_str_eid, l_int_grupo, l_obj_ot3), DataTable).Rows.Cast(Of DataRow).Select(Function(r) CInt(r("id"))).OrderBy(Function(i) i).ToArray())
 
         ' Todo el grupo sin OT; con más de diez técnicos no hay lista.

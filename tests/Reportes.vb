@@ -55,7 +55,7 @@ Public Class Reportes
     Public Sub REP_1_creaElReporteDeDosTecnicosConSusActividades()
         Dim e As New escenario
         ' Las ayudas del formulario: la fecha sale de la última programación ya pasada de la OT.
-        Programaciones.f_int_programacion(e.t1, e.ot, 3, e.inicio.AddHours(-2), 1.5)
+        Programaciones.f_int_programacion(e.t1, e.ot, enu_tipoProgramacion.ot_asignada, e.inicio.AddHours(-2), 1.5)
         Assert.Equal(e.inicio.AddHours(-2), Reporte.f_dat_fechaReporte(e.ot, e.reportador, c_str_eid))
         Assert.Equal(e.inicio.AddHours(-0.5), Reporte.f_dat_fechaReporteFin(e.ot, e.reportador, c_str_eid))
         Assert.Equal({"", "seleccioneFecha", "seleccioneFechaMenor"}, {Reporte.f_str_validarFecha(e.inicio, 6), Reporte.f_str_validarFecha(Nothing, 6), Reporte.f_str_validarFecha(Now.AddHours(-1), 2)})
@@ -163,7 +163,7 @@ Public Class Reportes
         Assert.Equal({20000.0, 10000.0}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r("costo"))).ToArray())
         Assert.Equal({12.0, 6.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2))
         ' Un técnico que ya reportó esa franja en otro reporte no se agrega: vuelve la actividad que se cruza.
-        Dim l_int_cruce As Integer = Programaciones.f_int_programacion(l_int_t4, Programaciones.f_int_ot(), 6, e.inicio.AddHours(1), 1, p_int_reporte:=l_obj_reporte.a_int_id + 100000)
+        Dim l_int_cruce As Integer = Programaciones.f_int_programacion(l_int_t4, Programaciones.f_int_ot(), enu_tipoProgramacion.reportada, e.inicio.AddHours(1), 1, p_int_reporte:=l_obj_reporte.a_int_id + 100000)
         Assert.Equal(CStr(l_int_cruce), Reporte.f_str_agregarTecnico(CStr(l_int_t4), l_obj_reporte, e.reportador, c_str_eid, c_str_uid))
         Assert.Equal(0, ort_programacion.f_dttort_programaciones("id_reporteTecnico=" & l_obj_reporte.a_int_id & " and id_usuario=" & l_int_t4, "", "id", c_str_eid).Rows.Count)
 

@@ -241,7 +241,7 @@ Public Class SeguridadAplicacion
         ' El usuario pasa al perfil 1: sin licencia no hay lista cifrada que leer (el valor vacío no
         ' se puede descifrar) y no se guarda nada.
         Dim l_obj_usuario As New seg_usuario(l_int_u1, 1)
-        l_obj_usuario.a_int_id_perfil = 1
+        l_obj_usuario.a_int_id_perfil = enu_perfil.superAdministrador
         Assert.Equal("", l_obj_usuario.f_strActualizar())
         Dim l_obj_seguridad As New Seguridad()
         Assert.Throws(Of CryptographicException)(Function() l_obj_seguridad.f_str_keySuperAdministrador(l_obj_usuario, 2, False, f_str_licencia()))
