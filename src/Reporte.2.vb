@@ -14,7 +14,7 @@ Partial Public Class Reporte
         
         ' Because id is the first sort key, rows are processed in id order. The later keys only
         ' break ties between equal ids. The loop below walks this view, not the ArrayList.
-        l_dtv_programaciones = New DataView(f_dtt_a(p_objV_programaciones), "", "id,id_reporte,id_usuario,fechaIni,id_soporte", DataViewRowState.CurrentRows)
+        l_dtv_programaciones = New DataView(f_dtt_tablaProgramaciones(p_objV_programaciones), "", "id,id_reporte,id_usuario,fechaIni,id_soporte", DataViewRowState.CurrentRows)
 
         ' se arma una sola consulta para traer los soportes de las ots involucradas
         ' solucion a la lentitud que se encontró en el servidor
@@ -41,40 +41,40 @@ Partial Public Class Reporte
             l_dtt_soportes = samm_datos.doc_soporteItemDocumento.f_dttdoc_soporteItemDocumentos("doc_itemdocumento_id_documento in(" & l_str_idDocumentos & ")", "", "id,id_usuario,periodo,doc_itemdocumento_id_catalogo,doc_itemdocumento_id_documento", p_str_eid)
         End If
 
-        Dim l_int_idActividad As Integer = 0
+        Dim l_int_fila As Integer = 0
         Dim l_dbl_dura As Double
 
-        For l_int_idActividad = 0 To l_dtv_programaciones.Count - 1
+        For l_int_fila = 0 To l_dtv_programaciones.Count - 1
             l_dbl_Festivas = 0
             l_dbl_nocturnas = 0
 
             ' The period is the four-digit year followed by the two-digit month of the slot start.
             ' It must match the periodo column used in the filter below.
-            If l_str_periodoAnterior <> Format(l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), "yyyyMM") Then
-                l_str_periodoAnterior = Format(l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), "yyyyMM")
+            If l_str_periodoAnterior <> Format(l_dtv_programaciones(l_int_fila).Item("fechaIni"), "yyyyMM") Then
+                l_str_periodoAnterior = Format(l_dtv_programaciones(l_int_fila).Item("fechaIni"), "yyyyMM")
             End If
-            If l_int_idUsuarioAnterior <> l_dtv_programaciones(l_int_idActividad).Item("id_usuario") Then
-                l_int_idUsuarioAnterior = l_dtv_programaciones(l_int_idActividad).Item("id_usuario")
+            If l_int_idUsuarioAnterior <> l_dtv_programaciones(l_int_fila).Item("id_usuario") Then
+                l_int_idUsuarioAnterior = l_dtv_programaciones(l_int_fila).Item("id_usuario")
             End If
-            If l_int_IdActividadAnterior <> l_dtv_programaciones(l_int_idActividad).Item("id_actividad") Then
-                l_int_IdActividadAnterior = l_dtv_programaciones(l_int_idActividad).Item("id_actividad")
+            If l_int_IdActividadAnterior <> l_dtv_programaciones(l_int_fila).Item("id_actividad") Then
+                l_int_IdActividadAnterior = l_dtv_programaciones(l_int_fila).Item("id_actividad")
             End If
 
 
             ' id_soporte 0 means the slot has no support record yet. A record is looked up by
             ' user, period, activity catalog and OT among those loaded before the loop. If one is
             ' found it is added to, otherwise a new one is inserted.
-            If l_dtv_programaciones(l_int_idActividad).Item("id_soporte") = 0 Then
-                Dim l_dtv_soportes As New DataView(l_dtt_soportes, "id_usuario=" & l_int_idUsuarioAnterior & " and periodo='" & l_str_periodoAnterior & "'" & " and doc_itemdocumento_id_catalogo=" & l_int_IdActividadAnterior & " and doc_itemdocumento_id_documento= " & l_dtv_programaciones(l_int_idActividad).Item("id_ot"), "", DataViewRowState.CurrentRows)
+            If l_dtv_programaciones(l_int_fila).Item("id_soporte") = 0 Then
+                Dim l_dtv_soportes As New DataView(l_dtt_soportes, "id_usuario=" & l_int_idUsuarioAnterior & " and periodo='" & l_str_periodoAnterior & "'" & " and doc_itemdocumento_id_catalogo=" & l_int_IdActividadAnterior & " and doc_itemdocumento_id_documento= " & l_dtv_programaciones(l_int_fila).Item("id_ot"), "", DataViewRowState.CurrentRows)
                 If l_dtv_soportes.Count > 0 Then
                     l_obj_soporteItem = New samm_datos.doc_soporteItemDocumento(l_dtv_soportes(0).Item("id"), p_int_idUsuario)
-                    l_obj_soporteItem.a_dbl_Costo += f_dbl_costoProgramacion(New samm_datos.ort_programacion(l_dtv_programaciones(l_int_idActividad).Item("id"), -1))
-                    l_obj_soporteItem.a_dbl_duracionEjecutada += l_dtv_programaciones(l_int_idActividad).Item("duracion")
-                    l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(l_dtv_programaciones(l_int_idActividad).Item("duracion"), l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
-                    l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(l_dtv_programaciones(l_int_idActividad).Item("duracion"), l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
+                    l_obj_soporteItem.a_dbl_Costo += f_dbl_costoProgramacion(New samm_datos.ort_programacion(l_dtv_programaciones(l_int_fila).Item("id"), -1))
+                    l_obj_soporteItem.a_dbl_duracionEjecutada += l_dtv_programaciones(l_int_fila).Item("duracion")
+                    l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(l_dtv_programaciones(l_int_fila).Item("duracion"), l_dtv_programaciones(l_int_fila).Item("fechaIni"), p_str_eid)
+                    l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(l_dtv_programaciones(l_int_fila).Item("duracion"), l_dtv_programaciones(l_int_fila).Item("fechaIni"), p_str_eid)
                     l_obj_soporteItem.a_dbl_horasFestivas += l_dbl_Festivas
                     l_obj_soporteItem.a_dbl_horasNocturnas += l_dbl_nocturnas
-                    l_obj_soporteItem.a_dbl_horasOrdinales += l_dtv_programaciones(l_int_idActividad).Item("duracion") - l_dbl_nocturnas - l_dbl_Festivas
+                    l_obj_soporteItem.a_dbl_horasOrdinales += l_dtv_programaciones(l_int_fila).Item("duracion") - l_dbl_nocturnas - l_dbl_Festivas
                     ' Each total is floored at zero before saving, so a negative duration
                     ' difference can reduce a record but never drive it below zero.
                     If l_obj_soporteItem.a_dbl_duracionEjecutada < 0 Then
@@ -93,15 +93,15 @@ Partial Public Class Reporte
                 Else
                     l_obj_soporteItem = New samm_datos.doc_soporteItemDocumento(p_int_idUsuario)
                     With l_obj_soporteItem
-                        .a_dbl_Costo = Documento.f_dbl_costearActividad(p_objV_programaciones.Item(l_dtv_programaciones.Table.Rows.IndexOf(l_dtv_programaciones(l_int_idActividad).Row)), False)
-                        .a_dbl_duracionEjecutada = l_dtv_programaciones(l_int_idActividad).Item("duracion")
-                        l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(.a_dbl_duracionEjecutada, l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
-                        l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(.a_dbl_duracionEjecutada, l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
+                        .a_dbl_Costo = Documento.f_dbl_costearActividad(p_objV_programaciones.Item(l_dtv_programaciones.Table.Rows.IndexOf(l_dtv_programaciones(l_int_fila).Row)), False)
+                        .a_dbl_duracionEjecutada = l_dtv_programaciones(l_int_fila).Item("duracion")
+                        l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(.a_dbl_duracionEjecutada, l_dtv_programaciones(l_int_fila).Item("fechaIni"), p_str_eid)
+                        l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(.a_dbl_duracionEjecutada, l_dtv_programaciones(l_int_fila).Item("fechaIni"), p_str_eid)
                         .a_dbl_horasFestivas = l_dbl_Festivas
                         .a_dbl_horasNocturnas = l_dbl_nocturnas
-                        .a_dbl_horasOrdinales = l_dtv_programaciones(l_int_idActividad).Item("duracion") - l_dbl_nocturnas - l_dbl_Festivas
-                        .a_int_id_itemDocumento = f_int_calculaItem(l_dtv_programaciones(l_int_idActividad).Item("id_ot"), l_dtv_programaciones(l_int_idActividad).Item("id_actividad"))
-                        .a_int_id_usuario = l_dtv_programaciones(l_int_idActividad).Item("id_usuario")
+                        .a_dbl_horasOrdinales = l_dtv_programaciones(l_int_fila).Item("duracion") - l_dbl_nocturnas - l_dbl_Festivas
+                        .a_int_id_itemDocumento = f_int_calculaItem(l_dtv_programaciones(l_int_fila).Item("id_ot"), l_dtv_programaciones(l_int_fila).Item("id_actividad"))
+                        .a_int_id_usuario = l_dtv_programaciones(l_int_fila).Item("id_usuario")
                         .a_str_periodo = l_str_periodoAnterior
                     End With
                     If l_obj_soporteItem.a_dbl_duracionEjecutada < 0 Then
@@ -122,13 +122,13 @@ Partial Public Class Reporte
                 ' An already linked support record is changed only by the duration difference
                 ' recorded for this programacion, which may be negative. Cost moves by the user's
                 ' hourly cost times that difference, so 20 per hour and -1.5 h gives -30.
-                If p_dblV_difDuraciones.ContainsKey(l_dtv_programaciones(l_int_idActividad).Item("id")) Then
-                    l_obj_soporteItem = New samm_datos.doc_soporteItemDocumento(l_dtv_programaciones(l_int_idActividad).Item("id_soporte"), p_int_idUsuario)
-                    l_dbl_dura = p_dblV_difDuraciones(l_dtv_programaciones(l_int_idActividad).Item("id"))
-                    l_obj_soporteItem.a_dbl_Costo += New samm_datos.seg_usuario(l_dtv_programaciones(l_int_idActividad).Item("id_usuario"), p_int_idUsuario).a_dbl_costoHora * l_dbl_dura
+                If p_dblV_difDuraciones.ContainsKey(l_dtv_programaciones(l_int_fila).Item("id")) Then
+                    l_obj_soporteItem = New samm_datos.doc_soporteItemDocumento(l_dtv_programaciones(l_int_fila).Item("id_soporte"), p_int_idUsuario)
+                    l_dbl_dura = p_dblV_difDuraciones(l_dtv_programaciones(l_int_fila).Item("id"))
+                    l_obj_soporteItem.a_dbl_Costo += New samm_datos.seg_usuario(l_dtv_programaciones(l_int_fila).Item("id_usuario"), p_int_idUsuario).a_dbl_costoHora * l_dbl_dura
                     l_obj_soporteItem.a_dbl_duracionEjecutada += l_dbl_dura
-                    l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(l_dbl_dura, l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
-                    l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(l_dbl_dura, l_dtv_programaciones(l_int_idActividad).Item("fechaIni"), p_str_eid)
+                    l_dbl_nocturnas = Aplicacion.f_dbl_horasNocturnas(l_dbl_dura, l_dtv_programaciones(l_int_fila).Item("fechaIni"), p_str_eid)
+                    l_dbl_Festivas = Aplicacion.f_dbl_horasFestivas(l_dbl_dura, l_dtv_programaciones(l_int_fila).Item("fechaIni"), p_str_eid)
                     l_obj_soporteItem.a_dbl_horasFestivas += l_dbl_Festivas
                     l_obj_soporteItem.a_dbl_horasNocturnas += l_dbl_nocturnas
                     l_obj_soporteItem.a_dbl_horasOrdinales += l_dbl_dura - l_dbl_nocturnas - l_dbl_Festivas
@@ -202,7 +202,7 @@ Partial Public Class Reporte
     ''' <summary>
     ''' Column names here are the ones used by the sort and filters in f_str_agregaSoporteItem.
     ''' </summary>
-    Private Shared Function f_dtt_a(ByVal p_objV As ArrayList) As DataTable
+    Private Shared Function f_dtt_tablaProgramaciones(ByVal p_objV_programaciones As ArrayList) As DataTable
         ' 2014-08-27
         ' CREO UNA TABLA CON LAS PROGRAMACIONES PARA DESPUES HACER UNA VISTA Y ORDENARLAS
         Dim l_dtt_programaciones As New DataTable
@@ -217,7 +217,7 @@ Partial Public Class Reporte
 
         Dim l_row_New As DataRow
 
-        For Each prog As samm_datos.ort_programacion In p_objV
+        For Each prog As samm_datos.ort_programacion In p_objV_programaciones
             l_row_New = l_dtt_programaciones.NewRow
             l_row_New.Item("id") = prog.a_int_id
             l_row_New.Item("id_usuario") = prog.a_int_id_usuario
@@ -382,7 +382,7 @@ Partial Public Class Reporte
     ''' Adds desde_fh to the caller's own table, so calling twice on the same table throws because
     ''' the column already exists. At least one row is required.
     ''' </summary>
-    Private Shared Function f_str_reorganizarFechas(ByVal p_dtt_GrillaATabla As DataTable, ByVal m_dat_fechafinal As Date) As DataTable
+    Private Shared Function f_dtt_reorganizarFechas(ByVal p_dtt_GrillaATabla As DataTable, ByVal p_dat_fechaInicio As Date) As DataTable
         Dim l_dtt_RTabla As DataTable = p_dtt_GrillaATabla
         l_dtt_RTabla.Columns.Add("desde_fh", GetType(Date))
         Dim l_dtv_RVista As New DataView(l_dtt_RTabla)
@@ -390,7 +390,7 @@ Partial Public Class Reporte
         ' The first row starts at the given date. Its end is that day at the hasta_h hour and
         ' minute. When the end hour is earlier than the start hour the end moves to the next day,
         ' so 22:00 to 06:30 gives 8.5 h.
-        l_dtt_RTabla.Rows(0).Item("desde_fh") = m_dat_fechafinal
+        l_dtt_RTabla.Rows(0).Item("desde_fh") = p_dat_fechaInicio
         If CDate(l_dtt_RTabla.Rows(0).Item("hasta_h")).Hour < CDate(l_dtt_RTabla.Rows(0).Item("desde_fh")).Hour Then
             Dim l_dat_fecha As Date
             l_dat_fecha = CDate(l_dtt_RTabla.Rows(0).Item("desde_fh")).Date

@@ -44,7 +44,7 @@ Partial Public Class Reporte
         '-------------------
         Dim l_int_idTiempoEjecucion As Integer = 0
         ' The reorganized table replaces the caller's table for the rest of the method.
-        p_dtt_tiempos = f_str_reorganizarFechas(p_dtt_tiempos, p_dat_fecha)
+        p_dtt_tiempos = f_dtt_reorganizarFechas(p_dtt_tiempos, p_dat_fecha)
         Dim l_dic_duracionByid_actividad As New Dictionary(Of Integer, Double)
 
         Dim l_dti_itemsDoc_ot As DataView = New DataView(doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & p_obj_programacion.a_int_id_documento_ot, "", "id, id_catalogo", p_str_eid))
