@@ -154,9 +154,9 @@ Partial Public Class Programacion
         Dim v_tim_ini1 As TimeSpan = p_obj.a_dat_desde_fh.TimeOfDay
         Dim v_tim_ini2 As TimeSpan
         Dim v_tim_fin2 As TimeSpan
-        ' Zero doubles as the "does not fit" value returned by f_bol_fechaDentroEstrategia, so a
+        ' Zero doubles as the "does not fit" value returned by f_tim_horaDentroEstrategia, so a
         ' start of exactly 00:00 is treated as rejected.
-        Dim v_bol_fechaEnEstrategia As TimeSpan
+        Dim v_tim_cero As TimeSpan
 
         Dim v_tim_span As New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0)
         Dim v_dat_fechaValida As New DateTime
@@ -169,14 +169,14 @@ Partial Public Class Programacion
             v_tim_span = New TimeSpan(0, v_dra_fila.Item("duracion") * 60, 0)
             v_tim_fin2 = v_tim_ini2.Add(v_tim_span)
 
-            v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, v_tim_ini1, v_tim_fin1, p_str_eid)
+            v_tim_ini1 = f_tim_horaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, v_tim_ini1, v_tim_fin1, p_str_eid)
 
             ' While the slot does not fit the allowed hours of the current day, this moves the
             ' booking date forward one day at a time and retries each new day from midnight.
-            If v_tim_ini1 = v_bol_fechaEnEstrategia Then
-                Do While v_tim_ini1 = v_bol_fechaEnEstrategia And p_obj.a_dat_desde_fh <= p_dat_fechaHasta
+            If v_tim_ini1 = v_tim_cero Then
+                Do While v_tim_ini1 = v_tim_cero And p_obj.a_dat_desde_fh <= p_dat_fechaHasta
                     p_obj.a_dat_desde_fh = p_obj.a_dat_desde_fh.AddDays(1)
-                    v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, New TimeSpan(0, 0, 0), New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0), p_str_eid)
+                    v_tim_ini1 = f_tim_horaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, New TimeSpan(0, 0, 0), New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0), p_str_eid)
                 Loop
                 ' Stop once the search has passed the last allowed date.
                 If p_obj.a_dat_desde_fh > p_dat_fechaHasta Then Exit For
@@ -203,12 +203,12 @@ Partial Public Class Programacion
 
         ' With no bookings to avoid, the start only needs to be aligned to the allowed hours.
         If v_dtt.Rows.Count = 0 Then
-            v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, v_tim_ini1, v_tim_fin1, p_str_eid)
-            Do While v_tim_ini1 = v_bol_fechaEnEstrategia And p_obj.a_dat_desde_fh <= p_dat_fechaHasta
+            v_tim_ini1 = f_tim_horaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, v_tim_ini1, v_tim_fin1, p_str_eid)
+            Do While v_tim_ini1 = v_tim_cero And p_obj.a_dat_desde_fh <= p_dat_fechaHasta
                 p_obj.a_dat_desde_fh = p_obj.a_dat_desde_fh.AddDays(1)
-                v_tim_ini1 = f_bol_fechaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, New TimeSpan(0, 0, 0), New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0), p_str_eid)
+                v_tim_ini1 = f_tim_horaDentroEstrategia(p_obj_estrategiaPrioridad, p_obj.a_dat_desde_fh, New TimeSpan(0, 0, 0), New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0), p_str_eid)
             Loop
-            If v_tim_ini1 = v_bol_fechaEnEstrategia Or p_obj.a_dat_desde_fh > p_dat_fechaHasta Then Return v_dat_fechaValida
+            If v_tim_ini1 = v_tim_cero Or p_obj.a_dat_desde_fh > p_dat_fechaHasta Then Return v_dat_fechaValida
             v_tim_span = New TimeSpan(0, p_obj.a_dbl_duracion * 60, 0)
             v_tim_fin1 = v_tim_ini1.Add(v_tim_span)
 
@@ -245,7 +245,7 @@ Partial Public Class Programacion
     ''' is closed or the booking would end after closing. Holiday hours take precedence over the
     ''' weekday hours.
     ''' </summary>
-    Private Shared Function f_bol_fechaDentroEstrategia(ByVal p_obj_estrategia As capadatos.samm_datos.doc_estrategiaPrioridad,
+    Private Shared Function f_tim_horaDentroEstrategia(ByVal p_obj_estrategia As capadatos.samm_datos.doc_estrategiaPrioridad,
                                                         ByVal p_dat_desde_fh As Date,
                                                         ByVal p_tim_horaIni1 As TimeSpan,
                                                         ByVal p_tim_horaFin1 As TimeSpan,
