@@ -23,14 +23,14 @@ Partial Public Class Programacion
             p_str_codigoEstado = "REP"
         End If
 
-        Dim _doc_documento_ot As New Documento
-        Dim _doc_estadoTipoSiguiente As New samm_datos.doc_estadoTipoDocumento(_doc_documento_ot.f_int_estadoDocumento(p_str_codigoEstado, enu_tipoDocumento.ot, p_str_eid), p_int_idUsuario)
+        Dim _obj_documento As New Documento
+        Dim _doc_estadoTipoSiguiente As New samm_datos.doc_estadoTipoDocumento(_obj_documento.f_int_estadoDocumento(p_str_codigoEstado, enu_tipoDocumento.ot, p_str_eid), p_int_idUsuario)
 
         ' The state only moves forward by order. A target at or before the current state
         ' leaves the order untouched and returns the empty string, so once the order has
         ' reached that state, further calls make no change.
         If _doc_estadoTipoDocActual.a_int_orden < _doc_estadoTipoSiguiente.a_int_orden Then
-            _strEstadoAgenda = _doc_documento_ot.f_str_cambiarEstadoDocumento( _
+            _strEstadoAgenda = _obj_documento.f_str_cambiarEstadoDocumento( _
                                                     _doc_documento, _doc_estadoTipoSiguiente.a_int_id, _
                                                     p_str_eid, p_str_uid, p_int_idUsuario, p_str_eid, p_str_eid, "", Date.MinValue, True, _
                                                     Nothing, Nothing, Nothing)
@@ -48,7 +48,7 @@ Partial Public Class Programacion
                                                     ByVal p_dbl_duracion As Double, ByVal p_str_comentario As String, _
                                                     ByVal p_int_idUsuario As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String, _
                                                     ByVal p_str_carpetaTemp As String, ByVal p_str_actividades As String) As String
-        Dim _str_query As String = ""
+        Dim _str_resultado As String = ""
         Dim _bol_actualizadoSoloProgramacion As Boolean
 
         Dim _ort_programacion As New samm_datos.ort_programacion(p_int_idProgramacion, p_int_idUsuario)
@@ -64,7 +64,7 @@ Partial Public Class Programacion
 
         Dim _dtt_programaciones As New DataTable
 
-        Dim _arrayLi_usuariosAgendados As New ArrayList
+        Dim _arrayLi_actividadesAgendadas As New ArrayList
 
         Dim _int_idDocumentoOt As Integer = _ort_programacion.a_int_id_documento_ot
 
@@ -157,10 +157,10 @@ Partial Public Class Programacion
                     End If
                     _ort_programacionAuxiliar = _ort_programacion
 
-                    If _arrayLi_usuariosAgendados.Count = 0 Then
+                    If _arrayLi_actividadesAgendadas.Count = 0 Then
                         _bol_primeraFecha = True
                     Else
-                        If Not _arrayLi_usuariosAgendados.Contains(CInt(_str_actividad.Split("@")(0))) Then
+                        If Not _arrayLi_actividadesAgendadas.Contains(CInt(_str_actividad.Split("@")(0))) Then
                             _bol_primeraFecha = True
                         Else
                             _bol_primeraFecha = False
@@ -200,7 +200,7 @@ Partial Public Class Programacion
 
 
                     If _bol_primeraFecha Then
-                        _arrayLi_usuariosAgendados.Add(CInt(_str_actividad.Split("@")(0)))
+                        _arrayLi_actividadesAgendadas.Add(CInt(_str_actividad.Split("@")(0)))
                         For Each _dr_programacion In _dtt_programaciones.Rows
                             If _dr_programacion("id") = CInt(_str_actividad.Split("@")(0)) Then
                                 _dr_programacion("fecha_inicio") = p_dat_diaPuntual
@@ -243,7 +243,7 @@ Partial Public Class Programacion
                         _int_resultadoHorario = f_int_validarHorario(_ort_programacion, enu_tipoProgramacion.reprogramada & "," & enu_tipoProgramacion.programada, _ort_programacion.f_str_getEid, False)
 
                         If _int_resultadoHorario = 0 Then
-                            _str_query &= _ort_programacionAuxiliar.f_strInsertar(p_str_uid, p_str_eid)
+                            _str_resultado &= _ort_programacionAuxiliar.f_strInsertar(p_str_uid, p_str_eid)
                             If _int_contadorTecnicosEditados = 0 Then
                                 _int_nuevoId = _ort_programacionAuxiliar.a_int_id
                             End If
@@ -255,10 +255,10 @@ Partial Public Class Programacion
 
                         If _int_resultadoHorario = 0 Then
                             If _ort_programacionAuxiliar.a_int_id = 0 Then
-                                _str_query &= _ort_programacionAuxiliar.f_strInsertar(p_str_uid, p_str_eid)
+                                _str_resultado &= _ort_programacionAuxiliar.f_strInsertar(p_str_uid, p_str_eid)
                             Else
 
-                                _str_query &= _ort_programacionAuxiliar.f_strActualizar()
+                                _str_resultado &= _ort_programacionAuxiliar.f_strActualizar()
                             End If
                             If _int_contadorTecnicosEditados = 0 Then
                                 _int_nuevoId = _ort_programacionAuxiliar.a_int_id
@@ -287,21 +287,21 @@ Partial Public Class Programacion
 
                         _int_resultadoHorario = f_int_validarHorario(_ort_programacion, enu_tipoProgramacion.reprogramada & "," & enu_tipoProgramacion.programada, _ort_programacion.f_str_getEid, False)
 
-                        If _int_resultadoHorario = 0 Then _str_query &= .f_strInsertar(p_str_uid, p_str_eid)
+                        If _int_resultadoHorario = 0 Then _str_resultado &= .f_strInsertar(p_str_uid, p_str_eid)
                     Else
                         _bol_actualizadoSoloProgramacion = True
 
                         _int_resultadoHorario = f_int_validarHorario(_ort_programacion, enu_tipoProgramacion.reprogramada & "," & enu_tipoProgramacion.programada, p_str_eid, False)
 
                         If _int_resultadoHorario = 0 Then
-                            _str_query &= .f_strActualizar
+                            _str_resultado &= .f_strActualizar
                         End If
 
                     End If
                 End With
             End If
 
-            If _str_query = "" Then
+            If _str_resultado = "" Then
                 _obj_envioCorreo.f_str_envioCorreoProgramacion(_ort_programacion, p_str_carpetaTemp, p_str_eid, p_str_uid, p_int_idUsuario)
             End If
 
@@ -340,7 +340,7 @@ Partial Public Class Programacion
 
         Dim _ort_programacion As New samm_datos.ort_programacion(p_int_idProgramacion, p_int_idUsuario)
 
-        Dim _str_query As String = ""
+        Dim _str_resultado As String = ""
 
         _bol_bandera = _obj_envioCorreo.f_bol_validarEnviodeCorreos()
 
@@ -357,7 +357,7 @@ Partial Public Class Programacion
 
                 _ort_programacion.a_int_id_motivoCancelacion = p_int_idMotivo
                 _ort_programacion.a_int_id_tipoProgramacion = enu_tipoProgramacion.cancelada
-                _str_query += _ort_programacion.f_strActualizar()
+                _str_resultado += _ort_programacion.f_strActualizar()
 
                 If _bol_bandera Then
                     _obj_envioCorreo.f_str_envioCorreoCancelaProgramacion(_ort_programacion, p_str_eid, _ort_programacion.f_str_getUid, p_int_idUsuario)
@@ -368,14 +368,14 @@ Partial Public Class Programacion
 
             _ort_programacion.a_int_id_motivoCancelacion = p_int_idMotivo
             _ort_programacion.a_int_id_tipoProgramacion = enu_tipoProgramacion.cancelada
-            _str_query = _ort_programacion.f_strActualizar()
+            _str_resultado = _ort_programacion.f_strActualizar()
 
             If _bol_bandera Then
                 _obj_envioCorreo.f_str_envioCorreoCancelaProgramacion(_ort_programacion, p_str_eid, _ort_programacion.f_str_getUid, p_int_idUsuario)
             End If
         End If
 
-        Return _str_query
+        Return _str_resultado
 
     End Function
 
