@@ -78,14 +78,14 @@ Public Class doc_Alquiler
     ''' </summary>
     Public Shared Function f_str_crearDetalles(ByVal p_obj_pagoAlquiler As equ_pagoAlquiler, ByVal p_eid As String, ByVal p_uid As String, ByVal p_idUsuario As Integer) As String
         Dim str_mensaje As String
-        Dim paralthread As DataTable
+        Dim dtt_equipos As DataTable
         str_mensaje = ""
-        paralthread = equ_detalleAlquiler.f_dttequ_detalleAlquileres("fechadespacho_ff>'1900-01-01 00:00:00' and [id_documento.alquiler]=" & p_obj_pagoAlquiler.a_int_id_documento_alquiler, "", "id,id_equipo,valorPeriodo,horometro", p_eid)
+        dtt_equipos = equ_detalleAlquiler.f_dttequ_detalleAlquileres("fechadespacho_ff>'1900-01-01 00:00:00' and [id_documento.alquiler]=" & p_obj_pagoAlquiler.a_int_id_documento_alquiler, "", "id,id_equipo,valorPeriodo,horometro", p_eid)
         p_obj_pagoAlquiler.a_dbl_valorPorCobrar = 0
         ' a_dbl_valorPorCobrar is a property passed ByRef, so VB writes the summed detail values
         ' back into it after the call. The reset just above keeps this sum from being added to the
         ' old total.
-        str_mensaje = f_str_crearDetallePago(paralthread, p_obj_pagoAlquiler.a_int_id, p_obj_pagoAlquiler.a_dbl_valorPorCobrar, p_eid, p_uid, p_idUsuario)
+        str_mensaje = f_str_crearDetallePago(dtt_equipos, p_obj_pagoAlquiler.a_int_id, p_obj_pagoAlquiler.a_dbl_valorPorCobrar, p_eid, p_uid, p_idUsuario)
         str_mensaje = str_mensaje & p_obj_pagoAlquiler.f_strActualizar
         If str_mensaje = "" Then
             Return str_mensaje
