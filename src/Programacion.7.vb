@@ -95,9 +95,9 @@ Partial Public Class Programacion
                         Else
                             ' If no status with code PRO exists, the order keeps its current
                             ' status.
-                            Dim m_dtt_datos As System.Data.DataTable = capadatos.samm_datos.doc_estadoTipoDocumento.f_dttdoc_estadoTipoDocumentos("estadoTipoDocumento_codigo='PRO'", "", "id", p_str_eid)
-                            If m_dtt_datos.Rows.Count > 0 Then
-                                Dim l_str_resultado As String = New Documento().f_str_cambiarEstadoDocumento(l_obj_documentoOt, m_dtt_datos.Rows(0).Item("id"), p_str_eid, p_str_uid, p_int_usuario, "", "", False, "", DateTime.MinValue, True, Nothing, Nothing, Nothing, True, "")
+                            Dim l_dtt_estadoPRO As System.Data.DataTable = capadatos.samm_datos.doc_estadoTipoDocumento.f_dttdoc_estadoTipoDocumentos("estadoTipoDocumento_codigo='PRO'", "", "id", p_str_eid)
+                            If l_dtt_estadoPRO.Rows.Count > 0 Then
+                                Dim l_str_resultado As String = New Documento().f_str_cambiarEstadoDocumento(l_obj_documentoOt, l_dtt_estadoPRO.Rows(0).Item("id"), p_str_eid, p_str_uid, p_int_usuario, "", "", False, "", DateTime.MinValue, True, Nothing, Nothing, Nothing, True, "")
                             End If
                         End If
                         ' The email is sent for every order and technician, whether or not the
@@ -133,7 +133,7 @@ Partial Public Class Programacion
     ''' postponing.
     ''' </summary>
     Private Function f_str_ajustarMovimientoTecnicos(ByVal p_obj_prog As capadatos.samm_datos.ort_programacion, ByVal p_desde As DateTime, ByVal p_diferencia As Double, ByVal p_dbl_duracion As Double, ByVal p_bol_otrosTec As Boolean, ByVal p_bol_aplazar As Boolean, ByVal p_bol_noFestivos As Boolean, ByVal p_int_idUsuario As Integer, ByVal p_eid As String, ByVal p_uid As String) As String
-        Dim m_dtt_datos As System.Data.DataTable
+        Dim l_dtt_datos As System.Data.DataTable
 
 
         Dim l_arr_ortProgramacion As New ArrayList
@@ -142,17 +142,17 @@ Partial Public Class Programacion
         If p_desde = DateTime.MinValue Then
             If p_bol_otrosTec Then
 
-                m_dtt_datos = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_tipoProgramacion=" & enu_tipoProgramacion.ProgramacionTecnico & " and [id_documento.ot]=" & p_obj_prog.a_int_id_documento_ot & " and desde_fh>=" & capadatos.samm_datos.Idae.f_str_fechaBD_hora(p_obj_prog.a_dat_desde_fh), "", "id,id_usuario,desde_fh,duracion", p_eid)
+                l_dtt_datos = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_tipoProgramacion=" & enu_tipoProgramacion.ProgramacionTecnico & " and [id_documento.ot]=" & p_obj_prog.a_int_id_documento_ot & " and desde_fh>=" & capadatos.samm_datos.Idae.f_str_fechaBD_hora(p_obj_prog.a_dat_desde_fh), "", "id,id_usuario,desde_fh,duracion", p_eid)
             Else
-                m_dtt_datos = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_tipoProgramacion=" & enu_tipoProgramacion.ProgramacionTecnico & " and [id_documento.ot]=" & p_obj_prog.a_int_id_documento_ot & " and desde_fh>=" & capadatos.samm_datos.Idae.f_str_fechaBD_hora(p_obj_prog.a_dat_desde_fh) & " and id_usuario=" & p_obj_prog.a_int_id_usuario, "", "id,id_usuario,desde_fh,duracion", p_eid)
+                l_dtt_datos = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_tipoProgramacion=" & enu_tipoProgramacion.ProgramacionTecnico & " and [id_documento.ot]=" & p_obj_prog.a_int_id_documento_ot & " and desde_fh>=" & capadatos.samm_datos.Idae.f_str_fechaBD_hora(p_obj_prog.a_dat_desde_fh) & " and id_usuario=" & p_obj_prog.a_int_id_usuario, "", "id,id_usuario,desde_fh,duracion", p_eid)
             End If
         Else
-            m_dtt_datos = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_tipoProgramacion=" & enu_tipoProgramacion.ProgramacionTecnico & " and [id_documento.ot]=" & p_obj_prog.a_int_id_documento_ot & " and desde_fh=" & capadatos.samm_datos.Idae.f_str_fechaBD_hora(p_obj_prog.a_dat_desde_fh), "", "id,id_usuario", p_eid)
+            l_dtt_datos = capadatos.samm_datos.ort_programacion.f_dttort_programaciones("id_tipoProgramacion=" & enu_tipoProgramacion.ProgramacionTecnico & " and [id_documento.ot]=" & p_obj_prog.a_int_id_documento_ot & " and desde_fh=" & capadatos.samm_datos.Idae.f_str_fechaBD_hora(p_obj_prog.a_dat_desde_fh), "", "id,id_usuario", p_eid)
         End If
         ' Each booking is loaded twice so that l_arr_original keeps the stored values while
         ' l_arr_ortProgramacion is changed. Restoring and postponing both rely on the two lists
         ' sharing the same index order.
-        For Each l_dtr_fila As DataRow In m_dtt_datos.Rows
+        For Each l_dtr_fila As DataRow In l_dtt_datos.Rows
             l_arr_original.Add(New capadatos.samm_datos.ort_programacion(l_dtr_fila.Item("id"), p_int_idUsuario))
 
             l_arr_ortProgramacion.Add(New capadatos.samm_datos.ort_programacion(l_dtr_fila.Item("id"), p_int_idUsuario))
@@ -162,7 +162,7 @@ Partial Public Class Programacion
 
             If p_desde = DateTime.MinValue Then
                 ' For example, a difference of 90 moves a booking at 08:00 to 09:30. The time of
-                ' day is kept even when s_esFestivo moves the day.
+                ' day is kept even when s_moverAFechaHabil moves the day.
                 l_obj_programacion.a_dat_desde_fh = l_obj_programacion.a_dat_desde_fh.AddMinutes(p_diferencia)
             Else
                 l_obj_programacion.a_dat_desde_fh = p_desde
@@ -171,7 +171,7 @@ Partial Public Class Programacion
             l_obj_programacion.a_dbl_duracion = p_dbl_duracion
 
             If p_bol_noFestivos Then
-                s_esFestivo(l_obj_programacion)
+                s_moverAFechaHabil(l_obj_programacion)
             End If
             ' The new times are written before they are validated. A failed validation is undone
             ' below by writing the originals back, matched by index.
@@ -208,17 +208,17 @@ Partial Public Class Programacion
     ''' table, issuing one query per day tried. Only the starting date is tested for Sunday; days
     ''' reached by skipping holidays are not.
     ''' </summary>
-    Private Shared Sub s_esFestivo(ByRef p_prog As capadatos.samm_datos.ort_programacion)
+    Private Shared Sub s_moverAFechaHabil(ByRef p_prog As capadatos.samm_datos.ort_programacion)
         Dim l_dat_fecha As DateTime = p_prog.a_dat_desde_fh
-        Dim m_dtt_datos As System.Data.DataTable
+        Dim l_dtt_festivo As System.Data.DataTable
         If l_dat_fecha.DayOfWeek = DayOfWeek.Sunday Then
             l_dat_fecha = l_dat_fecha.AddDays(1)
         End If
         Dim l_bol_esFestivo As Boolean = True
         While l_bol_esFestivo
-            m_dtt_datos = capadatos.samm_datos.gen_diaFestivo.f_dttgen_diaFestivos("fecha_ff=" & capadatos.samm_datos.Idae.f_str_fechaBD(l_dat_fecha), "", "id", p_prog.f_str_getEid)
+            l_dtt_festivo = capadatos.samm_datos.gen_diaFestivo.f_dttgen_diaFestivos("fecha_ff=" & capadatos.samm_datos.Idae.f_str_fechaBD(l_dat_fecha), "", "id", p_prog.f_str_getEid)
 
-            If m_dtt_datos.Rows.Count = 0 Then
+            If l_dtt_festivo.Rows.Count = 0 Then
                 l_bol_esFestivo = False
             Else
                 l_dat_fecha = l_dat_fecha.AddDays(1)
@@ -380,9 +380,9 @@ Partial Public Class Programacion
                             End If
                             If l_obj_documentoOt Is Nothing OrElse New capadatos.samm_datos.doc_estadoTipoDocumento(l_obj_documentoOt.a_int_id_estadoTipoDocumento, p_int_usuario).a_str_estadoTipoDocumento_codigo = "PRO" Then
                             Else
-                                Dim m_dtt_datos As System.Data.DataTable = capadatos.samm_datos.doc_estadoTipoDocumento.f_dttdoc_estadoTipoDocumentos("estadoTipoDocumento_codigo='PRO'", "", "id", p_str_eid)
-                                If m_dtt_datos.Rows.Count > 0 Then
-                                    Dim l_str_resultado As String = New Documento().f_str_cambiarEstadoDocumento(l_obj_documentoOt, m_dtt_datos.Rows(0).Item("id"), p_str_eid, p_str_uid, p_int_usuario, "", "", False, "", DateTime.MinValue, True, Nothing, Nothing, Nothing, True, "")
+                                Dim l_dtt_estadoPRO As System.Data.DataTable = capadatos.samm_datos.doc_estadoTipoDocumento.f_dttdoc_estadoTipoDocumentos("estadoTipoDocumento_codigo='PRO'", "", "id", p_str_eid)
+                                If l_dtt_estadoPRO.Rows.Count > 0 Then
+                                    Dim l_str_resultado As String = New Documento().f_str_cambiarEstadoDocumento(l_obj_documentoOt, l_dtt_estadoPRO.Rows(0).Item("id"), p_str_eid, p_str_uid, p_int_usuario, "", "", False, "", DateTime.MinValue, True, Nothing, Nothing, Nothing, True, "")
                                 End If
                             End If
                             ' One email per row. With p_bol_otsParaTodos the booking then carries
