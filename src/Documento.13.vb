@@ -338,11 +338,11 @@ Partial Public Class Documento
     Dim v_obj_item As doc_itemDocumento
     Dim v_obj_respuesta As String
     Dim v_obj_salida As doc_documento_salida
-    Dim v_dtr_prog As DataTable
+    Dim v_dtt_transiciones As DataTable
     Dim v_obj_documento As doc_documento
 
 
-    v_dtr_prog = Nothing
+    v_dtt_transiciones = Nothing
     v_int_idEstado_nuevo = f_int_estadoDocumento("CER", enu_estadoTipoDocumento.entregado, p_str_eid)
     If v_str_resultado = "" Then
       'Almacena la bodega seleccionada en el item
@@ -366,9 +366,9 @@ Partial Public Class Documento
           If v_str_resultado = "" Then
             ' If the exit subtype has an active transition from the exit's current state to a CER
             ' state, its destination is used. Otherwise the CER "entregado" state is kept.
-            v_dtr_prog = doc_estadoTipoDocumento_subtipoDocumento.f_dttdoc_estadoTipoDocumento_subtipoDocumentos("active=1 and id_subtipodocumento=" & p_int_tipoSalida & " and doc_estadotipodocumento_destino_estadotipodocumento_codigo in('CER') and id_estadotipodocumento=" & v_obj_salida.a_int_id_estadoTipoDocumento)
-            If v_dtr_prog.Rows.Count > 0 Then
-              v_int_idEstado_nuevo = v_dtr_prog.Rows(0).Item("id_estadotipodocumento_destino")
+            v_dtt_transiciones = doc_estadoTipoDocumento_subtipoDocumento.f_dttdoc_estadoTipoDocumento_subtipoDocumentos("active=1 and id_subtipodocumento=" & p_int_tipoSalida & " and doc_estadotipodocumento_destino_estadotipodocumento_codigo in('CER') and id_estadotipodocumento=" & v_obj_salida.a_int_id_estadoTipoDocumento)
+            If v_dtt_transiciones.Rows.Count > 0 Then
+              v_int_idEstado_nuevo = v_dtt_transiciones.Rows(0).Item("id_estadotipodocumento_destino")
             End If
             'Cambia el estado de la salida
             v_obj_documento = v_obj_salida

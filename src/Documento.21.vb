@@ -13,7 +13,7 @@ Partial Public Class Documento
         ' check after saving uses it to see whether a team was set from the form.
         Dim v_int_id_equipoAnterior As Integer = v_obj_doc_documento_cotizacion.a_int_id_equipo
         Dim v_str_resultado As String = ""
-        Dim v_bol_replicarItems As enu_replicarItems
+        Dim v_enu_replicarItems As enu_replicarItems
         v_obj_doc_documento_cotizacion.a_str_documento_cotizacion = documento_cotizacion
         If version <> "" Then v_obj_doc_documento_cotizacion.a_int_version = version
         If validez <> "" Then
@@ -170,9 +170,9 @@ Partial Public Class Documento
 
         ' sinConfiguracion means no flow is set up from the parent's subtype and state to this
         ' subtype, so nothing is inserted.
-        v_bol_replicarItems = f_int_validaReplicarItemsEnFlujoDocumento(v_obj_doc_documento_doc_padre.a_int_id_subtipoDocumento, v_obj_doc_documento_doc_padre.a_int_id_estadoTipoDocumento, v_obj_doc_documento_cotizacion.a_int_id_subtipoDocumento, p_str_eid)
+        v_enu_replicarItems = f_int_validaReplicarItemsEnFlujoDocumento(v_obj_doc_documento_doc_padre.a_int_id_subtipoDocumento, v_obj_doc_documento_doc_padre.a_int_id_estadoTipoDocumento, v_obj_doc_documento_cotizacion.a_int_id_subtipoDocumento, p_str_eid)
 
-        If v_bol_replicarItems <> enu_replicarItems.sinConfiguracion Then
+        If v_enu_replicarItems <> enu_replicarItems.sinConfiguracion Then
 
             v_str_resultado = v_obj_doc_documento_cotizacion.f_strInsertar(p_str_uid, p_str_eid, Nothing)
         Else

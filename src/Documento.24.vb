@@ -214,7 +214,7 @@ Partial Public Class Documento
     ''' document is not found.
     ''' </summary>
     Public Shared Function f_dbl_DocHabilitados(ByVal P_int_docActual As Integer, ByVal p_uid As String, ByVal p_eid As String, ByVal p_int_idUsuario As Integer) As Double
-        Dim l_str_tieneParciales As Boolean = False
+        Dim l_bol_tieneParciales As Boolean = False
         Dim l_dtr_registro As DataRow
         Dim l_dtt_doc As DataTable
         ' Reads with the given eid and uses the last row returned.
@@ -224,13 +224,13 @@ Partial Public Class Documento
             Dim l_int_subtipoDocumento As Integer = CInt(CStr(l_dtr_registro("subtipodocactual")))
             l_dtt_doc = samm_datos.tablas.f_dtt_ejecutarcomando("select id_subtipoDocumento_origen from doc_subtipolectura where id_subtipoDocumento =" & l_int_subtipoDocumento & " and active=1")
             If l_dtt_doc.Rows.Count <> 0 Then
-                l_str_tieneParciales = True
+                l_bol_tieneParciales = True
             Else
-                l_str_tieneParciales = False
+                l_bol_tieneParciales = False
             End If
 
         End If
-        Return l_str_tieneParciales
+        Return l_bol_tieneParciales
     End Function
     Public Overloads Shared Function f_str_guardarItemDocumento(ByRef p_obj_item As samm_datos.doc_itemDocumento, _
             ByVal p_int_idTipodocumento As Integer, _

@@ -179,7 +179,7 @@ Partial Public Class Documento
         int_horasRespuesta = 0
         'Buscar el tiempo limite de respuesta en la tabla del contrato del equipo
         Dim dst_contratos As DataTable
-        Dim dst_prioridad As doc_prioridadDocumento
+        Dim obj_prioridad As doc_prioridadDocumento
         If p_obj_equipo.a_int_id > 0 Then
             If Equipo.f_bln_enContrato(p_obj_equipo, dtt_equipos) Then
                 ' The limits are sorted ascending, so the shortest limit among all contracts of
@@ -194,9 +194,9 @@ Partial Public Class Documento
         ' A contract limit of zero counts as no limit, so the general priority setting is used.
         If int_horasRespuesta = 0 Then
             'Buscar el tiempo limite en la configuracion general de prioridad si no estaba en el contrato
-            dst_prioridad = New doc_prioridadDocumento(p_int_id_prioridad, -1)
-            int_horasRespuesta = dst_prioridad.a_int_tiempoRespuesta
-            obj_estrategia = New doc_estrategiaPrioridad(dst_prioridad.a_int_id_estrategiaPrioridad, -1)
+            obj_prioridad = New doc_prioridadDocumento(p_int_id_prioridad, -1)
+            int_horasRespuesta = obj_prioridad.a_int_tiempoRespuesta
+            obj_estrategia = New doc_estrategiaPrioridad(obj_prioridad.a_int_id_estrategiaPrioridad, -1)
         End If
         ' The eid comes from the equipment if there is one, otherwise from the strategy, and
         ' otherwise from user 1.

@@ -274,10 +274,10 @@ Partial Public Class Documento
             End If
         End If
         If l_str_retorno = "" Then
-            Dim l_int_copiacomentarios As New Documento
+            Dim l_obj_documento As New Documento
             ' Comments are copied from the referenced document (a_int_id_documento) onto this one.
-            l_str_retorno = l_int_copiacomentarios.f_str_replicarComentarios(p_obj_documento.a_int_id_documento, p_obj_documento.a_int_id, p_int_idUsuario, l_str_eidEstadoActual, p_uid)
-            l_int_copiacomentarios = Nothing
+            l_str_retorno = l_obj_documento.f_str_replicarComentarios(p_obj_documento.a_int_id_documento, p_obj_documento.a_int_id, p_int_idUsuario, l_str_eidEstadoActual, p_uid)
+            l_obj_documento = Nothing
         End If
 
         If l_str_retorno = "" Then

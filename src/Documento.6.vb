@@ -379,13 +379,13 @@ Partial Public Class Documento
 								End If
 							Else 'Si bodegas asignadas no esta parametrizada
 
-								Dim l_dtv_itemDoc As DataTable
+								Dim l_dtt_itemDoc As DataTable
 
-								l_dtv_itemDoc = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & p_obj_documento.a_int_id, "id_bodega", "distinct id_bodega", p_eid)
+								l_dtt_itemDoc = doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & p_obj_documento.a_int_id, "id_bodega", "distinct id_bodega", p_eid)
 
 								' Passes only when every distinct warehouse is greater than 0 and
 								' the document is not an ALQ child.
-								If l_dtv_itemDoc.Rows.Count = l_dtv_itemDoc.Select("id_bodega>0").Length And Not l_bol_aliansAlq Then
+								If l_dtt_itemDoc.Rows.Count = l_dtt_itemDoc.Select("id_bodega>0").Length And Not l_bol_aliansAlq Then
 									l_bol_resp = True
 								Else
 									l_bol_resp = False
@@ -393,7 +393,7 @@ Partial Public Class Documento
 										p_str_error = "noConfigBodALQ"
 									End If
 								End If
-								l_dtv_itemDoc = Nothing
+								l_dtt_itemDoc = Nothing
 
 							End If
 					End If
