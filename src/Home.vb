@@ -7,22 +7,22 @@ Public Class Home
         Dim t_dtt_fechas As New DataTable
         t_dtt_fechas.Columns.Add(p_str_columna)
         t_dtt_fechas.Columns.Add("cantidad")
-        Dim t_dat_fecha1 As String
-        Dim t_dat_fecha2 As String
+        Dim t_str_fecha1 As String
+        Dim t_str_fecha2 As String
         Dim t_dtr_fila As DataRow
         Dim t_str_filtro As String
         If p_int_items > 0 Then
             For t_int_index = 0 To p_int_items
                 t_dtr_fila = t_dtt_fechas.NewRow
                 If t_int_index = 0 Then
-                    t_dat_fecha1 = f_dat_fecha(p_dat_principal, p_int_estrategia, p_intervalo * (0 - t_int_index), 1)
+                    t_str_fecha1 = f_dat_fecha(p_dat_principal, p_int_estrategia, p_intervalo * (0 - t_int_index), 1)
                 Else
-                    t_dat_fecha1 = f_dat_fecha(p_dat_principal, p_int_estrategia, p_intervalo * (0 - t_int_index))
+                    t_str_fecha1 = f_dat_fecha(p_dat_principal, p_int_estrategia, p_intervalo * (0 - t_int_index))
                 End If
 
-                t_dat_fecha2 = f_dat_fecha(p_dat_principal, p_int_estrategia, p_intervalo * (0 - t_int_index - 1))
-                t_dtr_fila.Item(p_str_columna) = t_dat_fecha1 & " * " & t_dat_fecha2
-                t_str_filtro = p_str_columna & ">='" & t_dat_fecha2 & "' and " & p_str_columna & "<'" & t_dat_fecha1 & "'"
+                t_str_fecha2 = f_dat_fecha(p_dat_principal, p_int_estrategia, p_intervalo * (0 - t_int_index - 1))
+                t_dtr_fila.Item(p_str_columna) = t_str_fecha1 & " * " & t_str_fecha2
+                t_str_filtro = p_str_columna & ">='" & t_str_fecha2 & "' and " & p_str_columna & "<'" & t_str_fecha1 & "'"
                 t_dtr_fila.Item("cantidad") = p_dtv.ToTable.Select(t_str_filtro).Length
                 If t_dtr_fila.Item("cantidad") > 0 Then
                     t_dtt_fechas.Rows.InsertAt(t_dtr_fila, t_int_index)
@@ -307,10 +307,10 @@ Public Class Home
         If t_dtt_color.Rows.Count > 0 Then
             t_str_color = t_dtt_color.Rows(0).Item("nombreControl")
         End If
-        Dim t_int_total As Double = 0.0
+        Dim t_dbl_total As Double = 0.0
         For Each t_dtr_fila As DataRow In p_dtt.Rows
             If IsNumeric(t_dtr_fila.Item("cantidad")) Then
-                t_int_total = t_int_total + t_dtr_fila.Item("cantidad")
+                t_dbl_total = t_dbl_total + t_dtr_fila.Item("cantidad")
             Else
                 t_dtr_fila.Item("cantidad") = 0
             End If
@@ -338,7 +338,7 @@ Public Class Home
             End If
             t_dtr_fila.Item("por") = Math.Round((CDbl(t_dtr_fila.Item("cantidad")) * 100) / t_int_mayor, 1)
             t_dtr_fila.Item("link") = t_dtr_fila.Item("link").Replace("~", "").Replace(",", "%2C").Replace("'", "%27")
-            t_dtr_fila.Item("porh") = Math.Round((CDbl(t_dtr_fila.Item("cantidad")) * 100) / t_int_total, 1)
+            t_dtr_fila.Item("porh") = Math.Round((CDbl(t_dtr_fila.Item("cantidad")) * 100) / t_dbl_total, 1)
         Next
         Dim t_dtv As DataView = p_dtt.DefaultView
         t_dtv.RowStateFilter = DataViewRowState.CurrentRows

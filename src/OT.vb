@@ -561,7 +561,7 @@ Public Class OT
     ''' <remarks></remarks>
     Private Shared Function f_bol_ValidarSuma(ByRef m_obj_OT As doc_documento_ot, p_str_eid As String, p_str_eidFlujo As String) As Boolean
         Dim l_dtv_items As DataView
-        Dim l_int_sumaitems As Double
+        Dim l_dbl_sumaItems As Double
         Dim l_str_validacionIndividual As String
         Dim l_bol_existeCliente As Boolean
         Dim l_bol_existeDisribuidor As Boolean
@@ -586,25 +586,25 @@ Public Class OT
         Else
             ' Without cost-center distribution the three header percentages must add up to exactly
             ' 100, for example 60 + 40 + 0. With 60 + 30 + 0 the check fails.
-            l_int_sumaitems = (m_obj_OT.a_dbl_porcentajeDistribuidor + m_obj_OT.a_dbl_porcentajeFabricante + m_obj_OT.a_dbl_porcentajeCliente) 'Suma de los porcentajes en la cabeza de la OT
-            If l_int_sumaitems = 0 Then 'Por documentos ingresados a travez de la api
+            l_dbl_sumaItems = (m_obj_OT.a_dbl_porcentajeDistribuidor + m_obj_OT.a_dbl_porcentajeFabricante + m_obj_OT.a_dbl_porcentajeCliente) 'Suma de los porcentajes en la cabeza de la OT
+            If l_dbl_sumaItems = 0 Then 'Por documentos ingresados a travez de la api
                 l_dtv_items = New DataView(doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & m_obj_OT.a_int_id, "id_itemdocumento_superior",
                                                                                        "id,itemDocumento as item,id_itemDocumento_superior," &
                                                                                        "porcentajeCliente as cliente,porcentajeDistribuidor as proveedor," &
                                                                                        "porcentajeFabricante as fabricante,(ValorUnitarioEjecutado*CantidadEjecutado-dtoEjecutado) as Total", p_str_eid),
                                            "", "", DataViewRowState.CurrentRows)
                 For Each Item As DataRow In l_dtv_items.ToTable.Rows
-                    l_int_sumaitems = Item("fabricante") + Item("proveedor") + Item("cliente")
+                    l_dbl_sumaItems = Item("fabricante") + Item("proveedor") + Item("cliente")
                     ''para verificar que exista un el item
                     If Item("Total") > 0 Then
-                        If l_int_sumaitems = 100 Then
+                        If l_dbl_sumaItems = 100 Then
                         Else
                             Return False
                         End If
                     End If
                 Next
             Else
-                If l_int_sumaitems <> 100 Then
+                If l_dbl_sumaItems <> 100 Then
                     Return False
                 End If
             End If
@@ -616,7 +616,7 @@ Public Class OT
 #Region "Verificar Suma Docs Hijos"
     Private Shared Function f_str_validarSumaTipoPreliquidacionXValor(ByRef m_obj_OT As doc_documento_ot, p_enu_tipoPreq As enu_tipoPreliquidacion, p_str_eid As String, p_str_eidFlujo As String) As String
         Dim l_dtv_items As DataView
-        Dim l_int_sumaitems As Double
+        Dim l_dbl_sumaItems As Double
         Dim l_dbl_total As Double
         Dim l_int_subtipoPreliquidacion As Integer
         Dim l_int_replicarItems As enu_replicarItems
@@ -625,7 +625,7 @@ Public Class OT
         l_int_subtipoPreliquidacion = Aplicacion.f_str_parametroGeneral(IIf(p_enu_tipoPreq = enu_tipoPreliquidacion.distribuidor, "subtipoPreliquidacionDistribuidor", IIf(p_enu_tipoPreq = enu_tipoPreliquidacion.fabricante, "subtipoPreliquidacionFabricante", "subtipoPreliquidacionCliente")), "ots", p_str_eidFlujo)
         l_int_replicarItems = Documento.f_int_validaReplicarItemsEnFlujoDocumento(m_obj_OT.a_int_id_subtipoDocumento, m_obj_OT.a_int_id_estadoTipoDocumento, l_int_subtipoPreliquidacion, p_str_eidFlujo)
 
-        l_int_sumaitems = (m_obj_OT.a_dbl_porcentajeDistribuidor + m_obj_OT.a_dbl_porcentajeFabricante + m_obj_OT.a_dbl_porcentajeCliente)
+        l_dbl_sumaItems = (m_obj_OT.a_dbl_porcentajeDistribuidor + m_obj_OT.a_dbl_porcentajeFabricante + m_obj_OT.a_dbl_porcentajeCliente)
 
         l_dtv_items = New DataView(doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & m_obj_OT.a_int_id, "id_itemdocumento_superior",
                                                                                "id,itemDocumento as item,id_itemDocumento_superior," &
@@ -648,20 +648,20 @@ Public Class OT
 
         ' A header sum of 0 means each item is checked on its own against its executed or planned
         ' total. Items with a total of 0 or less are skipped.
-        If l_int_sumaitems = 0 Then 'Por documentos ingresados a travez de la api
+        If l_dbl_sumaItems = 0 Then 'Por documentos ingresados a travez de la api
             For Each Item As DataRow In l_dtv_items.ToTable.Rows
-                l_int_sumaitems = Item("fabricante") + Item("proveedor") + Item("cliente")
+                l_dbl_sumaItems = Item("fabricante") + Item("proveedor") + Item("cliente")
                 l_dbl_total = IIf(l_bol_esPlaneado, Item("totalPlaneado"), Item("Total"))
                 ''para verificar que exista un el item
                 If l_dbl_total > 0 Then
-                    If l_int_sumaitems = l_dbl_total Then
+                    If l_dbl_sumaItems = l_dbl_total Then
                     Else
                         Return "sumaInvalida"
                     End If
                 End If
             Next
         Else
-            If l_int_sumaitems <> l_dbl_total Then
+            If l_dbl_sumaItems <> l_dbl_total Then
                 Return "sumaInvalida"
             End If
         End If
