@@ -7,7 +7,7 @@ Partial Public Class Programacion
     ''' </summary>
     Private Sub s_ubicarProgramacionEnTabla(ByVal p_int_idProgramacion As Integer,
                                              ByVal p_dat_fechaHora As DateTime,
-                                             ByVal p_int_duracion As Double,
+                                             ByVal p_dbl_duracion As Double,
                                              ByVal p_int_id_tecnico As Integer,
                                              ByRef p_dtt As DataTable)
 
@@ -20,14 +20,14 @@ Partial Public Class Programacion
         Dim v_him As String = f_str_calculaHoraConMinutos(0, 0, True)
 
 
-        Dim v_bln_dia2 As Boolean = p_dat_fechaHora.AddHours(p_int_duracion).Date > p_dat_fechaHora.Date
-        Dim v_tim_span_dia2 As TimeSpan = p_dat_fechaHora.AddHours(p_int_duracion).TimeOfDay
+        Dim v_bln_dia2 As Boolean = p_dat_fechaHora.AddHours(p_dbl_duracion).Date > p_dat_fechaHora.Date
+        Dim v_tim_span_dia2 As TimeSpan = p_dat_fechaHora.AddHours(p_dbl_duracion).TimeOfDay
 
 
         ' The booking is split across two days only when it ends strictly after midnight. A
         ' booking ending at exactly 00:00 takes the single-day branch.
         If v_bln_dia2 And v_tim_span_dia2 > New TimeSpan(0, 0, 0) Then
-            v_str_hf = f_str_calculaHoraConMinutos(Format(p_dat_fechaHora.AddHours(p_int_duracion), "HH"), Format(p_dat_fechaHora.AddHours(p_int_duracion), "mm"), False)
+            v_str_hf = f_str_calculaHoraConMinutos(Format(p_dat_fechaHora.AddHours(p_dbl_duracion), "HH"), Format(p_dat_fechaHora.AddHours(p_dbl_duracion), "mm"), False)
             Dim v_str_dia As String = Format(p_dat_fechaHora, "dddd")
             Dim v_str_rango1 As String = ""
 
@@ -51,7 +51,7 @@ Partial Public Class Programacion
             End If
 
             'segundo dia
-            p_dat_fechaHora = p_dat_fechaHora.AddHours(p_int_duracion)
+            p_dat_fechaHora = p_dat_fechaHora.AddHours(p_dbl_duracion)
             v_str_dia = Format(p_dat_fechaHora, "dddd")
 
             If p_dat_fechaHora >= m_dat_fecha And p_dat_fechaHora <= m_dat_fecha.AddDays(7) Then
@@ -69,7 +69,7 @@ Partial Public Class Programacion
             End If
 
         Else
-            v_str_hf = f_str_calculaHoraConMinutos(Format(p_dat_fechaHora.AddHours(p_int_duracion), "HH"), Format(p_dat_fechaHora.AddHours(p_int_duracion), "mm"), False)
+            v_str_hf = f_str_calculaHoraConMinutos(Format(p_dat_fechaHora.AddHours(p_dbl_duracion), "HH"), Format(p_dat_fechaHora.AddHours(p_dbl_duracion), "mm"), False)
             Dim v_str_dia As String = Format(p_dat_fechaHora, "dddd")
             Dim v_str_rango1 As String = ""
 

@@ -28,33 +28,33 @@ Partial Public Class Programacion
         Dim int_id_tipoServicio As Integer = p_obj_ot.a_int_id_tipoServicio
         ' The four lookups are loaded once and then narrowed per technician with RowFilter,
         ' avoiding one query per row.
-        Dim dtt_prioridad_sucursal As Data.DataView = New DataView(ter_contacto_sucursal.f_dttter_contacto_sucursales("active=1 and id_sucursal=" & int_id_sucursal, "", "ter_contacto_id_usuario as id_usuario", p_str_eid))
-        Dim dtt_prioridad_cliente As Data.DataView = New DataView(ter_contacto.f_dttter_contactos("id_tercero=" & int_id_tercero_cliente, "", "id_usuario", p_str_eid))
-        Dim dtt_prioridad_servicio As Data.DataView = New DataView(seg_usuario_catalogo_equipo.f_dttseg_usuario_catalogo_equipos("[id_catalogo.equipo]=" & int_id_catalogo_equipo & " and active=1 and id_tipoServicio=" & int_id_tipoServicio, "", "id_usuario", p_str_eid))
-        Dim dtt_prioridad_zona As Data.DataView = New DataView(seg_usuario.f_dttseg_usuarios("id_zona=" & int_id_zona, "", "id", p_str_eid))
+        Dim dtv_prioridad_sucursal As Data.DataView = New DataView(ter_contacto_sucursal.f_dttter_contacto_sucursales("active=1 and id_sucursal=" & int_id_sucursal, "", "ter_contacto_id_usuario as id_usuario", p_str_eid))
+        Dim dtv_prioridad_cliente As Data.DataView = New DataView(ter_contacto.f_dttter_contactos("id_tercero=" & int_id_tercero_cliente, "", "id_usuario", p_str_eid))
+        Dim dtv_prioridad_servicio As Data.DataView = New DataView(seg_usuario_catalogo_equipo.f_dttseg_usuario_catalogo_equipos("[id_catalogo.equipo]=" & int_id_catalogo_equipo & " and active=1 and id_tipoServicio=" & int_id_tipoServicio, "", "id_usuario", p_str_eid))
+        Dim dtv_prioridad_zona As Data.DataView = New DataView(seg_usuario.f_dttseg_usuarios("id_zona=" & int_id_zona, "", "id", p_str_eid))
 
         For Each dtr As DataRow In p_dtt.Rows
             Dim dtr_ As DataRow
             ' The id is concatenated into the filter, so it must be numeric.
-            dtt_prioridad_sucursal.RowFilter = "id_usuario=" & dtr("id")
-            If dtt_prioridad_sucursal.Count > 0 Then
+            dtv_prioridad_sucursal.RowFilter = "id_usuario=" & dtr("id")
+            If dtv_prioridad_sucursal.Count > 0 Then
                 dtr_ = dtr
                 ' Weights are branch 4, client 3, equipment type with service type 2, and zone 1.
                 ' A branch-only match (4) outranks equipment plus zone (3).
                 dtr_("peso") += 4
             End If
-            dtt_prioridad_cliente.RowFilter = "id_usuario=" & dtr("id")
-            If dtt_prioridad_cliente.Count > 0 Then
+            dtv_prioridad_cliente.RowFilter = "id_usuario=" & dtr("id")
+            If dtv_prioridad_cliente.Count > 0 Then
                 dtr_ = dtr
                 dtr_("peso") += 3
             End If
-            dtt_prioridad_servicio.RowFilter = "id_usuario=" & dtr("id")
-            If dtt_prioridad_servicio.Count > 0 Then
+            dtv_prioridad_servicio.RowFilter = "id_usuario=" & dtr("id")
+            If dtv_prioridad_servicio.Count > 0 Then
                 dtr_ = dtr
                 dtr_("peso") += 2
             End If
-            dtt_prioridad_zona.RowFilter = "id=" & dtr("id")
-            If dtt_prioridad_zona.Count > 0 Then
+            dtv_prioridad_zona.RowFilter = "id=" & dtr("id")
+            If dtv_prioridad_zona.Count > 0 Then
                 dtr_ = dtr
                 dtr_("peso") += 1
             End If
@@ -328,9 +328,9 @@ Partial Public Class Programacion
         Dim arrl_actividades As ArrayList
         Dim bln_envioCorreo, val_boo_bandTecRepetido, bln_horarioOcupado As Boolean
         Dim po_not As samm_notificacion.Correo
-        Dim val_int_ActividadesConDuracion, val_dbl_Suma_ActividadProgamada As Double
+        Dim val_dbl_horasSinDuracion, val_dbl_Suma_ActividadProgamada As Double
         Dim val_dtt_Actividades As DataTable
-        Dim val_dat_View As DataView
+        Dim val_dtv_actividades As DataView
         Dim val_intCont_Duracion, val_int_cont, int_idProgramacion As Integer
         Dim ort_programacion_ As ort_programacion = Nothing
         Dim arrl_programaciones As ArrayList
@@ -349,14 +349,14 @@ Partial Public Class Programacion
         arrl_programaciones = New ArrayList
         bln_horarioOcupado = False
         val_dbl_Suma_ActividadProgamada = 0
-        val_int_ActividadesConDuracion = 0
+        val_dbl_horasSinDuracion = 0
 
         val_dtt_Actividades.Columns.Add("id")
         val_dtt_Actividades.Columns.Add("duracion")
         val_dtt_Actividades.Columns.Add("fecha_inicio")
 
-        val_dat_View = val_dtt_Actividades.DefaultView
-        val_dat_View.RowStateFilter = DataViewRowState.CurrentRows
+        val_dtv_actividades = val_dtt_Actividades.DefaultView
+        val_dtv_actividades.RowStateFilter = DataViewRowState.CurrentRows
 
         'Se crea la tabla con las actividades cargadas por primera vez
         If p_str_actividades <> "" Then
@@ -369,7 +369,7 @@ Partial Public Class Programacion
 
                 If CDbl(str_actividad.Split("@")(1)) = 0 Then
                     val_dbl_Suma_ActividadProgamada += 1
-                    val_int_ActividadesConDuracion += 1
+                    val_dbl_horasSinDuracion += 1
                 Else
                     val_dbl_Suma_ActividadProgamada += CDbl(str_actividad.Split("@")(1))
                 End If
@@ -379,7 +379,7 @@ Partial Public Class Programacion
             ' Turns the count of zero-duration activities into hours by giving each one an even
             ' share of p_dbl_duracion. Example: 6 h over three activities with one at zero gives 1
             ' * (6 / 3) = 2 h.
-            val_int_ActividadesConDuracion = val_int_ActividadesConDuracion * (p_dbl_duracion / p_str_actividades.Split("|").Length)
+            val_dbl_horasSinDuracion = val_dbl_horasSinDuracion * (p_dbl_duracion / p_str_actividades.Split("|").Length)
         End If
 
         ' p_str_tecnicos lista de IDS
@@ -406,9 +406,9 @@ Partial Public Class Programacion
 
                         ' Columns added without a type hold strings, so the id is quoted in the
                         ' filter.
-                        val_dat_View.RowFilter = "id ='" & CInt(str_actividad.Split("@")(0)) & "'"
+                        val_dtv_actividades.RowFilter = "id ='" & CInt(str_actividad.Split("@")(0)) & "'"
 
-                        If val_dat_View.ToTable.Rows.Count > 0 Then
+                        If val_dtv_actividades.ToTable.Rows.Count > 0 Then
 
                             ' When no total duration is given, each activity keeps its own listed
                             ' duration.
@@ -416,7 +416,7 @@ Partial Public Class Programacion
 
                                 If val_dbl_Suma_ActividadProgamada > 0 Then ' si hay actividades sin programar
 
-                                    If CDbl(val_dat_View.ToTable.Rows(0)("duracion")) = 0 Then
+                                    If CDbl(val_dtv_actividades.ToTable.Rows(0)("duracion")) = 0 Then
                                         .a_dbl_duracion = (1 * p_dbl_duracion) / (val_dbl_Suma_ActividadProgamada)
 
                                     Else
@@ -424,7 +424,7 @@ Partial Public Class Programacion
                                         ' hours in proportion to that duration. Example: "2@2|3@1"
                                         ' with 6 h gives a sum of 3, so activity 2 gets 2 * 6 / 3
                                         ' = 4 h and activity 3 gets 1 * 6 / 3 = 2 h.
-                                        .a_dbl_duracion = (CDbl(val_dat_View.ToTable.Rows(0)("duracion")) * p_dbl_duracion) / val_dbl_Suma_ActividadProgamada
+                                        .a_dbl_duracion = (CDbl(val_dtv_actividades.ToTable.Rows(0)("duracion")) * p_dbl_duracion) / val_dbl_Suma_ActividadProgamada
 
                                     End If
 
@@ -433,7 +433,7 @@ Partial Public Class Programacion
                                 End If
                             Else
 
-                                .a_dbl_duracion = val_dat_View.ToTable.Rows(0)("duracion")
+                                .a_dbl_duracion = val_dtv_actividades.ToTable.Rows(0)("duracion")
 
                             End If
 
@@ -462,8 +462,8 @@ Partial Public Class Programacion
 
                         Else
 
-                            If val_dat_View.ToTable.Rows.Count > 0 Then
-                                .a_dat_desde_fh = val_dat_View.ToTable.Rows(0)("fecha_inicio")
+                            If val_dtv_actividades.ToTable.Rows.Count > 0 Then
+                                .a_dat_desde_fh = val_dtv_actividades.ToTable.Rows(0)("fecha_inicio")
                             End If
 
                         End If

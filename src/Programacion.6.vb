@@ -22,7 +22,7 @@ Partial Public Class Programacion
         Dim l_prog_anterior As New samm_datos.ort_programacion(p_int_idPROG, -1)
         Dim l_dt_PROG As DataTable = Nothing
         Dim l_dt_PROG_usuario As DataTable = Nothing
-        Dim l_int_cont_actividades As Double = 0
+        Dim l_dbl_horasSinDuracion As Double = 0
         Dim l_PROG As samm_datos.ort_programacion
         ' "0@0" stands for no activity and is treated as an empty list.
         If p_str_actividades = "0@0" Then p_str_actividades = ""
@@ -50,10 +50,10 @@ Partial Public Class Programacion
         If p_str_actividades.Contains("|") Then
             For Each l_id_actividad As String In p_str_actividades.Split("|")
                 l_dbl_duracionOTS += l_id_actividad.Split("@")(1)
-                If l_id_actividad.Split("@")(1) = 0 Then l_int_cont_actividades += 1
+                If l_id_actividad.Split("@")(1) = 0 Then l_dbl_horasSinDuracion += 1
             Next
             'calcula la duracion de las actividades que tienen valor cero 
-            l_int_cont_actividades *= p_dbl_duracion / p_str_actividades.Split("|").Length
+            l_dbl_horasSinDuracion *= p_dbl_duracion / p_str_actividades.Split("|").Length
         End If
 
         For Each l_id_ot As String In p_str_tecnicos.Split(",")
@@ -125,7 +125,7 @@ Partial Public Class Programacion
                                                 ' activity 5 gets 2 * (9 - 3) / 6 = 2, activity 7
                                                 ' gets 4 and activity 6 gets 9 / 3 = 3, for a total
                                                 ' of 9.
-                                                .a_dbl_duracion = l_actividad.Split("@")(1) * (p_dbl_duracion - l_int_cont_actividades) / l_dbl_duracionOTS
+                                                .a_dbl_duracion = l_actividad.Split("@")(1) * (p_dbl_duracion - l_dbl_horasSinDuracion) / l_dbl_duracionOTS
                                             End If
 
                                         Else 'si se edita por medio de la ot
