@@ -644,7 +644,7 @@ Partial Public Class Contrato
     ''' meter reading. Day-driven ones start from the earliest projected visit or the last
     ''' programming entry.
     ''' </summary>
-    Private Sub s_proyectarTempario(ByVal p_int_idEquipo As Integer, ByVal p_int_periodoHoras As Double, ByVal p_dbl_periodoDias As Double, ByVal p_dbl_promedio As Double, ByVal p_dat_fechaFin As Date, _
+    Private Sub s_proyectarTempario(ByVal p_int_idEquipo As Integer, ByVal p_dbl_periodoHoras As Double, ByVal p_dbl_periodoDias As Double, ByVal p_dbl_promedio As Double, ByVal p_dat_fechaFin As Date, _
                                     ByVal p_dbl_horometro As Double, ByVal p_int_idTempario As Integer, ByVal p_enu_modoAjuste As enu_modoAjuste, ByVal p_bln_manejaHorometro As Boolean, _
                                     ByVal p_bln_esCiclico As Boolean, ByVal p_idcontratoEquipo As Integer, ByVal p_bln_sombreado As Boolean, ByVal p_dtv_temparios As DataView)
         Dim dbl_horometro As Double
@@ -665,7 +665,7 @@ Partial Public Class Contrato
         Dim dat_limite As Date
 
         ' A service with both periods at zero projects nothing.
-        If p_dbl_periodoDias <> 0 Or p_int_periodoHoras <> 0 Then
+        If p_dbl_periodoDias <> 0 Or p_dbl_periodoHoras <> 0 Then
             obj_contratoEquipo = New cnt_contratoEquipo(p_idcontratoEquipo, -1)
             ' IIf evaluates both branches, so the last-reading lookup runs even for equipment
             ' without a meter.
@@ -673,7 +673,7 @@ Partial Public Class Contrato
             dat_fechaInicio = CDate(IIf(p_bln_manejaHorometro, Equipo.f_dat_fechaUltimaLectura(obj_contratoEquipo.a_int_id_equipo, obj_contratoEquipo.f_str_getEid()), m_dat_fecha))
             ' On a normal generation, day-driven services start at the contract-equipment start
             ' date instead of the last reading.
-            If Not m_bol_renovar AndAlso (p_dbl_periodoDias > p_int_periodoHoras And Not m_bol_actualizarVisitas) Then
+            If Not m_bol_renovar AndAlso (p_dbl_periodoDias > p_dbl_periodoHoras And Not m_bol_actualizarVisitas) Then
                 dat_fechaInicio = obj_contratoEquipo.a_dat_fecha_ff
             End If
 
@@ -681,7 +681,7 @@ Partial Public Class Contrato
             ' is why callers iterate a separate view of the same table.
             p_dtv_temparios.RowFilter = "id_equipo = " & p_int_idEquipo & " and id=" & p_int_idTempario
             str_periodoTomado = ""
-            dbl_periodo = f_dbl_calculaPeriodo(p_bln_manejaHorometro, p_dbl_periodoDias, p_int_periodoHoras, p_dbl_promedio, str_periodoTomado)
+            dbl_periodo = f_dbl_calculaPeriodo(p_bln_manejaHorometro, p_dbl_periodoDias, p_dbl_periodoHoras, p_dbl_promedio, str_periodoTomado)
             dat_fechaAnterior = dat_fecha
 
             ' Matches both "periodoHoras" and "periodohoras".
@@ -703,7 +703,7 @@ Partial Public Class Contrato
                     intV_divisores = Nothing
                 End If
                 dat_fecha = dat_fechaInicio
-                s_fechaYhorometroInicial(dbl_horometro, dat_fecha, p_enu_modoAjuste, CInt(p_int_periodoHoras), p_dbl_horometro, p_int_idTempario, obj_contratoEquipo.a_int_id_equipo, p_dbl_promedio, intV_divisores)
+                s_fechaYhorometroInicial(dbl_horometro, dat_fecha, p_enu_modoAjuste, CInt(p_dbl_periodoHoras), p_dbl_horometro, p_int_idTempario, obj_contratoEquipo.a_int_id_equipo, p_dbl_promedio, intV_divisores)
                 dat_fechaAnterior = dat_fecha
                 If p_bln_sombreado Then
                     ' If this service already has a visit that day, its exact time is reused so
