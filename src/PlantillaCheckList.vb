@@ -37,12 +37,12 @@ Public Class PlantillaCheckList
         End Using
 
         Dim l_fst_imagen As FileStream
-        Dim l_str_archivoD As Byte()
+        Dim l_bytV_archivo As Byte()
 
 
         l_fst_imagen = New FileStream(l_str_rutaCarpeta & l_str_nombreImagen, FileMode.Open)
-        ReDim l_str_archivoD(l_fst_imagen.Length)
-        l_fst_imagen.Read(l_str_archivoD, 0, System.Convert.ToInt32(l_fst_imagen.Length))
+        ReDim l_bytV_archivo(l_fst_imagen.Length)
+        l_fst_imagen.Read(l_bytV_archivo, 0, System.Convert.ToInt32(l_fst_imagen.Length))
         l_fst_imagen.Close()
         Dim l_obj_archivo As New samm_datos.gen_archivo(p_int_idUsuario)
 
@@ -810,12 +810,12 @@ Public Class PlantillaCheckList
         End Using
 
         Dim l_fst_imagen As FileStream
-        Dim l_str_archivoD As Byte()
+        Dim l_bytV_archivo As Byte()
 
 
         l_fst_imagen = New FileStream(l_str_rutaCarpeta & l_str_nombreImagen, FileMode.Open)
-        ReDim l_str_archivoD(l_fst_imagen.Length)
-        l_fst_imagen.Read(l_str_archivoD, 0, System.Convert.ToInt32(l_fst_imagen.Length))
+        ReDim l_bytV_archivo(l_fst_imagen.Length)
+        l_fst_imagen.Read(l_bytV_archivo, 0, System.Convert.ToInt32(l_fst_imagen.Length))
         l_fst_imagen.Close()
         Dim l_obj_archivo As New samm_datos.gen_archivo(p_int_idUsuario)
 

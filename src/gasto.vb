@@ -496,26 +496,26 @@ Public Class Gasto
     ''' fecha:16/04/2014 Completada: NO
     '''Descripcion:1.2 funcion para totalizar el items padre CATEGORI
     ''' </summary>
-    ''' <param name="p_dtt"></param>
+    ''' <param name="p_dtv"></param>
     ''' <param name="p_bln_planeado"></param>
     ''' <param name="p_int_idUsuario"></param>
     ''' <remarks></remarks>
-    Private Shared Sub s_totalCategoria(ByVal p_dtt As DataView, ByVal p_bln_planeado As Boolean, ByVal p_int_idUsuario As Integer)
+    Private Shared Sub s_totalCategoria(ByVal p_dtv As DataView, ByVal p_bln_planeado As Boolean, ByVal p_int_idUsuario As Integer)
         Dim l_doc_itemdocumento As doc_itemDocumento
         ' ToTable is taken once when the loop starts, so changing RowFilter inside does not
         ' alter the rows iterated. The view is left filtered when the method returns.
-        For Each l_dtr As DataRow In p_dtt.ToTable().Rows
+        For Each l_dtr As DataRow In p_dtv.ToTable().Rows
             ' Items with no parent are treated as categories. Each one that has children gets
             ' its cost and total replaced by the sum of its children, e.g. children of 30 and
             ' 20 give 50. Categories without children keep their stored values.
             If l_dtr("id_itemDocumento_superior") = 0 Then
                 l_doc_itemdocumento = New doc_itemDocumento(l_dtr("id"), p_int_idUsuario)
-                p_dtt.RowFilter = "id_itemDocumento_superior=" & l_dtr("id")
-                If p_dtt.ToTable().Rows.Count > 0 Then
+                p_dtv.RowFilter = "id_itemDocumento_superior=" & l_dtr("id")
+                If p_dtv.ToTable().Rows.Count > 0 Then
                     If p_bln_planeado Then
                         l_doc_itemdocumento.a_dbl_costoPlaneado = 0
                         l_doc_itemdocumento.a_dbl_totalPlaneado = 0
-                        For Each l_dtr2 As DataRow In p_dtt.ToTable().Rows
+                        For Each l_dtr2 As DataRow In p_dtv.ToTable().Rows
                             ' Child values come from the table passed in, so they are what was
                             ' read before this call, not what was saved during it.
                             l_doc_itemdocumento.a_dbl_costoPlaneado += l_dtr2("costoPlaneado")
@@ -526,7 +526,7 @@ Public Class Gasto
                     Else
                         l_doc_itemdocumento.a_dbl_costoEjecutado = 0
                         l_doc_itemdocumento.a_dbl_totalEjecutado = 0
-                        For Each l_dtr2 As DataRow In p_dtt.ToTable().Rows
+                        For Each l_dtr2 As DataRow In p_dtv.ToTable().Rows
                             l_doc_itemdocumento.a_dbl_costoEjecutado += l_dtr2("costoEjecutado")
                             l_doc_itemdocumento.a_dbl_totalEjecutado += l_dtr2("totalEjecutado")
 

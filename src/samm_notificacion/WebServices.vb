@@ -314,8 +314,8 @@ Public Class WebServices
             l_obj_ws.Headers("content-type") = "application/json; charset=utf-8"  ''confirma al APICliente que la entrada es Json
             l_obj_ws.Headers("authorization") = l_str_token ''esquema de seguridad
             Dim l_byt_databyte As Byte() = System.Text.Encoding.UTF8.GetBytes(l_str_body) '' Arma un byte
-            Dim l_lng_resultadoEnvio As Byte() = l_obj_ws.UploadData(New Uri(l_str_urlNuevo), "POST", l_byt_databyte)  '' consume el url cliente
-            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_lng_resultadoEnvio)
+            Dim l_bytV_respuesta As Byte() = l_obj_ws.UploadData(New Uri(l_str_urlNuevo), "POST", l_byt_databyte)  '' consume el url cliente
+            Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_bytV_respuesta)
             ' Every "[" and "]" is removed, inner ones too, e.g. [{"a":[1]}] becomes {"a":1}.
             Dim l_str_sincorchetes = l_str_RespuestaHTTP.Replace("[", "")
             l_str_sincorchetes = l_str_sincorchetes.Replace("]", "")
@@ -332,8 +332,8 @@ Public Class WebServices
                 l_obj_ws.Headers("content-type") = "application/json; charset=utf-8"  ''confirma al APICliente que la entrada es Json
                 l_obj_ws.Headers("authorization") = l_str_token ''esquema de seguridad
                 Dim l_byt_databyte As Byte() = System.Text.Encoding.UTF8.GetBytes(l_str_body) '' Arma un byte
-                Dim l_lng_resultadoEnvio As Byte() = l_obj_ws.UploadData(New Uri(l_str_urlNuevo), "POST", l_byt_databyte)  '' consume el url cliente
-                Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_lng_resultadoEnvio)
+                Dim l_bytV_respuesta As Byte() = l_obj_ws.UploadData(New Uri(l_str_urlNuevo), "POST", l_byt_databyte)  '' consume el url cliente
+                Dim l_str_RespuestaHTTP As String = System.Text.Encoding.UTF8.GetString(l_bytV_respuesta)
                 Dim l_str_sincorchetes = l_str_RespuestaHTTP.Replace("[", "")
                 l_str_sincorchetes = l_str_sincorchetes.Replace("]", "")
                 l_str_JsonRespuesta = l_str_sincorchetes
