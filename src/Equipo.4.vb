@@ -460,8 +460,8 @@ Partial Public Class Equipo
                                                     capadatos.samm_datos.Quavavan.f_str_fechaBD(Now()), "", _
                                                     "id,id_contrato", "")
         Dim obj_contratoEquipo As capadatos.samm_datos.cnt_contratoEquipo
-        For Each int_contratoEquipo As DataRow In dtt_contratos.Rows
-            obj_contratoEquipo = New capadatos.samm_datos.cnt_contratoEquipo(int_contratoEquipo("id"), -1)
+        For Each drw_contratoEquipo As DataRow In dtt_contratos.Rows
+            obj_contratoEquipo = New capadatos.samm_datos.cnt_contratoEquipo(drw_contratoEquipo("id"), -1)
             Dim bln_porTrabajo As Boolean = _
                 New capadatos.samm_datos.cnt_contratoDetalleVisita( _
                                             obj_contratoEquipo.a_int_id_contratoDetalleVisita, -1).a_bol_porTrabajo
@@ -470,7 +470,7 @@ Partial Public Class Equipo
                     ' Only the part of the uid before the first underscore is passed.
                     Contrato.s_ajustarCronograma(obj_contratoEquipo, p_int_idUsuario, True, -1, _
                                                  p_objEquipo.f_str_getUid.Split("_"c)(0), "", p_objEquipo.f_str_getEid, _
-                                                 (New capadatos.samm_datos.cnt_contrato(int_contratoEquipo("id_contrato"), -1)).f_str_getEid)
+                                                 (New capadatos.samm_datos.cnt_contrato(drw_contratoEquipo("id_contrato"), -1)).f_str_getEid)
                 Catch ex As Exception
                     ' Each contract is tried on its own. An exception's message is appended and
                     ' the loop goes on, so the caller gets every failure in one string.

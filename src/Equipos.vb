@@ -236,7 +236,7 @@ Partial Public Class Equipo
     Public Shared Function f_str_registrarOverhall(ByVal p_id_equipo As Integer, p_int_idOT As Integer, ByVal p_bol_afectaProyeccion As Boolean, p_bol_reparacion As Boolean, ByVal p_bol_reiniciarHorometro As Boolean, ByVal p_dbl_horometroActual As Double, ByVal p_dbl_horometroNuevo As Double, ByVal p_dat_fecha As Date, ByVal p_str_observaciones As String, ByVal p_int_idUsuario As Integer, ByVal p_str_uid As String, ByVal p_str_eid As String)
         Dim db As Database = conexion.CrearBaseDatos(New capadatos.samm_datos.conexion().f_str_cadenaConexion())
         Dim dba_ejecutor As DbConnection, str_resultado As String = ""
-        Dim dtr_transaccion As DbTransaction, obj_equipo As equ_equipo
+        Dim trn_transaccion As DbTransaction, obj_equipo As equ_equipo
         obj_equipo = New equ_equipo(p_id_equipo, p_int_idUsuario)
         Dim obj_traza As New equ_trazabilidad(obj_equipo.f_int_getIdUsuarioModifico), obj_overHall As New capadatos.samm_datos.equ_overhall(obj_equipo.f_int_getIdUsuarioModifico())
         Dim obj_trazaOriginal As New capadatos.samm_datos.equ_trazabilidad(obj_equipo.f_int_getIdUsuarioModifico())
@@ -305,27 +305,27 @@ Partial Public Class Equipo
             dba_ejecutor.Open()
             ' The equipment, closed cycle, traces and overhaul are written in one transaction. Any
             ' failure rolls everything back, and the exception message becomes the result.
-            dtr_transaccion = dba_ejecutor.BeginTransaction()
+            trn_transaccion = dba_ejecutor.BeginTransaction()
             Try
-                obj_equipo.f_strActualizar(dtr_transaccion)
-                obj_cicloActual.f_strActualizar(dtr_transaccion)
-                obj_trazaOriginal.f_strInsertar(p_str_uid, p_str_eid, dtr_transaccion)
+                obj_equipo.f_strActualizar(trn_transaccion)
+                obj_cicloActual.f_strActualizar(trn_transaccion)
+                obj_trazaOriginal.f_strInsertar(p_str_uid, p_str_eid, trn_transaccion)
                 ' The new cycle and its trace are inserted only on a reset. Without a reset the
                 ' current cycle is still closed and the pre-change trace is still written.
                 If p_bol_reiniciarHorometro Then
-                    obj_cicloNuevo.f_strInsertar(p_str_uid, p_str_eid, dtr_transaccion)
+                    obj_cicloNuevo.f_strInsertar(p_str_uid, p_str_eid, trn_transaccion)
                     ' The new cycle's id exists only after its insert, so the cycle must be
                     ' inserted before this trace is linked to it.
                     obj_traza.a_int_id_cicloHorometro = obj_cicloNuevo.a_int_id
-                    obj_traza.f_strInsertar(p_str_uid, p_str_eid, dtr_transaccion)
+                    obj_traza.f_strInsertar(p_str_uid, p_str_eid, trn_transaccion)
                 End If
                 If p_bol_reparacion Then
-                    obj_overHall.f_strInsertar(p_str_uid, p_str_eid, dtr_transaccion)
+                    obj_overHall.f_strInsertar(p_str_uid, p_str_eid, trn_transaccion)
                 End If
-                dtr_transaccion.Commit()
+                trn_transaccion.Commit()
             Catch ex As Exception
                 Try
-                    dtr_transaccion.Rollback()
+                    trn_transaccion.Rollback()
                     str_resultado = ex.Message
                 Catch ex1 As Exception
                     str_resultado = "Rollback Exception Type: " & ex1.GetType.ToString()

@@ -232,8 +232,8 @@ Public Class Tercero
 		If p_int_idJefeAnterior = 0 Then Exit Sub
 		Dim l_dtt_contactos As DataTable = capadatos.samm_datos.ter_contacto.f_dttter_contactos("active=1 and id_usuario=" & p_int_idJefeAnterior, "", "id,id_tercero", p_str_eid)
 		For Each l_con_r As DataRow In l_dtt_contactos.Rows
-			For Each p_str_contacto As DataRow In p_dtt_contactos.Rows
-				If l_con_r("id_tercero") = p_str_contacto("id_tercero") Then
+			For Each l_dtr_contacto As DataRow In p_dtt_contactos.Rows
+				If l_con_r("id_tercero") = l_dtr_contacto("id_tercero") Then
 					Dim l_con_contactoAntiguo As New capadatos.samm_datos.ter_contacto(CInt(l_con_r("id")), p_int_idUsuario)
 					l_con_contactoAntiguo.a_bol_active = False
 					l_con_contactoAntiguo.f_strActivar(Nothing)

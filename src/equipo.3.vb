@@ -541,7 +541,7 @@ Partial Public Class Equipo
     Public Shared Function f_str_ajustarVisitasSegunParametro(ByVal t_obj_traz As equ_trazabilidad,
                                                           ByVal t_obj_equipo As equ_equipo,
                                                           ByVal p_int_idUsuario As Integer) As String
-        Dim bol_resultadoAjuste As String = ""
+        Dim str_resultadoAjuste As String = ""
         Dim str_param As String
         Dim bol_esUltimaVistaSalida As Boolean
         str_param = Aplicacion.f_str_parametroGeneral(enu_config.actualizarVisitas.ToString, "con", t_obj_equipo.f_str_getEid)
@@ -575,13 +575,13 @@ Partial Public Class Equipo
                         bol_esUltimaVistaSalida = True
                     End If
                     If bol_esUltimaVistaSalida Then
-                        bol_resultadoAjuste = str_ajustarCronograma(t_obj_equipo, p_int_idUsuario, 0)
+                        str_resultadoAjuste = str_ajustarCronograma(t_obj_equipo, p_int_idUsuario, 0)
                         Exit For
                     End If
                 Next
             End If
         End If
-        Return bol_resultadoAjuste
+        Return str_resultadoAjuste
     End Function
 
 
