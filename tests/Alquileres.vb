@@ -1006,10 +1006,10 @@ Public Class Alquileres
         Dim l_int_rs As Integer = f_int_movimiento(True, f_dat(5, 20))
         ' Dos equipos reservados en este alquiler, uno de ellos también en otro; y 10 andamios reservados.
         Dim l_intV_equipos As Integer() = {f_int_eq("C1", 0), f_int_eq("C2", 0)}
-        Dim l_intV_lineas As New List(Of Integer)
+        Dim l_intL_lineas As New List(Of Integer)
         For Each l_int_equipo As Integer In l_intV_equipos
-            l_intV_lineas.Add(f_int_linea(m_int_alq, l_int_equipo, 100, New Date(1900, 1, 1), 1, m_int_suc))
-            s_enlace(l_int_rs, l_intV_lineas.Last, l_int_catalogo + 1000000, 1)
+            l_intL_lineas.Add(f_int_linea(m_int_alq, l_int_equipo, 100, New Date(1900, 1, 1), 1, m_int_suc))
+            s_enlace(l_int_rs, l_intL_lineas.Last, l_int_catalogo + 1000000, 1)
             s_traza(l_int_equipo, l_int_rs)
         Next
         Dim l_int_reservaOtro As Integer = f_int_linea(l_int_otro, l_intV_equipos(0), 100, New Date(1900, 1, 1), 1, m_int_suc)
@@ -1018,7 +1018,7 @@ Public Class Alquileres
 
         s_ok(doc_Alquiler.f_str_EjecReservarNoserializados(New doc_documento(l_int_rs, c_int_u), m_int_alq, c_str_uid, f_dat(5, 20), c_str_eid, c_int_u))
 
-        s_cuenta(2, "equ_detalleAlquiler where estadoalquiler=2 and detalleAlquiler_codigo='ALQ' and fechaDespacho_ff='2025-05-20' and id in (" & String.Join(",", l_intV_lineas) & ")")
+        s_cuenta(2, "equ_detalleAlquiler where estadoalquiler=2 and detalleAlquiler_codigo='ALQ' and fechaDespacho_ff='2025-05-20' and id in (" & String.Join(",", l_intL_lineas) & ")")
         s_cuenta(1, "equ_detalleAlquiler where estadoalquiler=2 and cantidadAlquilada=10 and fechaDespacho_ff='2025-05-20' and id=" & l_int_lineaElemento)
         ' La reserva del mismo equipo en el otro alquiler queda perdida.
         Dim l_obj_perdida As New equ_detalleAlquiler(l_int_reservaOtro, c_int_u)

@@ -1024,7 +1024,7 @@ Public Class Equipos
         dtt = f_dtt_preguntasDe(int_lista, "cat_atributo_atributo like '%batería - %'")
         Assert.Equal("Marca batería - 1,Carga batería - 1,Marca batería - 2,Carga batería - 2", f_str_unir(dtt, Function(r) r("cat_atributo_atributo").ToString))
         ' La copia 1 se pregunta con una o dos baterías; la 2 solo con dos.
-        Dim f_str_opcionesDe = Function(p_int As Integer) f_str_unir(cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_atributo=" & p_int, "id_opcionAtributo", "id_opcionAtributo", "01"), Function(r) r(0).ToString)
+        Dim f_str_opcionesDe = Function(p_int_idAtributo As Integer) f_str_unir(cat_atributo_opcionAtributo.f_dttcat_atributo_opcionAtributos("id_atributo=" & p_int_idAtributo, "id_opcionAtributo", "id_opcionAtributo", "01"), Function(r) r(0).ToString)
         Assert.Equal(f_str_unir(dtt_cuantas, Function(r) r("id").ToString), f_str_opcionesDe(CInt(dtt.Rows(0)("id_atributo"))))
         Assert.Equal(dtt_cuantas.Rows(1)("id").ToString, f_str_opcionesDe(CInt(dtt.Rows(2)("id_atributo"))))
         Assert.Equal("Llena - 1,Baja - 1", f_str_unir(f_dtt_opcionesDe(CInt(dtt.Rows(1)("id_atributo"))), Function(r) r("opcionAtributo").ToString))

@@ -114,10 +114,10 @@ Public Class Reportes
         Dim e As New escenario
         Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
         Dim l_int_a3 As Integer = Programaciones.f_int_actividad("Limpieza")
-        Dim f_obj_fila As Func(Of Integer, Integer, ort_programacion) = Function(t, a) New ort_programacion(CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Select("id_usuario=" & t & " and [id_catalogo.actividad]=" & a)(0)("id")), 1)
+        Dim f_obj_programacion As Func(Of Integer, Integer, ort_programacion) = Function(t, a) New ort_programacion(CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Select("id_usuario=" & t & " and [id_catalogo.actividad]=" & a)(0)("id")), 1)
 
         ' Una actividad nueva de 2 h cabe en las 6 h de cada técnico: las demás se encogen 6/8.
-        Dim l_str_avisos As String = Reporte.f_str_agregarActividades(f_obj_fila(e.t1, e.a1), l_int_a3 & "@2", False, 0, e.inicio, e.reportador, c_str_eid, c_str_uid)
+        Dim l_str_avisos As String = Reporte.f_str_agregarActividades(f_obj_programacion(e.t1, e.a1), l_int_a3 & "@2", False, 0, e.inicio, e.reportador, c_str_eid, c_str_uid)
         Assert.Equal("", l_str_avisos)
         Assert.Equal({"0@3", "3@1.5", "4.5@1.5", "0@3", "3@1.5", "4.5@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
         Assert.Equal({6.0, 3.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
@@ -128,9 +128,9 @@ Public Class Reportes
         l_dtt_tiempos.Columns.Add("id_catalogoActividad", GetType(Integer))
         l_dtt_tiempos.Columns.Add("hasta_h", GetType(Date))
         l_dtt_tiempos.Columns.Add("cantidad", GetType(Double))
-        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a1).a_int_id, e.a1, New Date(1900, 1, 1, 10, 0, 0), 0)
-        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a2).a_int_id, e.a2, New Date(1900, 1, 1, 11, 0, 0), 0)
-        Assert.Equal("", Reporte.f_str_guardarTiempos(f_obj_fila(e.t1, e.a1), l_dtt_tiempos, e.inicio, e.reportador, c_str_eid, c_str_uid, False))
+        l_dtt_tiempos.Rows.Add(f_obj_programacion(e.t1, e.a1).a_int_id, e.a1, New Date(1900, 1, 1, 10, 0, 0), 0)
+        l_dtt_tiempos.Rows.Add(f_obj_programacion(e.t1, e.a2).a_int_id, e.a2, New Date(1900, 1, 1, 11, 0, 0), 0)
+        Assert.Equal("", Reporte.f_str_guardarTiempos(f_obj_programacion(e.t1, e.a1), l_dtt_tiempos, e.inicio, e.reportador, c_str_eid, c_str_uid, False))
         Assert.Equal({"0@2", "2@1", "4.5@1.5", "0@2", "2@1", "4.5@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
         Assert.Equal({4.0, 2.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
 
@@ -138,14 +138,14 @@ Public Class Reportes
         l_dtt_tiempos = New DataTable
         l_dtt_tiempos.Columns.Add("id", GetType(Integer))
         l_dtt_tiempos.Columns.Add("id_catalogoActividad", GetType(Integer))
-        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a1).a_int_id, e.a1)
-        l_dtt_tiempos.Rows.Add(f_obj_fila(e.t1, e.a2).a_int_id, e.a2)
-        Assert.Equal("", Reporte.f_str_quitarActividad(f_obj_fila(e.t1, e.a1), l_dtt_tiempos, 1, e.inicio.AddHours(2), e.reportador, c_str_eid, c_str_uid))
+        l_dtt_tiempos.Rows.Add(f_obj_programacion(e.t1, e.a1).a_int_id, e.a1)
+        l_dtt_tiempos.Rows.Add(f_obj_programacion(e.t1, e.a2).a_int_id, e.a2)
+        Assert.Equal("", Reporte.f_str_quitarActividad(f_obj_programacion(e.t1, e.a1), l_dtt_tiempos, 1, e.inicio.AddHours(2), e.reportador, c_str_eid, c_str_uid))
         Assert.Equal({"0@2", "2@1.5", "0@2", "2@1.5"}, f_strV_horas(l_obj_reporte.a_int_id, e.inicio))
         Assert.Equal({4.0, 0.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
 
         ' Alargar una actividad que ya tienen los técnicos suma las horas a sus filas sin fallar.
-        Assert.Equal("", Reporte.f_str_agregarActividades(f_obj_fila(e.t1, e.a1), e.a1 & "@0", True, 2, e.inicio, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal("", Reporte.f_str_agregarActividades(f_obj_programacion(e.t1, e.a1), e.a1 & "@0", True, 2, e.inicio, e.reportador, c_str_eid, c_str_uid))
         Assert.Equal({8.0, 0.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
     End Sub
 
@@ -203,8 +203,8 @@ Public Class Reportes
         Assert.Equal("", Reporte.f_str_EliminarOTenREporte(l_obj_reporte.a_int_id, l_int_ot2, e.reportador, c_str_eid, c_str_uid, False))
         Assert.Equal(0, f_dtt_reportadas(l_obj_reporte.a_int_id).Rows.Cast(Of DataRow).Count(Function(r) CInt(r("id_documento.ot")) = l_int_ot2))
         Assert.Equal({0.0}, f_dblV_ejecutado(l_int_ot2, e.a1))
-        Dim l_str_ot As Func(Of Integer, String) = Function(i) "OT-" & New doc_documento(i, 1).a_int_documento_numero & " "
-        Assert.Equal(l_str_ot(l_int_ot1), New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_str_reporteTecnico)
+        Dim l_fun_textoOT As Func(Of Integer, String) = Function(i) "OT-" & New doc_documento(i, 1).a_int_documento_numero & " "
+        Assert.Equal(l_fun_textoOT(l_int_ot1), New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_str_reporteTecnico)
 
         ' Pasar el reporte a otra OT del mismo equipo lleva todas sus actividades y la pone en curso.
         Dim l_int_prog As Integer = CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Rows(0)("id"))
@@ -212,7 +212,7 @@ Public Class Reportes
         Assert.True(f_dtt_reportadas(l_obj_reporte.a_int_id).Rows.Cast(Of DataRow).All(Function(r) CInt(r("id_documento.ot")) = l_int_ot3))
         Assert.Equal({8.0, 4.0}, f_dblV_ejecutado(l_int_ot3, e.a1, e.a2))
         Assert.Equal(23, New doc_documento(l_int_ot3, 1).a_int_id_estadoTipoDocumento)
-        Assert.Equal(l_str_ot(l_int_ot3), New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_str_reporteTecnico)
+        Assert.Equal(l_fun_textoOT(l_int_ot3), New ort_reporteTecnico(l_obj_reporte.a_int_id, 1).a_str_reporteTecnico)
         ' A una OT de otro equipo no se puede pasar.
         Assert.Equal("equipoDistinto", Reporte.f_str_editarOTenReporte(l_int_prog, e.ot, e.reportador, c_str_eid, c_str_uid))
     End Sub
