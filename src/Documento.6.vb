@@ -149,11 +149,7 @@ Partial Public Class Documento
 					l_obj_detalleALQ.a_dat_fechaDespacho_ff = #1/1/1900#
 					ls_msg &= l_obj_detalleALQ.f_strActualizar(Nothing)
 
-			End Select
-
-			' This runs for the same row and uses the objects built from it. A row in state 3 has
-			' its return reverted to state 2 / ALQ and its return date reset.
-			Select Case CInt(l_dr_itemALQ("equ_detalleAlquiler_estadoalquiler"))
+				' A row in state 3 has its return reverted to state 2 / ALQ and its return date reset.
 				Case doc_Alquiler.enu_estadoEquipo.devuelto
 					'Revierto la devolucion de los equipos retomados
 					l_obj_ItemALQ.a_bol_active = False
