@@ -15,7 +15,6 @@ Namespace samm_datos
     ''' </summary>
     Public MustInherit Class registro
 
-        Private Const c_str_fechaVacia As String = "1900-01-01"
         Private Shared ReadOnly s_strV_estandar As String() = {"id", "eid", "uid", "active", "fechacreacion", "fechamodificacion", "id_usuario_creo", "id_usuario_modifico"}
         Private Shared ReadOnly s_dat_fechaVacia As New Date(1900, 1, 1)
         Private Shared ReadOnly s_objV_bloqueo As New Object
