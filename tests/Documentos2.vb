@@ -887,7 +887,7 @@ Public Class Documentos2
         Assert.False(Documento.f_bln_puedeCancelar(l_obj_doc))
         ' La solicitud padre se puede cancelar si sus demás hijas están canceladas.
         Assert.True(Documento.f_bol_puedeCancelarPadre(l_obj_doc.a_int_id))
-        Dim l_int_otraOT As Integer = f_int_documento(2, l_int_sub, 21, "OT", 3, l_obj_sol.a_int_id)
+        f_int_documento(2, l_int_sub, 21, "OT", 3, l_obj_sol.a_int_id)
         Assert.False(Documento.f_bol_puedeCancelarPadre(l_obj_doc.a_int_id))
         Assert.False(Documento.f_bol_puedeCancelarPadre(l_int_nieta))
 
