@@ -107,7 +107,7 @@ Partial Public Class Contrato
                                 ' inactive.
                                 str_err += obj_contrato1.f_strActualizar()
 
-                                If CDate(obj_contrato1.a_dat_fecha_ff) <= CDate(dtFin) And CDate(obj_contrato1.a_dat_fecha_ff) >= CDate(dtInicio) Then
+                                If obj_contrato1.a_dat_fecha_ff <= dtFin And obj_contrato1.a_dat_fecha_ff >= dtInicio Then
                                 Else
                                     obj_contrato1.a_bol_active = False
                                     obj_contrato1.f_strActivar()
@@ -131,7 +131,7 @@ Partial Public Class Contrato
                             ' selected date.
                             obj_contrato1.a_dat_fecha_ff = p_dat_fechaSeleccionada
                             str_err += obj_contrato1.f_strActualizar()
-                            If CDate(obj_contrato1.a_dat_fecha_ff) <= CDate(dtFin) And CDate(obj_contrato1.a_dat_fecha_ff) >= CDate(dtInicio) Then
+                            If obj_contrato1.a_dat_fecha_ff <= dtFin And obj_contrato1.a_dat_fecha_ff >= dtInicio Then
                             Else
                                 obj_contrato1.a_bol_active = False
                                 obj_contrato1.f_strActivar()
@@ -172,7 +172,7 @@ Partial Public Class Contrato
                                     obj_contrato1.a_dat_fecha_ff = DateAdd(DateInterval.Day, int_dias, obj_contrato1.a_dat_fecha_ff)
                                     str_err += obj_contrato1.f_strActualizar()
 
-                                    If CDate(obj_contrato1.a_dat_fecha_ff) <= CDate(dtFin) And CDate(obj_contrato1.a_dat_fecha_ff) >= CDate(dtInicio) Then
+                                    If obj_contrato1.a_dat_fecha_ff <= dtFin And obj_contrato1.a_dat_fecha_ff >= dtInicio Then
                                     Else
                                         obj_contrato1.a_bol_active = False
                                         obj_contrato1.f_strActivar()
@@ -186,7 +186,7 @@ Partial Public Class Contrato
                     obj_visita.a_dat_fecha_ff = p_dat_fechaSeleccionada
                     ' A single move outside the contract range is refused rather than saved and
                     ' deactivated.
-                    If CDate(obj_visita.a_dat_fecha_ff) <= CDate(dtFin) And CDate(obj_visita.a_dat_fecha_ff) >= CDate(dtInicio) Then
+                    If obj_visita.a_dat_fecha_ff <= dtFin And obj_visita.a_dat_fecha_ff >= dtInicio Then
                         str_err += obj_visita.f_strActualizar()
                     Else
                         str_err = "visitaFueraRangoContrato"
@@ -446,7 +446,7 @@ Partial Public Class Contrato
                 ' Readings are projected only for metered equipment with a current reading;
                 ' otherwise they are left unset.
                 If Not row("horometro").GetType().ToString = "System.DBNull" AndAlso CBool(row("manejahorometro")) Then
-                    If CDate(dat_Fecha) <> CDate(fechaAnterior) Then 'Se calcula en visita inicial
+                    If dat_Fecha <> fechaAnterior Then 'Se calcula en visita inicial
                         ' Example: reading 1200 at 8 h/day, base 1 March, visit 15 March gives
                         ' 1200 + 8 × 14 = 1312.
                         obj_visita.a_dbl_horometro = CDbl(row("horometro")) + CDbl(row("promedio")) * _
@@ -492,7 +492,7 @@ Partial Public Class Contrato
                     obj_visita.a_dat_fecha_ff = dat_Fecha
 
                     If Not row("horometro").GetType().ToString = "System.DBNull" AndAlso CBool(row("manejahorometro")) Then
-                        If CDate(dat_Fecha) <> CDate(fechaAnterior) Then
+                        If dat_Fecha <> fechaAnterior Then
                             obj_visita.a_dbl_horometro = CDbl(row("horometro")) + CDbl(row("promedio")) * _
                                                     DateDiff(DateInterval.Day, fechaAnterior, dat_Fecha, _
                                                             FirstDayOfWeek.Sunday, FirstWeekOfYear.Jan1)

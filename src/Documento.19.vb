@@ -311,7 +311,7 @@ Partial Public Class Documento
 
         For Each a_dtr_item In a_dtt_items.Rows
             If CType(a_dtr_item("id_catalogo"), Integer) > 0 Then
-                a_dtv_itemsComparacion.RowFilter = "id_catalogo=" & CStr(CType(a_dtr_item("id_catalogo"), Integer))
+                a_dtv_itemsComparacion.RowFilter = "id_catalogo=" & CType(a_dtr_item("id_catalogo"), Integer)
                 ' Only items whose catalog also appears in the comparison document are replicated,
                 ' and rows with id_catalogo 0 never are.
                 If a_dtv_itemsComparacion.ToTable().Rows.Count > 0 Then

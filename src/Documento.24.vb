@@ -221,7 +221,7 @@ Partial Public Class Documento
         Dim l_doc_Actual As DataTable = samm_datos.doc_documento.f_dttdoc_documentos("id=" & P_int_docActual & " ", , "id_subtipoDocumento as subtipoDocActual", p_eid)
         If l_doc_Actual.Rows.Count > 0 Then
             l_dtr_registro = l_doc_Actual.Rows(l_doc_Actual.Rows.Count - 1)
-            Dim l_int_subtipoDocumento As Integer = CInt(CStr(l_dtr_registro("subtipodocactual")))
+            Dim l_int_subtipoDocumento As Integer = CInt(l_dtr_registro("subtipodocactual"))
             l_dtt_doc = samm_datos.tablas.f_dtt_ejecutarcomando("select id_subtipoDocumento_origen from doc_subtipolectura where id_subtipoDocumento =" & l_int_subtipoDocumento & " and active=1")
             If l_dtt_doc.Rows.Count <> 0 Then
                 l_bol_tieneParciales = True

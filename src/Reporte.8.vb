@@ -355,7 +355,7 @@ Partial Public Class Reporte
         Dim obj_estadoTipoDocumento_destino = New samm_datos.doc_estadoTipoDocumento(sellario.Documento.f_int_estadoDocumento(p_str_codigoEstado, enu_tipoDocumento.ot, p_str_eid), p_int_usuario)
         ' The state only moves forward. With a current order of 3, a target of order 5 is applied,
         ' while a target of 3 or lower leaves the state unchanged and returns an empty message.
-        If CInt(obj_estadoTipoDocumento_original.a_int_orden) < CType(obj_estadoTipoDocumento_destino.a_int_orden, Integer) Then
+        If obj_estadoTipoDocumento_original.a_int_orden < obj_estadoTipoDocumento_destino.a_int_orden Then
             r_str_mensaje = obj_documento.f_str_cambiarEstadoDocumento(obj_ot_original, obj_estadoTipoDocumento_destino.a_int_id, p_str_eid, p_str_uid, p_int_usuario, p_str_eid, p_str_eid, "", Date.MinValue, True, Nothing, Nothing, Nothing)
         End If
         Return r_str_mensaje
