@@ -244,15 +244,12 @@ Partial Public Class Documento
     Dim v_int_idEstado_nuevo As Integer
     Dim v_dtr_dr As DataRow
     Dim v_obj_item As doc_itemDocumento
-    Dim v_obj_respuesta As String
     Dim v_obj_entrada As doc_documento_entrada
     Dim v_dtt_bodega As DataTable
     Dim v_obj_catalogoBodega As cat_catalogo_bodega
-    Dim v_dtr_prog As DataTable
     Dim v_dr_dr As DataRow
     Dim v_obj_documento As doc_documento
 
-    v_dtr_prog = Nothing
     v_int_idEstado_nuevo = f_int_estadoDocumento("CER", enu_estadoTipoDocumento.recibido, p_str_eid)
     If v_str_resultado = "" Then
       'Almacena la bodega seleccionada en el item
@@ -283,9 +280,8 @@ Partial Public Class Documento
             v_obj_documento = v_obj_entrada
             ' The state change works on a doc_documento variable. The result is copied back so the
             ' typed variable refers to the object left after the call.
-            v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
+            v_str_resultado = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
             v_obj_entrada = v_obj_documento
-            v_str_resultado = v_obj_respuesta
 
             If v_str_resultado = "" Then
               For Each v_dr_dr In p_dtt.Rows
@@ -308,9 +304,8 @@ Partial Public Class Documento
               If New doc_documento(p_idOC, 0).a_int_id_estadoTipoDocumento <> v_int_idEstado_nuevo AndAlso (doc_itemDocumento.f_dttdoc_itemDocumentos("id_documento=" & v_obj_OC.a_int_id & " and cantidadplaneado>cantidadejecutado", , "id", p_str_eid).Rows.Count = 0) Then
                 'Cambia el estado de la OC
                 v_obj_documento = v_obj_OC
-                v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
+                v_str_resultado = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
                 v_obj_OC = v_obj_documento
-                v_str_resultado = v_obj_respuesta
               End If
 
             End If
@@ -336,7 +331,6 @@ Partial Public Class Documento
     Dim v_int_idEstado_nuevo As Integer
     Dim v_dtr_dr As DataRow
     Dim v_obj_item As doc_itemDocumento
-    Dim v_obj_respuesta As String
     Dim v_obj_salida As doc_documento_salida
     Dim v_dtt_transiciones As DataTable
     Dim v_obj_documento As doc_documento
@@ -372,9 +366,8 @@ Partial Public Class Documento
             End If
             'Cambia el estado de la salida
             v_obj_documento = v_obj_salida
-            v_obj_respuesta = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
+            v_str_resultado = New Documento().f_str_cambiarEstadoDocumento(v_obj_documento, v_int_idEstado_nuevo, p_str_eid, p_str_uid, p_idUsuario, p_str_eid, p_str_eid)
             v_obj_salida = v_obj_documento
-            v_str_resultado = v_obj_respuesta
 
             ' Details are refreshed for the parent work order only when the requisition has one.
             ' Both refreshes append their messages after the state change result.

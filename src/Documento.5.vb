@@ -40,7 +40,6 @@ Partial Public Class Documento
         Dim l_str_eidEstadoActual As String = l_obj_estado.f_str_getEid()
         Dim l_dtt_detallesAlquiler As DataTable = Nothing
         Dim l_int_idAlquiler As Integer = 0
-        Dim l_bol_movioIventario As Integer = 0
 
         Dim l_str_SPFinal As String = ""
         Dim l_str_validacion As String
@@ -165,7 +164,6 @@ Partial Public Class Documento
             ' p_bol_afectarInventario set.
             If f_bol_validarBodegas(p_obj_documento, p_eid, p_int_idUsuario, l_str_retorno) Then
                 'crea trazas ejecutadas y planeadas 
-                l_bol_movioIventario = 1
 
                 ' Transfers run the origin leg as an exit (True) before the destination leg as an
                 ' entry (False). Each leg runs after the warehouse items of that side are updated.

@@ -409,8 +409,6 @@ Partial Public Class Programacion
                                                 ByVal p_int_usuario As Integer, ByVal p_int_actividad As Integer, ByVal p_int_reporte As Integer, _
                                                 ByVal p_str_licencia As String) As String
 
-        Dim _int_nuevoId As String = ""
-
         Dim _obj_programacion As New samm_datos.ort_programacion(p_int_usuario)
 
         _obj_programacion.a_int_id_catalogo_actividad = p_int_actividad
@@ -423,9 +421,7 @@ Partial Public Class Programacion
         _obj_programacion.a_int_id_tipoProgramacion = enu_tipoProgramacion.reporte_tecnico
         _obj_programacion.a_int_id_usuario = p_int_usuario
 
-        _int_nuevoId = _obj_programacion.f_strInsertar(p_str_licencia, "01")
-
-        Return _int_nuevoId
+        Return _obj_programacion.f_strInsertar(p_str_licencia, "01")
 
     End Function
 

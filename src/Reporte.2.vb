@@ -385,7 +385,6 @@ Partial Public Class Reporte
     Private Shared Function f_dtt_reorganizarFechas(ByVal p_dtt_GrillaATabla As DataTable, ByVal p_dat_fechaInicio As Date) As DataTable
         Dim l_dtt_RTabla As DataTable = p_dtt_GrillaATabla
         l_dtt_RTabla.Columns.Add("desde_fh", GetType(Date))
-        Dim l_dtv_RVista As New DataView(l_dtt_RTabla)
         Dim l_int_Contador As Integer = 0
         ' The first row starts at the given date. Its end is that day at the hasta_h hour and
         ' minute. When the end hour is earlier than the start hour the end moves to the next day,

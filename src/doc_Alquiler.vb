@@ -477,19 +477,17 @@ Public Class doc_Alquiler
         Dim sucursal As ter_sucursal
         Dim obj_Traza As equ_trazabilidad
         Dim itemDocumento As doc_itemDocumento
-        Dim arrity_itemdoc As String
         Dim fi As DataRow
         Dim dtt_tarifas As DataTable
         str_mensaje = ""
         int_ot = 0
         obj_doc_documento_salida = Nothing
-        ' Tariffs are collected across all units and registered once after the loop. Each one
-        ' needs the id of the detail line created for its unit.
-        arrity_itemdoc = "0"
         itemDocumento = New doc_itemDocumento(p_str_eid)
         int_idSucursal = 0
         obj_Traza = Nothing
         dtt_hijo = Nothing
+        ' Tariffs are collected across all units and registered once after the loop. Each one
+        ' needs the id of the detail line created for its unit.
         dtt_tarifas = New DataTable
         dtt_tarifas.Columns.Add("id_itemdocumento")
         dtt_tarifas.Columns.Add("id_detallealquiler")
