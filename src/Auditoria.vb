@@ -78,7 +78,7 @@ Public Class Auditoria
     ''' <summary>
     ''' Función que devuelve las sesiones activas
     ''' </summary>
-    ''' <returns>Un datataste con las sesiones activas</returns>
+    ''' <returns>Un DataTable con las sesiones activas</returns>
     Public Shared Function f_dttsesionesActivas()
         Return capadatos.samm_datos.auditoria.f_dtt_sesiones_activas()
     End Function

@@ -501,12 +501,12 @@ Public Class Seguridad
         ' Create a new TripleDES service provider
         Dim tdes_Provider As New TripleDESCryptoServiceProvider()
 
-        ' The ICryptTransform interface uses the TripleDES
-        ' crpyto provider along with encryption key and init vector
+        ' The ICryptoTransform interface uses the TripleDES
+        ' crypto provider along with encryption key and init vector
         ' information
         Dim cryptoTransform As ICryptoTransform
 
-        ' Declare a new Md5HashProvider to generate Hash value
+        ' Declare a new MD5CryptoServiceProvider to generate Hash value
         Dim hash_md5 As New MD5CryptoServiceProvider()
 
         ' Populate the encryption key
@@ -545,12 +545,12 @@ Public Class Seguridad
     Public Shared Function f_str_encSerial(ByVal p_str_texto As String, ByVal p_str_llave As String) As String
         Dim tdes_Provider As New TripleDESCryptoServiceProvider()
 
-        ' The ICryptTransform interface uses the TripleDES
-        ' crpyto provider along with encryption key and init vector
+        ' The ICryptoTransform interface uses the TripleDES
+        ' crypto provider along with encryption key and init vector
         ' information
         Dim cryptoTransform As ICryptoTransform
 
-        ' Declare a new Md5HashProvider to generate Hash value
+        ' Declare a new MD5CryptoServiceProvider to generate Hash value
         Dim hash_md5 As New MD5CryptoServiceProvider()
 
         ' Populate the encryption key
