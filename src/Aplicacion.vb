@@ -816,7 +816,6 @@ Public Class Aplicacion
                 Dim doc_documento As New doc_documento_solicitud(p_int_idRegistro, -1)
                 Dim equ_equipo As New equ_equipo(doc_documento.a_int_id_equipo, -1)
 
-                'Caso 154987
                 col_propiedades.Add("equ_equipo@" & doc_documento.a_int_id_equipo & "@0@" & equ_equipo.a_str_equipo & "@" & enu_relacion.asociado)
                 'Se agrega los items de la catalogo equipo OT
                 col_propiedades.Add("cat_catalogo_equipo@" & equ_equipo.a_int_id_catalogo_equipo & "@0@" & New cat_catalogo_equipo(equ_equipo.a_int_id_catalogo_equipo, -1).a_str_catalogo_equipo & "@" & enu_relacion.asociado)
@@ -838,7 +837,6 @@ Public Class Aplicacion
                 Dim doc_documento As New doc_documento_cotizacion(p_int_idRegistro, -1)
                 Dim equ_equipo As New equ_equipo(doc_documento.a_int_id_equipo, -1)
 
-                'Caso 154987
                 col_propiedades.Add("equ_equipo@" & doc_documento.a_int_id_equipo & "@0@" & equ_equipo.a_str_equipo & "@" & enu_relacion.asociado)
                 'Se agrega los items de la catalogo equipo OT
                 col_propiedades.Add("cat_catalogo_equipo@" & equ_equipo.a_int_id_catalogo_equipo & "@0@" & New cat_catalogo_equipo(equ_equipo.a_int_id_catalogo_equipo, -1).a_str_catalogo_equipo & "@" & enu_relacion.asociado)
@@ -906,7 +904,7 @@ Public Class Aplicacion
     End Function
 
     ' TRAE LOS COMENTARIOS DE LOS DOCUMENTOS INCLUYENDO LOS DE COMPRAS
-    ' 15.07.14 caso 115833
+    ' 15.07.14
     Public Shared Function f_dtt_comentarios(p_int_idDocumento As Integer, p_str_eid As String) As DataTable
         ' Sorted by newest change, then by id. A parent id of 0 becomes the comment's own id,
         ' so a root comment and its replies share one grouping value. Columns are aliased to
@@ -1299,7 +1297,7 @@ Public Class Aplicacion
         Return bol_existeColumna
     End Function
 
-    ' Restaurar objeto caso 105622
+    ' Restaurar objeto
     ' 15.06.15
     ' ------------------------------------------------------------------------------------------
     ' 17.06.27 Se le adicionó un rollback al error de eliminación (caso OT y solicitud 122236)
@@ -1431,7 +1429,7 @@ Public Class Aplicacion
 
     ' Determina si el usuario tiene un contacto asociado
     ' ------------------------------------------------------------------------------------------------------------------
-    ' 15.03.03 caso 81259
+    ' 15.03.03
     ' 16.03.04 se quita la busqueda de la tabla contable
     ' ------------------------------------------------------------------------------------------------------------------
     Public Shared Function f_bol_usuarioHijo(p_int_id As Integer) As Boolean
@@ -1479,7 +1477,6 @@ Public Class Aplicacion
 
             End If
 
-            ' BLOQUE INTRODUCIDO EN EL CASO 83849, CON EL IDSAM => GAP 0
             If p_str_columna.StartsWith("id_") AndAlso p_str_columna.Split("_").Length = 3 Then
                 ' Three-part "id_" keys return here even when the lookup misses, so the later
                 ' fallbacks never apply to them.
