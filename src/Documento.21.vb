@@ -9,8 +9,8 @@ Partial Public Class Documento
 
     Public Shared Function f_str_crearDocumentoCotizacion(ByVal p_int_iddocPadre As Integer, ByVal documento_cotizacion As String, ByVal version As String, ByVal validez As String, ByVal contacto As String, ByVal cargo As String, ByVal email As String, ByVal encabezado As String, ByVal condiciones As String, ByVal notas As String, ByVal esAIU As String, ByVal porcentajeA As String, ByVal porcentajeI As String, ByVal porcentajeU As String, ByVal valorA As String, ByVal valorI As String, ByVal valorU As String, ByVal id_sucursal As String, ByVal id_equipo As String, ByVal id_usuario_asesor As String, ByVal documento_codigo As String, ByVal documento_numero As String, ByVal prefijo As String, ByVal subtotal As String, ByVal descuento As String, ByVal iva As String, ByVal total As String, ByVal trm As String, ByVal fecha_fh As String, ByVal fechaSugerida_fh As String, ByVal fechaCierre_ff As String, ByVal fechaLimite_fh As String, ByVal id_subTipoDocumento As String, ByVal id_tercero_cliente As String, ByVal id_documento As String, ByVal id_tercero_proveedor As String, ByVal id_prioridadDocumento As String, ByVal id_moneda As String, ByVal id_estadoTipoDocumento As String, ByVal id_motivoEstado As String, ByVal ids_contactos As String, ByVal p_int_idUsuario As Integer, ByVal p_str_eid As String, ByVal p_str_uid As String)
         Dim v_obj_doc_documento_cotizacion As New doc_documento_cotizacion(p_int_idUsuario)
-        ' Read before any field is assigned, so this is the team a fresh object starts with; the
-        ' check after saving uses it to see whether a team was set from the form.
+        ' Read before any field is assigned, so this is the equipment a fresh object starts with; the
+        ' check after saving uses it to see whether equipment was set from the form.
         Dim v_int_id_equipoAnterior As Integer = v_obj_doc_documento_cotizacion.a_int_id_equipo
         Dim v_str_resultado As String = ""
         Dim v_enu_replicarItems As enu_replicarItems

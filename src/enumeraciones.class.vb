@@ -140,7 +140,7 @@ Public Enum enu_tipoMovimientoALQ
     reservado = 0
     ''' <summary>
     ''' Defined from enu_tipoTraza.alquiler rather than a literal, so renumbering that member
-    ''' silently changes this one too. Both are 6 now.
+    ''' silently changes this one too. Both are 6.
     ''' </summary>
     movimiento = enu_tipoTraza.alquiler ' 6
     ''' <summary>
