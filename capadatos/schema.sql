@@ -2755,7 +2755,7 @@ INSERT INTO gen_config (eid, modulo, config, Valor) VALUES
   ('01', 'documentos', 'CotClientesAsociados', '0'), ('01', 'documentos', 'usarSoporteItem', '0'),
   ('01', 'documentos', 'usarRecordatorio', '0'), ('01', 'documentos', 'encabezadoPreliquidacion', ''),
   ('01', 'documentos', 'costearValorIngreso', '0'), ('01', 'documentos', 'crearDocAtributoObligatorio', '0'),
-  -- ots: el horario de programación (inicio antes que fin: Documento.4.vb los toma por posición),
+  -- ots: el horario de programación (inicio antes que fin: Documento.ConfiguracionEstados.vb los toma por posición),
   -- la preliquidación del schema para cliente, distribuidor y fabricante, sin recargos ni horario
   -- nocturno (HoraFinNocturno, el que rutinas toma cuando falta), cobro de actividades por hora.
   ('01', 'ots', 'horaInicioProgramacion', '08:00'), ('01', 'ots', 'horaFinProgramacion', '18:00'),
@@ -2785,7 +2785,7 @@ INSERT INTO gen_config (eid, modulo, config, Valor) VALUES
 -- Filas de referencia, procedimientos y funciones de cada área.
 
 -- Documentos.
--- Al guardar ítems, un tipo que no puede ser ni mayor ni menor exige la cantidad de la línea padre (Documento.18.vb):
+-- Al guardar ítems, un tipo que no puede ser ni mayor ni menor exige la cantidad de la línea padre (Documento.GuardadoDetalle.vb):
 -- los tipos de documento admiten cualquier cantidad.
 UPDATE doc_tipoDocumento SET puedeSerMayor = 1, puedeSerMenor = 1;
 -- Tipos de catálogo con los ids de enu_tipoCatalogo: el costeo, el cobro, las garantías y el

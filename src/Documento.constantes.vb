@@ -1,5 +1,5 @@
 ''' <summary>
-''' Tipos de documento que Documento.24.vb compara con a_int_id_tipodocumento (valores de enu_tipoDocumento).
+''' Tipos de documento que Documento.GuardadoItem.vb compara con a_int_id_tipodocumento (valores de enu_tipoDocumento).
 ''' </summary>
 Partial Public Class Documento
     Public Const p_k_enu_tipoDocumento_solicitud As Integer = enu_tipoDocumento.solicitud

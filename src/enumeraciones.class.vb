@@ -23,9 +23,9 @@ Public Enum enu_tipoCatalogo
     Otros = 6
     ''' <summary>Alias de Actividades.</summary>
     Actividad = Actividades
-    ''' <summary>Alias de Repuestos (Documento.10.vb recostea los repuestos desde inventario).</summary>
+    ''' <summary>Alias de Repuestos (Documento.Recosteo.vb recostea los repuestos desde inventario).</summary>
     repuesto = Repuestos
-    ''' <summary>Alias de Temparios (Documento.24.vb compara el tipo 4 con el tempario).</summary>
+    ''' <summary>Alias de Temparios (Documento.GuardadoItem.vb compara el tipo 4 con el tempario).</summary>
     Tempario = Temparios
     ''' <summary>Alias de Productos.</summary>
     PRODUCTO = Productos
@@ -404,21 +404,21 @@ Public Enum enu_tipoProgramacion
     aplazada = 4
     cancelada = 5
     reportada = 6
-    ''' <summary>Alias de ot_asignada: Programacion.7.vb crea las programaciones de técnico con tipo 3.</summary>
+    ''' <summary>Alias de ot_asignada: Programacion.ProgramacionMasiva.vb crea las programaciones de técnico con tipo 3.</summary>
     ProgramacionTecnico = ot_asignada
     ''' <summary>Alias de ot_asignada: las programaciones de una OT se guardan con tipo 3.</summary>
     ProgramacionOT = ot_asignada
-    ''' <summary>Alias de ot_asignada: al editar, Programacion.4.vb guarda tipo 3 y valida cruces contra programada.</summary>
+    ''' <summary>Alias de ot_asignada: al editar, Programacion.EdicionYGrupos.vb guarda tipo 3 y valida cruces contra programada.</summary>
     programada = ot_asignada
-    ''' <summary>Alias de aplazada: la programación vieja que se mueve queda aplazada (Programacion.5.vb, tipo 4).</summary>
+    ''' <summary>Alias de aplazada: la programación vieja que se mueve queda aplazada (Programacion.ProgramacionIndividual.vb, tipo 4).</summary>
     Aplazamiento = aplazada
     ''' <summary>Alias de reportada: los reportes técnicos se programan con tipo 6.</summary>
     reporte_tecnico = reportada
-    ''' <summary>Alias de no_disponible: al editar se validan cruces contra reprogramada y programada, como "2,3" en Programacion.5/.6; f_dtt_generarGrupoProgramacion lo agrupa como los no disponibles de f_dtt_infoProgramaciones.</summary>
+    ''' <summary>Alias de no_disponible: al editar se validan cruces contra reprogramada y programada, como "2,3" en Programacion.ProgramacionIndividual.vb y Programacion.EdicionMasiva.vb; f_dtt_generarGrupoProgramacion lo agrupa como los no disponibles de f_dtt_infoProgramaciones.</summary>
     reprogramada = no_disponible
     ''' <summary>Alias de disponible: el tercer tipo del tablero que f_dtt_generarGrupoProgramacion crea (bloque que solo se cruza con otros iguales).</summary>
     incapacitada = disponible
-    ''' <summary>Alias de no_disponible: Programacion.7.vb valida cruces contra ProgramacionTecnico y Planificacion, como "2,3" en Programacion.6.vb.</summary>
+    ''' <summary>Alias de no_disponible: Programacion.ProgramacionMasiva.vb valida cruces contra ProgramacionTecnico y Planificacion, como "2,3" en Programacion.EdicionMasiva.vb.</summary>
     Planificacion = no_disponible
     ''' <summary>Alias de ot_asignada: la programación automática promedia las programaciones del técnico en las OT.</summary>
     Programado = ot_asignada
@@ -1124,7 +1124,7 @@ Public Enum enu_tipoDocumento
     ''' Zero is the default of an unassigned variable, so an unset document type reads as gas_gasto.
     ''' </summary>
     gas_gasto = 0
-    ' Este orden de declaración hace que ToString (Mono) siga dando ot, solicitud, entrada, salida, ordenCompra y alquiler, que Documento.15.vb, Documento.22.vb, Seguridad.vb y Aplicacion.vb concatenan como nombres de tabla.
+    ' Este orden de declaración hace que ToString (Mono) siga dando ot, solicitud, entrada, salida, ordenCompra y alquiler, que Documento.ItemsEntregaRecepcion.vb, Documento.CreacionEntrada.vb, Seguridad.vb y Aplicacion.vb concatenan como nombres de tabla.
     ''' <summary>Alias de ot.</summary>
     ordenTrabajo = ot
     ''' <summary>Alias de ordenCompra: lo recostea f_str_recostear con p_bol_ordenCompra.</summary>
