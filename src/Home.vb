@@ -180,8 +180,8 @@ Public Class Home
                                                 , ByVal t_str_preferenciaGrafica As String, COL_IDUSUARIO As String, ByVal eid As String) As DataTable
 
         Dim t_dtt_resultado As New DataTable
-        Dim t_dat_fecha1 As String
-        Dim t_dat_fecha2 As String
+        Dim t_str_fecha1 As String
+        Dim t_str_fecha2 As String
 
         t_dtt_resultado.Columns.Add("link")
         t_dtt_resultado.Columns.Add("texto")
@@ -215,20 +215,20 @@ Public Class Home
                             t_str_filtroC = t_str_filtroC & t_str_campo & "='" & Format(t_dtr_fila.Item(t_str_campo), "yyyyMMdd HH") & ":" & Format(t_dtr_fila.Item(t_str_campo), "mm") & ":" & Format(t_dtr_fila.Item(t_str_campo), "ss") & "'"
                         Else
                             If t_dtr_fila.Item(t_str_campo).ToString.Length = 23 Then
-                                t_dat_fecha1 = t_dtr_fila.Item(t_str_campo).ToString.Substring(6, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(0, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(3, 2)
-                                t_dat_fecha2 = t_dtr_fila.Item(t_str_campo).ToString.Substring(19, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(13, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(16, 2)
-                                If CInt(t_dat_fecha2.Substring(0, 4)) < 1901 Then
+                                t_str_fecha1 = t_dtr_fila.Item(t_str_campo).ToString.Substring(6, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(0, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(3, 2)
+                                t_str_fecha2 = t_dtr_fila.Item(t_str_campo).ToString.Substring(19, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(13, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(16, 2)
+                                If CInt(t_str_fecha2.Substring(0, 4)) < 1901 Then
                                     t_str_filtroC = t_str_filtroC & t_str_campo & "='19000101 00:00'"
                                 Else
-                                    t_str_filtroC = t_str_filtroC & t_str_campo & ">='" & t_dat_fecha2 & "' and " & t_str_campo & "<'" & t_dat_fecha1 & "'"
+                                    t_str_filtroC = t_str_filtroC & t_str_campo & ">='" & t_str_fecha2 & "' and " & t_str_campo & "<'" & t_str_fecha1 & "'"
                                 End If
                             ElseIf t_dtr_fila.Item(t_str_campo).ToString.Length = 35 Then
-                                t_dat_fecha1 = t_dtr_fila.Item(t_str_campo).ToString.Substring(6, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(0, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(3, 2) & " " & t_dtr_fila.Item(t_str_campo).ToString.Substring(11, 2) & ":" & t_dtr_fila.Item(t_str_campo).ToString.Substring(14, 2) & ":00"
-                                t_dat_fecha2 = t_dtr_fila.Item(t_str_campo).ToString.Substring(25, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(19, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(22, 2) & " " & t_dtr_fila.Item(t_str_campo).ToString.Substring(30, 2) & ":" & t_dtr_fila.Item(t_str_campo).ToString.Substring(33, 2) & ":00"
-                                If CInt(t_dat_fecha2.Substring(0, 4)) < 1901 Then
+                                t_str_fecha1 = t_dtr_fila.Item(t_str_campo).ToString.Substring(6, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(0, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(3, 2) & " " & t_dtr_fila.Item(t_str_campo).ToString.Substring(11, 2) & ":" & t_dtr_fila.Item(t_str_campo).ToString.Substring(14, 2) & ":00"
+                                t_str_fecha2 = t_dtr_fila.Item(t_str_campo).ToString.Substring(25, 4) & t_dtr_fila.Item(t_str_campo).ToString.Substring(19, 2) & t_dtr_fila.Item(t_str_campo).ToString.Substring(22, 2) & " " & t_dtr_fila.Item(t_str_campo).ToString.Substring(30, 2) & ":" & t_dtr_fila.Item(t_str_campo).ToString.Substring(33, 2) & ":00"
+                                If CInt(t_str_fecha2.Substring(0, 4)) < 1901 Then
                                     t_str_filtroC = t_str_filtroC & t_str_campo & "='19000101 00:00'"
                                 Else
-                                    t_str_filtroC = t_str_filtroC & t_str_campo & ">='" & t_dat_fecha2 & "' and " & t_str_campo & "<'" & t_dat_fecha1 & "'"
+                                    t_str_filtroC = t_str_filtroC & t_str_campo & ">='" & t_str_fecha2 & "' and " & t_str_campo & "<'" & t_str_fecha1 & "'"
                                 End If
                             End If
                         End If
