@@ -260,8 +260,9 @@ Public Class Notificaciones
 
             ' Una regla sin destinatarios no envía: el detalle del registro lo dice.
             l_obj_doc.a_int_id_estadoTipoDocumento = 23
-            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario))
+            Dim l_str_resultado As String = New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario)
             l_dtt_detalle = f_dtt_detalleEnvio(l_int_idReglaVacia)
+            Assert.Equal(l_dtt_detalle.Rows(0)("detalleRegistroEnvio").ToString, l_str_resultado)
             Assert.False(CBool(l_dtt_detalle.Rows(0)("enviado")))
             Assert.Contains(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "correo_sinEmailDestinatario"), l_dtt_detalle.Rows(0)("detalleRegistroEnvio").ToString)
             Assert.Contains("El correo no tiene destinatarios válidos", l_dtt_detalle.Rows(0)("detalleRegistroEnvio").ToString)
@@ -330,6 +331,13 @@ Public Class Notificaciones
             Assert.Equal(2, l_dtt_detalle.Rows.Count)
             Assert.Contains(Aplicacion.f_str_textoRecurso("res_etiquetas_gen", "correo_contieneEspacios"), l_dtt_detalle.Rows(1)("detalleRegistroEnvio").ToString)
             Assert.Equal(f_str_correo("autor"), f_str_campo(f_strL_correosApi().Last(), "Para"))
+
+            ' Sin correos dados la respuesta va a los cargos de la regla, sin responder a.
+            Dim l_int_idCargo As Integer = f_int_cargo()
+            f_int_usuario("cargo", l_int_idCargo)
+            tablas.f_dtt_ejecutarcomando("insert into seg_cargo_enviocorreo (eid, id_cargo, id_envioCorreo) values ('01', " & l_int_idCargo & ", " & l_int_idRegla & ")")
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarRespuestaComentario(l_obj_comentario, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario))
+            Assert.Equal(f_str_correo("cargo"), f_str_campo(f_strL_correosApi().Last(), "Para"))
         Finally
             s_borrarReglas(l_int_idRegla)
         End Try
@@ -374,6 +382,28 @@ Public Class Notificaciones
             Assert.Equal({f_str_correo("clienteA"), f_str_correo("clienteB")}, l_strL.Select(Function(c) f_str_campo(c, "Para")).ToArray())
             Assert.All(l_strL, Sub(c) Assert.Equal("gsuite", f_str_campo(c, "Canal")))
             Assert.Contains("Le enviamos una notificación sobre su alquiler de equipos.", l_strL(1))
+        Finally
+            s_borrarReglas(l_int_idRegla)
+        End Try
+    End Sub
+
+    ''' <summary>Otra regla sobre la vista de alquileres va a sus cargos y a su correo adicional, cuyo filtro lleva un nombre con comilla.</summary>
+    <Fact>
+    Public Sub COR_3_otraReglaDeAlquileresVaASusDestinatarios()
+        s_sesion(1)
+        Dim l_int_idCargo As Integer = f_int_cargo()
+        f_int_usuario("ana", l_int_idCargo)
+        Dim l_int_idUsuario As Integer = f_int_usuario("alquileres")
+        Dim l_int_idRegla As Integer = f_int_regla("4_cambioEstado", "Aviso [prefijo]-[documento_numero] " & m_str_marca, "v_notificacionAlquiler", {l_int_idCargo},
+                                                   p_int_idRemitente:=f_int_remitente("avisos@sellario.test", "127.0.0.1"), p_str_correoAdicional:="ter_tercero|tercero=''[tercero]*''")
+        Dim l_int_alquiler As Integer = f_int_alquiler(f_str_correo("cliente"))
+        tablas.f_dtt_ejecutarcomando("update ter_tercero set tercero = 'O''Brien " & m_str_marca & "' where id = (select id_tercero_cliente from doc_documento where id = " & l_int_alquiler & ")")
+        Try
+            Dim l_obj_correo As New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid)
+            Dim l_dtr_regla As DataRow = gen_envioCorreo.f_dttgen_envioCorreos("id = " & l_int_idRegla, "", "id,envioCorreo,estrategia,envioCorreo_codigo,tabla,id_reporte,correoAdicional,plantillaAdjunto,id_remitenteCorreo,gen_remitenteCorreo_esGSuite", Datos.c_str_eid).Rows(0)
+            Dim l_int_idRegistro As Integer = f_int_registrarEnvio(l_obj_correo, l_dtr_regla, {l_int_alquiler}, 0, l_int_idUsuario)
+            Assert.Equal("", f_str_notificarAlquiler(l_obj_correo, l_dtr_regla, l_int_alquiler, l_int_idRegistro, l_int_idUsuario))
+            Assert.Equal(f_str_correo("ana") & "," & f_str_correo("cliente"), f_str_campo(f_strL_correosApi().Single(), "Para"))
         Finally
             s_borrarReglas(l_int_idRegla)
         End Try
@@ -561,7 +591,8 @@ Public Class Notificaciones
         Dim l_int_idRegla As Integer = f_int_regla("2_programacion", "Programación [programacion]", "ort_programacion", {}, p_int_idReporte:=7,
                                                    p_str_plantillaAdjunto:="citaProgramacion.ics", p_str_correoAdicional:="seg_usuario|id=[id_usuario]*")
         Try
-            Dim l_dat_inicio As Date = Now.Date.AddDays(30).AddHours(8)
+            ' Termina a las 20:00, que en UTC ya es el día siguiente.
+            Dim l_dat_inicio As Date = Now.Date.AddDays(30).AddHours(17)
             Assert.Equal(0, Programacion.f_bln_agregarProgramacionUnitaria(l_obj_ot.a_int_id, String.Join(",", l_intV_tecnicos), l_dat_inicio, 3, "Cambio de aceite", "", l_int_idUsuario,
                                                                             Datos.c_str_uid, Datos.c_str_eid, Web.HttpContext.Current.Server.MapPath("../../archivos/temp/"), ""))
 
@@ -578,6 +609,7 @@ Public Class Notificaciones
                 ' La cita de calendario del técnico y el reporte que escribió info_sammWeb.asmx.
                 Dim l_str_cita As String = File.ReadAllText(Path.Combine(l_str_carpeta, "citaProgramacion_" & l_int_idProg & "_" & l_intV_tecnicos(i) & ".ics"))
                 Assert.Contains("DTSTART:" & l_dat_inicio.ToString("yyyyMMdd") & "T" & l_dat_inicio.AddHours(5).ToString("HH") & "0000Z", l_str_cita)
+                Assert.Contains("DTEND:" & l_dat_inicio.AddHours(8).ToString("yyyyMMdd") & "T" & l_dat_inicio.AddHours(8).ToString("HH") & "0000Z", l_str_cita)
                 Assert.Contains("SUMMARY:Mantenimiento " & m_str_marca, l_str_cita)
                 Assert.Contains("LOCATION:Calle 5 # 10-20", l_str_cita)
                 Assert.Contains("Registro " & l_int_idProg, File.ReadAllText(Path.Combine(l_str_carpeta, "reporte_7_" & l_int_idProg & ".txt")))
@@ -623,7 +655,7 @@ Public Class Notificaciones
                                           f_int_regla("4_sinPlantilla", "Sin plantilla " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion),
                                           f_int_regla("4_cambioEstado", "Enviado " & m_str_marca, "doc_documento", {l_int_idCargo}, 42, enu_subTipoDocumento.cotizacion)}
         Try
-            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, f_int_usuario("envia")))
+            Dim l_str_resultado As String = New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_enviarCorreoconAdjunto(l_obj_doc, Datos.c_str_eid, Datos.c_str_uid, f_int_usuario("envia"))
 
             Assert.Equal({"Enviado " & m_str_marca}, f_strL_correosApi().Select(Function(c) f_str_campo(c, "Asunto")).ToArray())
             Dim l_dtr_sinDestinatarios As DataRow = f_dtt_detalleEnvio(l_intV_reglas(0)).Rows(0)
@@ -638,6 +670,8 @@ Public Class Notificaciones
             Assert.True(CBool(l_dtr_enviado("enviado")))
             Assert.Equal(f_str_correo("ana"), l_dtr_enviado("email"))
             Assert.Equal("", l_dtr_enviado("detalleRegistroEnvio").ToString)
+            ' Quien envía recibe los errores de las reglas que no salieron.
+            Assert.Equal(l_dtr_sinDestinatarios("detalleRegistroEnvio").ToString & l_dtr_sinPlantilla("detalleRegistroEnvio").ToString, l_str_resultado)
         Finally
             s_borrarReglas(l_intV_reglas)
         End Try

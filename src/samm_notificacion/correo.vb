@@ -219,9 +219,9 @@ Namespace samm_notificacion
 
             If l_str_archivo <> "" Then
                 l_str_archivo = l_str_archivo.Replace("[DESCRIPCION]", l_dtr_fila("comentario"))
-                l_str_archivo = l_str_archivo.Replace("[DTFIN]", Format(l_date_fin, "yyyy") + Format(l_date_fin, "MM") + Format(l_date_fin, "dd"))
+                l_str_archivo = l_str_archivo.Replace("[DTFIN]", Format(l_date_fin.AddHours(5), "yyyy") + Format(l_date_fin.AddHours(5), "MM") + Format(l_date_fin.AddHours(5), "dd"))
                 l_str_archivo = l_str_archivo.Replace("[HRFIN]", Format(l_date_fin.AddHours(5), "HH") + Format(l_date_fin, "mm") + Format(l_date_fin, "ss"))
-                l_str_archivo = l_str_archivo.Replace("[DTINICIO]", Format(l_date_inicioServicio, "yyyy") + Format(l_date_inicioServicio, "MM") + Format(l_date_inicioServicio, "dd"))
+                l_str_archivo = l_str_archivo.Replace("[DTINICIO]", Format(l_date_inicioServicio.AddHours(5), "yyyy") + Format(l_date_inicioServicio.AddHours(5), "MM") + Format(l_date_inicioServicio.AddHours(5), "dd"))
                 l_str_archivo = l_str_archivo.Replace("[HRINICIO]", Format(l_date_inicioServicio.AddHours(5), "HH") + Format(l_date_inicioServicio, "mm") + Format(l_date_inicioServicio, "ss"))
                 l_str_archivo = l_str_archivo.Replace("[UBICACION]", l_obj_otDocumento.a_str_direccionUbicacion)
                 l_str_archivo = l_str_archivo.Replace("[PRIORIDAD]", CStr(IIf(New doc_prioridadDocumento(l_obj_otDocumento.a_int_id_prioridadDocumento, 0).a_str_prioridadDocumento_codigo = "ALTA", "1", "0")))
@@ -295,6 +295,7 @@ Namespace samm_notificacion
             Dim l_obj_correoModel As CorreoModel
             Dim l_dtt_datosPrincipal, l_dtt_registroEnvio As DataTable
             Dim l_str_textoError As String = ""
+            Dim l_str_erroresReglas As String = ""
             Dim l_bol_correoEnviado As Boolean
             Dim l_lst_archivosAdjunto As List(Of ArchivosCorreoModel)
             m_int_idUsuarioActual = p_int_usuarioActual
@@ -493,9 +494,10 @@ Namespace samm_notificacion
                         l_bol_correoEnviado = True
                     End If
                     Me.f_str_actualizarDetalleRegistroEnvio(p_int_idPrincipal, l_dtt_registroEnvio.Rows(0)("id"), l_str_textoError, l_bol_correoEnviado, False, p_int_usuarioActual, p_str_eid)
+                    If Not l_bol_correoEnviado Then l_str_erroresReglas &= l_str_textoError
                 End If
             Next
-            Return ""
+            Return l_str_erroresReglas
         End Function
 
         Private Function f_str_envioCorreoXReglaXRegla(p_dtr_envios As DataRow, p_int_idPrincipal As Integer, p_str_carpetaTemp As String,
@@ -636,7 +638,7 @@ Namespace samm_notificacion
                     Dim l_str_errorEnvio As String = ""
                     If l_str_plantilla <> "" Then
                         l_obj_correoModel.m_str_cuerpo = l_str_plantilla
-                        l_obj_correoModel.m_strV_destinatarios.AddRange(l_dtt_datosPrincipal.Rows(0)("email_tercero").ToString.Split(","))
+                        l_obj_correoModel.m_strV_destinatarios.AddRange(l_str_destinatarios.TrimEnd(","c).Split(","))
                         l_obj_correoModel.m_dtr_envioCorreo = p_dtr_envios
                         l_obj_correoModel.m_dtt_datos = l_dtt_datosPrincipal
                         l_obj_correoModel.m_msg_mail = l_msg_mail
@@ -706,7 +708,7 @@ Namespace samm_notificacion
         Public Function f_str_enviarRespuestaComentario(p_obj_documento As doc_documentoComentario, p_str_eid As String, p_str_uid As String, p_int_usuarioActual As Integer, Optional p_dtt_correos As DataTable = Nothing) As String
             Dim l_obj_dtt_datosxEnviar As DataTable
             l_obj_dtt_datosxEnviar = capadatos.samm_datos.gen_envioCorreo.f_dttgen_envioCorreos("estrategia>0 and envioCorreo_codigo like '" & 8 & "_%'", "", "id,envioCorreo,estrategia,envioCorreo_codigo,tabla,id_reporte,correoAdicional,plantillaAdjunto,id_remitenteCorreo,gen_remitenteCorreo_esGSuite", p_str_eid)
-            Return Me.f_str_envioCorreoXRegla(l_obj_dtt_datosxEnviar, p_obj_documento.a_int_id, HttpContext.Current.Server.MapPath("../../archivos/temp/"), p_str_eid, p_str_uid, p_int_usuarioActual, Nothing, Nothing, Nothing, p_dtt_correos, p_dtt_correos.Rows(0)("email"))
+            Return Me.f_str_envioCorreoXRegla(l_obj_dtt_datosxEnviar, p_obj_documento.a_int_id, HttpContext.Current.Server.MapPath("../../archivos/temp/"), p_str_eid, p_str_uid, p_int_usuarioActual, Nothing, Nothing, Nothing, p_dtt_correos, If(p_dtt_correos Is Nothing, "", p_dtt_correos.Rows(0)("email")))
         End Function
         'Para enviar OTROS CORREOS o el CAMBIO DE ESTADO.
         Public Function f_str_enviarCorreoCambioEstado(p_obj_documento As doc_documento, p_str_eid As String,
@@ -808,7 +810,8 @@ Namespace samm_notificacion
 
                     If p_dtt_datos.Columns.Contains(l_str_matchValue) Then
                         If Not Miscelanea.f_bol_esDBNULL(p_dtt_datos.Rows(0)(l_str_matchValue).GetType) Then
-                            p_str_texto = p_str_texto.Replace(m.Value + p_str_caracterEspecial, CStr(p_dtt_datos.Rows(0)(l_str_matchValue)))
+                            ' A value followed by the special character goes into a SQL filter, so its quotes are doubled.
+                            p_str_texto = p_str_texto.Replace(m.Value + p_str_caracterEspecial, CStr(IIf(p_str_caracterEspecial = "", p_dtt_datos.Rows(0)(l_str_matchValue), CStr(p_dtt_datos.Rows(0)(l_str_matchValue)).Replace("'", "''"))))
                         End If
                     End If
 
