@@ -143,7 +143,7 @@ Partial Public Class Documento
 
         Dim l_str_sql As String = ""
 
-        Dim l_dtt_atributosOrigen As DataTable = doc_subtipoDocumento_atributo.f_dttdoc_subtipoDocumento_atributos("[id_subtipoDocumento]=" & p_obj_documento_destino.a_int_id_subtipoDocumento & "or [id_subtipoDocumento]=" & p_obj_documento_origen.a_int_id_subtipoDocumento & " and cat_atributo_esVariable=0 and active=1", "id_atributo", "id_atributo,id_subtipoDocumento", p_str_eid)
+        Dim l_dtt_atributosOrigen As DataTable = doc_subtipoDocumento_atributo.f_dttdoc_subtipoDocumento_atributos("([id_subtipoDocumento]=" & p_obj_documento_destino.a_int_id_subtipoDocumento & " or [id_subtipoDocumento]=" & p_obj_documento_origen.a_int_id_subtipoDocumento & ") and cat_atributo_esVariable=0 and active=1", "id_atributo", "id_atributo,id_subtipoDocumento", p_str_eid)
         Dim l_dtt_atributosDocumento As DataTable = doc_documentoAtributo.f_dttdoc_documentoAtributos("active = 1 and id_documento=" & p_obj_documento_origen.a_int_id, "", "id,id_atributo", p_str_eid)
 
         Dim l_doc_documentoAtributo As doc_documentoAtributo

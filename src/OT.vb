@@ -30,13 +30,13 @@ Public Class OT
         Dim l_str_validacionDocumentosHijos As String
         Dim l_str_validacionHorometro As String
         Dim l_str_validacionProgramacion As String
-        Dim l_str_codValidacion As String
+        Dim l_lst_codValidacion As List(Of String)
         Dim l_str_validacionEvaluaciones As String
         Dim validacionIndividual As String
 
         ' The cierreOT setting is read for the OT's own eid, so each company can enable a
         ' different set of checks.
-        l_str_codValidacion = Aplicacion.f_str_parametroGeneral(enu_config.cierreOT.ToString, "ots", p_obj_OT.f_str_getEid())
+        l_lst_codValidacion = Aplicacion.f_str_parametroGeneral(enu_config.cierreOT.ToString, "ots", p_obj_OT.f_str_getEid()).Replace(" ", "").Split(",").ToList()
         Dim l_bol_validar As Boolean 'Determina que tipo de validaciones se activas para cerrar una OT
         ' 1-Preliquidación
         ' 2-Suma centros de costo
@@ -54,11 +54,11 @@ Public Class OT
 
         l_str_validacionProgramacion = f_str_validarProgramacionesPendientes(p_obj_OT)
 
-        ' And binds tighter than Or, so a check runs when its number appears in the cierreOT
-        ' setting and p_bol_tipoMensaje is True, or when its number is absent and
+        ' And binds tighter than Or, so a check runs when its number is an entry of the
+        ' comma-separated cierreOT setting and p_bol_tipoMensaje is True, or when it is not and
         ' p_bol_tipoMensaje is False. The same setting therefore splits the checks into two
         ' complementary groups, one for each mode.
-        l_bol_validar = l_str_codValidacion.IndexOf(1) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(1) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(1) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(1) <= -1 And p_bol_tipoMensaje = False
 
         If l_bol_validar Then
             l_str_validacionSubtipoPreliquidacion = f_str_validacionFlujoDocumento(p_obj_OT, p_str_eid, p_str_eidFlujo)
@@ -67,7 +67,7 @@ Public Class OT
             validacionIndividual = IIf(l_str_validacionSubtipoPreliquidacion <> "", l_str_validacionSubtipoPreliquidacion & "|", "")
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(2) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(2) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(2) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(2) <= -1 And p_bol_tipoMensaje = False
 
         If l_bol_validar Then
             l_str_validacionSumaPreliquidacion = IIf(f_bol_ValidarSuma(p_obj_OT, p_str_eid, p_str_eidFlujo), "", "ErrorQuienpaga")
@@ -77,21 +77,21 @@ Public Class OT
             validacionIndividual = IIf(l_str_validacionSumaPreliquidacion <> "", l_str_validacionSumaPreliquidacion & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(3) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(3) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(3) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(3) <= -1 And p_bol_tipoMensaje = False
 
         If l_bol_validar Then
             l_str_validacionVariablesOT = f_str_validarVariablesBloqueanOT(p_obj_OT, p_str_eid, True)
             validacionIndividual = IIf(l_str_validacionVariablesOT <> "", l_str_validacionVariablesOT & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(4) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(4) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(4) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(4) <= -1 And p_bol_tipoMensaje = False
 
         If l_bol_validar Then
             l_str_validacionEquiposDevueltos = f_str_validarEquiposDevueltos(p_obj_OT)
             validacionIndividual = IIf(l_str_validacionEquiposDevueltos <> "", l_str_validacionEquiposDevueltos & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(5) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(5) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(5) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(5) <= -1 And p_bol_tipoMensaje = False
 
         If l_bol_validar Then
             l_str_validacionDocumentosHijos = f_str_validarDocumentosHijos(p_obj_OT)
@@ -99,39 +99,39 @@ Public Class OT
         End If
 
 
-        l_bol_validar = l_str_codValidacion.IndexOf(6) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(6) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(6) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(6) <= -1 And p_bol_tipoMensaje = False
 
         If l_bol_validar Then
             l_str_validacionReportesTecnico = f_str_validaReportesTecnicoParaOT(p_obj_OT)
             validacionIndividual = IIf(l_str_validacionReportesTecnico <> "", l_str_validacionReportesTecnico & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(7) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(7) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(7) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(7) <= -1 And p_bol_tipoMensaje = False
         If l_bol_validar Then
             l_str_validacionItemsOt = IIf(f_dtt_itemsOTValidos(p_obj_OT).Rows.Count > 0, "itemsNoValidos", "")
             validacionIndividual = IIf(l_str_validacionItemsOt <> "", l_str_validacionItemsOt & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(8) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(8) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(8) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(8) <= -1 And p_bol_tipoMensaje = False
         If l_bol_validar Then
             l_str_validacionHorometro = f_str_horometroRegistrado(p_obj_OT)
             validacionIndividual = IIf(l_str_validacionHorometro <> "", l_str_validacionHorometro & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(9) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(9) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(9) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(9) <= -1 And p_bol_tipoMensaje = False
         If l_bol_validar Then
             ' Check 9 only requires the OT to have equipment assigned (id greater than 0).
             l_str_validacionEvaluaciones = IIf(p_obj_OT.a_int_id_equipo > 0, "", "faltaequipo")
             validacionIndividual = IIf(l_str_validacionEvaluaciones <> "", l_str_validacionEvaluaciones & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(10) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(10) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(10) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(10) <= -1 And p_bol_tipoMensaje = False
         If l_bol_validar Then
             l_str_validacionProgramacion = f_str_validarProgramacionesPendientes(p_obj_OT)
             validacionIndividual = IIf(l_str_validacionProgramacion <> "", l_str_validacionProgramacion & "|", "") & validacionIndividual
         End If
 
-        l_bol_validar = l_str_codValidacion.IndexOf(11) > -1 And p_bol_tipoMensaje Or l_str_codValidacion.IndexOf(11) <= -1 And p_bol_tipoMensaje = False
+        l_bol_validar = l_lst_codValidacion.IndexOf(11) > -1 And p_bol_tipoMensaje Or l_lst_codValidacion.IndexOf(11) <= -1 And p_bol_tipoMensaje = False
         If l_bol_validar Then
             l_str_validacionProgramacion = f_str_validarEvaluacionesPendientes(p_obj_OT.a_int_id)
             validacionIndividual = IIf(l_str_validacionProgramacion <> "", l_str_validacionProgramacion & "|", "") & validacionIndividual

@@ -361,6 +361,23 @@ Public Class Documentos1
         Assert.Equal(1, f_dtt_historico(l_int_ot).Rows.Count)
     End Sub
 
+    ''' <summary>Al duplicar, el nuevo documento toma los atributos que su subtipo lista activos, no los retirados.</summary>
+    <Fact>
+    Public Sub DOC_3_alDuplicarCopiaSoloLosAtributosActivosDelSubtipo()
+        Dim l_int_subtipo As Integer = f_int_subtipo(2, "DUP")
+        Dim l_obj_origen As New doc_documento_ot(f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21), c_int_usuario)
+        Dim l_intV_atributos(1) As Integer
+        For i As Integer = 0 To 1
+            l_intV_atributos(i) = CInt(tablas.f_dtt_ejecutarcomando("insert into cat_atributo (eid, active, atributo, esVariable) values ('01', 1, 'Atributo " & i & "', 0); select last_insert_id()").Rows(0)(0))
+            tablas.f_dtt_ejecutarcomando("insert into doc_subtipoDocumento_atributo (eid, active, id_subtipoDocumento, id_atributo) values ('01', " & i & ", " & l_int_subtipo & ", " & l_intV_atributos(i) & ")")
+            tablas.f_dtt_ejecutarcomando("insert into doc_documentoAtributo (eid, active, id_documento, id_atributo) values ('01', 1, " & l_obj_origen.a_int_id & ", " & l_intV_atributos(i) & ")")
+        Next
+        Dim l_int_copia As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), l_int_subtipo, 21)
+
+        Assert.Equal("", Documento.f_str_replicarAtributos(New doc_documento(l_int_copia, c_int_usuario), l_obj_origen, Datos.c_str_uid, Datos.c_str_eid, c_int_usuario))
+        Assert.Equal({l_intV_atributos(1)}, doc_documentoAtributo.f_dttdoc_documentoAtributos("id_documento=" & l_int_copia, "", "id_atributo", "").Rows.Cast(Of DataRow).Select(Function(r) CInt(r(0))).ToArray())
+    End Sub
+
     <Fact>
     Public Sub DOC_3_sinReglaDeFlujoElPadreNoCambia()
         Dim l_int_ot As Integer = f_int_documento(New doc_documento_ot(c_int_usuario), 2, 21)
@@ -649,6 +666,10 @@ Public Class Documentos1
         Assert.Equal("evaluacionPendientes|itemsNoValidos|errorFlujoDocumento|", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, False))
         Assert.Equal("faltaReporte|evaluacionPendientes|itemsNoValidos|faltaequipo|", OT.f_str_informacionCierreOT(l_obj_ot, l_str_eid, l_str_eid))
         Assert.Equal(1, OT.f_dtt_itemsOTValidos(l_obj_ot).Rows.Count)
+        ' Cada número de cierreOT es una validación: la 10 sola no activa la 1, la del flujo.
+        tablas.f_dtt_ejecutarcomando("update gen_config set valor = '10' where eid = '" & l_str_eid & "' and config = 'cierreOT'")
+        Assert.Equal("", OT.f_str_permitirCierreOT(l_obj_ot, "", l_str_eid, l_str_eid, True))
+        tablas.f_dtt_ejecutarcomando("update gen_config set valor = '5,6,9' where eid = '" & l_str_eid & "' and config = 'cierreOT'")
 
         ' Con equipo, reporte técnico, la salida cerrada, evaluación, lo planeado ejecutado y el flujo, nada la detiene.
         Dim l_int_sucursal As Integer = Datos.f_int_sucursal(Datos.f_int_tercero("Cliente " & Datos.f_str_marca()), "Sede")
