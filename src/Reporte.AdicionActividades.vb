@@ -221,6 +221,8 @@ Partial Public Class Reporte
                 For Each ldr_actividadesIniciales As DataRow In l_dt_actividades.Rows
                     l_dbl_duracionInicial += ldr_actividadesIniciales("duracion")
                 Next
+                ' A technician with no rows here has nothing to shrink, so new activities keep their hours.
+                Dim l_dbl_factor As Double = IIf(l_dbl_duracionInicial = 0, 1, l_dbl_duracionInicial / (l_dbl_duracionInicial + l_dbl_actividadesHoras))
                 For Each ldr_actividadesIniciales As DataRow In l_dt_actividades.Rows
                     l_obj_programacion = New ort_programacion(ldr_actividadesIniciales("id"), p_int_idUsuario)
 
@@ -284,11 +286,11 @@ Partial Public Class Reporte
                                     ' The same factor is applied to the requested hours, with 0
                                     ' treated as 1 and reported in "$$". Example: 8 existing hours
                                     ' and a total of 2 give 0.8 hours. With no existing rows the
-                                    ' factor is 0, so the duration is 0.
-                                    .a_dbl_duracion = 1 * l_dbl_duracionInicial / (l_dbl_duracionInicial + l_dbl_actividadesHoras)
+                                    ' factor is 1.
+                                    .a_dbl_duracion = 1 * l_dbl_factor
                                     l_arr_actividadesNoConfiguradas.Add(New cat_catalogo_actividad(l_str_actividad.Split("@")(0), p_int_idUsuario).a_str_catalogo)
                                 Else
-                                    .a_dbl_duracion = l_str_actividad.Split("@")(1) * l_dbl_duracionInicial / (l_dbl_duracionInicial + l_dbl_actividadesHoras)
+                                    .a_dbl_duracion = l_str_actividad.Split("@")(1) * l_dbl_factor
                                 End If
 
                                 .a_int_id_catalogo_actividad = l_str_actividad.Split("@")(0)

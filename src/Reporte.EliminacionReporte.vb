@@ -61,7 +61,7 @@ Partial Public Class Reporte
                         l_obj_itemDocumento.a_dbl_cantidadEjecutado -= l_obj_prog.a_dbl_duracion
                         l_obj_itemDocumento.a_dbl_horasNocturnas -= Aplicacion.f_dbl_horasNocturnas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid)
                         l_obj_itemDocumento.a_dbl_horasFestivas -= Aplicacion.f_dbl_horasFestivas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid)
-                        l_obj_itemDocumento.a_dbl_horasOrdinales -= (l_obj_prog.a_dbl_duracion - l_obj_itemDocumento.a_dbl_horasFestivas - l_obj_itemDocumento.a_dbl_horasNocturnas)
+                        l_obj_itemDocumento.a_dbl_horasOrdinales -= (l_obj_prog.a_dbl_duracion - Aplicacion.f_dbl_horasFestivas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid) - Aplicacion.f_dbl_horasNocturnas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid))
                         ' Worked value: costoEjecutado 500 and programming cost 120 give 380,
                         ' which is passed to the save call.
                         l_dbl_costoExtra = l_obj_itemDocumento.a_dbl_costoEjecutado - l_obj_prog.a_dbl_costo
@@ -95,7 +95,7 @@ Partial Public Class Reporte
                         l_obj_soporte.a_dbl_duracionEjecutada -= l_obj_prog.a_dbl_duracion
                         l_obj_soporte.a_dbl_horasFestivas -= Aplicacion.f_dbl_horasFestivas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid)
                         l_obj_soporte.a_dbl_horasNocturnas -= Aplicacion.f_dbl_horasNocturnas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid)
-                        l_obj_soporte.a_dbl_horasOrdinales -= (l_obj_soporte.a_dbl_duracionEjecutada - l_obj_soporte.a_dbl_horasFestivas - l_obj_soporte.a_dbl_horasNocturnas)
+                        l_obj_soporte.a_dbl_horasOrdinales -= (l_obj_prog.a_dbl_duracion - Aplicacion.f_dbl_horasFestivas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid) - Aplicacion.f_dbl_horasNocturnas(l_obj_prog.a_dbl_duracion, l_obj_prog.a_dat_desde_fh, p_str_eid))
                         l_obj_soporte.a_dbl_Costo -= l_obj_prog.a_dbl_costo
 
                         If l_obj_soporte.a_dbl_duracionEjecutada < 0 Then

@@ -149,6 +149,20 @@ Public Class Reportes
         Assert.Equal({8.0, 0.0, 3.0}, f_dblV_ejecutado(e.ot, e.a1, e.a2, l_int_a3))
     End Sub
 
+    ''' <summary>Un técnico del reporte que no tiene filas en esta OT recibe la actividad nueva con sus horas, sin nada que encoger.</summary>
+    <Fact>
+    Public Sub REP_3_elTecnicoSinFilasEnLaOTTomaLasHorasPedidas()
+        Dim e As New escenario
+        Dim l_obj_reporte As ort_reporteTecnico = e.f_obj_reporte()
+        Dim l_int_t3 As Integer = Datos.f_int_usuario("c" & e.marca, 2, 5000)
+        Programaciones.f_int_programacion(l_int_t3, Programaciones.f_int_ot(), enu_tipoProgramacion.reportada, e.inicio, 1, 0, e.a1, l_obj_reporte.a_int_id)
+        Dim l_int_a3 As Integer = Programaciones.f_int_actividad("Limpieza")
+        Dim l_int_prog As Integer = CInt(f_dtt_reportadas(l_obj_reporte.a_int_id).Select("id_usuario=" & e.t1 & " and [id_catalogo.actividad]=" & e.a1)(0)("id"))
+
+        Assert.Equal("", Reporte.f_str_agregarActividades(New ort_programacion(l_int_prog, 1), l_int_a3 & "@2", False, 0, e.inicio, e.reportador, c_str_eid, c_str_uid))
+        Assert.Equal(2.0, CDbl(f_dtt_reportadas(l_obj_reporte.a_int_id).Select("id_usuario=" & l_int_t3 & " and [id_catalogo.actividad]=" & l_int_a3)(0)("duracion")))
+    End Sub
+
     <Fact>
     Public Sub REP_4_agregaYQuitaTecnicosDelReporte()
         Dim e As New escenario
@@ -266,6 +280,25 @@ Public Class Reportes
         Assert.False(New gas_gasto(l_intV_gasto(0), 1).a_bol_active)
         Assert.True({New gas_detalleGasto(l_intV_gasto(1), 1).a_bol_active, New gas_detalleGasto(l_intV_gasto(2), 1).a_bol_active,
                      New gas_documento_ot_detalleGasto(l_intV_gasto(3), 1).a_bol_active, New gas_documento_ot_detalleGasto(l_intV_gasto(4), 1).a_bol_active}.All(Function(b) Not b))
+    End Sub
+
+    ''' <summary>Dos reportes del mes sobre la OT, uno en festivo: al borrar ese, el soporte de cada técnico guarda las horas ordinarias del otro.</summary>
+    <Fact>
+    Public Sub REP_6_alBorrarElReporteFestivoQuedanLasHorasOrdinariasDelOtro()
+        Dim e As New escenario
+        Datos.s_config("documentos", "usarSoporteItem", "1")
+        Try
+            e.f_obj_reporte()
+            e.inicio = New Date(2024, 3, 25, 8, 0, 0)
+            tablas.f_dtt_ejecutarcomando("insert into gen_diaFestivo (eid, diaFestivo, fecha_ff) values ('01', 'Festivo', '2024-03-25')")
+            Dim l_obj_festivo As ort_reporteTecnico = e.f_obj_reporte()
+
+            Assert.Equal("", Reporte.f_str_eliminarReporteTecnico(l_obj_festivo.a_int_id, e.reportador, c_str_eid))
+            Dim l_dtt As DataTable = doc_soporteItemDocumento.f_dttdoc_soporteItemDocumentos("doc_itemdocumento_id_documento=" & e.ot & " and id_usuario=" & e.t1, "doc_itemdocumento_id_catalogo", "duracionEjecutada, horasFestivas, horasOrdinales", c_str_eid)
+            Assert.Equal({"4@0@4", "2@0@2"}, l_dtt.Rows.Cast(Of DataRow).Select(Function(r) CDbl(r(0)) & "@" & CDbl(r(1)) & "@" & CDbl(r(2))).ToArray())
+        Finally
+            Datos.s_config("documentos", "usarSoporteItem", "0")
+        End Try
     End Sub
 
     ''' <summary>Un equipo de un catálogo que maneja horómetro, con lecturas de 100 h el 1 y de 200 h el 10 de marzo de 2024.</summary>
