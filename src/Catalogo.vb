@@ -117,7 +117,7 @@ Public Module Catalogo
                     ' 1.5.
                     str_mensaje = f_str_actualizarSoporte(obj_itemTempario, CType(drs_actividad("cantidad"), Double), p_int_idUsuario)
                     obj_itemTempario.a_dbl_cantidadTropicalizada = CType(drs_actividad("cantidad"), Double)
-                    str_mensaje = obj_itemTempario.f_strActualizar(Nothing)
+                    If str_mensaje = "" Then str_mensaje = obj_itemTempario.f_strActualizar(Nothing)
                     If Not str_mensaje = "" Then Exit For
                 Next
                 If Not str_mensaje = "" Then Exit For
@@ -135,9 +135,10 @@ Public Module Catalogo
         For Each drw_soporteActividad As DataRow In dtt_soporteActividad.Rows
             obj_soporteActividad = New cat_soporteActividad(drw_soporteActividad("id"), p_int_idUsuario)
             ' The ratio uses the detail's tropicalized quantity as it stands at the call, so
-            ' callers pass the detail before changing it. That quantity must not be 0, since
-            ' Double division then gives Infinity or NaN rather than an error. Example: duration
-            ' 0.5, new 4 and current 2 give 1.0.
+            ' callers pass the detail before changing it. When that quantity is 0 there is no
+            ' ratio, and the supports keep their durations. Example: duration 0.5, new 4 and
+            ' current 2 give 1.0.
+            If p_detalle.a_dbl_cantidadTropicalizada = 0 Then Exit For
             obj_soporteActividad.a_dbl_duracion = obj_soporteActividad.a_dbl_duracion * (p_dbl_duracion / p_detalle.a_dbl_cantidadTropicalizada)
             str_mensaje = obj_soporteActividad.f_strActualizar(Nothing)
             If Not str_mensaje = "" Then Exit For
@@ -497,7 +498,7 @@ Public Module Catalogo
         obj_catalogo_bodegaOrigen.a_int_id = 0
         obj_catalogo_bodegaOrigen.a_bol_active = True
         obj_catalogo_bodegaOrigen.a_int_id_catalogo = p_int_destino
-        str_mensaje = obj_catalogo_bodegaOrigen.f_strInsertar(p_str_uid, p_str_eid, Nothing)
+        If str_mensaje = "" Then str_mensaje = obj_catalogo_bodegaOrigen.f_strInsertar(p_str_uid, p_str_eid, Nothing)
         obj_catalogo_bodegaOrigen = Nothing
         Return str_mensaje
     End Function

@@ -1165,6 +1165,12 @@ Public Class Equipos
         Assert.Equal(4.0, f_dbl_tropicalizada(int_detalle1))
         Dim dtt As DataTable = cat_soporteActividad.f_dttcat_soporteActividades("id_detalleTempario=" & int_detalle1, "duracion", "duracion", "01")
         Assert.Equal("1.3333,2.6667", f_str_unir(dtt, Function(r) Math.Round(CDbl(r(0)), 4).ToString(Globalization.CultureInfo.InvariantCulture)))
+        ' Con la cantidad tropicalizada en 0 no hay proporción: los soportes quedan como estaban.
+        s_sql("update cat_detalleTempario set cantidadTropicalizada = 0 where id = " & int_detalle1)
+        s_ok(Catalogo.f_str_tropicalizarPorHistorico(int_tempario, c_int_usr, "01", "01", "01", s_dat_base.AddDays(-1), s_dat_base.AddDays(1)))
+        Assert.Equal(4.0, f_dbl_tropicalizada(int_detalle1))
+        dtt = cat_soporteActividad.f_dttcat_soporteActividades("id_detalleTempario=" & int_detalle1, "duracion", "duracion", "01")
+        Assert.Equal("1.3333,2.6667", f_str_unir(dtt, Function(r) Math.Round(CDbl(r(0)), 4).ToString(Globalization.CultureInfo.InvariantCulture)))
 
         ' Por porcentaje sobre la cantidad estándar, solo las actividades.
         s_ok(Catalogo.f_str_tropicalizarPorPorcentaje(int_tempario, c_int_usr, 10, "01"))
