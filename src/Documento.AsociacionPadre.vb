@@ -230,18 +230,18 @@ Partial Public Class Documento
         Dim dtt_DocEstHist As DataTable
         ' Finds the child's latest active history row, by highest id.
         dtt_DocEstHist = capadatos.samm_datos.doc_documento_estadoTipoDocumento.f_dttdoc_documento_estadoTipoDocumentos(" active= 1 and id_documento=" & p_int_doc, " id desc", " top 1 id ", p_str_eid)
-        ' When the child has no active history row, the parent's state is changed and logged here.
-        ' This happens before f_str_validarAsociacion runs, so those writes remain even if the
-        ' association is then rejected.
+        ' When the child has no active history row, the parent's state is changed and logged here,
+        ' if the user may make the association. This happens before f_str_validarAsociacion runs,
+        ' so those writes remain if the flow check below then rejects it.
         If dtt_DocEstHist.Rows.Count = 0 Then
             Dim obj_DocPadre As capadatos.samm_datos.doc_documento
             Dim dtt_flujoDOC As DataTable
             obj_DocPadre = New capadatos.samm_datos.doc_documento(p_int_padre, p_int_usuario)
             dtt_flujoDOC = capadatos.samm_datos.doc_flujoDocumento.f_dttdoc_flujoDocumentos(" active=1 and id_subtipodocumento_origen=" & New capadatos.samm_datos.doc_documento(p_int_padre, enu_doc_solicitud.id).a_int_id_subtipoDocumento & " and id_estadoTipodocumento_origen=" & New capadatos.samm_datos.doc_documento(p_int_padre, enu_doc_solicitud.id).a_int_id_estadoTipoDocumento & " and id_subtipoDocumento_destino=" & New capadatos.samm_datos.doc_documento(p_int_doc, enu_doc_solicitud.id).a_int_id_subtipoDocumento, "", "id_estadoTipodocumento_resultado", "")
             ' Requires an active flow from the parent's current subtype and state to the child's
-            ' subtype. The parent moves to that flow's result state. With no match the parent is not
-            ' moved and the validation below rejects the association.
-            If dtt_flujoDOC.Rows.Count > 0 Then
+            ' subtype. The parent moves to that flow's result state. With no match, or without the
+            ' permission, the parent is not moved and the validation below rejects the association.
+            If dtt_flujoDOC.Rows.Count > 0 AndAlso Documento.f_str_docvalidopermisoAsociacion(p_int_doc, p_int_padre, p_int_usuario) = "" Then
                 obj_DocPadre.a_int_id_estadoTipoDocumento = CInt(dtt_flujoDOC.Rows(0)("id_estadoTipodocumento_resultado"))
 
                 str_error &= obj_DocPadre.f_strActualizar(Nothing)

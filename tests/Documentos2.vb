@@ -380,6 +380,12 @@ Public Class Documentos2
         Dim l_int_solCerrada As Integer = f_int_documento(1, l_int_subSol, 14, "SOL", 2)
         Assert.Equal("flujoInvalido|permisoInvalido", Documento.f_str_AsociarDesasociarDOCPADRE(l_int_ot, l_int_solCerrada, l_int_otro, c_str_eid, c_str_uid, True, "Asociado por"))
         Assert.Equal(0, New doc_documento(l_int_ot, 1).a_int_id_documento)
+
+        ' Sin permiso, una OT sin historia no mueve a la solicitud aunque haya flujo.
+        Dim l_int_sol2 As Integer = f_int_documento(1, l_int_subSol, 11, "SOL", 3)
+        Assert.Equal("|permisoInvalido", Documento.f_str_AsociarDesasociarDOCPADRE(f_int_documento(2, l_int_subOT, 21, "OT", 3), l_int_sol2, l_int_otro, c_str_eid, c_str_uid, True, "Asociado por"))
+        Assert.Equal(11, New doc_documento(l_int_sol2, 1).a_int_id_estadoTipoDocumento)
+        Assert.Equal(0, f_dtt("select id from doc_documento_estadoTipoDocumento where id_documento=" & l_int_sol2).Rows.Count)
     End Sub
 
     ''' <summary>El padre y el hijo no pueden tener líneas los dos; sin padre dado se compara con el actual.</summary>
