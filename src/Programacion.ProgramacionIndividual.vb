@@ -242,12 +242,12 @@ Partial Public Class Programacion
         dtt_programaciones = samm_datos.ort_programacion.f_dtt_infoProgramaciones( _
         "hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaInicio), "dd/MM/yyyy") & "',103) and " _
       & "desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaFin), "dd/MM/yyyy") & "',103) " _
-      & p_str_filtroUsuario & " and id_tipoProgramacion in(" & p_str_tiposProg & ")" _
-      & IIf(p_str_filtroOT = "", "", " and [id_documento.ot] in (" & p_str_filtroOT & ")") _
+      & p_str_filtroUsuario & IIf(p_str_filtroOT = "", "", " and [id_documento.ot] in (" & p_str_filtroOT & ")") _
+      & " and (id_tipoProgramacion in(" & p_str_tiposProg & ")" _
         & IIf(p_str_tiposProg.Contains(2), " or(id_tipoProgramacion=" & 2 & " and id_programacion>0 and " _
       & " hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaInicio), "dd/MM/yyyy") & "',103) and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaFin), "dd/MM/yyyy") & "',103))", "") _
          & IIf(p_str_tiposProg.Contains(enu_tipoProgramacion.ot_asignada), " or(id_tipoProgramacion=" & enu_tipoProgramacion.ot_asignada & " and id_programacion>0 and [id_catalogo.actividad]=0 and " _
-            & " hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaInicio), "dd/MM/yyyy") & "',103) and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaFin), "dd/MM/yyyy") & "',103))", "") _
+            & " hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaInicio), "dd/MM/yyyy") & "',103) and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(diaFin), "dd/MM/yyyy") & "',103))", "") & ")" _
        , p_str_eid)
 
         Return dtt_programaciones

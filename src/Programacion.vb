@@ -15,12 +15,12 @@ Partial Public Class Programacion
     dtt = f_dtt_agrupadaProgramaciones(ort_programacion.f_dttort_programaciones( _
                                        "hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_desdeRelAddDay), "dd/MM/yyyy") & "',103) " & _
                                        "and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_hastaRelAddDay), "dd/MM/yyyy") & "',103) " & _
-                                       p_str_filtroUsuario & " and id_tipoProgramacion in(" & p_str_tiposProg & ")" & _
-                                       IIf(p_str_filtroOT = "", "", " and [id_documento.ot] in (" & p_str_filtroOT & ")") & _
+                                       p_str_filtroUsuario & IIf(p_str_filtroOT = "", "", " and [id_documento.ot] in (" & p_str_filtroOT & ")") & _
+                                       " and (id_tipoProgramacion in(" & p_str_tiposProg & ")" & _
                                        IIf(p_str_tiposProg.Contains(enu_tipoProgramacion.reportada), _
                                          " or(id_tipoProgramacion=" & enu_tipoProgramacion.reportada & " and id_programacion>0 and  hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_desdeRelAddDay), "dd/MM/yyyy") & "',103) and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_hastaRelAddDay), "dd/MM/yyyy") & "',103))", "") & _
                                        IIf(p_str_tiposProg.Contains(enu_tipoProgramacion.ot_asignada), _
-                                         " or(id_tipoProgramacion=" & enu_tipoProgramacion.ot_asignada & " and id_programacion>0 and [id_catalogo.actividad]=0 and  hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_desdeRelAddDay), "dd/MM/yyyy") & "',103) and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_hastaRelAddDay), "dd/MM/yyyy") & "',103))", "") _
+                                         " or(id_tipoProgramacion=" & enu_tipoProgramacion.ot_asignada & " and id_programacion>0 and [id_catalogo.actividad]=0 and  hasta_fh>=convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_desdeRelAddDay), "dd/MM/yyyy") & "',103) and desde_fh<convert(smalldatetime,'" & Format(p_dat_fecha.AddDays(int_hastaRelAddDay), "dd/MM/yyyy") & "',103))", "") & ")" _
                                        , "desde_fh", "id,cast(id_usuario as int) as id_tecnico,desde_fh,[id_catalogo.actividad],duracion,id_tipoProgramacion,[id_documento.ot] as id_ot,id_reporteTecnico,id_programacion,seg_usuario_nombre as nombre, seg_usuario_usuario usuario, seg_usuario_cargo as cargo", p_str_eid))
     Dim tableAux As New DataTable
     Dim intTecnicoPrev As Integer = 0

@@ -106,6 +106,9 @@ Public Class Programaciones
         Dim l_int_p2 As Integer = f_int_programacion(l_int_t1, 0, enu_tipoProgramacion.no_disponible, l_dat_lunes.AddDays(3).AddHours(14), 1)
         Dim l_int_p3 As Integer = f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(2).AddHours(9.5), 1.5)
         f_int_programacion(l_int_t2, l_int_ot, enu_tipoProgramacion.cancelada, l_dat_lunes.AddDays(2).AddHours(13), 1)
+        ' La programación de otro técnico que cuelga de otra no entra al filtrar por usuario.
+        Dim l_int_t3 As Integer = Datos.f_int_usuario("c" & l_str_marca)
+        f_int_programacion(l_int_t3, l_int_ot, enu_tipoProgramacion.ot_asignada, l_dat_lunes.AddDays(1).AddHours(13), 1, l_int_p1)
         Dim l_str_filtroUsuario As String = " and id_usuario in (" & l_int_t1 & "," & l_int_t2 & ")"
 
         Dim l_dtt As DataTable = New Programacion().f_dtt_tecnicosPorSemana(l_dat_lunes, c_str_eid, False, "1,2,3,6", "", l_str_filtroUsuario)
@@ -124,6 +127,8 @@ Public Class Programaciones
         Assert.Equal({l_int_p3}, f_dtrV_filas(l_dtt_dia, "id_tecnico", l_int_t1, l_int_t2).Select(Function(r) CInt(r("id"))).ToArray())
         Dim l_dtt_info As DataTable = New Programacion().f_dtt_infoProgramaciones(l_dat_lunes, c_str_eid, False, "1,2,3,6", "", l_str_filtroUsuario)
         Assert.Equal({l_int_p1, l_int_p3, l_int_p2}, f_dtrV_filas(l_dtt_info, "id_usuario", l_int_t1, l_int_t2).Select(Function(r) CInt(r("id"))).ToArray())
+        Assert.Empty(f_dtrV_filas(l_dtt, "id_tecnico", l_int_t3))
+        Assert.Empty(f_dtrV_filas(l_dtt_info, "id_usuario", l_int_t3))
     End Sub
 
     <Fact>
