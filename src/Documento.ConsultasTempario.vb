@@ -46,6 +46,7 @@ Partial Public Class Documento
                     .a_int_id_catalogo = int_idCatalogo
                     .a_int_id_documento = p_obj_itemDocumento.a_int_id_documento
                     .a_str_itemDocumento = enu_catalogoPredeterminado.SAMMVC.ToString
+                    .f_strInsertar(p_obj_itemDocumento.f_str_getUid, p_str_eid)
                 End With
                 dbl_valor = 0 'se setea en cero porque la primera vez que crea el item no se ha digitado las segundas
             End If

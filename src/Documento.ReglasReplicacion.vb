@@ -174,6 +174,7 @@ Private Shared Sub s_preliquidarTempario(ByRef p_dtt_items As DataTable)
         Next
     Next
     Dim catalogo_tempario As cat_catalogo_tempario = Nothing
+    Dim bln_facturaTodo As Boolean = False
     dtt_id_items = doc_documento_catalogo_tempario.f_dttdoc_documento_catalogo_temparios("active=1 and id_itemdocumento in (-1," & Miscelanea.f_str_campoToComas(p_dtt_items, "id", ",") & ")", "", "id_itemdocumento as id_item,[id_catalogo.tempario] as id_tempario", "")
     For Each row As DataRow In dtt_id_items.Rows
         ' The item must still be in the table. An earlier pass of this loop may have removed
@@ -181,6 +182,7 @@ Private Shared Sub s_preliquidarTempario(ByRef p_dtt_items As DataTable)
         If row.Item("id_tempario") > 0 And p_dtt_items.Select("id=" & row.Item("id_item")).Length > 0 Then 'solo si tiene tempario asignado
             catalogo_tempario = New cat_catalogo_tempario(CInt(row.Item("id_tempario")), 0)
             If catalogo_tempario.a_bol_facturaTodo Then
+                bln_facturaTodo = True
                 ' Children are collapsed first, then the row takes the catalog, sale price and
                 ' tax of its tempario, so it is billed as one line.
                 bln_quitarHijosPreliquidacion(CInt(row.Item("id_item")), p_dtt_items, False)
@@ -203,9 +205,9 @@ Private Shared Sub s_preliquidarTempario(ByRef p_dtt_items As DataTable)
             End If
         End If
     Next
-    ' The ByRef table is replaced, so the caller ends up with only the rows that have
-    ' id_catalogo > 0.
-    If Not catalogo_tempario Is Nothing AndAlso catalogo_tempario.a_bol_facturaTodo Then p_dtt_items = New System.Data.DataView(p_dtt_items, "id_catalogo>0  ", "", System.Data.DataViewRowState.CurrentRows).ToTable
+    ' When any tempario bills everything, the ByRef table is replaced, so the caller ends up
+    ' with only the rows that have id_catalogo > 0.
+    If bln_facturaTodo Then p_dtt_items = New System.Data.DataView(p_dtt_items, "id_catalogo>0  ", "", System.Data.DataViewRowState.CurrentRows).ToTable
 End Sub
 ''' <summary>
 ''' Returns True only when the row for t_int_idItem was removed from p_dtt_estructura. Children

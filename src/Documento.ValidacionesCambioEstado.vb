@@ -117,8 +117,8 @@ Partial Public Class Documento
             ' The rental must be inserted first, because item replication needs its generated id.
             Dim strnodo As String = _obj_alquiler.f_strInsertar(p_str_uid, p_str_eid)
 
-            ' Copies the quote's planned items to the rental as planned items.
-            strnodo = strnodo & f_str_replicarItemsNormales(New doc_documento(_obj_alquiler.a_int_id, -1), p_cotizacion, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.noReplica, p_str_eid, p_str_uid, p_int_idUsuario, False)
+            ' Copies the quote's planned items to the rental as planned items, once it exists.
+            If strnodo = "" Then strnodo = f_str_replicarItemsNormales(New doc_documento(_obj_alquiler.a_int_id, -1), p_cotizacion, enu_replicarItems.planeadoAPlaneado, enu_replicarItems.noReplica, p_str_eid, p_str_uid, p_int_idUsuario, False)
 
         End If
 

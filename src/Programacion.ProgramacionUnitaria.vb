@@ -247,10 +247,10 @@ Partial Public Class Programacion
         Return str_error
     End Function
 
-    Public Shared Function f_dat_fechaReporte(ByVal p_int_idReporteTecnico As Integer) As DateTime
+    Public Shared Function f_dat_fechaReporte(ByVal p_int_idReporteTecnico As Integer, Optional ByVal p_str_eid As String = "01") As DateTime
         ' Returns the earliest start among entries linked to the report, or Nothing unless exactly
-        ' one row comes back. The schema is fixed at "01" here.
-        Dim dtt_ As DataTable = ort_programacion.f_dttort_programaciones("id_reporteTecnico=" & p_int_idReporteTecnico, "desde_fh", "min(desde_fh) as desde_fh", "01")
+        ' one row comes back. The schema is "01" unless the caller gives its own.
+        Dim dtt_ As DataTable = ort_programacion.f_dttort_programaciones("id_reporteTecnico=" & p_int_idReporteTecnico, "desde_fh", "min(desde_fh) as desde_fh", p_str_eid)
         If dtt_.Rows.Count = 1 AndAlso Not IsDBNull(dtt_.Rows(0)(0)) Then
             Return CDate(dtt_.Rows(0)(0))
         Else
