@@ -733,6 +733,43 @@ Public Class Documentos1
         Assert.Equal(l_obj_ot.a_int_id_equipo, CInt(l_dtt_traza.Rows(0)("id_equipo")))
     End Sub
 
+    ''' <summary>Un tempario que factura todo, aunque el último de la OT no lo haga, deja en la preliquidación solo las líneas con catálogo.</summary>
+    <Fact>
+    Public Sub DOC_9_conUnTemparioQueFacturaTodoQuitaLasLineasSinCatalogo()
+        Dim l_str_marca As String = Datos.f_str_marca()
+        Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTT")
+        s_transicion(5, 41, 42)
+        s_flujo(l_int_subtipo, 23, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado)
+        Dim l_int_cliente As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_cliente, "Sede " & l_str_marca)
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_tercero_cliente = l_int_cliente
+        l_obj_ot.a_int_id_sucursal = l_int_sucursal
+        l_obj_ot.a_int_id_equipo = Datos.f_int_equipo(l_int_sucursal, "T" & l_str_marca)
+        l_obj_ot.a_dbl_porcentajeCliente = 100
+        Dim l_int_ot As Integer = f_int_documento(l_obj_ot, l_int_subtipo, 23)
+        f_int_item(l_int_ot, f_int_catalogo("Tornillo " & l_str_marca), 1, 5, 0, 0, f_int_item(l_int_ot, 0, 1, 0))
+        For Each l_bol_facturaTodo As Boolean In {True, False}
+            Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
+            l_obj_tempario.a_str_catalogo = "Tempario " & l_bol_facturaTodo & " " & l_str_marca
+            l_obj_tempario.a_int_id_tipoCatalogo = enu_tipoCatalogo.Temparios
+            l_obj_tempario.a_dbl_precioVenta = 100
+            l_obj_tempario.a_bol_facturaTodo = l_bol_facturaTodo
+            Assert.Equal("", l_obj_tempario.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+            Dim l_int_raiz As Integer = f_int_item(l_int_ot, 0, 1, 0)
+            f_int_item(l_int_ot, f_int_catalogo("Pieza " & l_bol_facturaTodo & " " & l_str_marca), 1, 10, 0, 0, l_int_raiz)
+            tablas.f_dtt_ejecutarcomando("insert into `doc_documento_catalogo.tempario` (eid, active, id_documento, id_itemDocumento, `id_catalogo.tempario`) values ('01', 1, " & l_int_ot & ", " & l_int_raiz & ", " & l_obj_tempario.a_int_id & ")")
+        Next
+        tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado = cantidadPlaneado, valorUnitarioEjecutado = valorUnitarioPlaneado, subtotalEjecutado = totalPlaneado, totalEjecutado = totalPlaneado where id_documento = " & l_int_ot)
+
+        Assert.Equal("", OT.f_str_cerrarOT(New doc_documento_ot(l_int_ot, c_int_usuario), -1, False, l_int_cliente, l_int_cliente, c_int_usuario, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_uid, True))
+
+        Dim l_int_pre As Integer = CInt(doc_documento_cotizacion.f_dttdoc_documento_cotizaciones("id_documento=" & l_int_ot, "id", "id", "").Rows(0)(0))
+        Dim l_dtt As DataTable = doc_itemDocumento.f_dttdoc_itemDocumentos("active=1 and id_documento=" & l_int_pre, "id", "id_catalogo", "")
+        Assert.NotEqual(0, l_dtt.Rows.Count)
+        Assert.All(l_dtt.Rows.Cast(Of DataRow), Sub(r) Assert.NotEqual(0, CInt(r(0))))
+    End Sub
+
     <Fact>
     Public Sub DOC_10_cierraVariasOTsEnUnaSolaPreliquidacion()
         tablas.f_dtt_ejecutarcomando("create procedure if not exists val_docConItems(p_id INT, p_eid VARCHAR(20), p_usuario INT) select case when (select count(*) from doc_itemDocumento where id_documento = p_id and active = 1) = 0 then 'sinItems' else '' end as mensaje")
