@@ -697,26 +697,31 @@ Public Class Documentos1
         Assert.Equal("evaluacionPendientes|faltaequipo|faltaReporte|", OT.f_str_permitirCierreOT(l_obj_otPagos, "", Datos.c_str_eid, Datos.c_str_eid, False))
     End Sub
 
+    ''' <summary>Una OT de un subtipo propio que al cerrarse crea la preliquidación (subtipo 5), del cliente con su sede y equipo, y lo que paga cada parte.</summary>
+    Private Shared Function f_int_otPreliquidable(ByVal p_str_prefijo As String, ByVal p_str_marca As String, ByVal p_int_cliente As Integer, ByVal p_dbl_cliente As Double, ByVal p_dbl_distribuidor As Double) As Integer
+        Dim l_int_subtipo As Integer = f_int_subtipo(2, p_str_prefijo)
+        s_transicion(5, 41, 42)
+        s_flujo(l_int_subtipo, 23, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado)
+        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(p_int_cliente, "Sede " & p_str_marca)
+        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
+        l_obj_ot.a_int_id_tercero_cliente = p_int_cliente
+        l_obj_ot.a_int_id_sucursal = l_int_sucursal
+        l_obj_ot.a_int_id_equipo = Datos.f_int_equipo(l_int_sucursal, p_str_prefijo & p_str_marca)
+        l_obj_ot.a_dbl_porcentajeCliente = p_dbl_cliente
+        l_obj_ot.a_dbl_porcentajeDistribuidor = p_dbl_distribuidor
+        Return f_int_documento(l_obj_ot, l_int_subtipo, 23)
+    End Function
+
     <Fact>
     Public Sub DOC_9_cierraLaOTConLasPreliquidacionesDeQuienesPagan()
         Dim l_str_marca As String = Datos.f_str_marca()
-        Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTC")
-        s_transicion(5, 41, 42)
-        s_flujo(l_int_subtipo, 23, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado)
         Dim l_int_cliente As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
         Dim l_int_propia As Integer = Datos.f_int_tercero("Distribuidor " & l_str_marca)
-        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_cliente, "Sede " & l_str_marca)
-        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
-        l_obj_ot.a_int_id_tercero_cliente = l_int_cliente
-        l_obj_ot.a_int_id_sucursal = l_int_sucursal
-        l_obj_ot.a_int_id_equipo = Datos.f_int_equipo(l_int_sucursal, "C" & l_str_marca)
-        l_obj_ot.a_dbl_porcentajeCliente = 70
-        l_obj_ot.a_dbl_porcentajeDistribuidor = 30
-        Dim l_int_ot As Integer = f_int_documento(l_obj_ot, l_int_subtipo, 23)
+        Dim l_int_ot As Integer = f_int_otPreliquidable("OTC", l_str_marca, l_int_cliente, 70, 30)
         For Each l_int_item As Integer In {f_int_item(l_int_ot, f_int_catalogo("Pieza " & l_str_marca), 2, 100), f_int_item(l_int_ot, f_int_catalogo("Labor " & l_str_marca, 3), 1, 50)}
             tablas.f_dtt_ejecutarcomando("update doc_itemDocumento set cantidadEjecutado = cantidadPlaneado, valorUnitarioEjecutado = valorUnitarioPlaneado, subtotalEjecutado = totalPlaneado, totalEjecutado = totalPlaneado where id = " & l_int_item)
         Next
-        l_obj_ot = New doc_documento_ot(l_int_ot, c_int_usuario)
+        Dim l_obj_ot As New doc_documento_ot(l_int_ot, c_int_usuario)
 
         Assert.Equal("", OT.f_str_cerrarOT(l_obj_ot, -1, False, l_int_cliente, l_int_propia, c_int_usuario, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_eid, Datos.c_str_uid, True))
 
@@ -737,17 +742,8 @@ Public Class Documentos1
     <Fact>
     Public Sub DOC_9_conUnTemparioQueFacturaTodoQuitaLasLineasSinCatalogo()
         Dim l_str_marca As String = Datos.f_str_marca()
-        Dim l_int_subtipo As Integer = f_int_subtipo(2, "OTT")
-        s_transicion(5, 41, 42)
-        s_flujo(l_int_subtipo, 23, 5, 24, enu_replicarItems.ejecutadoAPlaneado, enu_replicarItems.ejecutadoAPlaneado)
         Dim l_int_cliente As Integer = Datos.f_int_tercero("Cliente " & l_str_marca)
-        Dim l_int_sucursal As Integer = Datos.f_int_sucursal(l_int_cliente, "Sede " & l_str_marca)
-        Dim l_obj_ot As New doc_documento_ot(c_int_usuario)
-        l_obj_ot.a_int_id_tercero_cliente = l_int_cliente
-        l_obj_ot.a_int_id_sucursal = l_int_sucursal
-        l_obj_ot.a_int_id_equipo = Datos.f_int_equipo(l_int_sucursal, "T" & l_str_marca)
-        l_obj_ot.a_dbl_porcentajeCliente = 100
-        Dim l_int_ot As Integer = f_int_documento(l_obj_ot, l_int_subtipo, 23)
+        Dim l_int_ot As Integer = f_int_otPreliquidable("OTT", l_str_marca, l_int_cliente, 100, 0)
         f_int_item(l_int_ot, f_int_catalogo("Tornillo " & l_str_marca), 1, 5, 0, 0, f_int_item(l_int_ot, 0, 1, 0))
         For Each l_bol_facturaTodo As Boolean In {True, False}
             Dim l_obj_tempario As New cat_catalogo_tempario(c_int_usuario)
