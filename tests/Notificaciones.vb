@@ -60,10 +60,10 @@ Public Class Notificaciones
         Return l_int_id
     End Function
 
-    Private Sub s_sesion(ByVal p_int_idUsuario As Integer)
+    Private Sub s_sesion(ByVal p_int_idUsuario As Integer, Optional ByVal p_str_eid As String = Datos.c_str_eid)
         Dim l_obj As New seg_sesion(p_int_idUsuario)
         l_obj.a_str_sesion = "ses" & Datos.f_str_marca()
-        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
+        Assert.Equal("", l_obj.f_strInsertar(Datos.c_str_uid, p_str_eid))
     End Sub
 
     Private Function f_str_correo(ByVal p_str_nombre As String) As String
@@ -89,11 +89,11 @@ Public Class Notificaciones
     ''' <summary>Una regla de correo (gen_envioCorreo) y los cargos que la reciben.</summary>
     Private Function f_int_regla(ByVal p_str_codigo As String, ByVal p_str_asunto As String, ByVal p_str_tabla As String, ByVal p_intV_cargos As Integer(),
                                  Optional ByVal p_int_idEstado As Integer = 0, Optional ByVal p_int_idSubtipo As Integer = 0, Optional ByVal p_int_idRemitente As Integer = 0,
-                                 Optional ByVal p_int_idReporte As Integer = 0, Optional ByVal p_str_plantillaAdjunto As String = "", Optional ByVal p_str_correoAdicional As String = "") As Integer
-        Dim l_int_id As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into gen_envioCorreo (eid, uid, envioCorreo, envioCorreo_codigo, estrategia, tabla, id_estadoTipoDocumento, id_subtipodocumento, id_remitenteCorreo, id_reporte, plantillaAdjunto, correoAdicional) values ('01', 'lic', '" &
+                                 Optional ByVal p_int_idReporte As Integer = 0, Optional ByVal p_str_plantillaAdjunto As String = "", Optional ByVal p_str_correoAdicional As String = "", Optional ByVal p_str_eid As String = Datos.c_str_eid) As Integer
+        Dim l_int_id As Integer = CInt(tablas.f_dtt_ejecutarcomando("insert into gen_envioCorreo (eid, uid, envioCorreo, envioCorreo_codigo, estrategia, tabla, id_estadoTipoDocumento, id_subtipodocumento, id_remitenteCorreo, id_reporte, plantillaAdjunto, correoAdicional) values ('" & p_str_eid & "', 'lic', '" &
                                                                     p_str_asunto & "', '" & p_str_codigo & "', 1, '" & p_str_tabla & "', " & p_int_idEstado & ", " & p_int_idSubtipo & ", " & p_int_idRemitente & ", " & p_int_idReporte & ", '" & p_str_plantillaAdjunto & "', '" & p_str_correoAdicional & "'); select last_insert_id()").Rows(0)(0))
         For Each l_int_cargo As Integer In p_intV_cargos
-            tablas.f_dtt_ejecutarcomando("insert into seg_cargo_enviocorreo (eid, id_cargo, id_envioCorreo) values ('01', " & l_int_cargo & ", " & l_int_id & ")")
+            tablas.f_dtt_ejecutarcomando("insert into seg_cargo_enviocorreo (eid, id_cargo, id_envioCorreo) values ('" & p_str_eid & "', " & l_int_cargo & ", " & l_int_id & ")")
         Next
         Return l_int_id
     End Function
@@ -281,7 +281,8 @@ Public Class Notificaciones
         l_obj_prog.a_dat_desde_fh = Now.Date.AddHours(8)
         l_obj_prog.a_dbl_duracion = 2
         Assert.Equal("", l_obj_prog.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
-        Dim l_int_idRegla As Integer = f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {})
+        Dim l_intV_reglas As Integer() = {f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {}), 0}
+        Dim l_int_idRegla As Integer = l_intV_reglas(0)
         Try
             Dim l_str_firmado As String = f_str_archivo("reporteFirmado", "Reporte con firma del cliente")
             Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_envioCorreoReporteTecnicoFirmado(l_obj_prog.a_int_id, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario,
@@ -295,8 +296,21 @@ Public Class Notificaciones
             Dim l_dtt_detalle As DataTable = f_dtt_detalleEnvio(l_int_idRegla)
             Assert.Equal(l_obj_prog.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
             Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
+
+            ' Otra empresa, con sus parámetros, su sesión y su regla: el registro del envío es suyo y anota que salió.
+            tablas.f_dtt_ejecutarcomando("insert into gen_config (eid, modulo, config, valor, active) select '02', modulo, config, valor, active from gen_config where eid = '01' and modulo = 'otros'")
+            s_sesion(l_int_idUsuario, "02")
+            l_obj_prog.a_int_id = 0
+            Assert.Equal("", l_obj_prog.f_strInsertar(Datos.c_str_uid, "02"))
+            l_intV_reglas(1) = f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {}, p_str_eid:="02")
+            Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, "02").f_str_envioCorreoReporteTecnicoFirmado(l_obj_prog.a_int_id, "02", Datos.c_str_uid, l_int_idUsuario,
+                                                                                                          {l_str_firmado}, f_dtt_correos(f_str_correo("cliente"))))
+            l_dtt_detalle = gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio in (select id from gen_registroEnvio where id_envioCorreo = " & l_intV_reglas(1) & ")", "", "", "02")
+            Assert.Equal(l_obj_prog.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
+            Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
         Finally
-            s_borrarReglas(l_int_idRegla)
+            s_borrarReglas(l_intV_reglas)
+            tablas.f_dtt_ejecutarcomando("delete from gen_config where eid = '02'")
         End Try
     End Sub
 
@@ -534,6 +548,9 @@ Public Class Notificaciones
                                            f_int_visita(l_obj_contrato.a_int_id, l_int_idSucursal, Now.Date.AddDays(2).AddHours(15), ""),
                                            f_int_visita(l_obj_contrato.a_int_id, l_int_idSucursal, Now.Date.AddDays(20), ""),
                                            f_int_visita(l_obj_contrato.a_int_id, l_int_idSucursal, Now.Date.AddDays(2).AddHours(10), "ya recordada")}
+        ' Sin regla de recordatorio de visitas no se envía ni se anota nada.
+        Contrato.s_enviarcorreosVisitas(l_int_idUsuario, Datos.c_str_eid)
+        Assert.Equal("", New cnt_visitaFija(l_intV_visitas(0), 1).a_str_correoRecordatorio)
         Dim l_int_idRegla As Integer = f_int_regla("6_recordatorioVisita", "Recordatorio [visitaFija]", "cnt_visitaFija", {l_int_idCargo})
         Try
             Contrato.s_enviarcorreosVisitas(l_int_idUsuario, Datos.c_str_eid)

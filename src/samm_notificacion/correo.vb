@@ -323,7 +323,7 @@ Namespace samm_notificacion
                 l_bol_correoEnviado = False
                 If l_dtt_datosPrincipal.Rows.Count > 0 Then
                     Dim l_str_descRegistro As String = Aplicacion.f_str_textoRecurso("res_metadata", "gen_envioCorreo_inicioEnvioMasivo")
-                    Me.f_str_registrarEnvioCorreo(l_str_descRegistro, l_dtr_dato("tabla"), False, l_dtr_dato("id"), 0, p_int_usuarioActual, p_str_uid, "01")
+                    Me.f_str_registrarEnvioCorreo(l_str_descRegistro, l_dtr_dato("tabla"), False, l_dtr_dato("id"), 0, p_int_usuarioActual, p_str_uid, p_str_eid)
                     l_dtt_datosPrincipal.Columns.Add("email_tercero")
 
                     'Asignacion de correos(otros correos del evento + correos de los destinatarios en la regla)
@@ -407,8 +407,8 @@ Namespace samm_notificacion
                     End If
 
                     'Archivos Adjuntos Automaticos
-                    l_dtt_registroEnvio = capadatos.samm_datos.gen_registroEnvio.f_dttgen_registroEnvios("active = 1 and id_envioCorreo = " & l_dtr_dato("id") & " ", " id DESC  ", " TOP 1 id ", "01")
-                    Me.f_str_insertarCorreosRegistroEnvio(l_dtt_datosPrincipal, CInt(l_dtt_registroEnvio.Rows(0)("id")), p_int_usuarioActual, p_str_uid, "01", 0)
+                    l_dtt_registroEnvio = capadatos.samm_datos.gen_registroEnvio.f_dttgen_registroEnvios("active = 1 and id_envioCorreo = " & l_dtr_dato("id") & " ", " id DESC  ", " TOP 1 id ", p_str_eid)
+                    Me.f_str_insertarCorreosRegistroEnvio(l_dtt_datosPrincipal, CInt(l_dtt_registroEnvio.Rows(0)("id")), p_int_usuarioActual, p_str_uid, p_str_eid, 0)
 
                     If Not Miscelanea.f_bol_esDBNULL(l_dtr_dato("plantillaAdjunto").GetType) AndAlso l_dtr_dato("plantillaAdjunto") <> "" Then
                         l_lst_archivosAdjunto.Add(Me.f_obj_agregarArchivo(f_str_crearArchivoAdjuntoProgramacion(p_str_carpetaTemp, CStr(l_dtr_dato("plantillaAdjunto")), l_dtt_datosPrincipal), l_obj_correoModel.m_bol_esGSuite))
@@ -688,7 +688,7 @@ Namespace samm_notificacion
 
             l_str_error = Me.f_str_envioCorreoXRegla(l_obj_dtt_datosxEnviar, p_obj_visita.a_int_id, "", p_str_eid, p_str_uid, p_int_usuarioActual)
 
-            If l_str_error = String.Empty Then
+            If l_str_error = String.Empty AndAlso l_obj_dtt_datosxEnviar.Rows.Count > 0 Then
                 l_str_error = "ok|" & Miscelanea.f_str_campoToComas(Me.f_dtt_obtenerDestinatarios(l_obj_dtt_datosxEnviar.Rows(0)("id"), p_str_eid), "email", ",")
             End If
 
