@@ -281,8 +281,8 @@ Public Class Notificaciones
         l_obj_prog.a_dat_desde_fh = Now.Date.AddHours(8)
         l_obj_prog.a_dbl_duracion = 2
         Assert.Equal("", l_obj_prog.f_strInsertar(Datos.c_str_uid, Datos.c_str_eid))
-        Dim l_intV_reglas As Integer() = {f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {}), 0}
-        Dim l_int_idRegla As Integer = l_intV_reglas(0)
+        Dim l_int_idRegla As Integer = f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {})
+        Dim l_int_idReglaOtra As Integer = 0
         Try
             Dim l_str_firmado As String = f_str_archivo("reporteFirmado", "Reporte con firma del cliente")
             Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, Datos.c_str_eid).f_str_envioCorreoReporteTecnicoFirmado(l_obj_prog.a_int_id, Datos.c_str_eid, Datos.c_str_uid, l_int_idUsuario,
@@ -302,14 +302,14 @@ Public Class Notificaciones
             s_sesion(l_int_idUsuario, "02")
             l_obj_prog.a_int_id = 0
             Assert.Equal("", l_obj_prog.f_strInsertar(Datos.c_str_uid, "02"))
-            l_intV_reglas(1) = f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {}, p_str_eid:="02")
+            l_int_idReglaOtra = f_int_regla("5_documentoFirmado", "Reporte firmado [programacion]", "ort_programacion", {}, p_str_eid:="02")
             Assert.Equal("", New Correo(Aplicacion.f_str_sitioWeb, "02").f_str_envioCorreoReporteTecnicoFirmado(l_obj_prog.a_int_id, "02", Datos.c_str_uid, l_int_idUsuario,
                                                                                                           {l_str_firmado}, f_dtt_correos(f_str_correo("cliente"))))
-            l_dtt_detalle = gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio in (select id from gen_registroEnvio where id_envioCorreo = " & l_intV_reglas(1) & ")", "", "", "02")
+            l_dtt_detalle = gen_detalleRegistroEnvio.f_dttgen_detalleRegistroEnvios("id_registroEnvio in (select id from gen_registroEnvio where id_envioCorreo = " & l_int_idReglaOtra & ")", "", "", "02")
             Assert.Equal(l_obj_prog.a_int_id, CInt(l_dtt_detalle.Rows(0)("idObjeto")))
             Assert.True(CBool(l_dtt_detalle.Rows(0)("enviado")))
         Finally
-            s_borrarReglas(l_intV_reglas)
+            s_borrarReglas(l_int_idRegla, l_int_idReglaOtra)
             tablas.f_dtt_ejecutarcomando("delete from gen_config where eid = '02'")
         End Try
     End Sub
